@@ -1,0 +1,25 @@
+Partial Class jeua2
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents triangle48_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle48_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle48_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle48_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle48_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle48_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle47_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle47_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle47_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle47_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle47_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle47_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle46_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle46_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle46_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle46_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle46_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle46_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle45_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle45_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle45_4 As AxTransPicture.AxTransPictureCtl
+End Class

@@ -1,0 +1,25 @@
+Partial Class jeua2
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents triangle41_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle41_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle41_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle41_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle41_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle41_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle40_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle40_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle40_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle40_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle40_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle40_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle39_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle39_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle39_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle39_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle39_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle39_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle38_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle38_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle38_4 As AxTransPicture.AxTransPictureCtl
+End Class

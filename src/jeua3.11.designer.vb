@@ -1,0 +1,25 @@
+Partial Class jeua3
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents triangle24_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle24_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle24_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle23_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle23_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle23_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle23_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle23_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle23_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle22_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle22_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle22_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle22_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle22_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle22_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle21_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle21_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle21_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle21_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle21_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle21_1 As AxTransPicture.AxTransPictureCtl
+End Class

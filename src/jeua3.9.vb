@@ -1,0 +1,803 @@
+Partial Public Class jeua3
+    Inherits System.Windows.Forms.Form
+
+#Region "Triangle4_6"
+
+    ''' <summary>
+    ''' Drag handler for triangle4_6. While dragging, each mouse move puts the piece at the cursor
+    ''' position. Near the top or left limit, one axis steps by one pixel instead of following the
+    ''' cursor.
+    ''' </summary>
+    Private Sub triangle4_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_6.MouseMoveEvent
+
+        ' This runs before the button check, so moving the cursor over the piece with no button
+        ' pressed still raises it above the other pieces.
+        triangle4_6.BringToFront()
+        ' The control reports pressed buttons as a bit mask in which 1 is the left button. The
+        ' test is for equality, so holding another button along with the left one gives a
+        ' different value and stops the drag.
+        If e.button = 1 Then
+            ' The left button alone is not enough; _mouseDown must also be True.
+            If _mouseDown = True Then
+                ' The top test comes first, so when the piece is at both the top and left limits
+                ' only this branch runs, and X keeps following the cursor. The piece's Top is
+                ' compared with the form's own Top.
+                If triangle4_6.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    ' Y does not follow the cursor here; it grows by one from the shared
+                    ' formNewPos. For example, formNewPos at (120, 30) with the cursor at (50,
+                    ' 200) gives a new location of (50, 31).
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle4_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle4_6.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    ' X does not follow the cursor here; it grows by one from the shared
+                    ' formNewPos. For example, formNewPos at (40, 80) with the cursor at (300, 90)
+                    ' gives a new location of (41, 90).
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle4_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    ' MousePosition gives the cursor in screen coordinates, and both values are
+                    ' copied into the piece's Location unchanged.
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle4_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    ' Only this branch repaints the whole form; the two edge branches rely on the
+                    ' Location change alone.
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle5_1"
+
+    ''' <summary>
+    ''' Drag handler for triangle5_1, with the same rules as triangle4_6: it raises the piece on any
+    ''' move and checks the top limit before the left limit.
+    ''' </summary>
+    Private Sub triangle5_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle5_1.MouseMoveEvent
+
+        triangle5_1.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle5_1.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle5_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle5_1.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle5_2"
+
+    ''' <summary>
+    ''' Drag handler for triangle5_2, with the same rules as triangle4_6. An edge step continues
+    ''' from the location last written by any piece.
+    ''' </summary>
+    Private Sub triangle5_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle5_2.MouseMoveEvent
+
+        triangle5_2.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle5_2.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle5_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle5_2.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle5_3"
+
+    ''' <summary>
+    ''' Drag handler for triangle5_3, with the same rules as triangle4_6: it drags only with the
+    ''' left button alone and _mouseDown True.
+    ''' </summary>
+    Private Sub triangle5_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle5_3.MouseMoveEvent
+
+        triangle5_3.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle5_3.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle5_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle5_3.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle5_4"
+
+    ''' <summary>
+    ''' Drag handler for triangle5_4, with the same rules as triangle4_6: it follows the cursor
+    ''' except for the one-pixel edge steps.
+    ''' </summary>
+    Private Sub triangle5_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle5_4.MouseMoveEvent
+
+        triangle5_4.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle5_4.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle5_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle5_4.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle5_5"
+
+    ''' <summary>
+    ''' Drag handler for triangle5_5, with the same rules as triangle4_6. Only the free-movement
+    ''' branch repaints the form.
+    ''' </summary>
+    Private Sub triangle5_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle5_5.MouseMoveEvent
+
+        triangle5_5.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle5_5.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle5_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle5_5.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle5_6"
+
+    ''' <summary>
+    ''' Drag handler for triangle5_6, with the same rules as triangle4_6: it raises the piece on any
+    ''' move and checks the top limit before the left limit.
+    ''' </summary>
+    Private Sub triangle5_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle5_6.MouseMoveEvent
+
+        triangle5_6.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle5_6.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle5_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle5_6.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle5_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle6_1"
+
+    ''' <summary>
+    ''' Drag handler for triangle6_1, with the same rules as triangle4_6. An edge step continues
+    ''' from the location last written by any piece.
+    ''' </summary>
+    Private Sub triangle6_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle6_1.MouseMoveEvent
+
+        triangle6_1.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle6_1.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle6_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle6_1.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle6_2"
+
+    ''' <summary>
+    ''' Drag handler for triangle6_2, with the same rules as triangle4_6: it drags only with the
+    ''' left button alone and _mouseDown True.
+    ''' </summary>
+    Private Sub triangle6_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle6_2.MouseMoveEvent
+
+        triangle6_2.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle6_2.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle6_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle6_2.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle6_3"
+
+    ''' <summary>
+    ''' Drag handler for triangle6_3, with the same rules as triangle4_6: it follows the cursor
+    ''' except for the one-pixel edge steps.
+    ''' </summary>
+    Private Sub triangle6_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle6_3.MouseMoveEvent
+
+        triangle6_3.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle6_3.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle6_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle6_3.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle6_4"
+
+    ''' <summary>
+    ''' Drag handler for triangle6_4, with the same rules as triangle4_6. Only the free-movement
+    ''' branch repaints the form.
+    ''' </summary>
+    Private Sub triangle6_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle6_4.MouseMoveEvent
+
+        triangle6_4.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle6_4.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle6_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle6_4.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle6_5"
+
+    ''' <summary>
+    ''' Drag handler for triangle6_5, with the same rules as triangle4_6: it raises the piece on any
+    ''' move and checks the top limit before the left limit.
+    ''' </summary>
+    Private Sub triangle6_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle6_5.MouseMoveEvent
+
+        triangle6_5.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle6_5.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle6_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle6_5.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle6_6"
+
+    ''' <summary>
+    ''' Drag handler for triangle6_6, with the same rules as triangle4_6. An edge step continues
+    ''' from the location last written by any piece.
+    ''' </summary>
+    Private Sub triangle6_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle6_6.MouseMoveEvent
+
+        triangle6_6.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle6_6.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle6_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle6_6.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle6_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle7_1"
+
+    ''' <summary>
+    ''' Drag handler for triangle7_1, with the same rules as triangle4_6: it drags only with the
+    ''' left button alone and _mouseDown True.
+    ''' </summary>
+    Private Sub triangle7_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle7_1.MouseMoveEvent
+
+        triangle7_1.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle7_1.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle7_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle7_1.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_1.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle7_2"
+
+    ''' <summary>
+    ''' Drag handler for triangle7_2, with the same rules as triangle4_6: it follows the cursor
+    ''' except for the one-pixel edge steps.
+    ''' </summary>
+    Private Sub triangle7_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle7_2.MouseMoveEvent
+
+        triangle7_2.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle7_2.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle7_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle7_2.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_2.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle7_3"
+
+    ''' <summary>
+    ''' Drag handler for triangle7_3, with the same rules as triangle4_6. Only the free-movement
+    ''' branch repaints the form.
+    ''' </summary>
+    Private Sub triangle7_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle7_3.MouseMoveEvent
+
+        triangle7_3.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle7_3.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle7_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle7_3.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_3.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle7_4"
+
+    ''' <summary>
+    ''' Drag handler for triangle7_4, with the same rules as triangle4_6: it raises the piece on any
+    ''' move and checks the top limit before the left limit.
+    ''' </summary>
+    Private Sub triangle7_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle7_4.MouseMoveEvent
+
+        triangle7_4.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle7_4.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle7_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle7_4.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_4.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle7_5"
+
+    ''' <summary>
+    ''' Drag handler for triangle7_5, with the same rules as triangle4_6. An edge step continues
+    ''' from the location last written by any piece.
+    ''' </summary>
+    Private Sub triangle7_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle7_5.MouseMoveEvent
+
+        triangle7_5.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle7_5.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle7_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle7_5.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_5.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+#Region "Triangle7_6"
+
+    ''' <summary>
+    ''' Drag handler for triangle7_6, with the same rules as triangle4_6: it drags only with the
+    ''' left button alone and _mouseDown True.
+    ''' </summary>
+    Private Sub triangle7_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle7_6.MouseMoveEvent
+
+        triangle7_6.BringToFront()
+        If e.button = 1 Then
+            If _mouseDown = True Then
+                If triangle7_6.Top <= Me.Top + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = formNewPos.Y + 1
+                    triangle7_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                ElseIf triangle7_6.Left <= Me.Left + 1 Then
+                    MouseNewPos = MousePosition
+                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                Else
+                    MouseNewPos = MousePosition
+                    formNewPos.X = MouseNewPos.X
+                    formNewPos.Y = MouseNewPos.Y
+                    triangle7_6.Location = formNewPos
+                    formPos = formNewPos
+                    MouseCurrentPos = MouseNewPos
+                    Refresh()
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class seul
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,25 @@
+Partial Class seul
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents triangle4_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle4_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle4_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle4_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle5_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle5_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle5_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle5_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle5_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle5_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle6_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle6_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle6_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle6_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle6_5 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle6_6 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle7_1 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle7_2 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle7_3 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle7_4 As AxTransPicture.AxTransPictureCtl
+    Friend WithEvents triangle7_5 As AxTransPicture.AxTransPictureCtl
+End Class
