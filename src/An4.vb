@@ -21,15 +21,6 @@ Module Module2
     Public timerheure4 As Integer = 0
 
     ''' <summary>
-    ''' The "A" entry points with a plain Declare marshal strings as ANSI, so characters outside the
-    ''' system code page do not survive a round trip.
-    ''' </summary>
-    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" _
-    (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, _
-     ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" _
-    (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
-    ''' <summary>
     ''' ChangeExtension replaces the program's extension, so "jeu.exe" gives
     ''' "jeu.configalvatra.ini" in the same folder.
     ''' </summary>

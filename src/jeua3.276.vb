@@ -6,6 +6,7 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 #Region "Code généré par le Concepteur Windows Form "
     Private Sub triangle42_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_4.MouseUpEvent
+        Dim calculer1, calculer2, calculer3 As calculseul
 
 
         ' The right button shows triangle42_5 instead and brings it to the front so it draws over
