@@ -1,11 +1,106 @@
+' Job 1 (start), 2 (settings persist), 3 (language) and 7 (Jouer with a wrong setting): the
+' settings window as Module2.main opens it.
 Public Class StartTests
-    <Fact>
-    Public Sub SettingsWindowOpens()
+    Private Function OpenSettings() As REGLAGES
         FromExeFolder()
         Dim reglages As New REGLAGES
         reglages.Show()
         Application.DoEvents()
+        Return reglages
+    End Function
+
+    <Fact>
+    Public Sub SplashThenSettingsWindowReadTheIni()
+        FromExeFolder()
+        ecrireINI("joueurs", "nom1", "Lucie")
+        Dim splash As New sortieseul
+        splash.Show()
+        Application.DoEvents()
+        Assert.True(splash.Visible)
+        splash.Close()
+        Dim reglages = OpenSettings()
         Assert.True(reglages.Visible)
+        Assert.Equal("Lucie", reglages.nom1.Text)
+        reglages.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TypedNameAndSavedConfigurationComeBackAtTheNextStart()
+        Dim first = OpenSettings()
+        first.nom1.Text = "Zoé"
+        first.a3.Checked = True
+        first.addition.Checked = False
+        first.division.Checked = True
+        first.RadioButton4.Checked = True
+        first.multiple.Checked = True
+        first.nombre.Text = "10"
+        first.Button3.PerformClick()
+        first.Close()
+
+        Dim again = OpenSettings()
+        Assert.Equal("Zoé", again.nom1.Text)
+        Assert.True(again.a3.Checked)
+        Assert.False(again.seul.Checked)
+        Assert.False(again.addition.Checked)
+        Assert.True(again.division.Checked)
+        Assert.True(again.RadioButton4.Checked)
+        Assert.Equal(4, langue)
+        Assert.True(again.multiple.Checked)
+        Assert.Equal("10", again.nombre.Text)
+
+        again.seul.Checked = True
+        again.niveau3.Checked = True
+        again.Button3.PerformClick()
+        again.Close()
+        Dim third = OpenSettings()
+        Assert.True(third.niveau3.Checked)
+        Assert.Equal(3, niveau)
+        third.Close()
+    End Sub
+
+    <Fact>
+    Public Sub LanguageButtonsRelabelTheSettings()
+        Dim reglages = OpenSettings()
+        reglages.RadioButton3.Checked = True
+        Assert.Equal(2, langue)
+        Assert.Equal("play", reglages.Button1.Text)
+        reglages.RadioButton2.Checked = True
+        Assert.Equal(1, langue)
+        Assert.Equal("spielen", reglages.Button1.Text)
+        reglages.RadioButton1.Checked = True
+        Assert.Equal(3, langue)
+        Assert.Equal("Jouer", reglages.Button1.Text)
+        reglages.Close()
+    End Sub
+
+    <Fact>
+    Public Sub JouerWithAWrongSettingGivesItsMessageAndStays()
+        Dim reglages = OpenSettings()
+        reglages.seul.Checked = True
+        reglages.multiple.Checked = True
+        reglages.nombre.Text = ""
+        Assert.Equal({"ERREUR"}, AnswerMessageBoxes(Sub() reglages.Button1.PerformClick()))
+        Assert.True(reglages.Visible)
+
+        reglages.multiple.Checked = False
+        reglages.addition.Checked = False
+        reglages.soustraction.Checked = False
+        reglages.multiplication.Checked = False
+        reglages.division.Checked = False
+        Assert.Equal({"ERREUR"}, AnswerMessageBoxes(Sub() reglages.Button1.PerformClick()))
+        Assert.True(reglages.Visible)
+        reglages.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MultiplierBoxTakesDigitsAndPointOnly()
+        Dim reglages = OpenSettings()
+        Dim onKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        For Each key In "7.a-"
+            Dim press As New KeyPressEventArgs(key)
+            onKeyPress.Invoke(reglages.nombre, {press})
+            Assert.Equal(Not (Char.IsDigit(key) Or key = "."c), press.Handled)
+        Next
         reglages.Close()
     End Sub
 End Class

@@ -6,4 +6,25 @@ Public Module TestSetup
     Public Sub FromExeFolder()
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
     End Sub
+
+    ' Runs action and closes each message box it opens (they are modal), giving their captions.
+    Public Function AnswerMessageBoxes(ByVal action As Action) As List(Of String)
+        Dim captions As New List(Of String)
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If form.GetType().Name.Contains("MessageBox") Then
+                                            captions.Add(form.Text)
+                                            form.Close()
+                                        End If
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            action()
+        Finally
+            closer.Stop()
+        End Try
+        Return captions
+    End Function
 End Module
