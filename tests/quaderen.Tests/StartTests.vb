@@ -93,6 +93,14 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub QuitterEndsTheProgram()
+        Dim reglages = OpenSettings()
+        reglages.anuler.PerformClick()
+        Application.DoEvents()
+        Assert.Empty(Application.OpenForms)
+    End Sub
+
+    <Fact>
     Public Sub MultiplierBoxTakesDigitsAndPointOnly()
         Dim reglages = OpenSettings()
         Dim onKeyPress = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
