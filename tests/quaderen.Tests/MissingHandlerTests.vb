@@ -1,0 +1,104 @@
+Imports System.Reflection
+Imports AxTransPicture
+
+' Issue 6: jeua2's triangle14_1 and triangle19_2 and jeua3's triangle44_4 had no MouseUp handler.
+' Each test opens the board as the program does (New, then Show), lays an anchor tile as Load lays
+' the dealt one (Enabled = False, above the stand), puts the tile beside it as a drag leaves it and
+' releases the left button through the control, whose OnMouseUp raises MouseUpEvent.
+Public Class MissingHandlerTests
+
+    Private Shared Sub Lacher(ByVal tuile As AxTransPictureCtl)
+        GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance) _
+            .Invoke(tuile, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function Calculs() As List(Of calculseul)
+        Return Application.OpenForms.OfType(Of calculseul)().ToList()
+    End Function
+
+    ' Drops the tile 30 px right of the anchor (the spot of the handler's first check), 3 px off
+    ' so the snap shows. Returns the exercise windows the drop opened.
+    Private Shared Function PoserADroite(ByVal tuile As AxTransPictureCtl, ByVal ancre As AxTransPictureCtl) As List(Of calculseul)
+        ancre.Top = 100
+        ancre.Left = 200
+        ancre.Visible = True
+        ancre.Enabled = False
+        tuile.Enabled = True
+        tuile.Visible = True
+        tuile.Top = ancre.Top + 3
+        tuile.Left = ancre.Left + 30 - 3
+        Dim avant = Calculs()
+        Lacher(tuile)
+        Return Calculs().Except(avant).ToList()
+    End Function
+
+    ' A fitting drop snaps, opens one exercise (row 1: the anchor's number against the tile's
+    ' left number chiffre1g, no second or third row) and counts the turn. An anchor whose right
+    ' side colour does not fit sends the tile home, with no exercise and no count.
+    Private Shared Sub Verifier(ByVal plateau As Form, ByVal tuile As AxTransPictureCtl, ByVal maison As AxTransPictureCtl,
+                                ByVal ancreBonne As AxTransPictureCtl, ByVal ancreMauvaise As AxTransPictureCtl,
+                                ByVal chiffreGauche As String, ByVal compteur As Label)
+        FromExeFolder()
+        operation = 1
+        chiffremultiple = 0
+        plateau.Show()
+        Application.DoEvents()
+        Try
+            Dim tours = compteurtriangle
+            Dim ouvertes = PoserADroite(tuile, ancreMauvaise)
+            Assert.Empty(ouvertes)
+            Assert.Equal(maison.Top, tuile.Top)
+            Assert.Equal(maison.Left, tuile.Left)
+            Assert.True(tuile.Enabled)
+            Assert.Equal(tours, compteurtriangle)
+
+            ancreMauvaise.Enabled = True
+            ouvertes = PoserADroite(tuile, ancreBonne)
+            Try
+                Assert.Equal(ancreBonne.Top, tuile.Top)
+                Assert.Equal(ancreBonne.Left + 30, tuile.Left)
+                Assert.False(tuile.Enabled)
+                Assert.Single(ouvertes)
+                Dim calcul As calculseul = ouvertes(0)
+                Assert.True(calcul.Visible)
+                Assert.Equal(chiffreGauche, calcul.chiffre2.Text)
+                Assert.Equal("+", calcul.signe1.Text)
+                Assert.Equal("/", calcul.chiffre3.Text)
+                Assert.Equal("/", calcul.chiffre5.Text)
+                Assert.False(calcul.total.Enabled)
+                Assert.Equal(tours + 1, compteurtriangle)
+                Assert.Equal(CStr(tours + 1), compteur.Text)
+            Finally
+                For Each fenetre As calculseul In ouvertes
+                    fenetre.Close()
+                Next
+            End Try
+        Finally
+            Cursor.Clip = Drawing.Rectangle.Empty
+            plateau.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Jeua2Triangle14_1SnapsRightOfAFittingTile()
+        ' triangle1_6's right side has colour 1 (fits), triangle1_2's has 2 (does not).
+        Dim p As New jeua2
+        Verifier(p, p.triangle14_1, p.triangle14_2, p.triangle1_6, p.triangle1_2, "6", p.compteur)
+    End Sub
+
+    <Fact>
+    Public Sub Jeua2Triangle19_2SnapsRightOfAFittingTile()
+        ' triangle1_5's right side has colour 1 (fits), triangle1_1's has 2 (does not).
+        Dim p As New jeua2
+        Verifier(p, p.triangle19_2, p.triangle19_1, p.triangle1_5, p.triangle1_1, "2", p.compteur)
+    End Sub
+
+    <Fact>
+    Public Sub Jeua3Triangle44_4SnapsRightOfAFittingTile()
+        ' For variant 4 the anchor's right side must be 2 or 4: triangle1_1 has 2, triangle1_5 1.
+        Dim p As New jeua3
+        Verifier(p, p.triangle44_4, p.triangle44_1, p.triangle1_1, p.triangle1_5, "3", p.compteur)
+    End Sub
+
+End Class
