@@ -1,7 +1,7 @@
 Partial Class seul
     Inherits System.Windows.Forms.Form
 
-    Private Sub triangle2_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle2_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_4.MouseUpEvent
 
         If e.button = 2 Then
             triangle2_4.Visible = False

@@ -6,7 +6,7 @@ Partial Public Class seul
     ''' Drags triangle1_6 while the left button is held and _mouseDown is set. Near the top or left
     ''' edge of the form the tile creeps one pixel per event instead of jumping to the pointer.
     ''' </summary>
-    Private Sub triangle1_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle1_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle1_6.MouseMoveEvent
         ' This runs on every mouse move over the tile, even with no button pressed. Just passing
         ' the pointer over a tile lifts it above the others.
         triangle1_6.BringToFront()
@@ -72,7 +72,7 @@ Partial Public Class seul
     ''' Same drag rules as triangle1_6, applied to triangle2_1. It shares the same position fields,
     ''' so it continues from wherever the last drag left formNewPos.
     ''' </summary>
-    Private Sub triangle2_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle2_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_1.MouseMoveEvent
         triangle2_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -116,7 +116,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle2_2.
     ''' </summary>
-    Private Sub triangle2_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle2_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_2.MouseMoveEvent
         triangle2_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -159,7 +159,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle2_3.
     ''' </summary>
-    Private Sub triangle2_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle2_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_3.MouseMoveEvent
         triangle2_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -201,7 +201,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle2_4.
     ''' </summary>
-    Private Sub triangle2_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle2_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_4.MouseMoveEvent
         triangle2_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -243,7 +243,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle2_5.
     ''' </summary>
-    Private Sub triangle2_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle2_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_5.MouseMoveEvent
         triangle2_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -285,7 +285,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle2_6.
     ''' </summary>
-    Private Sub triangle2_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle2_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_6.MouseMoveEvent
         triangle2_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -327,7 +327,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle3_1.
     ''' </summary>
-    Private Sub triangle3_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle3_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle3_1.MouseMoveEvent
         triangle3_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -369,7 +369,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle3_2.
     ''' </summary>
-    Private Sub triangle3_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle3_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle3_2.MouseMoveEvent
         triangle3_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -411,7 +411,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle3_3.
     ''' </summary>
-    Private Sub triangle3_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle3_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle3_3.MouseMoveEvent
         triangle3_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -453,7 +453,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle3_4.
     ''' </summary>
-    Private Sub triangle3_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle3_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle3_4.MouseMoveEvent
         triangle3_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -495,7 +495,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle3_5.
     ''' </summary>
-    Private Sub triangle3_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle3_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle3_5.MouseMoveEvent
         triangle3_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -537,7 +537,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle3_6.
     ''' </summary>
-    Private Sub triangle3_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle3_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle3_6.MouseMoveEvent
         triangle3_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -579,7 +579,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle4_1.
     ''' </summary>
-    Private Sub triangle4_1_MouseMveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle4_1_MouseMveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_1.MouseMoveEvent
         triangle4_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
@@ -621,7 +621,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle4_2.
     ''' </summary>
-    Private Sub triangle4_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle4_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_2.MouseMoveEvent
         triangle4_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then

@@ -679,7 +679,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle8_2_MouseMoveEvent, applied to triangle10_5.
     ''' </summary>
-    Private Sub triangle10_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle10_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle10_5.MouseMoveEvent
         triangle10_5.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
@@ -722,7 +722,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle8_2_MouseMoveEvent, applied to triangle10_6.
     ''' </summary>
-    Private Sub triangle10_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle10_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle10_6.MouseMoveEvent
         triangle10_6.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then

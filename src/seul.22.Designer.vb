@@ -1,7 +1,7 @@
 Partial Class seul
     Inherits System.Windows.Forms.Form
 
-    Private Sub triangle3_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle3_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_6.MouseUpEvent
 
         If e.button = 2 Then
             triangle3_6.Visible = False

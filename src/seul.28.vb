@@ -504,7 +504,7 @@ Partial Public Class seul
     ''' This is the same drag logic for triangle60_5. Its parameter list matches the MouseMoveEvent
     ''' signature used by the handlers above.
     ''' </summary>
-    Private Sub triangle60_5_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle60_5_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle60_5.MouseMoveEvent
         triangle60_5.BringToFront()
 
         If e.button = 1 Then
@@ -546,7 +546,7 @@ Partial Public Class seul
     ''' <summary>
     ''' This is the same drag logic for triangle60_6.
     ''' </summary>
-    Private Sub triangle60_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle60_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle60_6.MouseMoveEvent
         triangle60_6.BringToFront()
 
         If e.button = 1 Then
@@ -588,7 +588,7 @@ Partial Public Class seul
     ''' <summary>
     ''' This is the same drag logic for triangle61_1.
     ''' </summary>
-    Private Sub triangle61_1_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle61_1_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_1.MouseMoveEvent
         triangle61_1.BringToFront()
 
         If e.button = 1 Then
@@ -630,7 +630,7 @@ Partial Public Class seul
     ''' <summary>
     ''' This is the same drag logic for triangle61_2.
     ''' </summary>
-    Private Sub triangle61_2_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle61_2_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_2.MouseMoveEvent
         triangle61_2.BringToFront()
 
         If e.button = 1 Then
@@ -672,7 +672,7 @@ Partial Public Class seul
     ''' <summary>
     ''' This is the same drag logic for triangle61_3.
     ''' </summary>
-    Private Sub triangle61_3_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle61_3_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_3.MouseMoveEvent
         triangle61_3.BringToFront()
 
         If e.button = 1 Then
@@ -714,7 +714,7 @@ Partial Public Class seul
     ''' <summary>
     ''' This is the same drag logic for triangle61_4.
     ''' </summary>
-    Private Sub triangle61_4_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle61_4_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_4.MouseMoveEvent
         triangle61_4.BringToFront()
 
         If e.button = 1 Then
@@ -756,7 +756,7 @@ Partial Public Class seul
     ''' <summary>
     ''' This is the same drag logic for triangle61_5.
     ''' </summary>
-    Private Sub triangle61_5_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle61_5_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_5.MouseMoveEvent
         triangle61_5.BringToFront()
 
         If e.button = 1 Then
@@ -799,7 +799,7 @@ Partial Public Class seul
     ''' This is the same drag logic for triangle61_6. A change made to one piece's handler has to be
     ''' copied here and to every other piece.
     ''' </summary>
-    Private Sub triangle61_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle61_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_6.MouseMoveEvent
         triangle61_6.BringToFront()
 
         If e.button = 1 Then

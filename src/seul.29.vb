@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' mismatch or an occupied cell sends the piece back and leaves with Exit Sub. That skips the
     ''' exercise window and the counter.
     ''' </summary>
-    Private Sub triangle1_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle1_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_1.MouseUpEvent
         ' A right click hides this piece and brings triangle1_2 to the front. The rest of the
         ' handler still runs for triangle1_1.
         If e.button = 2 Then

@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' with one sum per touching edge and the tile is counted; otherwise the tile goes back to
     ''' where triangle1_1 sits.
     ''' </summary>
-    Private Sub triangle1_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle1_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_2.MouseUpEvent
         ' The right button hides this tile and brings triangle1_3 forward in its place. The
         ' placement checks below still run afterwards.
         If e.button = 2 Then

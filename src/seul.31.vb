@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' first that fits. Any edge-colour mismatch sends it back to triangle1_2's position and leaves
     ''' through Exit Sub, so the counter at the end is not raised.
     ''' </summary>
-    Private Sub triangle1_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle1_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_3.MouseUpEvent
         ' Only the right-click swap is conditional. The placement check below still runs after it.
         If e.button = 2 Then
             triangle1_3.Visible = False

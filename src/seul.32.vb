@@ -1,7 +1,7 @@
 Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
-    Private Sub triangle1_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle1_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_4.MouseUpEvent
         'ce code se produit lorsque l'utilisateur reléve le bouton de la souris  après avoir cliqué sur un triangle
         'ici je decris l'action produite lorsque l'utilisateur active le triangle numéro quatre
         'actions realisées lors du clic droit bouton de la souris

@@ -6,7 +6,7 @@ Partial Public Class seul
     ''' tile, then left of one, then above one. Only the first that succeeds builds the calculator.
     ''' Any colour clash or overlap sends the tile back to its box and leaves without counting it.
     ''' </summary>
-    Private Sub triangle1_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle1_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_5.MouseUpEvent
         ' The right button (2) swaps this tile for triangle1_6 and brings it to the front. The
         ' left button (1) ends the drag.
         If e.button = 2 Then

@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' the touching numbers and counts it. A mismatch or an overlap sends it back to triangle1_1's
     ''' position with no exercise.
     ''' </summary>
-    Private Sub triangle1_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle1_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_6.MouseUpEvent
         ' A right-button release hides this piece and shows triangle1_1 in front. The placement
         ' checks below run for either button.
         If e.button = 2 Then

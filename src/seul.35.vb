@@ -1,7 +1,7 @@
 Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
-    Private Sub triangle2_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle2_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_1.MouseUpEvent
         ' Button 2 hides this tile and brings triangle2_2 to the front in its place.
         If e.button = 2 Then
             triangle2_1.Visible = False

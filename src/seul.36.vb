@@ -9,7 +9,7 @@ Partial Public Class seul
     ''' mismatch or occupied slot sends the piece back to triangle2_1's position and leaves without
     ''' counting.
     ''' </summary>
-    Private Sub triangle2_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle2_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_2.MouseUpEvent
         ' Button 2 (right) swaps the visible piece for triangle2_3. Button 1 (left) ends the drag.
         ' The snap tests below run for either button.
         If e.button = 2 Then

@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' After that it opens one calculseul exercise and counts the piece. Any rejected drop sends
     ''' the piece back to where triangle2_2 sits and ends the handler with no exercise and no count.
     ''' </summary>
-    Private Sub triangle2_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle2_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_3.MouseUpEvent
         ' A right release swaps this piece for triangle2_4, and BringToFront draws the new piece
         ' above any neighbours it overlaps. The rest of the handler still runs afterwards.
         If e.button = 2 Then 'clique droit pour retourner

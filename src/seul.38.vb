@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' the counter. Any mismatch sends the piece back to where triangle2_2 sits and leaves the
     ''' handler without counting.
     ''' </summary>
-    Private Sub triangle2_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle2_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_5.MouseUpEvent
         ' Button 2 swaps the visible piece from triangle2_5 to triangle2_6. The snap checks below
         ' still run whichever button was released.
         If e.button = 2 Then

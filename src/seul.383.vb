@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' right, then below it. If a fit is found, the exercise window opens and the counter goes up.
     ''' If no fit is found, the piece goes back to the position of triangle60_2.
     ''' </summary>
-    Private Sub triangle60_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle60_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_5.MouseUpEvent
         ' Right button: hide this piece and show triangle60_6 in its place, brought to the front
         ' so it is the one that gets the next clicks. The placement checks below still run on
         ' triangle60_5.

@@ -10,7 +10,7 @@ Partial Public Class seul
     ''' window. Any colour mismatch or occupied spot sends the piece back to where triangle60_1 sits
     ''' and leaves the handler.
     ''' </summary>
-    Private Sub triangle60_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle60_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_6.MouseUpEvent
         ' Button code 2 is the right button and 1 the left. The right-click swap to triangle60_1
         ' does not end the handler, so the drop checks below still run against triangle60_6's
         ' position.

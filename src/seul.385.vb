@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' opens one calculseul window with one exercise per touching face. Any mismatch sends the
     ''' piece back to where triangle61_2 sits and ends the handler.
     ''' </summary>
-    Private Sub triangle61_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle61_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_1.MouseUpEvent
         ' Button 2 is the right button. It hides this piece and brings triangle61_2 to the front,
         ' and the drop checks below still run for triangle61_1.
         If e.button = 2 Then

@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' fit returns the piece to triangle61_1's position and ends the handler before the counter
     ''' changes.
     ''' </summary>
-    Private Sub triangle61_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle61_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_2.MouseUpEvent
         ' Button 2 swaps this piece for triangle61_3 and brings that one to the front. The
         ' placement logic below still runs for triangle61_2 either way.
         If e.button = 2 Then

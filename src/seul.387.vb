@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' earlier flags are still 0. A colour mismatch with any touching tile sends the tile back to
     ''' triangle61_2's position and leaves the handler, with no calculation window and no count.
     ''' </summary>
-    Private Sub triangle61_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle61_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_3.MouseUpEvent
 
         ' Button 2 swaps in triangle61_4 but does not return, so the placement search below still
         ' runs on triangle61_3's position.

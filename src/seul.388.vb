@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' colour mismatch or an occupied spot sends the piece back to triangle61_1's position and
     ''' leaves the handler without counting it.
     ''' </summary>
-    Private Sub triangle61_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle61_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_4.MouseUpEvent
         ' Button 2 is the right button. The piece is hidden, and triangle61_5 is shown in its
         ' place and raised above the others. The placement checks below still run afterwards.
         If e.button = 2 Then

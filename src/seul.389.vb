@@ -1,7 +1,7 @@
 Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
-    Private Sub triangle61_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle61_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_5.MouseUpEvent
 
 
         ' The right button (2) hides this control and shows triangle61_6 in front. The snap logic

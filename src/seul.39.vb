@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' window opens with up to three rows, one per touching edge, and the placed counter goes up by
     ''' one. On failure the piece returns to the Top and Left of triangle2_1.
     ''' </summary>
-    Private Sub triangle2_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle2_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_6.MouseUpEvent
 
         ' One variable per placement. Since at most one placement snaps, at most one window is
         ' created per drop.

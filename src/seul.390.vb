@@ -6,7 +6,7 @@ Partial Public Class seul
     ''' then left of one, then below one. It then checks the other touching edges and opens a
     ''' calculseul exercise with one row per shared edge.
     ''' </summary>
-    Private Sub triangle61_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle61_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_6.MouseUpEvent
         ' Right-click swaps this piece for triangle61_1, and the drop handling below still runs.
         If e.button = 2 Then triangle61_6.Visible = False : triangle61_1.Visible = True : triangle61_1.BringToFront()
         ' Only a left-button release clears _mouseDown.

@@ -4,7 +4,7 @@ Imports System.Media
 Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
-    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer2.Tick
         valtimer += 1
 
         If min = 59 And sec = 59 Then

@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' decides the exercise. A colour mismatch, an overlap or no snap at all sends the piece back
     ''' to where triangle3_1 stands, and only a piece that stays is counted.
     ''' </summary>
-    Private Sub triangle3_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle3_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_2.MouseUpEvent
         ' A right release swaps this piece for triangle3_3 by visibility. The placement checks
         ' below still run afterwards for triangle3_2.
         If e.button = 2 Then

@@ -6,7 +6,7 @@ Partial Public Class seul
     ''' checks its edges against neighbours. It rejects drops onto an occupied slot, then opens a
     ''' calculseul exercise built from the touching numbers.
     ''' </summary>
-    Private Sub triangle3_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle3_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_3.MouseUpEvent
 
         ' The right button hides this piece and brings triangle3_4 to the front. The placement
         ' checks below still run for triangle3_3.

@@ -1,7 +1,7 @@
 Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
-    Private Sub triangle3_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle3_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_4.MouseUpEvent
         Dim seul As calculseul
         Dim seul2 As calculseul
         Dim seul3 As calculseul

@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' placed-piece counter. On any rejection it sends the piece back to triangle3_2's position and
     ''' leaves through Exit Sub, so no window opens and nothing is counted.
     ''' </summary>
-    Private Sub triangle3_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle3_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_5.MouseUpEvent
         ' After the swap the rest of the handler still runs for triangle3_5, even though it is now
         ' hidden.
         If e.button = 2 Then 'clique droit

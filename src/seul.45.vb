@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' colour mismatch or an occupied slot, the tile goes back to triangle4_2's position. The
     ''' handler then returns without opening the calculation window and without counting the tile.
     ''' </summary>
-    Private Sub triangle4_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle4_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_1.MouseUpEvent
         ' The right button shows triangle4_2 in place of triangle4_1, but the placement checks
         ' below still run for triangle4_1.
         If e.button = 2 Then

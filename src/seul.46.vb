@@ -8,7 +8,7 @@ Partial Public Class seul
     ''' mismatch or a taken spot sends the piece back to triangle4_1's position and leaves the
     ''' counter unchanged.
     ''' </summary>
-    Private Sub triangle4_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle4_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_2.MouseUpEvent
         ' Button 2 swaps the visible piece to triangle4_3, and button 1 ends the drag. The
         ' placement checks below run for any button.
         If e.button = 2 Then

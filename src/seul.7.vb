@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' Runs on every activation, but calculseul only runs when active is 1. The flag is cleared
     ''' before the call, so an activation raised during calculseul does not run it a second time.
     ''' </summary>
-    Public Sub seul_Activated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Public Sub seul_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Refresh()
         If active = 1 Then
             active = 0
@@ -20,7 +20,7 @@ Partial Public Class seul
     ''' Sets up one round: lays out the labels around the stand and puts one random tile on the
     ''' board. It then deals five tiles with distinct numbers onto the stand.
     ''' </summary>
-    Public Sub ALVATRA_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Public Sub ALVATRA_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Lets pending window messages run before the layout, so other handlers may fire at this
         ' point.
         Application.DoEvents()
@@ -292,83 +292,83 @@ Partial Public Class seul
     ''' record which tile was pressed. Other buttons leave the flag as it is, and nothing in these
     ''' handlers clears it.
     ''' </summary>
-    Private Sub triangle1_1_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle1_1_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle1_1.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle1_2_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle1_2_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle1_2.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle1_3_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle1_3_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle1_3.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle1_4_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle1_4_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle1_4.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle1_5_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle1_5_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle1_5.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle1_6_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle1_6_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle1_6.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle2_1_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle2_1_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle2_1.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle2_2_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle2_2_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle2_2.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle2_3_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle2_3_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle2_3.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle2_4_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle2_4_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle2_4.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle2_5_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle2_5_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle2_5.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle2_6_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle2_6_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle2_6.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle3_1_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle3_1_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle3_1.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle3_2_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle3_2_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle3_2.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle3_3_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle3_3_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle3_3.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle3_4_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle3_4_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle3_4.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle3_5_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle3_5_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle3_5.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle3_6_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle3_6_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle3_6.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle4_1_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle4_1_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle4_1.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle4_2_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle4_2_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle4_2.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
@@ -527,11 +527,11 @@ Partial Public Class seul
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle10_5_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle10_5_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle10_5.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 
-    Private Sub triangle10_6_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle10_6_MouseDownEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle10_6.MouseDownEvent
         If e.button = 1 Then _mouseDown = True
     End Sub
 

@@ -1,7 +1,7 @@
 Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
-    Private Sub triangle10_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle10_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_5.MouseUpEvent
         ' Button 2 hides this piece and brings triangle10_6 forward in its place. The placement
         ' checks below still run for triangle10_5.
         If e.button = 2 Then

@@ -7,7 +7,7 @@ Partial Public Class seul
     ''' flags are still 0, so the first side that matches wins. Enabled = False is what marks a
     ''' piece as already placed on the board.
     ''' </summary>
-    Private Sub triangle10_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent)
+    Private Sub triangle10_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_6.MouseUpEvent
         ' In the button codes used here, 2 is the right button. triangle10_1 takes this piece's
         ' place on screen, and BringToFront keeps it above overlapping controls in Panel1.
         If e.button = 2 Then

@@ -623,42 +623,42 @@ Partial Public Class seul
     ''' Same left-press rule as the handlers above. It runs only when attached to a control event,
     ''' and it has no Handles clause.
     ''' </summary>
-    Private Sub triangle60_5_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle60_5_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle60_5.MouseDownEvent
         If e.button = 1 Then
             Me._mouseDown = True
         End If
     End Sub
-    Private Sub triangle60_6_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle60_6_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle60_6.MouseDownEvent
         If e.button = 1 Then
             Me._mouseDown = True
         End If
     End Sub
-    Private Sub triangle61_1_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle61_1_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle61_1.MouseDownEvent
         If e.button = 1 Then
             Me._mouseDown = True
         End If
     End Sub
-    Private Sub triangle61_2_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle61_2_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle61_2.MouseDownEvent
         If e.button = 1 Then
             Me._mouseDown = True
         End If
     End Sub
-    Private Sub triangle61_3_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle61_3_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle61_3.MouseDownEvent
         If e.button = 1 Then
             Me._mouseDown = True
         End If
     End Sub
-    Private Sub triangle61_4_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle61_4_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle61_4.MouseDownEvent
         If e.button = 1 Then
             Me._mouseDown = True
         End If
     End Sub
-    Private Sub triangle61_5_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle61_5_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle61_5.MouseDownEvent
         If e.button = 1 Then
             Me._mouseDown = True
         End If
     End Sub
-    Private Sub triangle61_6_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent)
+    Private Sub triangle61_6_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle61_6.MouseDownEvent
         If e.button = 1 Then
             Me._mouseDown = True
         End If
@@ -668,7 +668,7 @@ Partial Public Class seul
     ''' is down and the drag flag is set, the tile is then placed by the first matching rule, in
     ''' this order: top-edge nudge, left-edge nudge, or free follow.
     ''' </summary>
-    Private Sub triangle1_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle1_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle1_1.MouseMoveEvent
         ' This runs before the button test, so moving the cursor over the tile with no button held
         ' still brings it in front of the other tiles.
         Me.triangle1_1.BringToFront()
@@ -727,7 +727,7 @@ Partial Public Class seul
     ''' Drag handler for triangle1_2. It uses the same three ordered rules as triangle1_1 (top
     ''' nudge, left nudge, free follow), with a 1 pixel left margin.
     ''' </summary>
-    Private Sub triangle1_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle1_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle1_2.MouseMoveEvent
         ' Like the other move handlers, it raises the tile even when no button is held.
         Me.triangle1_2.BringToFront()
         If e.button = 1 Then
@@ -770,7 +770,7 @@ Partial Public Class seul
     ''' Drag handler for triangle1_3. It uses the same ordered rules as triangle1_2, with the top
     ''' test first and then a 1 pixel left margin.
     ''' </summary>
-    Private Sub triangle1_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle1_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle1_3.MouseMoveEvent
         Me.triangle1_3.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
@@ -811,7 +811,7 @@ Partial Public Class seul
     ''' Drag handler for triangle1_4. It uses the same ordered rules as triangle1_2, with the top
     ''' test first and then a 1 pixel left margin.
     ''' </summary>
-    Private Sub triangle1_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle1_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle1_4.MouseMoveEvent
         Me.triangle1_4.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
@@ -852,7 +852,7 @@ Partial Public Class seul
     ''' Drag handler for triangle1_5. It uses the same ordered rules as triangle1_2, with the top
     ''' test first and then a 1 pixel left margin.
     ''' </summary>
-    Private Sub triangle1_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent)
+    Private Sub triangle1_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle1_5.MouseMoveEvent
         Me.triangle1_5.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then

@@ -156,6 +156,14 @@ Partial Public Class seul
     Dim _mouseDown As Boolean
 
     ''' <summary>
+    ''' Every control field stays Nothing until InitializeComponent creates it and joins its
+    ''' handlers.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    ''' <summary>
     ''' Declare in a class is implicitly Shared and Public, so any code can call seul.BlockInput
     ''' without an instance. A nonzero argument blocks keyboard and mouse input system-wide and zero
     ''' releases it. Only the thread that blocked can release it; the block also ends if that thread
