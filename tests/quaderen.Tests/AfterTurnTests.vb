@@ -99,7 +99,12 @@ Public Class AfterTurnTests
         ' 1 + 3 + ... + 59 and 2 + 4 + ... + 60.
         Assert.Equal({"900", "930", ""}, {fin.point.Text, fin.point2.Text, fin.point3.Text})
         Assert.Equal({ja2.timern1.Text, ja2.timern3.Text, ""}, {fin.temps1.Text, fin.temps2.Text, fin.temps3.Text})
-        fin.Hide()
+        ' Its button brings back the settings.
+        fin.Button2.PerformClick()
+        Assert.False(fin.Visible)
+        Dim settings = Application.OpenForms.OfType(Of REGLAGES)().Single()
+        Assert.True(settings.Visible)
+        settings.Close()
     End Sub
 
     <Fact>

@@ -98,6 +98,9 @@ Public Class StartTests
         reglages.anuler.PerformClick()
         Application.DoEvents()
         Assert.Empty(Application.OpenForms)
+        ' Exit closed Module2's shared forms too; a new start makes them anew.
+        q = New calculseul : p = New fin_partie : l = New sortieseul : r = New entreeseul
+        jv = New entreea2 : jvr = New entreea3 : jvrb = New entreea4
     End Sub
 
     <Fact>
