@@ -11,7 +11,7 @@ Partial Public Class jeua2
     ''' closes the board without results.
     ''' </summary>
     Public Sub calcula2()
-        Dim place, tire As Integer
+        Dim place, tire, rangee As Integer
 
         If stopprogramme = 1 Then
             Timer1.Enabled = False
@@ -34,13 +34,22 @@ Partial Public Class jeua2
 
         If compteurtriangle <= 55 Then
             ' The free slot is the one where no tile is both shown and movable: the placed tile is
-            ' now disabled, and the other variants of its piece stay hidden on the slot.
-            For Each place In New Integer() {-130, -65, 0, 65, 130}
-                libre = 1
-                For Each ctrl In Panel1.Controls
-                    If ctrl.Visible And ctrl.Enabled And ctrl.Top = Me.Height - 105 And ctrl.Left = CInt((Me.Width / 2) - (ctrl.Width / 2) + place) Then libre = 0
-                Next
-                If libre = 1 Then Exit For
+            ' now disabled, and the other variants of its piece stay hidden on the slot. The slots
+            ' are read from where Load laid the tiles, in the row of the shown stand tiles, since
+            ' the form may be resized (maximized) after Load; a slot's tiles may lie a pixel apart
+            ' where scaling makes them 1 px wider or narrower.
+            For Each ctrl In Panel1.Controls
+                If ctrl.Name Like "triangle*" And ctrl.Visible And ctrl.Enabled Then rangee = ctrl.Top
+            Next
+            libre = 0
+            For Each ctrl In Panel1.Controls
+                If libre = 0 And ctrl.Name Like "triangle*" And ctrl.Enabled And ctrl.Top = rangee Then
+                    place = ctrl.Left
+                    libre = 1
+                    For Each ctrl2 In Panel1.Controls
+                        If ctrl2.Visible And ctrl2.Enabled And ctrl2.Top = rangee And Math.Abs(ctrl2.Left - place) <= 1 Then libre = 0
+                    Next
+                End If
             Next
 
             ' Turn n draws myvalue(n + 7), redrawn until it differs from the compteurtriangle + 5
@@ -122,8 +131,8 @@ Partial Public Class jeua2
                 concat = "triangle" & tire & "_" & i
                 For Each ctrl In Panel1.Controls
                     If ctrl.Name = concat Then
-                        ctrl.Top = Me.Height - 105
-                        ctrl.Left = (Me.Width / 2) - (ctrl.Width / 2) + place
+                        ctrl.Top = rangee
+                        ctrl.Left = place
                         If i = 1 Then
                             ctrl.Visible = True
                             ctrl.BringToFront()

@@ -24,17 +24,17 @@ Partial Public Class seul
         ' The stand: Load stacks the six tiles of each piece it deals on one slot and shows one of
         ' them, so every slot keeps tiles that can still be dragged, in the row of the tiles shown.
         ' A slot where none is shown is the one the player's tile left, and gets a piece not dealt
-        ' before.
+        ' before. A slot's tiles may lie a pixel apart where scaling makes them 1 px wider.
         Dim rangee As Integer = -1
         Dim socle As New List(Of Integer)
         For Each tr In Panel1.Controls
             If tr.Name Like "triangle*" And tr.Visible And tr.Enabled Then rangee = tr.Top
         Next
         For Each tr In Panel1.Controls
-            If tr.Name Like "triangle*" And tr.Enabled And tr.Top = rangee And Not socle.Contains(tr.Left) Then socle.Add(tr.Left)
+            If tr.Name Like "triangle*" And tr.Enabled And tr.Top = rangee And Not socle.Exists(Function(x) Math.Abs(x - tr.Left) <= 1) Then socle.Add(tr.Left)
         Next
         For Each tr In Panel1.Controls
-            If tr.Name Like "triangle*" And tr.Visible And tr.Enabled Then socle.Remove(tr.Left)
+            If tr.Name Like "triangle*" And tr.Visible And tr.Enabled Then socle.RemoveAll(Function(x) Math.Abs(x - tr.Left) <= 1)
         Next
         For Each emplacement As Integer In socle
             Dim reste As List(Of Integer) = restants()

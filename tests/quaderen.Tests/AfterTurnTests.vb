@@ -10,11 +10,13 @@ Public Class AfterTurnTests
         GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(board, New Object() {EventArgs.Empty})
     End Sub
 
-    ' The shown, movable tiles on the stand row, as Load deals them.
+    ' The shown, movable tiles on the stand row (5 px under the stand's top), as Load deals them.
     Private Shared Function Socle(ByVal board As Form, ByVal panel As Panel) As List(Of Control)
         Dim tuiles As New List(Of Control)
+        If board.IsDisposed Then Return tuiles
+        Dim rangee As Integer = panel.Controls("socle1").Top + 5
         For Each c As Control In panel.Controls
-            If c.Name.StartsWith("triangle") And c.Visible And c.Enabled And c.Top = board.Height - 105 Then tuiles.Add(c)
+            If c.Name.StartsWith("triangle") And c.Visible And c.Enabled And c.Top = rangee Then tuiles.Add(c)
         Next
         Return tuiles
     End Function

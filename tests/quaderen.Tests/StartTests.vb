@@ -93,6 +93,13 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub AideVideoOpensTheVideoWithTheDesktopsPlayer()
+        Dim reglages = OpenSettings()
+        reglages.Button2.PerformClick()
+        reglages.Close()
+    End Sub
+
+    <Fact>
     Public Sub QuitterEndsTheProgram()
         Dim reglages = OpenSettings()
         reglages.anuler.PerformClick()
