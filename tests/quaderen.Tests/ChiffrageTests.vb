@@ -1,12 +1,6 @@
 ' chiffrage (issue 3): the number on each side of a tile, on the four boards.
 Public Class ChiffrageTests
 
-    ' Releases the left button over a tile, as the mouse does: the tile's own MouseUp handler runs.
-    Private Sub LeftButtonUp(ByVal tile As Control)
-        Dim onMouseUp = GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        onMouseUp.Invoke(tile, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
-    End Sub
-
     Private Function Tile(ByVal board As Form, ByVal piece As Integer, ByVal variante As Integer) As Control
         Return board.Controls.Find("triangle" & piece & "_" & variante, True)(0)
     End Function
@@ -37,7 +31,7 @@ Public Class ChiffrageTests
         Next
         ' The anchor's own handler, on a board of its own, fixes the number on its right side.
         Dim other As New jeua4
-        LeftButtonUp(Tile(other, anchorPiece, anchorVariant))
+        Relache(Tile(other, anchorPiece, anchorVariant), MouseButtons.Left)
         Dim anchorNumber = chiffre1d
         other.Dispose()
 
@@ -45,7 +39,7 @@ Public Class ChiffrageTests
         dropped.Visible = True
         dropped.Left = anchor.Left + 30 + 4
         dropped.Top = anchor.Top - 3
-        LeftButtonUp(dropped)
+        Relache(dropped, MouseButtons.Left)
         Application.DoEvents()
 
         Assert.Equal(anchor.Left + 30, dropped.Left)
@@ -66,7 +60,7 @@ Public Class ChiffrageTests
         Dim boards As New List(Of Object) From {New seul, New jeua2, New jeua3, handlers}
         For piece = 1 To 61
             For variante = 1 To 6
-                LeftButtonUp(Tile(handlers, piece, variante))
+                Relache(Tile(handlers, piece, variante), MouseButtons.Left)
                 Dim key = "coul" & piece & "_" & variante
                 Dim even = variante Mod 2 = 0
                 For Each board In boards

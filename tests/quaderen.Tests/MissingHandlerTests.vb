@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports AxTransPicture
 
 ' Issue 6: jeua2's triangle14_1 and triangle19_2 and jeua3's triangle44_4 had no MouseUp handler.
@@ -6,12 +5,6 @@ Imports AxTransPicture
 ' the dealt one (Enabled = False, above the stand), puts the tile beside it as a drag leaves it and
 ' releases the left button through the control, whose OnMouseUp raises MouseUpEvent.
 Public Class MissingHandlerTests
-
-    Private Shared Sub Lacher(ByVal tuile As AxTransPictureCtl)
-        GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance) _
-            .Invoke(tuile, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
-        Application.DoEvents()
-    End Sub
 
     Private Shared Function Calculs() As List(Of calculseul)
         Return Application.OpenForms.OfType(Of calculseul)().ToList()
@@ -29,7 +22,8 @@ Public Class MissingHandlerTests
         tuile.Top = ancre.Top + 3
         tuile.Left = ancre.Left + 30 - 3
         Dim avant = Calculs()
-        Lacher(tuile)
+        Relache(tuile, MouseButtons.Left)
+        Application.DoEvents()
         Return Calculs().Except(avant).ToList()
     End Function
 

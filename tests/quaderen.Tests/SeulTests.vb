@@ -23,12 +23,6 @@ Public Class SeulTests
         Return m
     End Function
 
-    ' Releases a mouse button on a tile, as the mouse does.
-    Private Sub Lache(ByVal tuile As Control, ByVal bouton As MouseButtons)
-        GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic) _
-            .Invoke(tuile, New Object() {New MouseEventArgs(bouton, 1, 0, 0, 0)})
-    End Sub
-
     ' The exercise window that is open, or Nothing.
     Private Function Exercice() As calculseul
         For Each f As Form In Application.OpenForms
@@ -142,13 +136,13 @@ Public Class SeulTests
         For Each tuile As Control In Tuiles(m, True, True)
             Dim joue As Control = tuile
             If haut And posee Is Nothing Then
-                Lache(tuile, MouseButtons.Right)
+                Relache(tuile, MouseButtons.Right)
                 joue = m.Panel1.Controls(Replace(tuile.Name, "_1", "_2"))
             End If
             For Each place As System.Drawing.Point In New System.Drawing.Point() {New System.Drawing.Point(centre.Left + 30, centre.Top), New System.Drawing.Point(centre.Left - 30, centre.Top), New System.Drawing.Point(centre.Left, centre.Top + If(haut, 53, -53))}
                 If posee Is Nothing Then
                     joue.Location = place
-                    Lache(joue, MouseButtons.Left)
+                    Relache(joue, MouseButtons.Left)
                     If Not joue.Enabled Then posee = joue
                 End If
             Next

@@ -7,6 +7,12 @@ Public Module TestSetup
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
     End Sub
 
+    ' Releases a mouse button over a tile, as the mouse does: the tile raises its MouseUpEvent.
+    Public Sub Relache(ByVal tuile As Control, ByVal bouton As MouseButtons)
+        GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic) _
+            .Invoke(tuile, New Object() {New MouseEventArgs(bouton, 1, 0, 0, 0)})
+    End Sub
+
     ' Runs action and closes each message box it opens (they are modal), giving their captions.
     Public Function AnswerMessageBoxes(ByVal action As Action) As List(Of String)
         Dim captions As New List(Of String)
