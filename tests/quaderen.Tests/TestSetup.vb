@@ -1,8 +1,18 @@
 ' Shared set-up for the tests: the forms run one at a time (they share Module2's fields), from the
 ' folder that holds the exe and the files it opens by name, as the README's start command does.
+' Under dotnet test the executable is the test host, so the settings go to a file of the tests' own
+' output folder, which each run starts from the settings file shipped with the program.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Module TestSetup
+    Sub New()
+        Dim dossier As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim fichier As String = IO.Path.Combine(dossier, "tests.configalvatra.ini")
+        IO.File.Copy(IO.Path.Combine(dossier, "quaderen.configalvatra.ini"), fichier, True)
+        GetType(REGLAGES).Assembly.GetType("quaderen.Module2") _
+            .GetField("fichier", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, fichier)
+    End Sub
+
     Public Sub FromExeFolder()
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
     End Sub
