@@ -10,9 +10,10 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub SplashThenSettingsWindowReadTheIni()
+    Public Sub FirstStartShowsTheSplashThenTheShippedDefaults()
         FromExeFolder()
-        ecrireINI("joueurs", "nom1", "Lucie")
+        ' Other tests save into the tests' settings file; a first start reads the shipped one.
+        IO.File.Copy("quaderen.configalvatra.ini", "tests.configalvatra.ini", True)
         Dim splash As New sortieseul
         splash.Show()
         Application.DoEvents()
@@ -20,7 +21,8 @@ Public Class StartTests
         splash.Close()
         Dim reglages = OpenSettings()
         Assert.True(reglages.Visible)
-        Assert.Equal("Lucie", reglages.nom1.Text)
+        Assert.True(reglages.seul.Checked And reglages.niveau1.Checked And reglages.RadioButton1.Checked)
+        Assert.True(reglages.addition.Checked And reglages.soustraction.Checked And reglages.multiplication.Checked And reglages.division.Checked)
         reglages.Close()
     End Sub
 
