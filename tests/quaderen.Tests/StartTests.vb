@@ -92,11 +92,29 @@ Public Class StartTests
         reglages.Close()
     End Sub
 
+    ' Job 5: an xdg-open of the tests' own, first on PATH, writes down the file it is asked to open.
     <Fact>
     Public Sub AideVideoOpensTheVideoWithTheDesktopsPlayer()
-        Dim reglages = OpenSettings()
-        reglages.Button2.PerformClick()
-        reglages.Close()
+        Dim dossier As String = IO.Directory.CreateDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ouvreur")).FullName
+        Dim ouvreur As String = IO.Path.Combine(dossier, "xdg-open")
+        Dim demande As String = IO.Path.Combine(dossier, "demande")
+        IO.File.Delete(demande)
+        IO.File.WriteAllText(ouvreur, "#!/bin/sh" & vbLf & "readlink -f ""$1"" > '" & demande & "'" & vbLf)
+        System.Diagnostics.Process.Start("chmod", "+x '" & ouvreur & "'").WaitForExit()
+        Dim chemin As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", dossier & ":" & chemin)
+        Try
+            Dim reglages = OpenSettings()
+            reglages.Button2.PerformClick()
+            reglages.Close()
+        Finally
+            Environment.SetEnvironmentVariable("PATH", chemin)
+        End Try
+        Dim fin As Date = Now.AddSeconds(10)
+        Do Until (IO.File.Exists(demande) AndAlso IO.File.ReadAllText(demande) <> "") Or Now > fin
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Equal(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "alvatrapc.wmv"), IO.File.ReadAllText(demande).TrimEnd())
     End Sub
 
     <Fact>

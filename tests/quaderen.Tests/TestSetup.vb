@@ -43,4 +43,25 @@ Public Module TestSetup
         End Try
         Return captions
     End Function
+
+    ' Runs action and closes the dialog it shows (ShowDialog is modal), giving that form.
+    Public Function CloseDialog(ByVal action As Action) As Form
+        Dim dialog As Form = Nothing
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If form.Modal And form.Visible Then
+                                            dialog = form
+                                            form.Close()
+                                        End If
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            action()
+        Finally
+            closer.Stop()
+        End Try
+        Return dialog
+    End Function
 End Module
