@@ -25,33 +25,22 @@ Public Module TestSetup
 
     ' Runs action and closes each message box it opens (they are modal), giving their captions.
     Public Function AnswerMessageBoxes(ByVal action As Action) As List(Of String)
-        Dim captions As New List(Of String)
-        Dim closer As New Timer With {.Interval = 100}
-        AddHandler closer.Tick, Sub()
-                                    For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                        If form.GetType().Name.Contains("MessageBox") Then
-                                            captions.Add(form.Text)
-                                            form.Close()
-                                        End If
-                                    Next
-                                End Sub
-        closer.Start()
-        Try
-            action()
-        Finally
-            closer.Stop()
-        End Try
-        Return captions
+        Return Ferme(action, Function(form) form.GetType().Name.Contains("MessageBox")).Select(Function(form) form.Text).ToList()
     End Function
 
     ' Runs action and closes the dialog it shows (ShowDialog is modal), giving that form.
     Public Function CloseDialog(ByVal action As Action) As Form
-        Dim dialog As Form = Nothing
+        Return Ferme(action, Function(form) form.Modal And form.Visible).LastOrDefault()
+    End Function
+
+    ' Runs action and, from a timer, closes each open form that choisir picks, giving them.
+    Private Function Ferme(ByVal action As Action, ByVal choisir As Func(Of Form, Boolean)) As List(Of Form)
+        Dim fermees As New List(Of Form)
         Dim closer As New Timer With {.Interval = 100}
         AddHandler closer.Tick, Sub()
                                     For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                        If form.Modal And form.Visible Then
-                                            dialog = form
+                                        If choisir(form) Then
+                                            fermees.Add(form)
                                             form.Close()
                                         End If
                                     Next
@@ -62,6 +51,6 @@ Public Module TestSetup
         Finally
             closer.Stop()
         End Try
-        Return dialog
+        Return fermees
     End Function
 End Module
