@@ -776,7 +776,7 @@ Public Class calculseul
 
     End Sub
     ''' <summary>
-    ''' Abandons the game. It resets the global flags and both timers, then returns to a new
+    ''' Abandons the game. It resets the global flags and each player's clock, then returns to a new
     ''' REGLAGES settings form.
     ''' </summary>
     Private Sub quitter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles quitter.Click
@@ -794,6 +794,14 @@ Public Class calculseul
         timerminute2 = 0
         heure2 = "0"
         sec2 = "0" + valtimer2.ToString()
+        valtimer3 = 0
+        timerminute3 = 0
+        heure3 = "0"
+        sec3 = "0" + valtimer3.ToString()
+        valtimer4 = 0
+        timerminute4 = 0
+        heure4 = "0"
+        sec4 = "0" + valtimer4.ToString()
 
         ' Close does not end this handler, so the lines below still run after the form closes.
         Me.Close()

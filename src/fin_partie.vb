@@ -11,6 +11,18 @@ Public Class fin_partie
         heure = "0"
         ' valtimer is 0 here, so sec becomes "00".
         sec = "0" & valtimer.ToString
+        valtimer2 = 0
+        timerminute2 = 0
+        heure2 = "0"
+        sec2 = "0" & valtimer2.ToString
+        valtimer3 = 0
+        timerminute3 = 0
+        heure3 = "0"
+        sec3 = "0" & valtimer3.ToString
+        valtimer4 = 0
+        timerminute4 = 0
+        heure4 = "0"
+        sec4 = "0" & valtimer4.ToString
         Me.Hide()
         Dim A As REGLAGES
         A = New REGLAGES

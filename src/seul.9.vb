@@ -620,8 +620,7 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Same left-press rule as the handlers above. It runs only when attached to a control event,
-    ''' and it has no Handles clause.
+    ''' Same left-press rule as the handlers above.
     ''' </summary>
     Private Sub triangle60_5_MouseDownEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseDownEvent) Handles triangle60_5.MouseDownEvent
         If e.button = 1 Then

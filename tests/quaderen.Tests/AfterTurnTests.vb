@@ -101,8 +101,14 @@ Public Class AfterTurnTests
         ' 1 + 3 + ... + 59 and 2 + 4 + ... + 60.
         Assert.Equal({"900", "930", ""}, {fin.point.Text, fin.point2.Text, fin.point3.Text})
         Assert.Equal({ja2.timern1.Text, ja2.timern3.Text, ""}, {fin.temps1.Text, fin.temps2.Text, fin.temps3.Text})
-        ' Its button brings back the settings.
+        ' Its button brings back the settings and sets each player's clock back to 0.
+        valtimer = 5 : valtimer2 = 5 : valtimer3 = 5 : valtimer4 = 5
+        timerminute = 3 : timerminute2 = 3 : timerminute3 = 3 : timerminute4 = 3
+        heure = "1" : heure2 = "1" : heure3 = "1" : heure4 = "1"
+        sec = "05" : sec2 = "05" : sec3 = "05" : sec4 = "05"
         fin.Button2.PerformClick()
+        Assert.Equal({0, 0, 0, 0, 0, 0, 0, 0}, {valtimer, valtimer2, valtimer3, valtimer4, timerminute, timerminute2, timerminute3, timerminute4})
+        Assert.Equal({"0", "0", "0", "0", "00", "00", "00", "00"}, {heure, heure2, heure3, heure4, sec, sec2, sec3, sec4})
         Assert.False(fin.Visible)
         Dim settings = Application.OpenForms.OfType(Of REGLAGES)().Single()
         Assert.True(settings.Visible)

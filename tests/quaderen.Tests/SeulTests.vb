@@ -225,6 +225,9 @@ Public Class SeulTests
         Next
         m.pcscore2.Text = "12"
         m.timern2.Text = "0:01:07"
+        ' The rows a 3- or 4-player game leaves on the shared p.
+        p.nom3.Text = "Cid" : p.nom4.Text = "Dan" : p.point3.Text = "630" : p.point4.Text = "480"
+        p.temps2.Text = "0:02:00" : p.temps3.Text = "0:03:00" : p.temps4.Text = "0:04:00"
         compteurtriangle = 5
         scorenom1 = 9
         active = 1
@@ -234,6 +237,7 @@ Public Class SeulTests
         Assert.Equal("PC", p.nom2.Text)
         Assert.Equal("12", p.point2.Text)
         Assert.Equal("0:01:07", p.temps1.Text)
+        Assert.Equal({"", "", "", "", "", "", ""}, {p.nom3.Text, p.nom4.Text, p.point3.Text, p.point4.Text, p.temps2.Text, p.temps3.Text, p.temps4.Text})
         Assert.True(p.Visible)
         Assert.False(m.Visible)
         Assert.Null(Exercice())
