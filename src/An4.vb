@@ -152,12 +152,11 @@ Module Module2
 
         ' The free slot is the one where no tile is both shown and movable: the placed tile is
         ' now disabled, and the other variants of its piece stay hidden on the slot. The slots
-        ' are read from where Load laid the tiles, in the row of the shown stand tiles, since
-        ' the form may be resized (maximized) after Load; a slot's tiles may lie a pixel apart
-        ' where scaling makes them 1 px wider or narrower.
-        For Each ctrl In Panel1.Controls
-            If ctrl.Name Like "triangle*" And ctrl.Visible And ctrl.Enabled Then rangee = ctrl.Top
-        Next
+        ' are read from where Load laid the tiles, 5 px under the stand's top, since the form
+        ' may be resized (maximized) after Load, and a tile the player left loose on the board
+        ' (triangle7_2, triangle7_4) is shown and movable too; a slot's tiles may lie a pixel
+        ' apart where scaling makes them 1 px wider or narrower.
+        rangee = Panel1.Controls("socle1").Top + 5
         libre = 0
         For Each ctrl In Panel1.Controls
             If libre = 0 And ctrl.Name Like "triangle*" And ctrl.Enabled And ctrl.Top = rangee Then

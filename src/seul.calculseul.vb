@@ -22,14 +22,11 @@ Partial Public Class seul
         nomscore2.Text = Val(nomscore2.Text) + scorenom1
 
         ' The stand: Load stacks the six tiles of each piece it deals on one slot and shows one of
-        ' them, so every slot keeps tiles that can still be dragged, in the row of the tiles shown.
+        ' them, so every slot keeps tiles that can still be dragged, 5 px under the stand's top.
         ' A slot where none is shown is the one the player's tile left, and gets a piece not dealt
         ' before. A slot's tiles may lie a pixel apart where scaling makes them 1 px wider.
-        Dim rangee As Integer = -1
+        Dim rangee As Integer = socle1.Top + 5
         Dim socle As New List(Of Integer)
-        For Each tr In Panel1.Controls
-            If tr.Name Like "triangle*" And tr.Visible And tr.Enabled Then rangee = tr.Top
-        Next
         For Each tr In Panel1.Controls
             If tr.Name Like "triangle*" And tr.Enabled And tr.Top = rangee And Not socle.Exists(Function(x) Math.Abs(x - tr.Left) <= 1) Then socle.Add(tr.Left)
         Next

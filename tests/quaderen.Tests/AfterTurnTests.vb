@@ -63,6 +63,36 @@ Public Class AfterTurnTests
     End Sub
 
     <Fact>
+    Public Sub StandRefillsWithATileLeftLooseOnTheBoard()
+        FromExeFolder()
+        operation = 1
+        chiffremultiple = 0
+        niveau = 1
+        For Each board As Form In New Form() {New jeua2, New seul}
+            board.Show()
+            Application.DoEvents()
+            Dim panel As Panel = board.Controls.Find("Panel1", False)(0)
+            ' Dropped away from the placed tiles, triangle7_4's handler leaves it where it lies.
+            Dim loose As Control = panel.Controls("triangle7_4")
+            loose.Visible = True
+            loose.Left = 20
+            loose.Top = 20
+            Relache(loose, MouseButtons.Left)
+            Assert.True(loose.Enabled And loose.Top = 20)
+            Dim place As Integer = Poser(board, panel)
+            scorenom1 = 1
+            active = 1
+            Activer(board)
+            Assert.Contains(Socle(board, panel), Function(c) Math.Abs(c.Left - place) <= 1)
+            ' The computer's turn on seul opens its exercise.
+            For Each exercice In Application.OpenForms.OfType(Of calculseul)().ToList()
+                exercice.Close()
+            Next
+            board.Close()
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Jeua2_TurnsPassAndLastTileEndsGame()
         FromExeFolder()
         Dim ja2 As New jeua2
