@@ -56,34 +56,30 @@ Public Class ChiffrageTests
     <Fact>
     Public Sub ChiffrageGivesEveryTileTheSidesItsHandlerFixes()
         ' jeua4 wires the MouseUp handler of every tile; each handler fixes its own sides first.
+        ' The four boards share the table; jeua2 and jeua4 hand Me.chiffrage on to it.
         Dim handlers As New jeua4
-        Dim boards As New List(Of Object) From {New seul, New jeua2, New jeua3, handlers}
         For piece = 1 To 61
             For variante = 1 To 6
                 Relache(Tile(handlers, piece, variante), MouseButtons.Left)
                 Dim key = "coul" & piece & "_" & variante
                 Dim even = variante Mod 2 = 0
-                For Each board In boards
-                    chiffreg = 0 : chiffred = 0 : chiffreh = 0 : chiffreb = 0
-                    chiffre = key & "g"
-                    board.chiffrage()
-                    chiffre = key & "d"
-                    board.chiffrage()
-                    chiffre = key & If(even, "h", "b")
-                    board.chiffrage()
-                    Assert.Equal(key & " " & chiffre1g & " " & chiffre1d & " " & If(even, chiffre1h, chiffre1b), key & " " & chiffreg & " " & chiffred & " " & If(even, chiffreh, chiffreb))
-                Next
+                chiffreg = 0 : chiffred = 0 : chiffreh = 0 : chiffreb = 0
+                chiffre = key & "g"
+                chiffrage()
+                chiffre = key & "d"
+                handlers.chiffrage()
+                chiffre = key & If(even, "h", "b")
+                chiffrage()
+                Assert.Equal(key & " " & chiffre1g & " " & chiffre1d & " " & If(even, chiffre1h, chiffre1b), key & " " & chiffreg & " " & chiffred & " " & If(even, chiffreh, chiffreb))
             Next
         Next
         ' A key no tile holds, like an even variant's bottom side, leaves the outputs as they were.
-        For Each board In boards
-            chiffreg = 7 : chiffred = 7 : chiffreh = 7 : chiffreb = 7
-            chiffre = "coul1_2b"
-            board.chiffrage()
-            chiffre = "coul62_1g"
-            board.chiffrage()
-            Assert.Equal("7 7 7 7", chiffreg & " " & chiffred & " " & chiffreh & " " & chiffreb)
-            board.Dispose()
-        Next
+        chiffreg = 7 : chiffred = 7 : chiffreh = 7 : chiffreb = 7
+        chiffre = "coul1_2b"
+        chiffrage()
+        chiffre = "coul62_1g"
+        chiffrage()
+        Assert.Equal("7 7 7 7", chiffreg & " " & chiffred & " " & chiffreh & " " & chiffreb)
+        handlers.Dispose()
     End Sub
 End Class

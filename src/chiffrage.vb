@@ -1,5 +1,7 @@
-Partial Public Class seul
-    Inherits System.Windows.Forms.Form
+''' <summary>
+''' One table for the four boards: their tiles' handlers fix the same numbers on each side.
+''' </summary>
+Module chiffrages
 
     ''' <summary>
     ''' Reads the side key held in chiffre and leaves that side's number in chiffreg, chiffred,
@@ -10,7 +12,7 @@ Partial Public Class seul
     ''' chiffre1h or chiffre1b. A key that is not listed assigns nothing, so the four outputs keep
     ''' whatever they held before the call.
     ''' </summary>
-    Sub chiffrage()
+    Public Sub chiffrage()
         ' The numbers follow the layout of the colours. Read a piece's variant 2 in the order g, d,
         ' h as a, b, c: variant 4 is b, c, a and variant 6 is c, a, b; read in the order g, d, b,
         ' variant 1 is c, b, a, variant 3 is a, c, b and variant 5 is b, a, c. Piece 1 has 3, 6, 5.
@@ -1122,4 +1124,4 @@ Partial Public Class seul
         If chiffre = "coul61_5d" Then chiffred = 5
         If chiffre = "coul61_5b" Then chiffreb = 1
     End Sub
-End Class
+End Module
