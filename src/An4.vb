@@ -257,6 +257,21 @@ Module Module2
             Next
         Next
     End Sub
+
+    ''' <summary>
+    ''' At the end of a game: the shared fin_partie p gets each player's name, points and time,
+    ''' one row a player; the rows and times that the game does not fill stay empty.
+    ''' </summary>
+    Public Sub resultats(ByVal noms() As String, ByVal points() As String, ByVal temps() As String)
+        Dim lignes() As Label = {p.nom, p.nom2, p.nom3, p.nom4}
+        Dim scores() As Label = {p.point, p.point2, p.point3, p.point4}
+        Dim horloges() As Label = {p.temps1, p.temps2, p.temps3, p.temps4}
+        For n As Integer = 0 To 3
+            lignes(n).Text = If(n < noms.Length, noms(n), "")
+            scores(n).Text = If(n < points.Length, points(n), "")
+            horloges(n).Text = If(n < temps.Length, temps(n), "")
+        Next
+    End Sub
 End Module
 Partial Public Class jeua4
     Inherits System.Windows.Forms.Form

@@ -35,19 +35,7 @@ Partial Public Class jeua2
         ElseIf compteurtriangle = 60 Then
             Timer1.Enabled = False
             Timer3.Enabled = False
-            ' p is the shared fin_partie; the rows of the third and fourth players stay empty.
-            p.nom.Text = nomscore.Text
-            p.nom2.Text = pcscore.Text
-            p.nom3.Text = ""
-            p.nom4.Text = ""
-            p.point.Text = nomscore2.Text
-            p.point2.Text = pcscore2.Text
-            p.point3.Text = ""
-            p.point4.Text = ""
-            p.temps1.Text = timern1.Text
-            p.temps2.Text = timern3.Text
-            p.temps3.Text = ""
-            p.temps4.Text = ""
+            resultats({nomscore.Text, pcscore.Text}, {nomscore2.Text, pcscore2.Text}, {timern1.Text, timern3.Text})
             ' Closing the board returns from REGLAGES' ShowDialog; the results stay on screen until
             ' fin_partie's button brings back the settings.
             Me.Close()

@@ -42,19 +42,7 @@ Partial Public Class jeua3
             Timer1.Enabled = False
             Timer2.Enabled = False
             Timer3.Enabled = False
-            ' p is the shared fin_partie; the row of the fourth player stays empty.
-            p.nom.Text = nomscoreI.Text
-            p.nom2.Text = nomscoreII.Text
-            p.nom3.Text = nomscoreIII.Text
-            p.nom4.Text = ""
-            p.point.Text = scoreI.Text
-            p.point2.Text = scoreII.Text
-            p.point3.Text = scoreIII.Text
-            p.point4.Text = ""
-            p.temps1.Text = timern1.Text
-            p.temps2.Text = timern2.Text
-            p.temps3.Text = timern3.Text
-            p.temps4.Text = ""
+            resultats({nomscoreI.Text, nomscoreII.Text, nomscoreIII.Text}, {scoreI.Text, scoreII.Text, scoreIII.Text}, {timern1.Text, timern2.Text, timern3.Text})
             ' Closing the board returns from REGLAGES' ShowDialog; the results stay on screen until
             ' fin_partie's button brings back the settings.
             Me.Close()

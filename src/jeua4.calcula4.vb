@@ -49,19 +49,7 @@ Partial Public Class jeua4
             Timer2.Enabled = False
             Timer3.Enabled = False
             Timer4.Enabled = False
-            ' p is the shared fin_partie.
-            p.nom.Text = nomscoreI.Text
-            p.nom2.Text = nomscoreII.Text
-            p.nom3.Text = nomscoreIII.Text
-            p.nom4.Text = nomscoreIIII.Text
-            p.point.Text = scoreI.Text
-            p.point2.Text = scoreII.Text
-            p.point3.Text = scoreIII.Text
-            p.point4.Text = scoreIIII.Text
-            p.temps1.Text = timern1.Text
-            p.temps2.Text = timern2.Text
-            p.temps3.Text = timern3.Text
-            p.temps4.Text = timern4.Text
+            resultats({nomscoreI.Text, nomscoreII.Text, nomscoreIII.Text, nomscoreIIII.Text}, {scoreI.Text, scoreII.Text, scoreIII.Text, scoreIIII.Text}, {timern1.Text, timern2.Text, timern3.Text, timern4.Text})
             ' Closing the board returns from REGLAGES' ShowDialog; the results stay on screen until
             ' fin_partie's button brings back the settings.
             Me.Close()

@@ -128,18 +128,7 @@ Partial Public Class seul
         ' computer's points and the player's time; the computer's time and the rows of the third
         ' and fourth players stay empty.
         If triangleordi Is Nothing Then
-            p.nom.Text = nom1.Text
-            p.point.Text = nomscore2.Text
-            p.nom2.Text = pcscore.Text
-            p.point2.Text = pcscore2.Text
-            p.nom3.Text = ""
-            p.nom4.Text = ""
-            p.point3.Text = ""
-            p.point4.Text = ""
-            p.temps1.Text = timern2.Text
-            p.temps2.Text = ""
-            p.temps3.Text = ""
-            p.temps4.Text = ""
+            resultats({nom1.Text, pcscore.Text}, {nomscore2.Text, pcscore2.Text}, {timern2.Text})
             p.Show()
             Me.Close()
         End If
