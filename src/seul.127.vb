@@ -348,17 +348,17 @@ Partial Public Class seul
             ' followed by " x". For example, a nombrechiffre of 3 gives "3 x". Rows whose side did
             ' not match are left unlabelled.
             If chiffremultiple = 1 Then
-                fenetreCalcul.m1.Text = nombrechiffre + " x"
-                fenetreCalcul.m2.Text = nombrechiffre + " x"
+                fenetreCalcul.m1.Text = nombrechiffre & " x"
+                fenetreCalcul.m2.Text = nombrechiffre & " x"
 
                 If trd1 = 1 Then
-                    fenetreCalcul.m3.Text = nombrechiffre + " x"
-                    fenetreCalcul.m4.Text = nombrechiffre + " x"
+                    fenetreCalcul.m3.Text = nombrechiffre & " x"
+                    fenetreCalcul.m4.Text = nombrechiffre & " x"
                 End If
 
                 If trh1 = 1 Then
-                    fenetreCalcul.m5.Text = nombrechiffre + " x"
-                    fenetreCalcul.m6.Text = nombrechiffre + " x"
+                    fenetreCalcul.m5.Text = nombrechiffre & " x"
+                    fenetreCalcul.m6.Text = nombrechiffre & " x"
                 End If
             End If
 
@@ -642,17 +642,17 @@ Partial Public Class seul
                 End If
 
                 If chiffremultiple = 1 Then
-                    fenetreCalcul.m1.Text = nombrechiffre + " x"
-                    fenetreCalcul.m2.Text = nombrechiffre + " x"
+                    fenetreCalcul.m1.Text = nombrechiffre & " x"
+                    fenetreCalcul.m2.Text = nombrechiffre & " x"
 
                     If trd2 = 1 Then
-                        fenetreCalcul.m3.Text = nombrechiffre + " x"
-                        fenetreCalcul.m4.Text = nombrechiffre + " x"
+                        fenetreCalcul.m3.Text = nombrechiffre & " x"
+                        fenetreCalcul.m4.Text = nombrechiffre & " x"
                     End If
 
                     If trh2 = 1 Then
-                        fenetreCalcul.m5.Text = nombrechiffre + " x"
-                        fenetreCalcul.m6.Text = nombrechiffre + " x"
+                        fenetreCalcul.m5.Text = nombrechiffre & " x"
+                        fenetreCalcul.m6.Text = nombrechiffre & " x"
                     End If
                 End If
 
@@ -934,17 +934,17 @@ Partial Public Class seul
                 End If
 
                 If chiffremultiple = 1 Then
-                    fenetreCalcul.m1.Text = nombrechiffre + " x"
-                    fenetreCalcul.m2.Text = nombrechiffre + " x"
+                    fenetreCalcul.m1.Text = nombrechiffre & " x"
+                    fenetreCalcul.m2.Text = nombrechiffre & " x"
 
                     If trd3 = 1 Then
-                        fenetreCalcul.m3.Text = nombrechiffre + " x"
-                        fenetreCalcul.m4.Text = nombrechiffre + " x"
+                        fenetreCalcul.m3.Text = nombrechiffre & " x"
+                        fenetreCalcul.m4.Text = nombrechiffre & " x"
                     End If
 
                     If trh3 = 1 Then
-                        fenetreCalcul.m5.Text = nombrechiffre + " x"
-                        fenetreCalcul.m6.Text = nombrechiffre + " x"
+                        fenetreCalcul.m5.Text = nombrechiffre & " x"
+                        fenetreCalcul.m6.Text = nombrechiffre & " x"
                     End If
                 End If
 

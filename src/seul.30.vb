@@ -126,9 +126,9 @@ Partial Public Class seul
                             If ctrl3.Enabled = False Then
                                 couleur1 = "coul" & Mid(triangle3, 9, 12) & "b"
                                 couleur_triangle()
-                                ' A tile exactly 52 px higher at the same Left touches this tile's
+                                ' A tile exactly 53 px higher at the same Left touches this tile's
                                 ' top, and its b edge must match.
-                                If triangle1_2.Top - 52 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
+                                If triangle1_2.Top - 53 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
                                     If couleur = 3 Or couleur = 4 Then
                                         chiffre = "coul" & Mid(triangle3, 9, 12) & "b"
                                         chiffrage()
@@ -419,7 +419,7 @@ Partial Public Class seul
                                     couleur_triangle()
                                     ' The upper neighbour is checked exactly as in the right-of
                                     ' pass.
-                                    If triangle1_2.Top - 52 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
+                                    If triangle1_2.Top - 53 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
                                         If couleur = 3 Or couleur = 4 Then
                                             chiffre = "coul" & Mid(triangle3, 9, 12) & "b"
                                             chiffrage()

@@ -301,6 +301,36 @@ Partial Public Class seul
                     operation10.signe3.Text = ":"
                 End If
             End If
+            '############################################
+            If trd1 = 0 Then
+                operation10.chiffre3.Text = "/"
+                operation10.chiffre4.Text = "/"
+                operation10.resultat2.Text = "/"
+                operation10.resultat2.Enabled = 0
+            End If
+            If trh1 = 0 Then
+                operation10.chiffre5.Text = "/"
+                operation10.chiffre6.Text = "/"
+                operation10.resultat3.Text = "/"
+                operation10.resultat3.Enabled = 0
+            End If
+            If trd1 = 0 And trh1 = 0 Then
+                operation10.total.Text = "/"
+                operation10.total.Enabled = 0
+            End If
+            If chiffremultiple = 1 Then
+                operation10.m1.Text = CStr(nombrechiffre) + " x"
+                operation10.m2.Text = CStr(nombrechiffre) + " x"
+                If trd1 = 1 Then
+                    operation10.m3.Text = CStr(nombrechiffre) + " x"
+                    operation10.m4.Text = CStr(nombrechiffre) + " x"
+                End If
+                If trh1 = 1 Then
+                    operation10.m5.Text = CStr(nombrechiffre) + " x"
+                    operation10.m6.Text = CStr(nombrechiffre) + " x"
+                End If
+            End If
+            '############################################
         '####################################################################################
         End If
         ' The left-side search runs only when no anchor was found on the right. The order right,
