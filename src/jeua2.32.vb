@@ -141,9 +141,9 @@ Partial Public Class jeua2
                             If ctrl3.Enabled = 0 Then
                                 couleur1 = "coul" & Mid(triangle3, 9, 12) & "b"
                                 Call couleur_triangle()
-                                ' A placed tile exactly 52 px higher at the same Left touches this
+                                ' A placed tile exactly 53 px higher at the same Left touches this
                                 ' tile from above; its "b" number is paired with chiffre1h, 5.
-                                If triangle1_2.Top - 52 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
+                                If triangle1_2.Top - 53 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
                                     If couleur = 3 Or couleur = 4 Then
                                         chiffre = "coul" & Mid(triangle3, 9, 12) & "b"
                                         Call chiffrage()
@@ -471,7 +471,7 @@ Partial Public Class jeua2
                                     couleur1 = "coul" & Mid(triangle3, 9, 12) & "b"
                                     Call couleur_triangle()
 
-                                    If triangle1_2.Top - 52 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
+                                    If triangle1_2.Top - 53 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
                                         If couleur = 3 Or couleur = 4 Then
                                             chiffre = "coul" & Mid(triangle3, 9, 12) & "b"
                                             Call chiffrage()

@@ -288,6 +288,34 @@ Partial Public Class jeua2
                     feuille1.signe3.Text = ":"
                 End If
             End If
+            If trd1 = 0 Then
+                feuille1.chiffre3.Text = "/"
+                feuille1.chiffre4.Text = "/"
+                feuille1.resultat2.Text = "/"
+                feuille1.resultat2.Enabled = False
+            End If
+            If trh1 = 0 Then
+                feuille1.chiffre5.Text = "/"
+                feuille1.chiffre6.Text = "/"
+                feuille1.resultat3.Text = "/"
+                feuille1.resultat3.Enabled = False
+            End If
+            If trd1 = 0 And trh1 = 0 Then
+                feuille1.total.Text = "/"
+                feuille1.total.Enabled = False
+            End If
+            If chiffremultiple = 1 Then
+                feuille1.m1.Text = nombrechiffre & " x"
+                feuille1.m2.Text = nombrechiffre & " x"
+                If trd1 = 1 Then
+                    feuille1.m3.Text = nombrechiffre & " x"
+                    feuille1.m4.Text = nombrechiffre & " x"
+                End If
+                If trh1 = 1 Then
+                    feuille1.m5.Text = nombrechiffre & " x"
+                    feuille1.m6.Text = nombrechiffre & " x"
+                End If
+            End If
         End If
         ' Second attempt, reached only if no right-side snap happened. The target spot is 30 px
         ' left of a placed tile, and the matching edge is that tile's g edge with colour 3 or 4.
