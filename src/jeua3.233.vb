@@ -382,15 +382,15 @@ Partial Public Class jeua3
             ' x" as a prefix.
             If chiffremultiple = 1 Then
 
-                calculseul.m1.Text = nombrechiffre + " x"
-                calculseul.m2.Text = nombrechiffre + " x"
+                calculseul.m1.Text = nombrechiffre & " x"
+                calculseul.m2.Text = nombrechiffre & " x"
                 If trd1 = 1 Then
-                    calculseul.m3.Text = nombrechiffre + " x"
-                    calculseul.m4.Text = nombrechiffre + " x"
+                    calculseul.m3.Text = nombrechiffre & " x"
+                    calculseul.m4.Text = nombrechiffre & " x"
                 End If
                 If trh1 = 1 Then
-                    calculseul.m5.Text = nombrechiffre + " x"
-                    calculseul.m6.Text = nombrechiffre + " x"
+                    calculseul.m5.Text = nombrechiffre & " x"
+                    calculseul.m6.Text = nombrechiffre & " x"
                 End If
 
             End If
@@ -686,15 +686,15 @@ Partial Public Class jeua3
 
                 If chiffremultiple = 1 Then
 
-                    calculseul.m1.Text = nombrechiffre + " x"
-                    calculseul.m2.Text = nombrechiffre + " x"
+                    calculseul.m1.Text = nombrechiffre & " x"
+                    calculseul.m2.Text = nombrechiffre & " x"
                     If trd2 = 1 Then
-                        calculseul.m3.Text = nombrechiffre + " x"
-                        calculseul.m4.Text = nombrechiffre + " x"
+                        calculseul.m3.Text = nombrechiffre & " x"
+                        calculseul.m4.Text = nombrechiffre & " x"
                     End If
                     If trh2 = 1 Then
-                        calculseul.m5.Text = nombrechiffre + " x"
-                        calculseul.m6.Text = nombrechiffre + " x"
+                        calculseul.m5.Text = nombrechiffre & " x"
+                        calculseul.m6.Text = nombrechiffre & " x"
                     End If
 
                 End If
@@ -993,15 +993,15 @@ Partial Public Class jeua3
 
                 If chiffremultiple = 1 Then
 
-                    calculseul.m1.Text = nombrechiffre + " x"
-                    calculseul.m2.Text = nombrechiffre + " x"
+                    calculseul.m1.Text = nombrechiffre & " x"
+                    calculseul.m2.Text = nombrechiffre & " x"
                     If trd3 = 1 Then
-                        calculseul.m3.Text = nombrechiffre + " x"
-                        calculseul.m4.Text = nombrechiffre + " x"
+                        calculseul.m3.Text = nombrechiffre & " x"
+                        calculseul.m4.Text = nombrechiffre & " x"
                     End If
                     If trh3 = 1 Then
-                        calculseul.m5.Text = nombrechiffre + " x"
-                        calculseul.m6.Text = nombrechiffre + " x"
+                        calculseul.m5.Text = nombrechiffre & " x"
+                        calculseul.m6.Text = nombrechiffre & " x"
                     End If
 
                 End If

@@ -127,9 +127,9 @@ Partial Public Class jeua3
                                 couleur1 = "coul" & Mid(triangle3, 9, 12) & "b"
                                 couleur_triangle()
                                 ' A placed piece counts as being above only when its Top is
-                                ' exactly 52 pixels higher and its Left is identical. Its bottom
+                                ' exactly 53 pixels higher and its Left is identical. Its bottom
                                 ' edge is then paired with this piece's top value.
-                                If triangle1_2.Top - 52 = ctrl3.Top And triangle1_2.Left() = ctrl3.Left() Then
+                                If triangle1_2.Top - 53 = ctrl3.Top And triangle1_2.Left() = ctrl3.Left() Then
                                     If couleur = 3 Or couleur = 4 Then
                                         chiffre = "coul" & Mid(triangle3, 9, 12) & "b"
                                         chiffrage()
@@ -403,9 +403,9 @@ Partial Public Class jeua3
                                     couleur1 = "coul" & Mid(triangle3, 9, 12) & "b"
                                     couleur_triangle()
                                     ' The top contact is the same as in the first mode: a piece
-                                    ' exactly 52 pixels higher at the same Left, paired with
+                                    ' exactly 53 pixels higher at the same Left, paired with
                                     ' chiffre1h.
-                                    If triangle1_2.Top - 52 = ctrl3.Top And triangle1_2.Left() = ctrl3.Left() Then
+                                    If triangle1_2.Top - 53 = ctrl3.Top And triangle1_2.Left() = ctrl3.Left() Then
                                         If couleur = 3 Or couleur = 4 Then
                                             chiffre = "coul" & Mid(triangle3, 9, 12) & "b"
                                             chiffrage()

@@ -330,6 +330,37 @@ Partial Public Class jeua3
                 End If
             End If
 
+            If trd1 = 0 Then
+                calcul.chiffre3.Text = "/"
+                calcul.chiffre4.Text = "/"
+                calcul.resultat2.Text = "/"
+                calcul.resultat2.Enabled = False
+            End If
+
+            If trh1 = 0 Then
+                calcul.chiffre5.Text = "/"
+                calcul.chiffre6.Text = "/"
+                calcul.resultat3.Text = "/"
+                calcul.resultat3.Enabled = False
+            End If
+
+            If trd1 = 0 And trh1 = 0 Then
+                calcul.total.Text = "/"
+                calcul.total.Enabled = False
+            End If
+
+            If chiffremultiple = 1 Then
+                calcul.m1.Text = nombrechiffre & " " & "x"
+                calcul.m2.Text = nombrechiffre & " " & "x"
+                If trd1 = 1 Then
+                    calcul.m3.Text = nombrechiffre & " " & "x"
+                    calcul.m4.Text = nombrechiffre & " " & "x"
+                End If
+                If trh1 = 1 Then
+                    calcul.m5.Text = nombrechiffre & " " & "x"
+                    calcul.m6.Text = nombrechiffre & " " & "x"
+                End If
+            End If
         End If
 
         ' The left placement is tried only when the right one did not snap. The tile goes 30 px to
