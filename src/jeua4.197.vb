@@ -845,41 +845,6 @@ Partial Public Class jeua4
                 Next 'c 
             End If ' fin triangle mobile superposé avec un triangle droit
 
-            If trg3 = 1 Then
-                ' traitement du groupe du haut
-                '+On parcourt les triangles fixes pour verifier si le triangle mobile est superposé avec un triangle fixe
-                For f = 1 To 61
-                    For g = 2 To 6 Step 2
-                        triangle3 = "triangle" & f & "_" & g
-
-                        For Each ctrl3 In Panel1.Controls
-                            If ctrl3.Name = triangle3 Then        ' c'est un triangle
-                                If ctrl3.Enabled = False Then ' triangle posé 
-                                    couleur1 = "coul" & Mid(triangle3, 9, 12) & "h" 'calcul de la couleur
-                                    couleur_triangle() ' appel de la sub couleur pour la couleur des zones
-                                    If triangle29_3.Top + 53 = ctrl3.Top And triangle29_3.Left = ctrl3.Left Then
-                                        ' si le meme endroit alors c'est qu'ils sont superposés
-
-                                        If couleur = 3 Or couleur = 4 Then ' mettre le chiffre du haut du triangle fixe dans chiffre du bas du mobile
-                                            chiffre = "coul" & Mid(triangle3, 9, 12) & "h"
-                                            chiffrage()
-                                            chiffre4h = chiffreh
-                                            trh3 = 1
-                                        Else
-                                            triangle29_3.Top = triangle29_2.Top ' on remet le triangle mobile à sa place d'origine
-                                            triangle29_3.Left = triangle29_2.Left
-                                            triangle29_3.Enabled = True
-                                            Exit Sub
-                                        End If
-                                    End If ' fin test couleurs positionnement
-                                End If 'fin triangle posé 
-
-                            End If ' fin triangle
-                        Next ' pour chaque controle
-                    Next 'd
-                Next 'c 
-            End If ' fin triangle mobile superposé avec un triangle fixe
-
             ' parcoure des triangle fixes pour verifier si groupe rouge superposé avec triangle
             '****************************************************************************
             For h = 1 To 61

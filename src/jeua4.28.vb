@@ -147,9 +147,9 @@ Partial Public Class jeua4
                             If Not (ctrl3.Enabled) Then
                                 couleur1 = "coul" + Mid(triangle3, 9, 12) + "b"
                                 Call couleur_triangle()
-                                ' A piece exactly 52 pixels higher at the same Left touches with
+                                ' A piece exactly 53 pixels higher at the same Left touches with
                                 ' its "b" edge. Its value goes to row 3 against chiffre1h.
-                                If triangle1_2.Top - 52 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
+                                If triangle1_2.Top - 53 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
 
                                     If couleur = 3 Or couleur = 4 Then
                                         chiffre = "coul" + Mid(triangle3, 9, 12) + "b"
@@ -462,7 +462,7 @@ Partial Public Class jeua4
                                     Call couleur_triangle()
                                     ' Same above-neighbour rule as in the first attempt. Row 3
                                     ' pairs chiffre4b with chiffre1h.
-                                    If triangle1_2.Top - 52 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
+                                    If triangle1_2.Top - 53 = ctrl3.Top And triangle1_2.Left = ctrl3.Left Then
 
                                         If couleur = 3 Or couleur = 4 Then
                                             chiffre = "coul" + Mid(triangle3, 9, 12) + "b"

@@ -324,6 +324,34 @@ Partial Public Class jeua4
                     End If
                 End If
             End If
+            If trd1 = 0 Then
+                calculgd.chiffre3.Text = "/"
+                calculgd.chiffre4.Text = "/"
+                calculgd.resultat2.Text = "/"
+                calculgd.resultat2.Enabled = False
+            End If
+            If trh1 = 0 Then
+                calculgd.chiffre5.Text = "/"
+                calculgd.chiffre6.Text = "/"
+                calculgd.resultat3.Text = "/"
+                calculgd.resultat3.Enabled = False
+            End If
+            If trd1 = 0 And trh1 = 0 Then
+                calculgd.total.Text = "/"
+                calculgd.total.Enabled = False
+            End If
+            If chiffremultiple = 1 Then
+                calculgd.m1.Text = nombrechiffre & " x"
+                calculgd.m2.Text = nombrechiffre & " x"
+                If trd1 = 1 Then
+                    calculgd.m3.Text = nombrechiffre & " x"
+                    calculgd.m4.Text = nombrechiffre & " x"
+                End If
+                If trh1 = 1 Then
+                    calculgd.m5.Text = nombrechiffre & " x"
+                    calculgd.m6.Text = nombrechiffre & " x"
+                End If
+            End If
         End If
 
         ' The left-side snap is tried only when no right-hand neighbour took the piece. The first
