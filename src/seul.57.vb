@@ -330,7 +330,6 @@ Partial Public Class seul
                     operation10.m6.Text = CStr(nombrechiffre) + " x"
                 End If
             End If
-            '############################################
         '####################################################################################
         End If
         ' The left-side search runs only when no anchor was found on the right. The order right,
