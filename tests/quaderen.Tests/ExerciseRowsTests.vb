@@ -3,33 +3,21 @@
 ' the settings Jouer gives for addition and the multiplier 3.
 Public Class ExerciseRowsTests
 
-    ' Shows the board, lays the anchor where Load lays a placed tile (disabled, above the stand),
-    ' and, when dessus is given, a placed tile touching the snapped spot's top side; drops the
-    ' tile gauche, haut from the anchor and checks the one exercise window it opens.
+    ' Shows the board, lays a placed tile touching the snapped spot's top side when dessus is
+    ' given, drops the tile gauche, haut from the anchor and checks the one exercise it opens.
     Private Shared Sub Poser(ByVal plateau As Form, ByVal nom As String, ByVal ancre As String, ByVal gauche As Integer, ByVal haut As Integer,
                              ByVal dessus As String, ByVal verifier As Action(Of calculseul))
         plateau.Show()
         Application.DoEvents()
         Try
-            Dim places As New List(Of Control) From {plateau.Controls.Find(ancre, True)(0)}
-            places(0).Top = 100 : places(0).Left = 200
             If dessus IsNot Nothing Then
-                places.Add(plateau.Controls.Find(dessus, True)(0))
-                places(1).Top = 100 + haut - 53 : places(1).Left = 200 + gauche
-            End If
-            For Each place In places
+                Dim place As Control = plateau.Controls.Find(dessus, True)(0)
+                place.Top = 100 + haut - 53
+                place.Left = 200 + gauche
                 place.Visible = True
                 place.Enabled = False
-            Next
-            Dim tuile As Control = plateau.Controls.Find(nom, True)(0)
-            tuile.Visible = True
-            tuile.Enabled = True
-            tuile.Top = 100 + haut + 3
-            tuile.Left = 200 + gauche - 3
-            Dim avant = Application.OpenForms.OfType(Of calculseul)().ToList()
-            Relache(tuile, MouseButtons.Left)
-            Application.DoEvents()
-            Dim ouvertes = Application.OpenForms.OfType(Of calculseul)().Except(avant).ToList()
+            End If
+            Dim ouvertes = Deposer(plateau.Controls.Find(nom, True)(0), plateau.Controls.Find(ancre, True)(0), gauche, haut)
             Try
                 verifier(ouvertes.Single())
             Finally

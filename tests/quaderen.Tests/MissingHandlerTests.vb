@@ -6,27 +6,6 @@ Imports AxTransPicture
 ' releases the left button through the control, whose OnMouseUp raises MouseUpEvent.
 Public Class MissingHandlerTests
 
-    Private Shared Function Calculs() As List(Of calculseul)
-        Return Application.OpenForms.OfType(Of calculseul)().ToList()
-    End Function
-
-    ' Drops the tile 30 px right of the anchor (the spot of the handler's first check), 3 px off
-    ' so the snap shows. Returns the exercise windows the drop opened.
-    Private Shared Function PoserADroite(ByVal tuile As AxTransPictureCtl, ByVal ancre As AxTransPictureCtl) As List(Of calculseul)
-        ancre.Top = 100
-        ancre.Left = 200
-        ancre.Visible = True
-        ancre.Enabled = False
-        tuile.Enabled = True
-        tuile.Visible = True
-        tuile.Top = ancre.Top + 3
-        tuile.Left = ancre.Left + 30 - 3
-        Dim avant = Calculs()
-        Relache(tuile, MouseButtons.Left)
-        Application.DoEvents()
-        Return Calculs().Except(avant).ToList()
-    End Function
-
     ' A fitting drop snaps, opens one exercise (row 1: the anchor's number against the tile's
     ' left number chiffre1g, no second or third row) and counts the turn. An anchor whose right
     ' side colour does not fit sends the tile home, with no exercise and no count.
@@ -40,7 +19,7 @@ Public Class MissingHandlerTests
         Application.DoEvents()
         Try
             Dim tours = compteurtriangle
-            Dim ouvertes = PoserADroite(tuile, ancreMauvaise)
+            Dim ouvertes = Deposer(tuile, ancreMauvaise, 30, 0)
             Assert.Empty(ouvertes)
             Assert.Equal(maison.Top, tuile.Top)
             Assert.Equal(maison.Left, tuile.Left)
@@ -48,7 +27,7 @@ Public Class MissingHandlerTests
             Assert.Equal(tours, compteurtriangle)
 
             ancreMauvaise.Enabled = True
-            ouvertes = PoserADroite(tuile, ancreBonne)
+            ouvertes = Deposer(tuile, ancreBonne, 30, 0)
             Try
                 Assert.Equal(ancreBonne.Top, tuile.Top)
                 Assert.Equal(ancreBonne.Left + 30, tuile.Left)

@@ -23,6 +23,24 @@ Public Module TestSetup
             .Invoke(tuile, New Object() {New MouseEventArgs(bouton, 1, 0, 0, 0)})
     End Sub
 
+    ' Lays ancre where Load lays a placed tile (disabled, above the stand), leaves tuile gauche, haut
+    ' from it as a drag does, 3 px off so the snap shows, and releases the left button on it.
+    ' Returns the exercise windows the drop opened.
+    Public Function Deposer(ByVal tuile As Control, ByVal ancre As Control, ByVal gauche As Integer, ByVal haut As Integer) As List(Of calculseul)
+        ancre.Top = 100
+        ancre.Left = 200
+        ancre.Visible = True
+        ancre.Enabled = False
+        tuile.Enabled = True
+        tuile.Visible = True
+        tuile.Top = ancre.Top + haut + 3
+        tuile.Left = ancre.Left + gauche - 3
+        Dim avant = Application.OpenForms.OfType(Of calculseul)().ToList()
+        Relache(tuile, MouseButtons.Left)
+        Application.DoEvents()
+        Return Application.OpenForms.OfType(Of calculseul)().Except(avant).ToList()
+    End Function
+
     ' Runs action and closes each message box it opens (they are modal), giving their captions.
     Public Function AnswerMessageBoxes(ByVal action As Action) As List(Of String)
         Return Ferme(action, Function(form) form.GetType().Name.Contains("MessageBox")).Select(Function(form) form.Text).ToList()
