@@ -39,6 +39,10 @@ Public Class REGLAGES
         If soustraction.Checked = True Then soustraction1 = 1 Else soustraction1 = 0
         If division.Checked = True Then division1 = 1 Else division1 = 0
         If multiplication.Checked = True Then multiplication1 = 1 Else multiplication1 = 0
+        If seul.Checked = False And a2.Checked = False And a3.Checked = False And a4.Checked = False Then
+            MessageBox.Show("Il faut choisir un mode", "ERREUR")
+            Exit Sub
+        End If
         ' The settings screen is hidden before a game opens. Nothing in this handler shows it
         ' again after the game form closes.
         Me.Hide()
@@ -921,7 +925,7 @@ Public Class REGLAGES
         choixdumode = 1
         ' FromFile resolves the name against the current directory and throws
         ' FileNotFoundException if the image is not there.
-        Me.BackgroundImage = System.Drawing.Image.FromFile("bonhommejrt.gif")
+        changerFond("bonhommejrt.gif")
         ' Only the name boxes that Play reads for this mode stay visible: nom1 here, nom2 and nom3
         ' for two players, nom4 to nom6 for three, and nom7 to nom10 for four.
         nom1.Visible = True
@@ -946,7 +950,7 @@ Public Class REGLAGES
         niveau2.Visible = False
         niveau3.Visible = False
         choixdumode = 2
-        Me.BackgroundImage = System.Drawing.Image.FromFile("bonhommejvt.gif")
+        changerFond("bonhommejvt.gif")
         nom1.Visible = False
         nom2.Visible = True
         nom3.Visible = True
@@ -967,7 +971,7 @@ Public Class REGLAGES
         niveau2.Visible = False
         niveau3.Visible = False
         choixdumode = 3
-        Me.BackgroundImage = System.Drawing.Image.FromFile("bonhommejrvt.gif")
+        changerFond("bonhommejrvt.gif")
         nom1.Visible = False
         nom2.Visible = False
         nom3.Visible = False
@@ -989,7 +993,7 @@ Public Class REGLAGES
         niveau2.Visible = False
         niveau3.Visible = False
         choixdumode = 4
-        Me.BackgroundImage = System.Drawing.Image.FromFile("bonhommejvbrt.gif")
+        changerFond("bonhommejvbrt.gif")
         nom1.Visible = False
         nom2.Visible = False
         nom3.Visible = False
@@ -1057,11 +1061,11 @@ Public Class REGLAGES
     End Sub
 
     ''' <summary>
-    ''' Digits and "." pass through. Every other typed character is discarded by setting Handled to
+    ''' Digits, "." and Backspace pass through. Every other typed character is discarded by setting Handled to
     ''' True. With MaxLength 4, the box holds at most four characters, for example "12.5".
     ''' </summary>
     Private Sub nombre_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles nombre.KeyPress
-        If IsNumeric(e.KeyChar) = True Or e.KeyChar = "." Then
+        If IsNumeric(e.KeyChar) = True Or e.KeyChar = "." Or e.KeyChar = ControlChars.Back Then
             e.Handled = False
         Else
             e.Handled = True
@@ -1283,5 +1287,11 @@ Public Class REGLAGES
     ''' </summary>
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Process.Start("alvatrapc.wmv")
+    End Sub
+
+    Private Sub changerFond(ByVal fichier As String)
+        Dim ancien As System.Drawing.Image = Me.BackgroundImage
+        Me.BackgroundImage = System.Drawing.Image.FromFile(fichier)
+        If ancien IsNot Nothing Then ancien.Dispose()
     End Sub
 End Class
