@@ -1,10 +1,10 @@
 Public Class aidef
 
     Private Sub aidef_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        RichTextBox1.Top = Me.Top
+        RichTextBox1.Top = 0
         RichTextBox1.Height = Me.Height
         RichTextBox1.Width = Me.Width
-        RichTextBox1.Left = Me.Left + 5
+        RichTextBox1.Left = 5
         ' Only langue values 1 to 4 load a help file; any other value keeps the designer's
         ' placeholder text.
         If langue = 1 Then
