@@ -2,7 +2,14 @@ Public Class calculseul
 
     <System.Runtime.InteropServices.DllImport("user32", EntryPoint:="BlockInput", ExactSpelling:=True, _
     CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
-    Public Shared Function BlockInput(ByVal fBlockIt As Long) As Long
+    Public Shared Function BlockInput(ByVal fBlockIt As Integer) As Integer
+    End Function
+
+    ' Loads the picture file, stretches it to the given size and releases the loaded file.
+    Private Shared Function ImageEtiree(ByVal fichier As String, ByVal largeur As Integer, ByVal hauteur As Integer) As Bitmap
+        Using source As Image = Image.FromFile(fichier)
+            Return New Bitmap(source, largeur, hauteur)
+        End Using
     End Function
 
     <System.Runtime.InteropServices.DllImport("kernel32", EntryPoint:="Sleep", ExactSpelling:=True, _
@@ -69,13 +76,13 @@ Public Class calculseul
                 Dim largeur As Integer = Me.Width
                 ' Image.FromFile resolves the name against the current directory and throws if the
                 ' file is missing. The Bitmap is stretched to the form's outer size.
-                Dim imgagrand1 As New Bitmap(Image.FromFile("bonhommejt.gif"), largeur, hauteur)
+                Dim imgagrand1 As Bitmap = ImageEtiree("bonhommejt.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand1
                 couleurfenetre = 0
             Else
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand2 As New Bitmap(Image.FromFile("bonhommert.gif"), largeur, hauteur)
+                Dim imgagrand2 As Bitmap = ImageEtiree("bonhommert.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand2
                 couleurfenetre = 1
             End If
@@ -84,13 +91,13 @@ Public Class calculseul
             If couleurfenetre = 1 Then
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand1 As New Bitmap(Image.FromFile("bonhommejt.gif"), largeur, hauteur)
+                Dim imgagrand1 As Bitmap = ImageEtiree("bonhommejt.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand1
                 couleurfenetre = 0
             Else
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand2 As New Bitmap(Image.FromFile("bonhommevt.gif"), largeur, hauteur)
+                Dim imgagrand2 As Bitmap = ImageEtiree("bonhommevt.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand2
                 couleurfenetre = 1
             End If
@@ -99,19 +106,19 @@ Public Class calculseul
             If couleurfenetre = 1 Then
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand1 As New Bitmap(Image.FromFile("bonhommejt.gif"), largeur, hauteur)
+                Dim imgagrand1 As Bitmap = ImageEtiree("bonhommejt.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand1
                 couleurfenetre = 2
             ElseIf couleurfenetre = 2 Then
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand2 As New Bitmap(Image.FromFile("bonhommevt.gif"), largeur, hauteur)
+                Dim imgagrand2 As Bitmap = ImageEtiree("bonhommevt.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand2
                 couleurfenetre = 0
             Else
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand1 As New Bitmap(Image.FromFile("bonhommert.gif"), largeur, hauteur)
+                Dim imgagrand1 As Bitmap = ImageEtiree("bonhommert.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand1
                 couleurfenetre = 1
             End If
@@ -120,25 +127,25 @@ Public Class calculseul
             If couleurfenetre = 1 Then
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand1 As New Bitmap(Image.FromFile("bonhommejt.gif"), largeur, hauteur)
+                Dim imgagrand1 As Bitmap = ImageEtiree("bonhommejt.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand1
                 couleurfenetre = 2
             ElseIf couleurfenetre = 2 Then
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand2 As New Bitmap(Image.FromFile("bonhommevt.gif"), largeur, hauteur)
+                Dim imgagrand2 As Bitmap = ImageEtiree("bonhommevt.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand2
                 couleurfenetre = 3
             ElseIf couleurfenetre = 3 Then
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand3 As New Bitmap(Image.FromFile("bonhommeb.gif"), largeur, hauteur)
+                Dim imgagrand3 As Bitmap = ImageEtiree("bonhommeb.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand3
                 couleurfenetre = 0
             Else
                 Dim hauteur As Integer = Me.Height
                 Dim largeur As Integer = Me.Width
-                Dim imgagrand3 As New Bitmap(Image.FromFile("bonhommert.gif"), largeur, hauteur)
+                Dim imgagrand3 As Bitmap = ImageEtiree("bonhommert.gif", largeur, hauteur)
                 Me.BackgroundImage = imgagrand3
                 couleurfenetre = 1
             End If
@@ -811,9 +818,16 @@ Public Class calculseul
         reg.Show() 'afficher la forme
     End Sub
 
+    ' Returns the chiffre operand, scaled by its m label when the row's first m label (temoin)
+    ' holds text, as Button1_Click does.
+    Private Function Operande(ByVal chiffre As Control, ByVal m As Control, ByVal temoin As Control) As Double
+        If temoin.Text = "" Then Return Val(chiffre.Text)
+        Return Val(chiffre.Text) * Val(m.Text)
+    End Function
+
     ''' <summary>
     ''' Hides the overlay, then focuses the first wrong box with its whole text selected, so typing
-    ''' replaces the old answer. These checks use only the chiffre operands, not the m labels. For
+    ''' replaces the old answer. As in Button1_Click, operands use the m labels when present. For
     ''' division, the Enabled flag decides which rows are checked. If all rows match, focus goes to
     ''' total when the sum differs.
     ''' </summary>
@@ -823,19 +837,19 @@ Public Class calculseul
 
         If signe1.Text = "+" Then
 
-            If Val(resultat1.Text) <> Val(chiffre1.Text) + Val(chiffre2.Text) Then
+            If Val(resultat1.Text) <> Operande(chiffre1, m1, m1) + Operande(chiffre2, m2, m1) Then
                 resultat1.Select()
                 resultat1.SelectionStart = 0
                 resultat1.SelectionLength = resultat1.Text.Length
                 Exit Sub
             End If
-            If Val(resultat2.Text) <> Val(chiffre3.Text) + Val(chiffre4.Text) Then
+            If Val(resultat2.Text) <> Operande(chiffre3, m3, m3) + Operande(chiffre4, m4, m3) Then
                 resultat2.Select()
                 resultat2.SelectionStart = 0
                 resultat2.SelectionLength = resultat2.Text.Length
                 Exit Sub
             End If
-            If Val(resultat3.Text) <> Val(chiffre5.Text) + Val(chiffre6.Text) Then
+            If Val(resultat3.Text) <> Operande(chiffre5, m5, m5) + Operande(chiffre6, m6, m5) Then
                 resultat3.Select()
                 resultat3.SelectionStart = 0
                 resultat3.SelectionLength = resultat3.Text.Length
@@ -846,21 +860,21 @@ Public Class calculseul
         If signe1.Text = "x" Then
 
 
-            If Val(resultat1.Text) <> Val(chiffre1.Text) * Val(chiffre2.Text) Then
+            If Val(resultat1.Text) <> Operande(chiffre1, m1, m1) * Operande(chiffre2, m2, m1) Then
                 resultat1.Select()
                 resultat1.SelectionStart = 0
                 resultat1.SelectionLength = resultat1.Text.Length
                 Exit Sub
             End If
 
-            If Val(resultat2.Text) <> Val(chiffre3.Text) * Val(chiffre4.Text) Then
+            If Val(resultat2.Text) <> Operande(chiffre3, m3, m3) * Operande(chiffre4, m4, m3) Then
                 resultat2.Select()
                 resultat2.SelectionStart = 0
                 resultat2.SelectionLength = resultat2.Text.Length
                 Exit Sub
             End If
 
-            If Val(resultat3.Text) <> Val(chiffre5.Text) * Val(chiffre6.Text) Then
+            If Val(resultat3.Text) <> Operande(chiffre5, m5, m5) * Operande(chiffre6, m6, m5) Then
                 resultat3.Select()
                 resultat3.SelectionStart = 0
                 resultat3.SelectionLength = resultat3.Text.Length
@@ -870,19 +884,19 @@ Public Class calculseul
 
         If signe1.Text = "-" Then
 
-            If Val(resultat1.Text) <> Val(chiffre1.Text) - Val(chiffre2.Text) Then
+            If Val(resultat1.Text) <> Operande(chiffre1, m1, m1) - Operande(chiffre2, m2, m1) Then
                 resultat1.Select()
                 resultat1.SelectionStart = 0
                 resultat1.SelectionLength = resultat1.Text.Length
                 Exit Sub
             End If
-            If Val(resultat2.Text) <> Val(chiffre3.Text) - Val(chiffre4.Text) Then
+            If Val(resultat2.Text) <> Operande(chiffre3, m3, m3) - Operande(chiffre4, m4, m3) Then
                 resultat2.Select()
                 resultat2.SelectionStart = 0
                 resultat2.SelectionLength = resultat2.Text.Length
                 Exit Sub
             End If
-            If Val(resultat3.Text) <> Val(chiffre5.Text) - Val(chiffre6.Text) Then
+            If Val(resultat3.Text) <> Operande(chiffre5, m5, m5) - Operande(chiffre6, m6, m5) Then
                 resultat3.Select()
                 resultat3.SelectionStart = 0
                 resultat3.SelectionLength = resultat3.Text.Length
@@ -895,7 +909,7 @@ Public Class calculseul
         If signe1.Text = ":" Then
 
             If resultat1.Enabled = True Then
-                If Val(resultat1.Text) <> Val(chiffre1.Text) \ Val(chiffre2.Text) Then
+                If Val(resultat1.Text) <> Operande(chiffre1, m1, m1) \ Operande(chiffre2, m2, m1) Then
                     resultat1.Select()
                     resultat1.SelectionStart = 0
                     resultat1.SelectionLength = resultat1.Text.Length
@@ -903,7 +917,7 @@ Public Class calculseul
                 End If
             End If
             If resultat2.Enabled = True Then
-                If Val(resultat2.Text) <> Val(chiffre3.Text) \ Val(chiffre4.Text) Then
+                If Val(resultat2.Text) <> Operande(chiffre3, m3, m3) \ Operande(chiffre4, m4, m3) Then
                     resultat2.Select()
                     resultat2.SelectionStart = 0
                     resultat2.SelectionLength = resultat2.Text.Length
@@ -911,7 +925,7 @@ Public Class calculseul
                 End If
             End If
             If resultat3.Enabled = True Then
-                If Val(resultat3.Text) <> Val(chiffre5.Text) \ Val(chiffre6.Text) Then
+                If Val(resultat3.Text) <> Operande(chiffre5, m5, m5) \ Operande(chiffre6, m6, m5) Then
                     resultat3.Select()
                     resultat3.SelectionStart = 0
                     resultat3.SelectionLength = resultat3.Text.Length
