@@ -756,7 +756,7 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Drag handler for triangle1_1. Its left-edge threshold is 10 pixels past the form's Left,
+    ''' Drag handler for triangle1_1. Its left-edge threshold is 10 pixels past the client left edge,
     ''' where the other four pieces use 1 pixel, so this piece is held further from the left edge.
     ''' </summary>
     Private Sub triangle1_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle1_1.MouseMoveEvent
@@ -771,32 +771,32 @@ Partial Public Class jeua2
             If _mouseDown Then
                 ' The top test runs first. In a corner where both the top and left thresholds are
                 ' met, only the top nudge applies and X keeps following the cursor. The threshold
-                ' is based on Me.Top, the form's own Top, so it shifts whenever the form itself is
-                ' moved.
-                If triangle1_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' is measured from the top of Panel1, the space the piece's Top
+                ' is given in.
+                If triangle1_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the cursor here. It steps one pixel down from the shared
-                    ' formNewPos each event, so with formNewPos.Y at 150 the piece goes to Y 151.
+                    ' Y is not taken from the cursor here. It steps one pixel down from the piece's
+                    ' own Top each event, so with Top at 0 the piece goes to Y 1.
                     ' Pulling back from the edge takes as many move events as pixels.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle1_1.Top + 1
                     triangle1_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle1_1.Left <= Me.Left + 10 Then
-                    MouseNewPos = MousePosition
-                    ' Mirror of the top nudge: X steps one pixel right from the shared formNewPos,
-                    ' for example 80 becomes 81, while Y follows the cursor.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle1_1.Left <= 10 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Mirror of the top nudge: X steps one pixel right from the piece's own Left,
+                    ' for example 8 becomes 9, while Y follows the cursor.
+                    formNewPos.X = triangle1_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' Free move. The cursor reading is applied as is, with no grab offset
-                    ' subtracted. The piece's top-left corner takes the cursor's coordinates, so a
-                    ' cursor at (300, 200) gives Location (300, 200).
-                    MouseNewPos = MousePosition
+                    ' Free move. The cursor reading is taken in Panel1's client coordinates, with no
+                    ' grab offset subtracted. The piece's top-left corner takes those coordinates,
+                    ' so a cursor at client point (300, 200) gives Location (300, 200).
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_1.Location = formNewPos
@@ -825,28 +825,28 @@ Partial Public Class jeua2
             If _mouseDown Then
                 ' The top threshold is checked before the left one, so in a corner only the
                 ' downward nudge applies.
-                If triangle1_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle1_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' One-pixel downward step built on the shared formNewPos, not on the cursor.
-                    ' With Y at 40 the piece goes to 41.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' One-pixel downward step built on the piece's own Top, not on the cursor.
+                    ' With Top at 40 the piece goes to 41.
+                    formNewPos.Y = triangle1_2.Top + 1
                     triangle1_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle1_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' One-pixel step to the right from the shared formNewPos; Y follows the
+                ElseIf triangle1_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' One-pixel step to the right from the piece's own Left; Y follows the
                     ' cursor.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle1_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' Free move: the piece's top-left corner takes the cursor's screen coordinates
+                    ' Free move: the piece's top-left corner takes the cursor's coordinates in Panel1
                     ' with no offset.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_2.Location = formNewPos
@@ -869,27 +869,27 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top test takes priority over the left test when both thresholds are met.
-                If triangle1_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle1_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Downward nudge of one pixel per move event, counted from the shared
-                    ' formNewPos.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Downward nudge of one pixel per move event, counted from the piece's
+                    ' own Top.
+                    formNewPos.Y = triangle1_3.Top + 1
                     triangle1_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle1_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' Rightward nudge of one pixel per move event, counted from the shared
-                    ' formNewPos.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle1_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Rightward nudge of one pixel per move event, counted from the piece's
+                    ' own Left.
+                    formNewPos.X = triangle1_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Free move: the piece's top-left corner is placed at the cursor reading.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_3.Location = formNewPos
@@ -910,27 +910,27 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top test takes priority over the left test when both thresholds are met.
-                If triangle1_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle1_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Downward nudge of one pixel per move event, counted from the shared
-                    ' formNewPos.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Downward nudge of one pixel per move event, counted from the piece's
+                    ' own Top.
+                    formNewPos.Y = triangle1_4.Top + 1
                     triangle1_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle1_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' Rightward nudge of one pixel per move event, counted from the shared
-                    ' formNewPos.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle1_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Rightward nudge of one pixel per move event, counted from the piece's
+                    ' own Left.
+                    formNewPos.X = triangle1_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Free move: the piece's top-left corner is placed at the cursor reading.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_4.Location = formNewPos
@@ -951,27 +951,27 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top test takes priority over the left test when both thresholds are met.
-                If triangle1_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle1_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Downward nudge of one pixel per move event, counted from the shared
-                    ' formNewPos.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Downward nudge of one pixel per move event, counted from the piece's
+                    ' own Top.
+                    formNewPos.Y = triangle1_5.Top + 1
                     triangle1_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle1_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' Rightward nudge of one pixel per move event, counted from the shared
-                    ' formNewPos.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle1_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Rightward nudge of one pixel per move event, counted from the piece's
+                    ' own Left.
+                    formNewPos.X = triangle1_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Free move: the piece's top-left corner is placed at the cursor reading.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_5.Location = formNewPos
