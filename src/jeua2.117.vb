@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
     Private Sub triangle15_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_4.MouseUpEvent
         ' Button 2 is the right button: the drag tile is swapped for triangle15_5, brought to the
-        ' front. There is no Return here, so the placement checks below still run for
+        ' front. It then returns, so the placement checks below do not run for
         ' triangle15_4.
         If e.button = 2 Then
             triangle15_4.Visible = False
             triangle15_5.Visible = True
             triangle15_5.BringToFront()
+            Return
         End If
 
         ' Button 1 is the left button, which ends the drag.
