@@ -18,37 +18,35 @@ Partial Public Class jeua2
             If _mouseDown Then
                 ' The top limit is tested before the left one, so at the corner only the top rule
                 ' runs: X follows the cursor while Y keeps creeping down.
-                If triangle1_6.Top <= Me.Top + 1 Then
-                    ' MousePosition is the cursor in screen coordinates, read fresh on every event
-                    ' rather than taken from e.
-                    MouseNewPos = MousePosition
-                    ' formNewPos is shared by every piece, so the nudge starts from the location
-                    ' the last handler wrote, not from this piece's own Top.
+                If triangle1_6.Top <= 1 Then
+                    ' MousePosition, the cursor in screen coordinates, is read fresh on every event
+                    ' rather than taken from e, and converted to Panel1's, those of Location.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not follow the cursor here. It is the last written Y plus one, so
-                    ' each move event pushes the piece down one pixel. For example, from
-                    ' formNewPos (250, 40) with the cursor at (300, 90), the piece goes to (300,
-                    ' 41), then (x, 42) on the next event, until its Top passes Me.Top + 1.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y does not follow the cursor here. It is this piece's Top plus one, so
+                    ' each move event pushes the piece down one pixel. For example, with the
+                    ' piece's Top at 0 and the cursor at (300, 90), the piece goes to (300,
+                    ' 1), then (x, 2) on the next event, until its Top passes 1.
+                    formNewPos.Y = triangle1_6.Top + 1
                     ' Location takes the whole point at once, so X and Y move in a single step.
                     triangle1_6.Location = formNewPos
                     ' formPos and MouseCurrentPos are updated in all three branches, so after any
                     ' move they match the location and cursor just applied.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle1_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top rule on the other axis. X is the last written X plus
-                    ' one per event, and Y follows the cursor. From (40, 250) the piece steps to
-                    ' (41, y), then (42, y), until its Left passes Me.Left + 1.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle1_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top rule on the other axis. X is this piece's Left plus
+                    ' one per event, and Y follows the cursor. From (0, 250) the piece steps to
+                    ' (1, y), then (2, y), until its Left passes 1.
+                    formNewPos.X = triangle1_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' Both axes take the cursor position directly. The piece's top-left corner
                     ' lands on the cursor, not at the point where the piece was grabbed.
                     formNewPos.X = MouseNewPos.X
@@ -72,25 +70,25 @@ Partial Public Class jeua2
         triangle2_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' One-pixel downward step from the shared last Y, not from this piece's Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' One-pixel downward step from this piece's own Top.
+                    formNewPos.Y = triangle2_1.Top + 1
                     triangle2_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle2_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' One-pixel rightward step from the shared last X, while Y follows the cursor.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' One-pixel rightward step from this piece's own Left, while Y follows the cursor.
+                    formNewPos.X = triangle2_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_1.Location = formNewPos
@@ -109,25 +107,25 @@ Partial Public Class jeua2
         triangle2_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y steps down one pixel per event from the shared formNewPos until the piece
-                    ' clears Me.Top + 1.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y steps down one pixel per event from the piece's own Top until its Top
+                    ' passes 1.
+                    formNewPos.Y = triangle2_2.Top + 1
                     triangle2_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle2_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_2.Location = formNewPos
@@ -146,23 +144,23 @@ Partial Public Class jeua2
         triangle2_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_3.Top + 1
                     triangle2_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle2_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_3.Location = formNewPos
@@ -181,23 +179,23 @@ Partial Public Class jeua2
         triangle2_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_4.Top + 1
                     triangle2_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle2_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_4.Location = formNewPos
@@ -216,23 +214,23 @@ Partial Public Class jeua2
         triangle2_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_5.Top + 1
                     triangle2_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle2_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_5.Location = formNewPos
@@ -251,23 +249,23 @@ Partial Public Class jeua2
         triangle2_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_6.Top + 1
                     triangle2_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle2_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_6.Location = formNewPos
@@ -286,23 +284,23 @@ Partial Public Class jeua2
         triangle3_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_1.Top + 1
                     triangle3_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle3_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_1.Location = formNewPos
@@ -321,23 +319,23 @@ Partial Public Class jeua2
         triangle3_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_2.Top + 1
                     triangle3_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle3_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_2.Location = formNewPos
@@ -356,23 +354,23 @@ Partial Public Class jeua2
         triangle3_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_3.Top + 1
                     triangle3_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle3_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_3.Location = formNewPos
@@ -391,23 +389,23 @@ Partial Public Class jeua2
         triangle3_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_4.Top + 1
                     triangle3_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle3_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_4.Location = formNewPos
@@ -426,23 +424,23 @@ Partial Public Class jeua2
         triangle3_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_5.Top + 1
                     triangle3_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle3_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_5.Location = formNewPos
@@ -461,23 +459,23 @@ Partial Public Class jeua2
         triangle3_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_6.Top + 1
                     triangle3_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle3_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_6.Location = formNewPos
@@ -500,23 +498,23 @@ Partial Public Class jeua2
             If _mouseDown Then
                 ' At the corner the top rule wins here too, so X follows the cursor and Y creeps
                 ' down one pixel per event.
-                If triangle4_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_1.Top + 1
                     triangle4_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle4_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_1.Location = formNewPos
@@ -535,23 +533,23 @@ Partial Public Class jeua2
         triangle4_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_2.Top + 1
                     triangle4_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle4_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_2.Location = formNewPos
@@ -570,23 +568,23 @@ Partial Public Class jeua2
         triangle4_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_3.Top + 1
                     triangle4_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle4_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_3.Location = formNewPos
@@ -605,23 +603,23 @@ Partial Public Class jeua2
         triangle4_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_4.Top + 1
                     triangle4_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle4_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_4.Location = formNewPos
@@ -640,23 +638,23 @@ Partial Public Class jeua2
         triangle4_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_5.Top + 1
                     triangle4_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle4_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_5.Location = formNewPos
@@ -675,23 +673,23 @@ Partial Public Class jeua2
         triangle4_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_6.Top + 1
                     triangle4_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle4_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' On déplace en abscisse et ordonnée
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_6.Location = formNewPos
