@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle16_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_1.MouseUpEvent
         ' e.button uses the VB6 codes, 1 for the left button and 2 for the right. A right release
-        ' swaps in triangle16_2, but the placement checks below still run.
+        ' swaps in triangle16_2 and ends the handler before the placement checks below.
         If e.button = 2 Then
             Me.triangle16_1.Visible = False
             Me.triangle16_2.Visible = True
             ' BringToFront puts triangle16_2 on top of overlapping controls in the same parent.
             Me.triangle16_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown; a right release leaves it as it was.
         If e.button = 1 Then _mouseDown = False
