@@ -2,18 +2,18 @@ Partial Public Class jeua2
     Inherits Form
 
     ''' <summary>
-    ''' Handles the release of tile triangle16_5. A right click swaps it for triangle16_6. Then the
-    ''' handler tries to attach the tile beside a placed tile, checks edge colours, opens one
+    ''' Handles the release of tile triangle16_5. A right click swaps it for triangle16_6. Otherwise
+    ''' the handler tries to attach the tile beside a placed tile, checks edge colours, opens one
     ''' exercise window per accepted drop and counts it.
     ''' </summary>
     Private Sub triangle16_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_5.MouseUpEvent
-        ' Button code 2 is the right button. After the swap, execution still falls through to the
+        ' Button code 2 is the right button. After the swap, the handler ends without running the
         ' placement checks below.
         If e.button = 2 Then
             triangle16_5.Visible = False
             triangle16_6.Visible = True
             triangle16_6.BringToFront()
-
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False
