@@ -15,19 +15,19 @@ Partial Public Class jeua2
         ' although it has already been brought to the front.
         If e.button = 1 Then
             If _mouseDown = True Then
-                ' The piece's Top is compared with the form's own Top plus one pixel. Because this
+                ' The piece's Top is compared with the top of Panel1 plus one pixel. Because this
                 ' test comes first, a piece meeting both the top and left conditions gets only the
                 ' Y nudge, and its X still follows the pointer.
-                If triangle8_2.Top <= Me.Top + 1 Then
-                    ' Control.MousePosition is read at this moment in screen coordinates rather
-                    ' than taken from the event arguments.
-                    MouseNewPos = MousePosition
+                If triangle8_2.Top <= 1 Then
+                    ' Control.MousePosition is read at this moment rather than taken from the
+                    ' event arguments, and converted from screen to Panel1 coordinates.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not come from the pointer: it is 1 more than the last Y given to any
-                    ' piece. For example, with formNewPos at (120, 5) and the pointer at (300, 2),
-                    ' the piece goes to (300, 6), and each further event while this test holds
+                    ' Y does not come from the pointer: it is 1 more than the piece's own Top.
+                    ' For example, with the piece at Top 0 and the pointer at (300, 2),
+                    ' the piece goes to (300, 1), and each further event while this test holds
                     ' adds another 1.
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle8_2.Top + 1
                     ' Location is set as one Point, so X and Y change in a single move.
                     triangle8_2.Location = formNewPos
                     ' Point is a structure, so formPos and MouseCurrentPos receive copies of the
@@ -36,22 +36,22 @@ Partial Public Class jeua2
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' This is reached only when the top test has failed. The piece's Left is
-                    ' compared with the form's Left plus one pixel in the same way.
-                    If triangle8_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    ' compared with Panel1's left edge plus one pixel in the same way.
+                    If triangle8_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         ' This mirrors the top-edge case: Y follows the pointer and X is 1 more
-                        ' than its last value. For example, with formNewPos at (3, 80) and the
-                        ' pointer at (1, 200), the piece goes to (4, 200).
-                        formNewPos.X += 1
+                        ' than the piece's own Left. For example, with the piece at Left 1 and the
+                        ' pointer at (0, 200), the piece goes to (2, 200).
+                        formNewPos.X = triangle8_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        ' In a free drag the piece's Location becomes the pointer's screen
-                        ' position as it is, with no offset for the point where the piece was
+                        ' In a free drag the piece's Location becomes the pointer's position in
+                        ' Panel1 as it is, with no offset for the point where the piece was
                         ' grabbed.
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_2.Location = formNewPos
@@ -75,23 +75,23 @@ Partial Public Class jeua2
         triangle8_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle8_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle8_3.Top + 1
                     triangle8_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle8_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_3.Location = formNewPos
@@ -106,30 +106,30 @@ Partial Public Class jeua2
 
 
     ''' <summary>
-    ''' Applies the same drag rules to triangle8_4. An edge nudge here continues from formNewPos as
-    ''' the previous move left it, whichever piece that was.
+    ''' Applies the same drag rules to triangle8_4. An edge nudge here continues from the piece's
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle8_4_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle8_4.MouseMoveEvent
         triangle8_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle8_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle8_4.Top + 1
                     triangle8_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle8_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_4.Location = formNewPos
@@ -151,23 +151,23 @@ Partial Public Class jeua2
         triangle8_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle8_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle8_5.Top + 1
                     triangle8_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle8_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_5.Location = formNewPos
@@ -188,23 +188,23 @@ Partial Public Class jeua2
         triangle8_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle8_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle8_6.Top + 1
                     triangle8_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle8_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_6.Location = formNewPos
@@ -224,23 +224,23 @@ Partial Public Class jeua2
         triangle9_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle9_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle9_1.Top + 1
                     triangle9_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle9_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_1.Location = formNewPos
@@ -260,23 +260,23 @@ Partial Public Class jeua2
         triangle9_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle9_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle9_2.Top + 1
                     triangle9_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle9_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_2.Location = formNewPos
@@ -297,23 +297,23 @@ Partial Public Class jeua2
         triangle9_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle9_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle9_3.Top + 1
                     triangle9_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle9_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_3.Location = formNewPos
@@ -335,23 +335,23 @@ Partial Public Class jeua2
         triangle9_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle9_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle9_4.Top + 1
                     triangle9_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle9_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_4.Location = formNewPos
@@ -372,23 +372,23 @@ Partial Public Class jeua2
         triangle9_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle9_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle9_5.Top + 1
                     triangle9_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle9_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_5.Location = formNewPos
@@ -408,23 +408,23 @@ Partial Public Class jeua2
         triangle9_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle9_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle9_6.Top + 1
                     triangle9_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle9_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle9_6.Location = formNewPos
@@ -443,23 +443,23 @@ Partial Public Class jeua2
         triangle10_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle10_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle10_1.Top + 1
                     triangle10_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle10_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_1.Location = formNewPos
@@ -473,30 +473,30 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Applies the same drag rules to triangle10_2. An edge nudge continues from the last position
-    ''' given to any piece.
+    ''' Applies the same drag rules to triangle10_2. An edge nudge continues from the piece's own
+    ''' position.
     ''' </summary>
     Private Sub triangle10_2_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle10_2.MouseMoveEvent
         triangle10_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle10_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle10_2.Top + 1
                     triangle10_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle10_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_2.Location = formNewPos
@@ -515,23 +515,23 @@ Partial Public Class jeua2
         triangle10_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle10_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle10_3.Top + 1
                     triangle10_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle10_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_3.Location = formNewPos
@@ -552,23 +552,23 @@ Partial Public Class jeua2
         triangle10_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle10_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle10_4.Top + 1
                     triangle10_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle10_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_4.Location = formNewPos
@@ -590,23 +590,23 @@ Partial Public Class jeua2
         triangle10_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle10_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle10_5.Top + 1
                     triangle10_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle10_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_5.Location = formNewPos
@@ -626,23 +626,23 @@ Partial Public Class jeua2
         triangle10_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle10_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle10_6.Top + 1
                     triangle10_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle10_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle10_6.Location = formNewPos
@@ -661,23 +661,23 @@ Partial Public Class jeua2
         triangle11_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle11_1.Top + 1
                     triangle11_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle11_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle11_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle11_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle11_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle11_1.Location = formNewPos
@@ -691,30 +691,30 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Applies the same drag rules to triangle11_2. The edge tests compare against the form's Top
-    ''' and Left plus one pixel, as in the other handlers.
+    ''' Applies the same drag rules to triangle11_2. The edge tests compare against Panel1's top
+    ''' and left edges plus one pixel, as in the other handlers.
     ''' </summary>
     Private Sub triangle11_2_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle11_2.MouseMoveEvent
         triangle11_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle11_2.Top + 1
                     triangle11_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle11_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle11_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle11_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle11_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle11_2.Location = formNewPos
