@@ -14,36 +14,36 @@ Partial Public Class jeua2
         ' no longer exactly 1.
         If e.button = 1 Then
             If _mouseDown Then
-                ' The piece's Top is compared with the form's own Top plus one pixel. The top test
+                ' The piece's Top is compared with the top of Panel1 plus one pixel. The top test
                 ' runs first, so when both edges are close only the top nudge applies and the left
                 ' nudge never runs.
-                If triangle17_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle17_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' X still follows the pointer, so the piece can slide sideways along the top
                     ' edge.
                     formNewPos.X = MouseNewPos.X
-                    ' Y steps from the previous shared value, not from the pointer. If
-                    ' formNewPos.Y was 120 it becomes 121, and it grows by one on each move event
+                    ' Y steps from the piece's own Top, not from the pointer. If
+                    ' its Top was 0 it becomes 1, and it grows by one on each move event
                     ' while this branch holds.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_5.Top + 1
                     triangle17_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' This is reached only when the top test failed. It mirrors the top case: X
-                    ' steps by one from the shared value (15 becomes 16) while Y follows the
+                    ' steps by one from the piece's own Left (1 becomes 2) while Y follows the
                     ' pointer.
-                    If triangle17_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle17_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle17_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle17_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        ' Free case: the piece is placed at the pointer's position as
-                        ' MousePosition reports it.
-                        MouseNewPos = MousePosition
+                        ' Free case: the piece is placed at the pointer's position, read from
+                        ' MousePosition in Panel1's coordinates.
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle17_5.Location = formNewPos
@@ -58,30 +58,30 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Drags triangle17_6 by the same rules as triangle17_5. Because formNewPos is shared, an edge
-    ''' nudge here starts from the point last set while dragging any other piece.
+    ''' Drags triangle17_6 by the same rules as triangle17_5. An edge
+    ''' nudge here starts from this piece's own Top or Left.
     ''' </summary>
     Private Sub triangle17_6_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle17_6.MouseMoveEvent
         triangle17_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle17_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_6.Top + 1
                     triangle17_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle17_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle17_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle17_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle17_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle17_6.Location = formNewPos
@@ -102,23 +102,23 @@ Partial Public Class jeua2
         triangle18_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle18_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_1.Top + 1
                     triangle18_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle18_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle18_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle18_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_1.Location = formNewPos
@@ -138,23 +138,23 @@ Partial Public Class jeua2
         triangle18_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle18_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_2.Top + 1
                     triangle18_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle18_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle18_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle18_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_2.Location = formNewPos
@@ -174,23 +174,23 @@ Partial Public Class jeua2
         triangle18_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle18_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_3.Top + 1
                     triangle18_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle18_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle18_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle18_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_3.Location = formNewPos
@@ -210,23 +210,23 @@ Partial Public Class jeua2
         triangle18_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle18_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_4.Top + 1
                     triangle18_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle18_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle18_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle18_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_4.Location = formNewPos
@@ -246,23 +246,23 @@ Partial Public Class jeua2
         triangle18_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle18_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_5.Top + 1
                     triangle18_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle18_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle18_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle18_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_5.Location = formNewPos
@@ -275,30 +275,30 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Drags triangle18_6 by the same rules. The edge tests compare against the form's Top and Left
-    ''' plus one pixel.
+    ''' Drags triangle18_6 by the same rules. The edge tests compare against Panel1's top and left
+    ''' edges plus one pixel.
     ''' </summary>
     Private Sub triangle18_6_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle18_6.MouseMoveEvent
         triangle18_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle18_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_6.Top + 1
                     triangle18_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle18_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle18_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle18_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle18_6.Location = formNewPos
@@ -312,30 +312,30 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Drags triangle19_1 by the same rules. An edge nudge continues from the shared formNewPos,
-    ''' not from this piece's own location.
+    ''' Drags triangle19_1 by the same rules. An edge nudge continues from this piece's own
+    ''' location.
     ''' </summary>
     Private Sub triangle19_1_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle19_1.MouseMoveEvent
         triangle19_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle19_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_1.Top + 1
                     triangle19_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle19_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle19_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle19_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_1.Location = formNewPos
@@ -355,23 +355,23 @@ Partial Public Class jeua2
         triangle19_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle19_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_2.Top + 1
                     triangle19_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle19_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle19_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle19_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_2.Location = formNewPos
@@ -390,23 +390,23 @@ Partial Public Class jeua2
         triangle19_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle19_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_3.Top + 1
                     triangle19_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle19_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle19_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle19_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_3.Location = formNewPos
@@ -426,23 +426,23 @@ Partial Public Class jeua2
         triangle19_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle19_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_4.Top + 1
                     triangle19_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle19_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle19_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle19_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_4.Location = formNewPos
@@ -462,23 +462,23 @@ Partial Public Class jeua2
         triangle19_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle19_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle19_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_5.Top + 1
                     triangle19_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle19_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle19_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle19_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_5.Location = formNewPos
@@ -492,29 +492,29 @@ Partial Public Class jeua2
     End Sub
     ''' <summary>
     ''' Drags triangle19_6 by the same rules. Near the top edge Y grows by one per event, for
-    ''' example 120, 121, 122, while X tracks the pointer.
+    ''' example 0, 1, 2, while X tracks the pointer.
     ''' </summary>
     Private Sub triangle19_6_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle19_6.MouseMoveEvent
         triangle19_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle19_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_6.Top + 1
                     triangle19_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle19_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle19_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle19_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle19_6.Location = formNewPos
@@ -535,23 +535,23 @@ Partial Public Class jeua2
         triangle20_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle20_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle20_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_1.Top + 1
                     triangle20_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle20_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle20_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle20_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_1.Location = formNewPos
@@ -571,23 +571,23 @@ Partial Public Class jeua2
         triangle20_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle20_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle20_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_2.Top + 1
                     triangle20_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle20_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle20_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle20_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_2.Location = formNewPos
@@ -607,23 +607,23 @@ Partial Public Class jeua2
         triangle20_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle20_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle20_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_3.Top + 1
                     triangle20_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle20_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle20_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle20_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_3.Location = formNewPos
@@ -636,30 +636,30 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Drags triangle20_4 by the same rules. An edge nudge starts from the point last set while
-    ''' dragging any piece, since formNewPos is shared.
+    ''' Drags triangle20_4 by the same rules. An edge nudge starts from this piece's own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle20_4_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle20_4.MouseMoveEvent
         triangle20_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle20_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle20_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_4.Top + 1
                     triangle20_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle20_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle20_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle20_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_4.Location = formNewPos
@@ -679,23 +679,23 @@ Partial Public Class jeua2
         triangle20_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle20_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle20_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_5.Top + 1
                     triangle20_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle20_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle20_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle20_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle20_5.Location = formNewPos
