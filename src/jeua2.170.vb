@@ -11,12 +11,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle24_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_4.MouseUpEvent
 
-        ' Button 2 swaps this piece for triangle24_5 and brings that one to the front. No Exit Sub
-        ' follows, so the snap checks below still run for triangle24_4 after a right click.
+        ' Button 2 swaps this piece for triangle24_5 and brings that one to the front. The handler
+        ' then leaves, so no snap checks run for triangle24_4 after a right click.
         If e.button = 2 Then
             triangle24_4.Visible = False 'Si je clique sur le bouton droit de la souris, je rends invisible le triangle que je manipule
             triangle24_5.Visible = True ' Et je rends visible son antagoniste pantoufle. Et je "focalize" l'antagoniste
             triangle24_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag. For other buttons _mouseDown keeps its value.
         If e.button = 1 Then
