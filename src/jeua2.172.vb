@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' counting.
     ''' </summary>
     Private Sub triangle24_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_6.MouseUpEvent
-        ' A right-button release swaps this control for triangle24_1 but does not return here. The
-        ' drop logic below still runs for both buttons.
+        ' A right-button release swaps this control for triangle24_1 and returns here. The drop
+        ' logic below runs only for other buttons.
         If e.button = 2 Then
             triangle24_6.Visible = False
             triangle24_1.Visible = True
             triangle24_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' Reset on every drop so that flags left by an earlier drop cannot carry into this one.
