@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' search below relies on that.
     ''' </summary>
     Private Sub triangle25_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_6.MouseUpEvent
-        ' A right-click hides this tile and brings triangle25_1 to the front. Nothing exits here,
-        ' so the drop checks below still run for the hidden tile.
+        ' A right-click hides this tile and brings triangle25_1 to the front, then leaves, so
+        ' the drop checks below do not run for the hidden tile.
         If e.button = 2 Then
             triangle25_6.Visible = False
             triangle25_1.Visible = True
             triangle25_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then
