@@ -3,7 +3,7 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Drags triangle20_6 while the left button is held. The piece follows the pointer freely,
-    ''' except within one pixel of the form's top or left position, where it is pushed one pixel
+    ''' except within one pixel of the board's top or left edge, where it is pushed one pixel
     ''' inward per event instead.
     ''' </summary>
     Private Sub triangle20_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle20_6.MouseMoveEvent
@@ -16,38 +16,37 @@ Partial Public Class jeua2
             ' Pieces move only while _mouseDown is True. There is one flag for the whole form, so
             ' it is not tied to the piece under the pointer.
             If _mouseDown Then
-                ' The piece's Top is measured inside its parent, while Me.Top is the form's
-                ' distance from the top of the screen. With the form at Top 100, this band holds
-                ' for any piece Top up to 101.
-                If triangle20_6.Top <= Me.Top + 1 Then
-                    ' Control.MousePosition is in screen coordinates. It is written into the
-                    ' piece's Location unchanged, so the piece's top-left corner, not the point
-                    ' that was grabbed, lands on those numbers.
-                    MouseNewPos = Control.MousePosition
+                ' The piece's Top is measured inside its parent, so the parent's top edge is at 0.
+                ' This band holds for any piece Top up to 1.
+                If triangle20_6.Top <= 1 Then
+                    ' Control.MousePosition is in screen coordinates. It is converted to Panel1's,
+                    ' those of the piece's Location, so the piece's top-left corner, not the point
+                    ' that was grabbed, lands on the pointer.
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' In the top band the height does not follow the pointer. It is the previous
-                    ' formNewPos.Y plus one, so each move event pushes the piece one pixel further
-                    ' down. With formNewPos.Y at 40 the piece goes to Y 41, then 42 on the next
+                    ' In the top band the height does not follow the pointer. It is the piece's
+                    ' own Top plus one, so each move event pushes the piece one pixel further
+                    ' down. With Top at 0 the piece goes to Y 1, then 2 on the next
                     ' event, while X still tracks the pointer.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_6.Top + 1
                     triangle20_6.Location = formNewPos
                     ' formPos and MouseCurrentPos keep the last location placed and the pointer
                     ' reading it came from. Like formNewPos, they are shared by all pieces.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' In the left band X is the previous formNewPos.X plus one and Y tracks the
-                    ' pointer. From X 15 the piece goes to 16, then 17, one pixel per move event.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle20_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' In the left band X is the piece's own Left plus one and Y tracks the
+                    ' pointer. From X 0 the piece goes to 1, then 2, one pixel per move event.
+                    formNewPos.X = triangle20_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Away from both limits, the piece's top-left corner is placed at the
-                    ' pointer's screen position on every move event.
-                    MouseNewPos = Control.MousePosition
+                    ' pointer's position inside the piece's parent on every move event.
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_6.Location = formNewPos
@@ -62,34 +61,32 @@ Partial Public Class jeua2
     End Sub
     ''' <summary>
     ''' Same drag rules as triangle20_6, applied to triangle21_1. It uses the same shared position
-    ''' fields, so a nudge here continues from the last piece moved.
+    ''' fields; its nudges start from its own Top and Left.
     ''' </summary>
     Private Sub triangle21_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle21_1.MouseMoveEvent
         triangle21_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                ' The top limit compares the piece's Top inside the form with the form's screen
-                ' Top plus one.
-                If triangle21_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                ' The top limit compares the piece's Top inside Panel1 with Panel1's top edge
+                ' plus one.
+                If triangle21_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The new Y is one more than the last Y stored in the shared formNewPos,
-                    ' whichever piece set it.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The new Y is one more than this piece's own Top.
+                    formNewPos.Y = triangle21_1.Top + 1
                     triangle21_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' The new X is one more than the last X stored in the shared formNewPos,
-                    ' whichever piece set it.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' The new X is one more than this piece's own Left.
+                    formNewPos.X = triangle21_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_1.Location = formNewPos
@@ -107,22 +104,22 @@ Partial Public Class jeua2
         triangle21_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle21_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle21_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_2.Top + 1
                     triangle21_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_2.Location = formNewPos
@@ -140,22 +137,22 @@ Partial Public Class jeua2
         triangle21_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle21_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle21_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_3.Top + 1
                     triangle21_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_3.Location = formNewPos
@@ -173,22 +170,22 @@ Partial Public Class jeua2
         triangle21_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle21_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle21_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_4.Top + 1
                     triangle21_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_4.Location = formNewPos
@@ -206,22 +203,22 @@ Partial Public Class jeua2
         triangle21_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle21_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle21_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_5.Top + 1
                     triangle21_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_5.Location = formNewPos
@@ -239,22 +236,22 @@ Partial Public Class jeua2
         triangle21_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle21_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle21_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_6.Top + 1
                     triangle21_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_6.Location = formNewPos
@@ -272,22 +269,22 @@ Partial Public Class jeua2
         triangle22_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle22_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle22_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_1.Top + 1
                     triangle22_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_1.Location = formNewPos
@@ -305,22 +302,22 @@ Partial Public Class jeua2
         triangle22_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle22_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle22_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_2.Top + 1
                     triangle22_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_2.Location = formNewPos
@@ -338,22 +335,22 @@ Partial Public Class jeua2
         triangle22_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle22_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle22_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_3.Top + 1
                     triangle22_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_3.Location = formNewPos
@@ -371,22 +368,22 @@ Partial Public Class jeua2
         triangle22_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle22_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle22_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_4.Top + 1
                     triangle22_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_4.Location = formNewPos
@@ -404,22 +401,22 @@ Partial Public Class jeua2
         triangle22_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle22_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle22_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_5.Top + 1
                     triangle22_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_5.Location = formNewPos
@@ -437,22 +434,22 @@ Partial Public Class jeua2
         triangle22_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle22_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle22_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_6.Top + 1
                     triangle22_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_6.Location = formNewPos
@@ -470,22 +467,22 @@ Partial Public Class jeua2
         triangle23_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle23_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle23_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_1.Top + 1
                     triangle23_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_1.Location = formNewPos
@@ -503,22 +500,22 @@ Partial Public Class jeua2
         triangle23_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle23_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle23_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_2.Top + 1
                     triangle23_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_2.Location = formNewPos
@@ -536,22 +533,22 @@ Partial Public Class jeua2
         triangle23_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle23_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle23_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_3.Top + 1
                     triangle23_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_3.Location = formNewPos
@@ -569,22 +566,22 @@ Partial Public Class jeua2
         triangle23_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle23_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle23_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_4.Top + 1
                     triangle23_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_4.Location = formNewPos
@@ -602,22 +599,22 @@ Partial Public Class jeua2
         triangle23_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle23_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle23_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_5.Top + 1
                     triangle23_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_5.Location = formNewPos
@@ -635,22 +632,22 @@ Partial Public Class jeua2
         triangle23_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle23_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle23_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_6.Top + 1
                     triangle23_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_6.Location = formNewPos
