@@ -91,6 +91,12 @@ Public Class StartTests
         reglages.division.Checked = False
         Assert.Equal({"ERREUR"}, AnswerMessageBoxes(Sub() reglages.Button1.PerformClick()))
         Assert.True(reglages.Visible)
+
+        ' A settings file that holds no mode leaves every mode button unchecked.
+        reglages.addition.Checked = True
+        reglages.seul.Checked = False
+        Assert.Equal({"ERREUR"}, AnswerMessageBoxes(Sub() reglages.Button1.PerformClick()))
+        Assert.True(reglages.Visible)
         reglages.Close()
     End Sub
 
@@ -139,6 +145,10 @@ Public Class StartTests
             onKeyPress.Invoke(reglages.nombre, {press})
             Assert.Equal(Not (Char.IsDigit(key) Or key = "."c), press.Handled)
         Next
+        ' Backspace is editing, not a typed character: it reaches the box.
+        Dim retour As New KeyPressEventArgs(ControlChars.Back)
+        onKeyPress.Invoke(reglages.nombre, {retour})
+        Assert.False(retour.Handled)
         reglages.Close()
     End Sub
 End Class
