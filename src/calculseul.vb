@@ -14,7 +14,7 @@ Public Class calculseul
 
     <System.Runtime.InteropServices.DllImport("kernel32", EntryPoint:="Sleep", ExactSpelling:=True, _
     CharSet:=System.Runtime.InteropServices.CharSet.Ansi, SetLastError:=True)> _
-    Private Shared Sub Sleep(ByVal dwMilliseconds As Long)
+    Private Shared Sub Sleep(ByVal dwMilliseconds As Integer)
     End Sub
 
 
