@@ -65,6 +65,20 @@ Public Class ExerciseWindowTests
     End Sub
 
     <Fact>
+    Public Sub OverlayButtonGoesToTheWrongBoxOfAMultiplierExercise()
+        Dim exercise = OpenExercise("+", 2)
+        exercise.m1.Text = "3 x" : exercise.m2.Text = "3 x"
+        exercise.m3.Text = "3 x" : exercise.m4.Text = "3 x"
+        exercise.resultat1.Text = "30"
+        exercise.resultat2.Text = "9"
+        exercise.Button1.PerformClick()
+        Assert.True(exercise.erreurcalcul.Visible)
+        exercise.erreur.PerformClick()
+        Assert.Same(exercise.resultat2, exercise.ActiveControl)
+        exercise.Close()
+    End Sub
+
+    <Fact>
     Public Sub TurnNumberPicksWhichScoreGetsThePoints()
         scorenom1 = 0 : scorepc1 = 0
         Dim exercise = OpenExercise("+", 1)
