@@ -7,7 +7,7 @@ Public Class REGLAGES
     ''' BlockInput from user32: a nonzero argument blocks keyboard and mouse input to applications,
     ''' and zero releases it.
     ''' </summary>
-    Public Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Long) As Long
+    Public Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Integer) As Integer
 #End Region
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

@@ -119,6 +119,6 @@ Partial Public Class jeua2
     ''' Declare statement is implicitly Shared, so other classes can call it as jeua2.BlockInput
     ''' without an instance of the form.
     ''' </summary>
-    Public Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Long) As Long
+    Public Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Integer) As Integer
 
 End Class

@@ -62,6 +62,6 @@ Partial Public Class jeua3
     ''' thread ends or Ctrl+Alt+Del is pressed. Declare members are implicitly Shared, so this can
     ''' be called as jeua3.BlockInput without an instance.
     ''' </summary>
-    Public Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Long) As Long
+    Public Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Integer) As Integer
 
 End Class

@@ -19,7 +19,7 @@ Partial Public Class jeua4
     ''' Otherwise the user has no input until the blocking thread calls again with zero or exits, or
     ''' presses Ctrl+Alt+Del, which releases the block.
     ''' </summary>
-    Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Long) As Long
+    Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Integer) As Integer
 
     ''' <summary>
     ''' Point is a structure, so storing one keeps a copy. Later cursor movement does not change a

@@ -172,5 +172,5 @@ Partial Public Class seul
     ''' between blocking and releasing leaves the user with no keyboard or mouse until one of those
     ''' events, so the release belongs in a Finally block.
     ''' </summary>
-    Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Long) As Long
+    Declare Function BlockInput Lib "user32" (ByVal fBlockIt As Integer) As Integer
 End Class
