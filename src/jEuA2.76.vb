@@ -14,6 +14,7 @@ Partial Public Class jeua2
             triangle8_4.Visible = False
             triangle8_5.Visible = True
             triangle8_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

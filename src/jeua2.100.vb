@@ -19,6 +19,7 @@ Partial Public Class jeua2
             triangle12_4.Visible = False
             triangle12_5.Visible = True
             triangle12_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -7,11 +7,12 @@ Partial Public Class jeua2
         Dim f3 As calculseul
 
         ' Button 2 is the right button: it hides this tile and shows triangle12_6 in front. The
-        ' placement checks below still run afterwards.
+        ' placement checks below do not run afterwards.
         If e.button = 2 Then
             triangle12_5.Visible = False
             triangle12_6.Visible = True
             triangle12_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown.

@@ -7,12 +7,13 @@ Partial Public Class jeua2
     ''' counter.
     ''' </summary>
     Private Sub triangle12_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_6.MouseUpEvent
-        ' A right click swaps triangle12_6 for triangle12_1. The placement checks below still run
+        ' A right click swaps triangle12_6 for triangle12_1. The placement checks below do not run
         ' afterwards.
         If e.button = 2 Then 'bouton droit
             triangle12_6.Visible = False
             triangle12_1.Visible = True
             triangle12_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

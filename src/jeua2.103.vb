@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' piece (trg3). A later one is tried only when no earlier one snapped.
     ''' </summary>
     Private Sub triangle13_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_1.MouseUpEvent
-        ' A right-button release swaps triangle13_1 for triangle13_2. The placement logic below
-        ' still runs for both buttons.
+        ' A right-button release swaps triangle13_1 for triangle13_2. The placement logic below does
+        ' not run after a right release.
         If e.button = 2 Then
             triangle13_1.Visible = False
             triangle13_2.Visible = True
             triangle13_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,11 +8,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle13_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_2.MouseUpEvent
         ' A right-click swaps this tile for triangle13_3 and brings that one to the front. The
-        ' placement logic below still runs for triangle13_2.
+        ' placement logic below does not run for triangle13_2.
         If e.button = 2 Then
             triangle13_2.Visible = False
             triangle13_3.Visible = True
             triangle13_3.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button ends the drag.

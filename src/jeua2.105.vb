@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle13_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_3.MouseUpEvent
         ' The right button swaps this piece for triangle13_4 and brings that one to the front. The
-        ' placement checks below still run for triangle13_3.
+        ' placement checks below do not run for triangle13_3.
         If e.button = 2 Then
             triangle13_3.Visible = False
             triangle13_4.Visible = True
             triangle13_4.BringToFront()
+            Exit Sub
 
         End If
         ' The left button ends the drag.

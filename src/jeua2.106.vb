@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle13_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_4.MouseUpEvent
-        ' Button 2 is the right button: it swaps this tile for triangle13_5. No Exit Sub follows,
-        ' so the placement checks below still run with triangle13_4's position.
+        ' Button 2 is the right button: it swaps this tile for triangle13_5. The handler leaves
+        ' here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle13_4.Visible = False
             triangle13_5.Visible = True
             triangle13_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

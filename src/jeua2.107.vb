@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' rejected drop sends the tile back to triangle13_2's position.
     ''' </summary>
     Private Sub triangle13_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_5.MouseUpEvent
-        ' The right button swaps this tile for triangle13_6. The placement logic below still runs,
-        ' because neither button check exits the handler.
+        ' The right button swaps this tile for triangle13_6. The placement logic below does not run,
+        ' because the handler leaves here.
         If e.button = 2 Then
             triangle13_5.Visible = False
             triangle13_6.Visible = True
             triangle13_6.BringToFront()
+            Exit Sub
         End If
         ' Ending the drag here stops the mouse-move code from moving the tile further once it has
         ' been released.

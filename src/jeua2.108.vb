@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle13_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_6.MouseUpEvent
-        ' A right click hides this piece and brings triangle13_1 to the front. The drop checks
-        ' below still run for triangle13_6.
+        ' A right click hides this piece and brings triangle13_1 to the front. The drop checks below
+        ' do not run for triangle13_6.
         If e.button = 2 Then
             triangle13_6.Visible = False
             triangle13_1.Visible = True
             triangle13_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then _mouseDown = False

@@ -14,11 +14,12 @@ Partial Public Class jeua2
         Dim calcul3 As calculseul
 
         ' A right-button release hides this tile and shows triangle14_3 in front of it. The
-        ' placement checks below still run on triangle14_2 afterwards.
+        ' placement checks below do not run on triangle14_2 afterwards.
         If e.button = 2 Then
             triangle14_2.Visible = False
             triangle14_3.Visible = True
             triangle14_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then

@@ -8,6 +8,7 @@ Partial Public Class jeua2
             triangle14_3.Visible = False
             triangle14_4.Visible = True
             triangle14_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only for the left button.

@@ -4,11 +4,12 @@ Partial Public Class jeua2
     Private Sub triangle14_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_4.MouseUpEvent
 
         ' A right click swaps this tile for triangle14_5 and brings that one to the front. The
-        ' placement logic below still runs for triangle14_4.
+        ' placement logic below does not run for triangle14_4.
         If e.button = 2 Then
             triangle14_4.Visible = False
             triangle14_5.Visible = True
             triangle14_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button ends the drag.

@@ -16,12 +16,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle14_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_6.MouseUpEvent
 
-        ' Button value 2 hides this face and brings triangle14_1 to the front in its place. There
-        ' is no Exit Sub here, so the placement passes below still run for this drop.
+        ' Button value 2 hides this face and brings triangle14_1 to the front in its place. The
+        ' handler leaves here, so the placement passes below do not run for this drop.
         If (e.button = 2) Then
             triangle14_6.Visible = False
             triangle14_1.Visible = True
             triangle14_1.BringToFront()
+            Exit Sub
 
         End If
 

@@ -15,6 +15,7 @@ Partial Public Class jeua2
             triangle15_2.Visible = False
             triangle15_3.Visible = True
             triangle15_3.BringToFront()
+            Exit Sub
         End If
         ' Button code 1 is the left button; clearing the flag ends the drag.
         If e.button = 1 Then

@@ -16,6 +16,7 @@ Partial Public Class jeua2
             Me.triangle15_3.Visible = False
             Me.triangle15_4.Visible = True
             triangle15_4.BringToFront()
+            Exit Sub
         End If
 
         ' 1 is the left button. Clearing _mouseDown ends the drag state.

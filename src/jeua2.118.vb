@@ -7,11 +7,12 @@ Partial Public Class jeua2
 
         ' e.button follows the control's button codes: 2 for the right button, 1 for the left. A
         ' right click hides this piece and brings triangle15_6 to the front. The placement tests
-        ' below still run on triangle15_5.
+        ' below do not run on triangle15_5.
         If e.button = 2 Then
             Me.triangle15_5.Visible = False
             Me.triangle15_6.Visible = True
             Me.triangle15_6.BringToFront()
+            Exit Sub
 
         End If
 

@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle15_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_6.MouseUpEvent
-        ' There is no Exit Sub after a right-button release, so the placement checks below run for
-        ' that button too.
+        ' There is an Exit Sub after a right-button release, so the placement checks below do not
+        ' run for that button.
         If e.button = 2 Then
             triangle15_6.Visible = False
             triangle15_1.Visible = True
             triangle15_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle16_2_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_2.MouseUpEvent
         ' A right click hides this piece and brings triangle16_3 to the front. The rest of the
-        ' handler still runs.
+        ' handler does not run.
         If e.button = vbRightButton Then
             triangle16_2.Visible = False
             triangle16_3.Visible = True
             triangle16_3.BringToFront()
+            Exit Sub
         End If
         If e.button = vbLeftButton Then _mouseDown = False
 

@@ -13,11 +13,12 @@ Partial Public Class jeua2
         Dim calc2 As calculseul
         Dim calc3 As calculseul
         ' The right button only swaps visibility with triangle16_4 and brings it forward. The
-        ' placement checks below still run for triangle16_3 on the same release.
+        ' placement checks below do not run for triangle16_3 on the same release.
         If e.button = 2 Then
             triangle16_3.Visible = False
             triangle16_4.Visible = True
             triangle16_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These flags must start at 0 on every drop. Otherwise a previous drop's attachments would

@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' increases the tile counter.
     ''' </summary>
     Private Sub triangle16_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_4.MouseUpEvent
-        ' The right button only swaps in triangle16_5 and does not leave the handler. The snapping
-        ' below still runs against the position of triangle16_4.
+        ' The right button only swaps in triangle16_5 and leaves the handler. The snapping below
+        ' does not run.
         If e.button = 2 Then
             triangle16_4.Visible = False
             triangle16_5.Visible = True
             triangle16_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle16_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_6.MouseUpEvent
         ' A right click hides this piece and shows triangle16_1 in its place. The placement checks
-        ' below still run afterwards.
+        ' below do not run afterwards.
         If e.button = 2 Then
             triangle16_6.Visible = False
             triangle16_1.Visible = True
             triangle16_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

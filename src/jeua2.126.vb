@@ -7,12 +7,12 @@ Partial Public Class jeua2
         'à la fin d'un mouvement de triangle17
         'lancer de calcul testeur
         If e.button = 2 Then 'si bouton droit
-            ' A right release swaps which of the two controls is shown, but the snap tests below
-            ' still run. triangle17_2's Top and Left are also the spot every rejected drop returns
-            ' to.
+            ' A right release swaps which of the two controls is shown, and the snap tests below do
+            ' not run. triangle17_2's Top and Left are also the spot every rejected drop returns to.
             triangle17_1.Visible = False
             triangle17_2.Visible = True
             triangle17_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These flags and values are not local to this handler, so they are reset on every

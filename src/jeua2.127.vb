@@ -12,13 +12,14 @@ Partial Public Class jeua2
     Private Sub triangle17_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_2.MouseUpEvent
 
         ' Button 2 is the right button. It swaps the tile for triangle17_3, which is brought to
-        ' the front so it gets the next clicks. The handler does not return here, so the placement
-        ' checks below still run against triangle17_2's position.
+        ' the front so it gets the next clicks. The handler leaves here, so the placement checks
+        ' below do not run.
         If e.button = 2 Then
 
             triangle17_2.Visible = False
             triangle17_3.Visible = True
             triangle17_3.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

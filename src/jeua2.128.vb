@@ -10,13 +10,14 @@ Partial Public Class jeua2
     ''' piece back over triangle17_2 and leaves before the counter and the exercise.
     ''' </summary>
     Private Sub triangle17_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_3.MouseUpEvent
-        ' Button 2 is the right button and 1 the left. The placement checks below run after either
-        ' button.
+        ' Button 2 is the right button and 1 the left. The placement checks below do not run after a
+        ' right release.
         If e.button = 2 Then
             triangle17_3.Visible = False 'quand on clique sur la souris droite, la piece revient à sa place
 
             triangle17_4.Visible = True
             triangle17_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -17,12 +17,13 @@ Partial Public Class jeua2
 
 
         ' Button code 2 swaps this tile for triangle17_5 and brings that one to the front. The
-        ' placement checks below still run against triangle17_4's position.
+        ' placement checks below do not run.
         Dim leftbutton As Boolean = (e.button = 2)
         If leftbutton Then
             triangle17_4.Visible = False
             triangle17_5.Visible = True
             triangle17_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button code 1 ends the drag by clearing _mouseDown.

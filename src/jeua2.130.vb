@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle17_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_5.MouseUpEvent
-        ' A right click shows triangle17_6 in front and hides this piece. The placement logic
-        ' below still runs for triangle17_5 on the same release.
+        ' A right click shows triangle17_6 in front and hides this piece. The placement logic below
+        ' does not run for triangle17_5 on the same release.
         If e.button = 2 Then
             triangle17_5.Visible = False
             triangle17_6.Visible = True
             triangle17_6.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears the drag flag.
         If e.button = 1 Then _mouseDown = False

@@ -9,7 +9,7 @@ Partial Public Class jeua2
     Private Sub triangle17_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_6.MouseUpEvent
         ' A right-click release hides this tile and shows triangle17_1 in its place, in front of
         ' the other controls.
-        If e.button = 2 Then triangle17_6.Visible = False : triangle17_1.Visible = True : triangle17_1.BringToFront()
+        If e.button = 2 Then triangle17_6.Visible = False : triangle17_1.Visible = True : triangle17_1.BringToFront() : Exit Sub
         If e.button = 1 Then _mouseDown = False
         ' The flags are cleared on every release. trg1/trg2/trg3 record which way the tile
         ' attached, and trd and trh record which extra neighbours matched; together they decide

@@ -9,12 +9,13 @@ Partial Public Class jeua2
     Private Sub triangle18_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_1.MouseUpEvent
         Dim couche As calculseul
         ' Button value 2 hides this piece and brings its twin triangle18_2 to the front. The
-        ' snapping below still runs on triangle18_1's coordinates.
+        ' snapping below does not run.
         If e.button = 2 Then
 
             triangle18_1.Visible = False
             triangle18_2.Visible = True
             triangle18_2.BringToFront()
+            Exit Sub
         End If
         ' Only button 1 clears _mouseDown. A button-2 release leaves it as it was.
         If e.button = 1 Then

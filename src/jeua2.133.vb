@@ -11,11 +11,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle18_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_2.MouseUpEvent
         ' The right button hides this tile and shows triangle18_3 in front of the others. The
-        ' placement checks below still run on this same release.
+        ' placement checks below do not run on this same release.
         If e.button = 2 Then
             triangle18_2.Visible = False
             triangle18_3.Visible = True
             triangle18_3.BringToFront()
+            Exit Sub
         End If
         ' The left button clears the drag flag so the tile stops following the mouse.
         If e.button = 1 Then

@@ -3,13 +3,14 @@ Partial Public Class jeua2
 
     Private Sub triangle18_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_3.MouseUpEvent 'TEST pour que le triangle revienne à sa place
 
-        ' The right button swaps triangle18_3 for triangle18_4. The handler does not return here,
-        ' so the placement tests below still run for triangle18_3.
+        ' The right button swaps triangle18_3 for triangle18_4. The handler leaves here, so the
+        ' placement tests below do not run for triangle18_3.
         If e.button = 2 Then
 
             triangle18_3.Visible = False
             triangle18_4.Visible = True
             triangle18_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' piece back to triangle18_1's position and leaves the counter unchanged.
     ''' </summary>
     Private Sub triangle18_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_4.MouseUpEvent
-        ' Button 2 swaps the visible piece to triangle18_5, but the placement checks below still
+        ' Button 2 swaps the visible piece to triangle18_5, and the placement checks below do not
         ' run for triangle18_4.
         If e.button = 2 Then
             triangle18_4.Visible = False
             triangle18_5.Visible = True
             triangle18_5.BringToFront()
+            Exit Sub
         End If
         ' Only button 1 ends the drag; for any other button _mouseDown keeps its value.
         If e.button = 1 Then _mouseDown = False

@@ -3,17 +3,18 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Handles release of tile triangle18_5. A right click hides it and shows triangle18_6. Any
-    ''' release then tries to snap the tile beside a placed neighbour whose touching edge colour
-    ''' matches. Anchors are tried in a fixed order: a tile on its left, then one on its right, then
-    ''' one below. On success one exercise window opens and the counter goes up by one.
+    ''' other release then tries to snap the tile beside a placed neighbour whose touching edge
+    ''' colour matches. Anchors are tried in a fixed order: a tile on its left, then one on its
+    ''' right, then one below. On success one exercise window opens and the counter goes up by one.
     ''' </summary>
     Private Sub triangle18_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_5.MouseUpEvent
-        ' After this swap the snapping below still runs for triangle18_5, since nothing exits
+        ' After this swap the snapping below does not run for triangle18_5, since the handler leaves
         ' here.
         If e.button = 2 Then
             triangle18_5.Visible = False
             triangle18_6.Visible = True
             triangle18_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release ends the drag. A right-button release leaves _mouseDown as it

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle18_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_6.MouseUpEvent
         ' The right button shows the triangle18_1 variant in place of this one. The rest of the
-        ' handler still runs against triangle18_6's position.
+        ' handler does not run.
         If e.button = 2 Then
             triangle18_6.Visible = False
             triangle18_1.Visible = True
             triangle18_1.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag that _mouseDown tracks.
         If e.button = 1 Then

@@ -13,12 +13,13 @@ Partial Public Class jeua2
 
 
         ' A right-button release swaps the visible control to triangle19_2 and brings it to the
-        ' front. The placement checks below still run afterwards.
+        ' front. The placement checks below do not run afterwards.
         If e.button = 2 Then
 
             triangle19_1.Visible = False
             triangle19_2.Visible = True
             triangle19_2.BringToFront()
+            Exit Sub
         End If
 
 

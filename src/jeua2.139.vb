@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle19_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_3.MouseUpEvent
-        ' Both buttons go on to the placement checks below. After a right click this piece is
-        ' hidden, but its position is still tested.
+        ' A right release does not go on to the placement checks below. After a right click this
+        ' piece is hidden, and its position is not tested.
         If e.button = 2 Then
             triangle19_3.Visible = False
             triangle19_4.Visible = True
             triangle19_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle19_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_4.MouseUpEvent
         ' The right button swaps this piece for triangle19_5 and brings that one to the front. The
-        ' handler does not return here, so the drop logic below still runs for triangle19_4 even
-        ' though it is now hidden.
+        ' handler leaves here, so the drop logic below does not run for triangle19_4.
         If e.button = 2 Then
             triangle19_4.Visible = False
             triangle19_5.Visible = True
             triangle19_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -5,11 +5,12 @@ Partial Public Class jeua2
 
     Private Sub triangle19_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_5.MouseUpEvent
         ' In this VB6-style event, 2 is the right button, which swaps this tile for triangle19_6.
-        ' The placement logic below still runs for either button.
+        ' The placement logic below does not run after a right release.
         If (e.button = 2) Then
             triangle19_5.Visible = False
             triangle19_6.Visible = True
             triangle19_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown; a right-button release leaves it as it was.

@@ -14,11 +14,12 @@ Partial Public Class jeua2
 
 
         ' Button 2 swaps this tile for triangle19_1 and brings that one to the front so it is not
-        ' drawn under other tiles. The placement checks below still run after the swap.
+        ' drawn under other tiles. The placement checks below do not run after the swap.
         If e.button = 2 Then
             triangle19_6.Visible = False
             triangle19_1.Visible = True
             triangle19_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag.
         If e.button = 1 Then

@@ -14,6 +14,7 @@ Partial Public Class jeua2
             triangle20_1.Visible = False
             triangle20_2.Visible = True
             triangle20_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release ends the drag. A right release leaves _mouseDown as it was.

@@ -6,12 +6,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle20_3_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_3.MouseUpEvent
-        ' The right button swaps this tile for triangle20_4. The handler does not stop there, so
-        ' the placement checks below still run for triangle20_3 even though it is now hidden.
+        ' The right button swaps this tile for triangle20_4. The handler stops there, so the
+        ' placement checks below do not run for triangle20_3.
         If eventArgs.button = 2 Then
             triangle20_3.Visible = False
             triangle20_4.Visible = True
             triangle20_4.BringToFront()
+            Exit Sub
         End If
 
         ' This ends the drag that began on mouse down.

@@ -7,12 +7,13 @@ Partial Class jeua2
     ''' and a calculseul window shows up to three problems.
     ''' </summary>
     Private Sub triangle20_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_4.MouseUpEvent
-        ' The right button swaps in triangle20_5 and brings it to the front. No Exit Sub follows,
-        ' so the placement checks below still run for triangle20_4.
+        ' The right button swaps in triangle20_5 and brings it to the front. The handler leaves
+        ' here, so the placement checks below do not run for triangle20_4.
         If e.button = 2 Then
             triangle20_4.Visible = False
             triangle20_5.Visible = True
             triangle20_5.BringToFront()
+            Exit Sub
         End If
 
      

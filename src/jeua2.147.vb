@@ -14,12 +14,13 @@ Partial Public Class jeua2
     Private Sub triangle20_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_5.MouseUpEvent
 
 
-        ' A right click hides this tile and shows triangle20_6 in front. The placement checks
-        ' below still run on triangle20_5's position.
+        ' A right click hides this tile and shows triangle20_6 in front. The placement checks below
+        ' do not run.
         If e.button = 2 Then
             triangle20_5.Visible = False
             triangle20_6.Visible = True
             triangle20_6.BringToFront()
+            Exit Sub
 
         End If
         ' Only a left-button release clears _mouseDown. A right click leaves it as it was.

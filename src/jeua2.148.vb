@@ -14,6 +14,7 @@ Partial Public Class jeua2
             triangle20_6.Visible = False
             triangle20_1.Visible = True
             triangle20_1.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,12 +3,13 @@ Option Explicit On
 Partial Public Class jeua2
 	Private Sub triangle21_1_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_1.MouseUpEvent
 		
-		' A right click swaps this tile for triangle21_2. The placement logic below still runs
+		' A right click swaps this tile for triangle21_2. The placement logic below does not run
 		' afterwards.
 		If eventArgs.button = 2 Then
 			triangle21_1.Visible = False
 			triangle21_2.Visible = True
 			triangle21_2.BringToFront()
+			Exit Sub
 		End If
 		
 		If eventArgs.button = 1 Then

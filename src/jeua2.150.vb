@@ -4,12 +4,13 @@ Partial Public Class jeua2
 
     Private Sub triangle21_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_2.MouseUpEvent
 
-        ' Button 2 (right) swaps the visible piece to triangle21_3. The placement checks below
-        ' still run for triangle21_2.
+        ' Button 2 (right) swaps the visible piece to triangle21_3. The placement checks below do
+        ' not run for triangle21_2.
         If e.button = 2 Then
             triangle21_2.Visible = False
             triangle21_3.Visible = True
             triangle21_3.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 (left) ends the drag.

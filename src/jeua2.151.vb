@@ -20,6 +20,7 @@ Partial Public Class jeua2
             triangle21_3.Visible = False
             triangle21_4.Visible = True
             triangle21_4.BringToFront()
+            Exit Sub
         End If
         If e.button = vbLeftButton Then _mouseDown = False
         ' All nine flags are cleared on every drop. Each trg/trd/trh trio belongs to one placement

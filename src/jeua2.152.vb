@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
     Private Sub triangle21_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_4.MouseUpEvent
         ' e.button uses the usual mouse codes: 1 for left, 2 for right. A right click swaps this
-        ' tile for triangle21_5, and the snap logic below still runs for either button.
+        ' tile for triangle21_5, and the snap logic below does not run after a right release.
         If e.button = 2 Then
             triangle21_4.Visible = False
             triangle21_5.Visible = True
             ' BringToFront keeps the replacement above the other tiles in Panel1.
             triangle21_5.BringToFront()
+            Exit Sub
 
         End If
 

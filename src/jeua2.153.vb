@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle21_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_5.MouseUpEvent
         ' Button 2 (right) swaps this tile for triangle21_6 and brings that one to the front. The
-        ' placement checks below still run, whichever button was released.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle21_5.Visible = False
             triangle21_6.Visible = True
             triangle21_6.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 (left) ends the drag.

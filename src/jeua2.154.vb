@@ -11,12 +11,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle21_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_6.MouseUpEvent
 
-        ' The right button swaps this tile for triangle21_1, shown in front. The rest of the
-        ' handler still runs afterwards.
+        ' The right button swaps this tile for triangle21_1, shown in front. The rest of the handler
+        ' does not run afterwards.
         If e.button = VB6.MouseButtonConstants.RightButton Then
             triangle21_6.Visible = False
             triangle21_1.Visible = True
             triangle21_1.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown ends the drag on left-button release.
         If e.button = VB6.MouseButtonConstants.LeftButton Then

@@ -5,12 +5,13 @@ Partial Public Class jeua2
 
     Private Sub triangle22_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_1.MouseUpEvent
 
-        ' The right button swaps triangle22_1 for triangle22_2. The rest of the handler still runs
-        ' afterwards with the hidden piece's position.
+        ' The right button swaps triangle22_1 for triangle22_2. The rest of the handler does not run
+        ' afterwards.
         If e.button = 2 Then
             triangle22_1.Visible = False
             triangle22_2.Visible = True
             triangle22_2.BringToFront()
+            Exit Sub
 
         End If
 

@@ -11,12 +11,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle22_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_2.MouseUpEvent
 
-        ' Button 2 hides this piece and shows triangle22_3 in its place. The snap checks below
-        ' still run for this piece whichever button was released.
+        ' Button 2 hides this piece and shows triangle22_3 in its place. The snap checks below do
+        ' not run for this piece after a right release.
         If e.button = 2 Then
             triangle22_2.Visible = False
             triangle22_3.Visible = True
             triangle22_3.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown.

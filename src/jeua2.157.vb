@@ -9,11 +9,12 @@ Partial Public Class jeua2
 
 
         ' Button 2 is the right button, and it shows triangle22_4 in place of triangle22_3. The
-        ' handler does not return here, so the snap searches below still run for triangle22_3.
+        ' handler leaves here, so the snap searches below do not run for triangle22_3.
         If e.button = 2 Then
             triangle22_3.Visible = False
             triangle22_4.Visible = True
             triangle22_4.BringToFront()
+            Exit Sub
         End If
 
 

@@ -16,13 +16,14 @@ Partial Public Class jeua2
         Dim objbisb As calculseul
         Dim objbisc As calculseul
 
-        ' Right button: this piece is hidden and triangle22_5 is shown in its place. The rest of
-        ' the handler still runs afterwards.
+        ' Right button: this piece is hidden and triangle22_5 is shown in its place. The rest of the
+        ' handler does not run afterwards.
         If e.button = 2 Then
 
             triangle22_4.Visible = False
             triangle22_5.Visible = True
             triangle22_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

@@ -3,20 +3,21 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Handles the release of piece triangle22_5. A right-button release swaps it for triangle22_6.
-    ''' Every release then tries to join the piece to a placed piece: first on that piece's right,
-    ''' then on its left, then above it. It opens one calculseul exercise for the first join that
-    ''' holds. Any colour mismatch or overlap sends the piece back to where triangle22_2 stands and
-    ''' leaves the sub.
+    ''' Every other release then tries to join the piece to a placed piece: first on that piece's
+    ''' right, then on its left, then above it. It opens one calculseul exercise for the first join
+    ''' that holds. Any colour mismatch or overlap sends the piece back to where triangle22_2 stands
+    ''' and leaves the sub.
     ''' </summary>
     Private Sub triangle22_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_5.MouseUpEvent
-        ' Button 2 is the right button. There is no Exit Sub here, so the placement checks below
-        ' still run for triangle22_5 after the swap, even though it is now hidden.
+        ' Button 2 is the right button. The handler leaves here, so the placement checks below do
+        ' not run for triangle22_5 after the swap.
         If e.button = 2 Then
             triangle22_5.Visible = False
             triangle22_6.Visible = True
             ' BringToFront puts triangle22_6 at the top of the z-order, so it is not drawn under
             ' the pictures around it.
             triangle22_6.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared only for the left button. The right-button path leaves it as it

@@ -19,12 +19,13 @@ Partial Public Class jeua2
         Dim Form3 As calculseul
 		Dim sack As Boolean
 		
-		' Right button swaps this piece for triangle22_1 brought to the front. There is no Exit
-		' Sub here, so the drop checks below still run for the now hidden triangle22_6.
+		' Right button swaps this piece for triangle22_1 brought to the front. The handler leaves
+		' here, so the drop checks below do not run for the now hidden triangle22_6.
 		If e.button = 2 Then
             triangle22_6.Visible = False
             triangle22_1.Visible = True
             triangle22_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

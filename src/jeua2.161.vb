@@ -14,12 +14,13 @@ Partial Public Class jeua2
         ' At most one of these sheets is created per drop.
         Dim Instance, Instance2, Instance3 As calculseul
 
-        ' The right button hides triangle23_1 and shows triangle23_2, but the rest of the handler
-        ' still runs for triangle23_1.
+        ' The right button hides triangle23_1 and shows triangle23_2, and the rest of the handler
+        ' does not run for triangle23_1.
         If eventArgs.button = 2 Then
             triangle23_1.Visible = False
             triangle23_2.Visible = True
             triangle23_2.BringToFront()
+            Exit Sub
         End If
         If eventArgs.button = 1 Then
             ' Only the left button clears _mouseDown.

@@ -16,11 +16,12 @@ Partial Public Class jeua2
         Dim oform3 As calculseul
         'bouton droit
         If e.button = 2 Then
-            ' The rest of the handler still runs after a right click, and it tests triangle23_2's
-            ' position even though that piece is now hidden.
+            ' The rest of the handler does not run after a right click, so triangle23_2's position
+            ' is not tested while that piece is hidden.
             triangle23_2.Visible = False
             triangle23_3.Visible = True
             triangle23_3.BringToFront()
+            Return
         End If
         'bouton gauche
         If e.button = 1 Then

@@ -10,6 +10,7 @@ Partial Public Class jeua2
             triangle23_3.Visible = False
             triangle23_4.Visible = True
             triangle23_4.BringToFront()
+            Exit Sub
 
         End If
 

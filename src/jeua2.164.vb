@@ -5,11 +5,12 @@ Partial Public Class jeua2
 
 
         ' Button 2 swaps this control for triangle23_5 and brings that one to the front. The
-        ' placement checks below run whichever button was released.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle23_4.Visible = False
             triangle23_5.Visible = True
             triangle23_5.BringToFront()
+            Exit Sub
         End If
 
 

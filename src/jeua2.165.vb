@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' triangle23_2's position and leaves the handler.
     ''' </summary>
     Private Sub triangle23_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_5.MouseUpEvent
-        ' A right-button release hides this tile and shows triangle23_6 in front. The placement
-        ' scan below still runs for triangle23_5 afterwards.
+        ' A right-button release hides this tile and shows triangle23_6 in front. The placement scan
+        ' below does not run for triangle23_5 afterwards.
         If e.button = 2 Then
             triangle23_5.Visible = False
             triangle23_6.Visible = True
             triangle23_6.BringToFront()
+            Exit Sub
         End If
 
         ' A left-button release ends the drag started on mouse down.

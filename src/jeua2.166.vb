@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle23_6.Visible = False
             triangle23_1.Visible = True
             triangle23_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle24_1_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_1.MouseUpEvent
         ' A right click hides this tile and shows triangle24_2 in its place. The placement checks
-        ' below still run on triangle24_1's current position.
+        ' below do not run.
         If e.button = 2 Then
             triangle24_1.Visible = False
             triangle24_2.Visible = True
             triangle24_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then

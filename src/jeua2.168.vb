@@ -11,6 +11,7 @@ Partial Public Class jeua2
             triangle24_2.Visible = False
             triangle24_3.Visible = True
             triangle24_3.BringToFront()
+            Exit Sub
         End If
 
         ' This runs before any Exit Sub below, so a left-button release always ends the drag,

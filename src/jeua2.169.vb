@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' same.
     ''' </summary>
     Private Sub triangle24_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_3.MouseUpEvent
-        ' Button 2 swaps this piece for triangle24_4. There is no Exit Sub, so the placement scans
-        ' below still run against the hidden piece's current position.
+        ' Button 2 swaps this piece for triangle24_4. The handler leaves here, so the placement
+        ' scans below do not run.
         If e.button = 2 Then
             triangle24_3.Visible = False
             triangle24_4.Visible = True
             triangle24_4.BringToFront()
+            Exit Sub
 
 
         End If

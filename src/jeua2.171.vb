@@ -12,6 +12,7 @@ Partial Public Class jeua2
             triangle24_5.Visible = False
             triangle24_6.Visible = True
             triangle24_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a left-button release clears the drag flag.

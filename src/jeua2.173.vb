@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle25_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_1.MouseUpEvent
         ' Button 2 is the right button. The piece is swapped for triangle25_2, which is brought to
-        ' the front so other controls do not cover it. The rest of the handler still runs after
+        ' the front so other controls do not cover it. The rest of the handler does not run after
         ' the swap.
         If e.button = 2 Then
             triangle25_1.Visible = False
             triangle25_2.Visible = True
             triangle25_2.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button. Clearing _mouseDown ends the drag.

@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' counter unchanged.
     ''' </summary>
     Private Sub triangle25_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_2.MouseUpEvent
-        ' Button 2 hides this tile and shows triangle25_3 in front. The placement checks below
-        ' still run for triangle25_2 after this swap.
+        ' Button 2 hides this tile and shows triangle25_3 in front. The placement checks below do
+        ' not run for triangle25_2 after this swap.
         If e.button = 2 Then
             triangle25_2.Visible = False
             triangle25_3.Visible = True
             triangle25_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

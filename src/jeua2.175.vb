@@ -12,12 +12,13 @@ Partial Public Class jeua2
     Private Sub triangle25_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_3.MouseUpEvent
 
     ' Button 2 is the right button. It swaps the visible piece for triangle25_4, and the fit tests
-    ' below still run on triangle25_3.
+    ' below do not run on triangle25_3.
     If e.button = 2 Then
 
             triangle25_3.Visible = False
             triangle25_4.Visible = True
             triangle25_4.BringToFront()
+            Return
 
         End If
 

@@ -6,13 +6,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle25_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_4.MouseUpEvent
-        ' There is no Exit Sub after the swap, so a right click also runs the placement search
-        ' below with triangle25_4's current position.
+        ' An Exit Sub follows the swap, so a right click does not run the placement search below.
         If e.button = 2 Then 'clic droit
 
             triangle25_4.Visible = False
             triangle25_5.Visible = True
             triangle25_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle25_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_5.MouseUpEvent
         ' Right button hides this piece and shows triangle25_6 on top instead; the rest of the
-        ' handler still runs afterwards.
+        ' handler does not run afterwards.
         If (e.button = 2) Then
 
             triangle25_5.Visible = False
             triangle25_6.Visible = True
             triangle25_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

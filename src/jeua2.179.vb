@@ -9,11 +9,12 @@ Partial Public Class jeua2
     Private Sub triangle26_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_1.MouseUpEvent
 
         ' A right-button release hides this triangle and brings triangle26_2 to the front in its
-        ' place. The checks below still run.
+        ' place. The checks below do not run.
         If e.button = 2 Then
             triangle26_1.Visible = False
             triangle26_2.Visible = True
             triangle26_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left-button release ends the drag state held in _mouseDown.

@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle26_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_2.MouseUpEvent
         ' The right button hides this piece and shows triangle26_3 in front. The placement checks
-        ' below still run for this drop.
+        ' below do not run for this drop.
         If e.button = 2 Then
             triangle26_2.Visible = False
             triangle26_3.Visible = True
             triangle26_3.BringToFront()
+            Exit Sub
         End If
 
         ' The left button clears the drag flag.

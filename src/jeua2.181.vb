@@ -10,11 +10,12 @@ Partial Public Class jeua2
     Private Sub triangle26_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_3.MouseUpEvent
 
         ' Right click hides this tile and brings triangle26_4 to the front in its place. The
-        ' placement checks below still run afterwards.
+        ' placement checks below do not run afterwards.
         If e.button = 2 Then
             triangle26_3.Visible = False
             triangle26_4.Visible = True
             triangle26_4.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag by clearing _mouseDown.
         If e.button = 1 Then

@@ -16,6 +16,7 @@ Private Sub triangle26_4_MouseUpEvent(sender As Object, e As AxTransPicture.__Tr
             triangle26_4.Visible = False
             triangle26_5.Visible = True
             triangle26_5.BringToFront()
+            Exit Sub
         End If
 
 

@@ -7,6 +7,7 @@ Partial Public Class jeua2
             triangle26_5.Visible = False
             triangle26_6.Visible = True
             triangle26_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only for button 1.

@@ -8,11 +8,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle26_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_6.MouseUpEvent
         ' Button 2 is the right button. This piece is hidden and triangle26_1 is shown in front of
-        ' it, and the placement checks below still run.
+        ' it, and the placement checks below do not run.
         If e.button = 2 Then
             triangle26_6.Visible = False
             triangle26_1.Visible = True
             triangle26_1.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 ends the drag that began on mouse down.

@@ -8,6 +8,7 @@ Partial Public Class jeua2
             triangle27_1.Visible = False
             triangle27_2.Visible = True
             triangle27_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -19,11 +19,12 @@ Partial Public Class jeua2
     Private Sub triangle27_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_2.MouseUpEvent
 
         ' The right button swaps this piece for triangle27_3, brought to front so it is the one
-        ' seen. The placement checks below still run for any button.
+        ' seen. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle27_2.Visible = False
             triangle27_3.Visible = True
             triangle27_3.BringToFront()
+            Exit Sub
         End If
 
 

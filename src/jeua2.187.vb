@@ -10,11 +10,12 @@ Partial Public Class jeua2
     Private Sub triangle27_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_3.MouseUpEvent
 
         ' The right button hides this piece and shows triangle27_4 in front of it. The placement
-        ' checks below still run afterwards.
+        ' checks below do not run afterwards.
         If e.button = 2 Then
             triangle27_3.Visible = False
             triangle27_4.Visible = True
             triangle27_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -2,18 +2,19 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the release of triangle27_4. A right click swaps it for triangle27_5. Any release
-    ''' then tries to snap it to a placed piece by one of three anchor rules, checks its other
-    ''' edges' colours, and opens a calculseul exercise that pairs the neighbours' numbers with this
-    ''' piece's own.
+    ''' Handles the release of triangle27_4. A right click swaps it for triangle27_5. Any other
+    ''' release then tries to snap it to a placed piece by one of three anchor rules, checks its
+    ''' other edges' colours, and opens a calculseul exercise that pairs the neighbours' numbers
+    ''' with this piece's own.
     ''' </summary>
     Private Sub triangle27_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_4.MouseUpEvent
-        ' The right button (2) hides this piece and brings triangle27_5 to the front. The
-        ' placement code below still runs against triangle27_4's current position.
+        ' The right button (2) hides this piece and brings triangle27_5 to the front. The placement
+        ' code below does not run.
         If e.button = 2 Then
             triangle27_4.Visible = False
             triangle27_5.Visible = True
             triangle27_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button ends the drag.

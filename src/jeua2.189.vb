@@ -12,11 +12,12 @@ Partial Public Class jeua2
 
 
         ' The right button swaps this piece for triangle27_6, which is brought to the front so
-        ' that it is the one drawn and clicked. The drop checks below still run for triangle27_5.
+        ' that it is the one drawn and clicked. The drop checks below do not run for triangle27_5.
         If e.button = 2 Then
             triangle27_5.Visible = False
             triangle27_6.Visible = True
             triangle27_6.BringToFront()
+            Return
         End If
 
     

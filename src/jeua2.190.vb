@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle27_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_6.MouseUpEvent
         ' Button 2 is the right button: it swaps this piece for triangle27_1, which is then
-        ' brought to the front. The placement logic below still runs afterwards.
+        ' brought to the front. The placement logic below does not run afterwards.
         If e.button = 2 Then
             triangle27_6.Visible = False
             triangle27_1.Visible = True
             triangle27_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' back at triangle28_2's position and returns before any window opens or the counter changes.
     ''' </summary>
     Private Sub triangle28_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_1.MouseUpEvent
-        ' Right button shows triangle28_2 in place of this piece. There is no return here, so the
-        ' snapping checks below still run for triangle28_1 while it is hidden.
+        ' Right button shows triangle28_2 in place of this piece. The handler leaves here, so the
+        ' snapping checks below do not run for triangle28_1 while it is hidden.
         If e.button = 2 Then
             triangle28_1.Visible = False
             triangle28_2.Visible = True
             triangle28_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag; a right click leaves _mouseDown as it was.
         If e.button = 1 Then _mouseDown = False

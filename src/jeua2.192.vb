@@ -7,11 +7,12 @@ Partial Public Class jeua2
     Private Sub triangle28_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_2.MouseUpEvent
 
         ' The right button (2) shows triangle28_3 in place of this tile. The rest of the handler
-        ' still runs for triangle28_2 afterwards.
+        ' does not run for triangle28_2 afterwards.
         If e.button = 2 Then
             Me.triangle28_2.Visible = False
             Me.triangle28_3.Visible = True
             Me.triangle28_3.BringToFront()
+            Exit Sub
         End If
 
         ' The left button (1) ends the drag that _mouseDown tracks, and other buttons leave it as

@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
 Private Sub triangle28_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_3.MouseUpEvent
 
-    ' A right-click shows triangle28_4 in front instead. The placement checks below still run for
-    ' triangle28_3 afterwards, whichever button was released.
+    ' A right-click shows triangle28_4 in front instead. The placement checks below do not run for
+    ' triangle28_3 after a right release.
     If e.button = 2 Then
         triangle28_3.Visible = False
         triangle28_4.Visible = True
         triangle28_4.BringToFront()
+        Exit Sub
     End If
 
     If e.button = 1 Then

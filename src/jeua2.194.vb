@@ -11,11 +11,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle28_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_4.MouseUpEvent
         ' The right button swaps this piece for triangle28_5 and brings that one to the front. The
-        ' checks below still run for triangle28_4.
+        ' checks below do not run for triangle28_4.
         If e.button = 2 Then
             triangle28_4.Visible = False
             triangle28_5.Visible = True
             triangle28_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle28_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_5.MouseUpEvent
         ' Right button (2) hides this piece and shows triangle28_6 in front in its place. The
-        ' placement checks below still run for triangle28_5.
+        ' placement checks below do not run for triangle28_5.
         If e.button = 2 Then
             triangle28_5.Visible = False
             triangle28_6.Visible = True
             triangle28_6.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only on a left release; a right release leaves it as it was.
         If e.button = 1 Then

@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle28_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_6.MouseUpEvent
-        ' A right click swaps this piece for triangle28_1 and brings that one to the front. The
-        ' drop checks below still run afterwards.
+        ' A right click swaps this piece for triangle28_1 and brings that one to the front. The drop
+        ' checks below do not run afterwards.
         If e.button = 2 Then
             triangle28_6.Visible = False
             triangle28_1.Visible = True
             triangle28_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then 'quand on lache le bouton de la souris

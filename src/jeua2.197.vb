@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle29_1.Visible = False
             triangle29_2.Visible = True
             triangle29_2.BringToFront()
+            Exit Sub
         End If
         ' Button 1 only clears _mouseDown to end the drag. The placement checks below run
         ' whichever button was released.

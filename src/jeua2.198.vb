@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' Every Exit Sub path leaves the counter unchanged and opens no window.
     ''' </summary>
     Private Sub triangle29_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_2.MouseUpEvent
-        ' Button 2 hides this piece and brings triangle29_3 to the front in its place. There is no
-        ' Exit Sub here, so the placement checks below still run on the now hidden triangle29_2.
+        ' Button 2 hides this piece and brings triangle29_3 to the front in its place. The handler
+        ' leaves here, so the placement checks below do not run on the now hidden triangle29_2.
         If e.button = 2 Then
             triangle29_2.Visible = False
             triangle29_3.Visible = True
             triangle29_3.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag.
         If e.button = 1 Then

@@ -16,7 +16,7 @@ Partial Public Class jeua2
 
         ' In a one-line If, all the colon-separated statements belong to the Then. A right-click
         ' hides triangle29_3 and brings triangle29_4 to the front in its place.
-        If (e.button = 2) Then triangle29_3.Visible = False : triangle29_4.Visible = True : triangle29_4.BringToFront()
+        If (e.button = 2) Then triangle29_3.Visible = False : triangle29_4.Visible = True : triangle29_4.BringToFront() : Exit Sub
         ' A left-button release ends the drag state held in _mouseDown.
         If (e.button = 1) Then _mouseDown = False
 

@@ -7,12 +7,13 @@ Partial Public Class jeua2
         Dim calc As calculseul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
-        ' A right click swaps triangle29_4 for triangle29_5. The placement checks below still run
-        ' afterwards, using triangle29_4's position.
+        ' A right click swaps triangle29_4 for triangle29_5. The placement checks below do not run
+        ' afterwards.
         If e.button = 2 Then
             triangle29_4.Visible = False
             triangle29_5.Visible = True
             triangle29_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

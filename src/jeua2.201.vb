@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle29_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_5.MouseUpEvent
         ' Button 2 hides this tile, shows triangle29_6 and brings it to the front. The placement
-        ' check below still runs for triangle29_5 whichever button was released.
+        ' check below does not run for triangle29_5 after a right release.
         If e.button = 2 Then
             triangle29_5.Visible = False
             triangle29_6.Visible = True
             triangle29_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Button 1 clears _mouseDown so the flag no longer reads as held after release.

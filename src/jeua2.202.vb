@@ -9,6 +9,7 @@ Partial Public Class jeua2
             triangle29_6.Visible = False
             triangle29_1.Visible = True
             triangle29_1.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

@@ -6,8 +6,8 @@ Partial Public Class jeua2
     ''' <summary>
     ''' Runs on every release of triangle30_1. The tile is locked beside or above a tile already on
     ''' the board, and every touching edge must match. If any edge does not match, or no anchor is
-    ''' found, the tile goes back to triangle30_2's position. A right release also swaps the visible
-    ''' tile for triangle30_2, then runs the same checks.
+    ''' found, the tile goes back to triangle30_2's position. A right release only swaps the visible
+    ''' tile for triangle30_2 and does not run these checks.
     ''' </summary>
     Private Sub triangle30_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_1.MouseUpEvent
         ' As in VB mouse events, 1 is the left button and 2 the right.
@@ -17,6 +17,7 @@ Partial Public Class jeua2
 
             ' BringToFront keeps triangle30_2 drawn over any board tile it overlaps.
             triangle30_2.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared only on a left release; a right release leaves it unchanged.

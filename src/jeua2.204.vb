@@ -10,14 +10,14 @@ Partial Public Class jeua2
     ''' up.
     ''' </summary>
     Private Sub triangle30_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_2.MouseUpEvent
-        ' e.button uses the ActiveX codes: 2 is the right button and 1 is the left. This block
-        ' does not end the handler, so the snap search below still runs on triangle30_2 after the
-        ' swap.
+        ' e.button uses the ActiveX codes: 2 is the right button and 1 is the left. This block ends
+        ' the handler, so the snap search below does not run on triangle30_2 after the swap.
         If e.button = 2 Then
             triangle30_2.Visible = False
             triangle30_3.Visible = True
             ' Brings triangle30_3 to the front so it draws above the tiles it overlaps.
             triangle30_3.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown. A right click leaves it as it was.

@@ -6,12 +6,13 @@ Partial Public Class jeua2
     Private Sub triangle30_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_3.MouseUpEvent
 
 
-        ' A right click swaps in triangle30_4 but does not return, so the placement search below
-        ' still runs for triangle30_3.
+        ' A right click swaps in triangle30_4 and returns, so the placement search below does not
+        ' run for triangle30_3.
         If e.button = vbRightButton Then
             triangle30_3.Visible = False
             triangle30_4.Visible = True
             triangle30_4.BringToFront()
+            Exit Sub
         End If
         If e.button = vbLeftButton Then
             ' Clearing _mouseDown ends the drag on a left release.

@@ -8,11 +8,12 @@ Partial Public Class jeua2
         Dim multiplication, multiplication2, multiplication3 As calculseul
 
         ' A right-button release hides this piece and shows triangle30_5 in front of the others.
-        ' The placement checks below still run for triangle30_4.
+        ' The placement checks below do not run for triangle30_4.
         If e.button = 2 Then
             triangle30_4.Visible = False
             triangle30_5.Visible = True
             triangle30_5.BringToFront()
+            Return
         End If
 
         ' Only a left-button release clears _mouseDown.

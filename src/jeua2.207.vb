@@ -10,6 +10,7 @@ Partial Public Class jeua2
             triangle30_5.Visible = False
             triangle30_6.Visible = True
             triangle30_6.BringToFront()
+            Exit Sub
         End If
         ' Only a left release ends the drag; the placement checks below run for either button.
         If e.button = 1 Then _mouseDown = False

@@ -11,11 +11,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle30_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_6.MouseUpEvent
         ' Releasing with button 2 hides this tile and shows triangle30_1 in front in its place.
-        ' The placement check below runs for both buttons.
+        ' The placement check below does not run after a right release.
         If e.button = 2 Then
             triangle30_6.Visible = False
             triangle30_1.Visible = True
             triangle30_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

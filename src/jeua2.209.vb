@@ -12,11 +12,12 @@ Partial Public Class jeua2
     Private Sub triangle31_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_1.MouseUpEvent
        
         ' Button 2 is the right button, and triangle31_2 is shown in place of triangle31_1. The
-        ' snapping checks below still run for triangle31_1 on that release.
+        ' snapping checks below do not run for triangle31_1 on that release.
         If e.button = 2 Then
             triangle31_1.Visible = False
             triangle31_2.Visible = True
             triangle31_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then

@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle31_2.Visible = False
             triangle31_3.Visible = True
             triangle31_3.BringToFront()
+            Exit Sub
 
         End If
         '-------------------------------------------------------------------------

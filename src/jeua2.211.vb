@@ -16,6 +16,7 @@ Partial Public Class jeua2
             triangle31_3.Visible = False
             triangle31_4.Visible = True
             triangle31_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -11,12 +11,13 @@ Partial Public Class jeua2
     ''' back to triangle31_1's position, and only a kept placement adds to compteurtriangle.
     ''' </summary>
     Private Sub triangle31_4_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_4.MouseUpEvent
-        ' A right button release swaps this piece on screen for triangle31_5. There is no Exit Sub
-        ' here, so the placement search below runs for triangle31_4 whichever button was released.
+        ' A right button release swaps this piece on screen for triangle31_5. The handler leaves
+        ' here, so the placement search below does not run for triangle31_4 after a right release.
         If eventArgs.button = &H2 Then
             triangle31_4.Visible = False
             triangle31_5.Visible = True
             triangle31_5.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag state kept in _mouseDown.
         If eventArgs.button = &H1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' below sends the tile back and skips both the window and the counter.
     ''' </summary>
     Private Sub triangle31_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_5.MouseUpEvent
-        ' A right click swaps this tile for triangle31_6 but does not return, so the placement
-        ' checks below still run.
+        ' A right click swaps this tile for triangle31_6 and returns, so the placement checks below
+        ' do not run.
         If e.button = vbRightButton Then
             triangle31_5.Visible = False
             triangle31_6.Visible = True
             triangle31_6.BringToFront()
+            Exit Sub
 
         End If
         ' Ends the drag only for the left button; the drag state is not touched by other buttons.

@@ -10,6 +10,7 @@ Partial Public Class jeua2
             triangle31_6.Visible = False
             triangle31_1.Visible = True
             triangle31_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

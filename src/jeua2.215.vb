@@ -12,11 +12,12 @@ Partial Public Class jeua2
 
 
         ' Right button: hides this tile and brings triangle32_2 to the front in its place. The
-        ' placement checks below still run afterwards.
+        ' placement checks below do not run afterwards.
         If e.button = 2 Then
             triangle32_1.Visible = False
             triangle32_2.Visible = True
             triangle32_2.BringToFront()
+            Exit Sub
         End If
         ' Left button ends the drag that _mouseDown tracks.
         If e.button = 1 Then

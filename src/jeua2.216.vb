@@ -11,11 +11,12 @@ Private Sub triangle32_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTrans
 
 
     ' Right button (2) hides this piece and shows triangle32_3 in its place, on top of the other
-    ' controls. The placement checks below still run for triangle32_2.
+    ' controls. The placement checks below do not run for triangle32_2.
     If e.button = 2 Then
         triangle32_2.Visible = False
         triangle32_3.Visible = True
         triangle32_3.BringToFront()
+        Exit Sub
     End If
 
     ' Only the left button (1) clears _mouseDown; other buttons leave it as it is.

@@ -11,11 +11,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle32_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_3.MouseUpEvent
         ' The right button hides this tile and brings triangle32_4 to the front. The snap checks
-        ' below still run for triangle32_3.
+        ' below do not run for triangle32_3.
         If e.button = 2 Then
             triangle32_3.Visible = False
             triangle32_4.Visible = True
             triangle32_4.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

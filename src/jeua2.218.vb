@@ -18,11 +18,12 @@ Partial Public Class jeua2
 
 		'si clic droit, triangle32_4 est remplacé par triangle32_5
 		If e.button = 2 Then
-			' A right click swaps the shown piece for triangle32_5, but the placement logic below
-			' still runs for triangle32_4.
+			' A right click swaps the shown piece for triangle32_5, and the placement logic below
+			' does not run for triangle32_4.
 			triangle32_4.Visible = False
 			triangle32_5.Visible = True
 			triangle32_5.BringToFront()
+			Exit Sub
 		End If
 
 		'si clic gauche

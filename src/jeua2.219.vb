@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' jumps to fin, which skips the drill and the counter.
     ''' </summary>
     Private Sub triangle32_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_5.MouseUpEvent
-        ' Button 2 is the right button in the Visual Basic mouse constants. It swaps this piece
-        ' for triangle32_6, but the placement logic below still runs for triangle32_5.
+        ' Button 2 is the right button in the Visual Basic mouse constants. It swaps this piece for
+        ' triangle32_6, and the placement logic below does not run for triangle32_5.
         If e.button = 2 Then
             triangle32_5.Visible = False
             triangle32_6.Visible = True
             triangle32_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button, so this ends the drag started on mouse down.
         If e.button = 1 Then _mouseDown = False

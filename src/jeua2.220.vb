@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' triangle32_1's position and leaves without counting it.
     ''' </summary>
     Private Sub triangle32_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_6.MouseUpEvent
-        ' A right-click swaps in triangle32_1. There is no Exit here, so the placement checks
-        ' below still run after a right-click.
+        ' A right-click swaps in triangle32_1. The handler leaves here, so the placement checks
+        ' below do not run after a right-click.
         If e.button = 2 Then
             triangle32_6.Visible = False
             triangle32_1.Visible = True
             triangle32_1.BringToFront()
+            Exit Sub
         End If
 
         ' The left button release only ends the drag. Snapping is decided by the position the

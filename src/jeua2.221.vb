@@ -3,11 +3,11 @@ Partial Public Class jeua2
 
 
     ''' <summary>
-    ''' Handles the release of tile 33, face 1. A right click swaps it to face 2. On any release the
-    ''' handler tries to attach the tile to a placed tile, in a fixed order: right of an anchor,
-    ''' then left of one, then above one. After attaching it checks the other touching edges and
-    ''' refuses a spot that is already taken. It then opens one exercise window and adds one to the
-    ''' tile counter. Every refused placement sends the tile back to triangle33_2's position and
+    ''' Handles the release of tile 33, face 1. A right click swaps it to face 2. On any other
+    ''' release the handler tries to attach the tile to a placed tile, in a fixed order: right of an
+    ''' anchor, then left of one, then above one. After attaching it checks the other touching edges
+    ''' and refuses a spot that is already taken. It then opens one exercise window and adds one to
+    ''' the tile counter. Every refused placement sends the tile back to triangle33_2's position and
     ''' leaves before the counter is touched.
     ''' </summary>
     Private Sub triangle33_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_1.MouseUpEvent
@@ -17,6 +17,7 @@ Partial Public Class jeua2
             triangle33_1.Visible = False
             triangle33_2.Visible = True
             triangle33_2.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag. The placement logic below still runs for either button.
         If e.button = 1 Then _mouseDown = False

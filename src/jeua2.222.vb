@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle33_2_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_2.MouseUpEvent
         ' Right button: triangle33_3 is shown and brought to the front in place of this tile. The
-        ' rest of the handler still runs for triangle33_2.
+        ' rest of the handler does not run for triangle33_2.
         If e.button = 2 Then
             triangle33_2.Visible = False
             triangle33_3.Visible = True
             triangle33_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These flags are fields, so they must be cleared on every release, or a previous drop

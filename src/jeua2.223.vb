@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' and no count.
     ''' </summary>
     Private Sub triangle33_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_3.MouseUpEvent
-        ' A right click swaps this tile for triangle33_4. The placement logic below still runs for
-        ' triangle33_3 on either button.
+        ' A right click swaps this tile for triangle33_4. The placement logic below does not run for
+        ' triangle33_3 after a right release.
         If (e.button = 2) Then
             triangle33_3.Visible = False
             triangle33_4.Visible = True
             triangle33_4.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then _mouseDown = False
 

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle33_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_4.MouseUpEvent
         ' Button 2 is the right mouse button. It swaps this tile for triangle33_5, which is shown
-        ' and brought to the front. The placement logic below still runs afterwards.
+        ' and brought to the front. The placement logic below does not run afterwards.
         If e.button = 2 Then
             triangle33_4.Visible = False
             triangle33_5.Visible = True
             triangle33_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

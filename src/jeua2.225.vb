@@ -16,13 +16,14 @@ Partial Public Class jeua2
 
 
         ' The right button swaps triangle33_5 for triangle33_6 by hiding one and bringing the
-        ' other to the front. The handler does not return here, so the placement logic below still
-        ' runs for triangle33_5.
+        ' other to the front. The handler leaves here, so the placement logic below does not run for
+        ' triangle33_5.
         If e.button = 2 Then
 
             triangle33_5.Visible = False
             triangle33_6.Visible = True
             triangle33_6.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown; a right click leaves it as it is.
         If e.button = 1 Then _mouseDown = False

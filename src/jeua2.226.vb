@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle33_6.Visible = False ' le triange "droit" disparait
             triangle33_1.Visible = True
             triangle33_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle34_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_2.MouseUpEvent
-        ' The right button swaps in triangle34_3, but the handler goes on. The drop checks
-        ' below still run against triangle34_2's position.
+        ' The right button swaps in triangle34_3, and the handler leaves here. The drop checks below
+        ' do not run.
         If e.button = 2 Then
             triangle34_2.Visible = False
             triangle34_3.Visible = True
             triangle34_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then

@@ -3,17 +3,17 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the release of piece triangle34_3. A right click swaps it for triangle34_4. The drop
-    ''' is then tested in three ways, in this order: right of a placed neighbour, left of one, above
-    ''' one. Only a drop that fits opens the exercise window and raises the counter.
+    ''' Handles the release of piece triangle34_3. A right click swaps it for triangle34_4.
+    ''' Otherwise the drop is tested in three ways, in this order: right of a placed neighbour, left
+    ''' of one, above one. Only a drop that fits opens the exercise window and raises the counter.
     ''' </summary>
     Private Sub triangle34_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_3.MouseUpEvent
-        ' Button 2 is the right button. The fit test below runs for any button, including after
-        ' this swap.
+        ' Button 2 is the right button. The fit test below does not run after a right release.
         If e.button = 2 Then
             triangle34_3.Visible = False
             triangle34_4.Visible = True
             triangle34_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

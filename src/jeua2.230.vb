@@ -3,11 +3,12 @@ Partial Class jeua2
 
     Private Sub triangle34_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_4.MouseUpEvent
         ' The right button swaps this tile for triangle34_5 and brings it to the front. The
-        ' placement checks below still run for triangle34_4.
+        ' placement checks below do not run for triangle34_4.
         If (e.button = 2) Then
             triangle34_4.Visible = False
             triangle34_5.Visible = True
             triangle34_5.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag started on mouse down.

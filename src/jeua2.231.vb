@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle34_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_5.MouseUpEvent
         ' Right button hides this piece and shows triangle34_6 on top in its place. The handler
-        ' does not return here, so the snap checks below still run for triangle34_5.
+        ' leaves here, so the snap checks below do not run for triangle34_5.
         If e.button = 2 Then
             triangle34_5.Visible = False
             triangle34_6.Visible = True
             triangle34_6.BringToFront()
+            Exit Sub
         End If
 
         ' Left button ends the drag by clearing _mouseDown.

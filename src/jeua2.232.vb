@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' piece back and leaves the handler before the counter moves.
     ''' </summary>
     Private Sub triangle34_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_6.MouseUpEvent
-        ' Button 2 is the right button. It only swaps which piece is visible and does not exit, so
-        ' the placement search below still runs for the now hidden triangle34_6.
+        ' Button 2 is the right button. It only swaps which piece is visible and exits, so the
+        ' placement search below does not run for the now hidden triangle34_6.
         If e.button = 2 Then
             triangle34_6.Visible = False
             triangle34_1.Visible = True
             triangle34_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown; a right release leaves it as it was.

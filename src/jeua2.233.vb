@@ -3,16 +3,17 @@ Imports System.Math
 Partial Public Class jeua2
     ''' <summary>
     ''' This handles the release of triangle35_1. A right click swaps it for triangle35_2. Every
-    ''' release then tries to snap it next to a placed tile, checks the touching edge colours, opens
-    ''' a calculseul exercise for each matching pair and counts the placement.
+    ''' other release then tries to snap it next to a placed tile, checks the touching edge colours,
+    ''' opens a calculseul exercise for each matching pair and counts the placement.
     ''' </summary>
     Private Sub triangle35_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_1.MouseUpEvent
-        ' A right click hides this tile and shows triangle35_2 on top. The rest of the handler
-        ' still runs afterwards.
+        ' A right click hides this tile and shows triangle35_2 on top. The rest of the handler does
+        ' not run afterwards.
         If e.button = 2 Then
             triangle35_1.Visible = False
             triangle35_2.Visible = True
             triangle35_2.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button clears _mouseDown.
         If e.button = 1 Then

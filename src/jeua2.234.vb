@@ -7,6 +7,7 @@ Partial Public Class jeua2
             triangle35_2.Visible = False
             triangle35_3.Visible = True
             triangle35_3.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then _mouseDown = False

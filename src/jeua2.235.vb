@@ -12,6 +12,7 @@ Partial Public Class jeua2
             triangle35_3.Visible = False
             triangle35_4.Visible = True
             triangle35_4.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag tracked by _mouseDown.
         If e.button = 1 Then

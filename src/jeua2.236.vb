@@ -8,6 +8,7 @@ Partial Public Class jeua2
             triangle35_4.Visible = False
             triangle35_5.Visible = True
             triangle35_5.BringToFront()
+            Exit Sub
 
 
         End If

@@ -13,12 +13,13 @@ Partial Public Class jeua2
         Dim test As calculseul
         Dim test2 As calculseul
         Dim test3 As calculseul
-        ' The right button swaps this tile for triangle35_6, brought in front. The handler does
-        ' not return here, so all the drop checks below still run against triangle35_5's position.
+        ' The right button swaps this tile for triangle35_6, brought in front. The handler leaves
+        ' here, so none of the drop checks below run.
         If e.button = 2 Then
             triangle35_5.Visible = False
             triangle35_6.Visible = True
             triangle35_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

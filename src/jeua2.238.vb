@@ -15,6 +15,7 @@ Partial Public Class jeua2
             triangle35_1.Visible = 1
             ' Brought to the front of the z-order so it is drawn above any tile at the same spot.
             triangle35_1.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag.
         If e.button = 1 Then

@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' triangle36_2's position and exits before the window and the counter.
     ''' </summary>
     Private Sub triangle36_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_1.MouseUpEvent
-        ' The right button only swaps which of the pair is visible. The placement logic below
-        ' still runs for triangle36_1.
+        ' The right button only swaps which of the pair is visible. The placement logic below does
+        ' not run for triangle36_1.
         If e.button = 2 Then
             triangle36_1.Visible = False
             triangle36_2.Visible = True
             triangle36_2.BringToFront()
+            Exit Sub
         End If
         ' The drag flag is cleared before any check, so even a rejected drop that exits early
         ' still ends the drag.

@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle36_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_2.MouseUpEvent
         ' The right button hides this tile and brings triangle36_3 forward. The placement checks
-        ' below still run for triangle36_2 on the same release.
+        ' below do not run for triangle36_2 on the same release.
         If e.button = 2 Then
             triangle36_2.Visible = False
             triangle36_3.Visible = True
             triangle36_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

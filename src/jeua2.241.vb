@@ -4,19 +4,20 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the release of triangle36_3. A right click swaps it for triangle36_4. Every release
-    ''' then tries to snap the piece next to a disabled piece, checks the colours of all touching
-    ''' sides, opens one calculseul exercise and counts the piece. On any mismatch the piece goes
-    ''' back to triangle36_2's position.
+    ''' Handles the release of triangle36_3. A right click swaps it for triangle36_4. Every other
+    ''' release then tries to snap the piece next to a disabled piece, checks the colours of all
+    ''' touching sides, opens one calculseul exercise and counts the piece. On any mismatch the
+    ''' piece goes back to triangle36_2's position.
     ''' </summary>
     Private Sub triangle36_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_3.MouseUpEvent
 
-        ' Button 2 hides this piece and shows triangle36_4 on top in its place. The placement
-        ' checks below still run for triangle36_3.
+        ' Button 2 hides this piece and shows triangle36_4 on top in its place. The placement checks
+        ' below do not run for triangle36_3.
         If e.button = 2 Then
             triangle36_3.Visible = False
             triangle36_4.Visible = True
             triangle36_4.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 ends the drag started on mouse down. The placement logic runs for every button.

@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle36_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_4.MouseUpEvent
-        ' A right-click swaps this tile for triangle36_5. The rest of the handler still runs
+        ' A right-click swaps this tile for triangle36_5. The rest of the handler does not run
         ' afterwards.
         If e.button = 2 Then
             triangle36_4.Visible = False
             triangle36_5.Visible = True
             Me.triangle36_5.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag that _mouseDown tracks.
         If e.button = 1 Then

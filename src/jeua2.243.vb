@@ -3,7 +3,7 @@ Partial Public Class jeua2
 
 	''' <summary>
 	''' Handles the release of tile triangle36_5. A right click swaps in triangle36_6 in front of
-	''' it, but the rest of the handler still works on triangle36_5. The drop is tested against
+	''' it, and the rest of the handler does not work on triangle36_5. The drop is tested against
 	''' placed tiles in a fixed order. First it checks the slot to the right of a tile, then the
 	''' slot to its left, then the slot above it. The first match snaps the tile, builds the
 	''' exercise window and counts the tile.
@@ -13,6 +13,7 @@ Partial Public Class jeua2
 			triangle36_5.Visible = False
 			triangle36_6.Visible = True
 			triangle36_6.BringToFront()
+			Exit Sub
 		End If
 		If e.button = vbLeftButton Then
 			_mouseDown = False

@@ -4,11 +4,12 @@ Partial Public Class jeua2
     Private Sub triangle36_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_6.MouseUpEvent
 
         ' Button 2 is the right button. It hides this tile and shows triangle36_1 in its place.
-        ' The rest of the handler still runs with this tile's current coordinates.
+        ' The rest of the handler does not run.
         If (e.button = 2) Then
             triangle36_6.Visible = False
             triangle36_1.Visible = True
             triangle36_1.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

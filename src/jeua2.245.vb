@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle37_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_1.MouseUpEvent
         ' In the usual ActiveX mouse convention, button value 2 is the right button. It swaps this
-        ' control for triangle37_2, and there is no Exit Sub here, so the placement search below
-        ' still runs afterwards.
+        ' control for triangle37_2, and the handler leaves here, so the placement search below does
+        ' not run afterwards.
         If e.button = 2 Then
             triangle37_1.Visible = False
             triangle37_2.Visible = True
             triangle37_2.BringToFront()
+            Exit Sub
         End If
 
 

@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' by Exit Sub, so neither the calculation window nor the counter is touched.
     ''' </summary>
     Private Sub triangle37_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_2.MouseUpEvent
-        ' The right button swaps this piece for triangle37_3 and brings that piece to the front;
-        ' the placement logic below still runs for triangle37_2.
+        ' The right button swaps this piece for triangle37_3 and brings that piece to the front; the
+        ' placement logic below does not run for triangle37_2.
         If e.button = 2 Then
             triangle37_2.Visible = False
             triangle37_3.Visible = True
             triangle37_3.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

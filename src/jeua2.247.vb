@@ -8,13 +8,14 @@ Partial Public Class jeua2
     Private Sub triangle37_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_3.MouseUpEvent
 
 
-        ' A right-click hides this piece and shows triangle37_4 on top. The handler does not exit
-        ' here, so the placement search below still runs for triangle37_3. In these ActiveX mouse
-        ' events, button 1 is the left button and 2 is the right.
+        ' A right-click hides this piece and shows triangle37_4 on top. The handler leaves here, so
+        ' the placement search below does not run for triangle37_3. In these ActiveX mouse events,
+        ' button 1 is the left button and 2 is the right.
         If e.button = 2 Then
             triangle37_3.Visible = False
             triangle37_4.Visible = True
             triangle37_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

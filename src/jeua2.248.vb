@@ -7,6 +7,7 @@ Partial Public Class jeua2
             triangle37_4.Visible = False
             triangle37_5.Visible = True
             triangle37_5.BringToFront()
+            Exit Sub
         End If
         ' Only button 1 ends the drag by clearing _mouseDown.
         If (e.button = 1) Then

@@ -14,6 +14,7 @@ Partial Public Class jeua2
             triangle37_5.Visible = False
             triangle37_6.Visible = True
             triangle37_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a left-button release clears _mouseDown. The snap logic below runs for either

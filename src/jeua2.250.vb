@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle37_6.Visible = False
             triangle37_1.Visible = True
             triangle37_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

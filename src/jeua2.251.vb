@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' back to triangle38_2's position and leaves the counter unchanged.
     ''' </summary>
     Private Sub triangle38_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_1.MouseUpEvent
-        ' The right button swaps the visible control for triangle38_2, but the placement checks
-        ' below still run afterwards, for either button.
+        ' The right button swaps the visible control for triangle38_2, and the placement checks
+        ' below do not run afterwards.
         If e.button = 2 Then
             triangle38_1.Visible = False
             triangle38_2.Visible = True
             triangle38_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

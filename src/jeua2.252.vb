@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
     Private Sub triangle38_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_2.MouseUpEvent
         ' Button 2 is the right button in this control's event convention. The tile is swapped for
-        ' triangle38_3, which is brought to the front. There is no Exit Sub here, so placement
-        ' below is still evaluated for triangle38_2 after a right-click.
+        ' triangle38_3, which is brought to the front. The handler leaves here, so placement below
+        ' is not evaluated for triangle38_2 after a right-click.
         If e.button = 2 Then
             triangle38_2.Visible = False
             triangle38_3.Visible = True
             triangle38_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -3,13 +3,14 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' This handles button release on triangle38_3. The right button hides the tile and brings
-    ''' triangle38_4 to the front. Either button then runs all the placement checks below.
+    ''' triangle38_4 to the front. A right release does not run the placement checks below.
     ''' </summary>
     Private Sub triangle38_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_3.MouseUpEvent
         If e.button = 2 Then
             triangle38_3.Visible = False
             triangle38_4.Visible = True
             triangle38_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
 

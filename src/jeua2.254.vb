@@ -12,12 +12,13 @@ Partial Public Class jeua2
     Private Sub triangle38_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_4.MouseUpEvent
 
 
-        ' The rest of the handler runs for either button, so a right-click also goes through the
-        ' snapping checks below.
+        ' The rest of the handler does not run after a right release, so a right-click does not go
+        ' through the snapping checks below.
         If e.button = 2 Then
             triangle38_4.Visible = False
             triangle38_5.Visible = True
             triangle38_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

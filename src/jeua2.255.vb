@@ -10,13 +10,14 @@ Partial Public Class jeua2
 	''' back to where triangle38_2 sits.
 	''' </summary>
 	Private Sub triangle38_5_MouseUpEvent(eventSender As System.Object, eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_5.MouseUpEvent
-		' Button 1 is the left button and 2 the right. The placement logic below runs whichever
-		' button was released.
+		' Button 1 is the left button and 2 the right. The placement logic below does not run after
+		' a right release.
 		Dim Button As Short = eventArgs.button
 		If Button = 2 Then
 			triangle38_5.Visible = False
 			triangle38_6.Visible = True
 			triangle38_6.BringToFront()
+			Exit Sub
 		End If
 		If Button = 1 Then
 			_mouseDown = False

@@ -13,9 +13,10 @@ Partial Public Class jeua2
 
         If e.button = 2 Then 'clic droit souris.
             ' Right click swaps this tile for triangle38_1. BringToFront keeps the shown tile
-            ' drawn above the other controls of Panel1. The handler does not stop here and runs
-            ' the drop checks below.
+            ' drawn above the other controls of Panel1. The handler stops here and does not run the
+            ' drop checks below.
             triangle38_6.Visible = False : triangle38_1.Visible = True : triangle38_1.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown; any other button leaves the drag state as it was.
         If e.button = 1 Then _mouseDown = False 'pass the mouse down field to false to stop draging.

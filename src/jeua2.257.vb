@@ -10,12 +10,13 @@ Partial Public Class jeua2
 Dim t1 As calculseul
 Dim t2 As calculseul
 Dim t3 As calculseul
-' The right button swaps which of the two tiles is visible. Nothing exits here, so the placement
-' checks below still run on a right-button release.
+' The right button swaps which of the two tiles is visible. The handler leaves here, so the
+' placement checks below do not run on a right-button release.
 If e.button = 2 Then
     triangle39_1.Visible = False
     triangle39_2.Visible = True
     triangle39_2.BringToFront()
+    Exit Sub
 End If
 If e.button = 1 Then
     _mouseDown = False

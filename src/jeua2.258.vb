@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' through Exit Sub, so the counter at the end moves only for accepted placements.
     ''' </summary>
     Private Sub triangle39_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_2.MouseUpEvent
-        ' Button code 2 hides this piece and shows triangle39_3 in front, but the placement logic
-        ' below still runs against triangle39_2.
+        ' Button code 2 hides this piece and shows triangle39_3 in front, and the placement logic
+        ' below does not run against triangle39_2.
         If e.button = 2 Then
             triangle39_2.Visible = False
             triangle39_3.Visible = True
             triangle39_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

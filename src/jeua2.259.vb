@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
     Private Sub triangle39_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_3.MouseUpEvent
         Dim seul, seul1, seul2 As calculseul
-        ' Right button swaps in triangle39_4. There is no Exit Sub, so the placement checks below
-        ' still run on triangle39_3.
+        ' Right button swaps in triangle39_4. The handler leaves here, so the placement checks below
+        ' do not run on triangle39_3.
         If e.button = 2 Then 'rotation de 90°
             triangle39_3.Visible = False
             triangle39_4.Visible = True
             triangle39_4.BringToFront()
+            Exit Sub
         End If
         'déplacement du triangle
         If e.button = 1 Then

@@ -9,10 +9,11 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle39_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_4.MouseUpEvent
         ' Right button swaps this tile for triangle39_5, shown at the front. The placement checks
-        ' below still run for triangle39_4.
+        ' below do not run for triangle39_4.
         If e.button = 2 Then
             triangle39_4.Visible = False : triangle39_5.Visible = True
             triangle39_5.BringToFront()
+            Exit Sub
         End If
 
         ' Left release ends the drag state used by the move handler.

@@ -8,11 +8,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle39_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_5.MouseUpEvent
         ' The right button swaps this tile for triangle39_6 and brings that one to the front. The
-        ' placement check below still runs afterwards.
+        ' placement check below does not run afterwards.
         If e.button = 2 Then
             triangle39_5.Visible = False
             triangle39_6.Visible = True
             triangle39_6.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag state.

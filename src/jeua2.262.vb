@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle39_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_6.MouseUpEvent
         ' Button 2 is the right button: it hides this tile and shows triangle39_1 in its place.
-        ' There is no early exit, so the placement checks below still run.
+        ' The handler leaves here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle39_6.Visible = False
             triangle39_1.Visible = True
             triangle39_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag started on mouse down.
         If e.button = 1 Then

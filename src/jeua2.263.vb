@@ -11,12 +11,12 @@ Partial Public Class jeua2
     Private Sub triangle40_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_1.MouseUpEvent
 
         ' Button 2 is the right button. It swaps in the other orientation, triangle40_2, and
-        ' brings it in front of overlapping pieces. The snap logic below still runs with
-        ' triangle40_1's coordinates.
+        ' brings it in front of overlapping pieces. The snap logic below does not run.
         If e.button = 2 Then
             triangle40_1.Visible = False
             triangle40_2.Visible = True
             triangle40_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown; a right release leaves the drag flag as it was.

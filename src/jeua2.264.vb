@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle40_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_2.MouseUpEvent
         ' Button value 2 is the right button. It hides this piece and shows triangle40_3 on top of
-        ' the other controls in its parent. The placement checks below still run for triangle40_2.
+        ' the other controls in its parent. The placement checks below do not run for triangle40_2.
         If e.button = 2 Then
             triangle40_2.Visible = False
             triangle40_3.Visible = True
             triangle40_3.BringToFront()
+            Exit Sub
         End If
 
         ' Button value 1 is the left button. Releasing it ends the drag started through

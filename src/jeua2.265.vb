@@ -12,11 +12,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle40_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_3.MouseUpEvent
         ' A right click swaps this tile for triangle40_4 and brings it to the front. The placement
-        ' checks below still run for triangle40_3.
+        ' checks below do not run for triangle40_3.
         If e.button = vbRightButton Then
             triangle40_3.Visible = False
             triangle40_4.Visible = True
             triangle40_4.BringToFront()
+            Exit Sub
         End If
         If e.button = vbLeftButton Then
             ' Clearing the drag flag ends the drag on a left release, before any snapping is

@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle40_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_4.MouseUpEvent
-        ' Right button shows the holder tile triangle40_5 in place of this one. The placement
-        ' checks below still run after it.
+        ' Right button shows the holder tile triangle40_5 in place of this one. The placement checks
+        ' below do not run after it.
         If e.button = 2 Then 'affichage du holder
             triangle40_4.Visible = False
             triangle40_5.Visible = True
             triangle40_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then

@@ -14,12 +14,13 @@ Partial Public Class jeua2
         Dim resultatcalculseul2 As calculseul
         Dim resultatcalculseul3 As calculseul
 
-        ' A right click hides this tile and brings triangle40_6 forward. The handler does not
-        ' return here, so the placement checks below still run for triangle40_5.
+        ' A right click hides this tile and brings triangle40_6 forward. The handler leaves here, so
+        ' the placement checks below do not run for triangle40_5.
         If e.button = vbRightButton Then
             triangle40_5.Visible = False
             triangle40_6.Visible = True
             triangle40_6.BringToFront()
+            Exit Sub
         End If
 
         ' Clearing _mouseDown ends the drag, so the tile stops following the mouse once it has

@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle40_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_6.MouseUpEvent
         ' The right button only hides triangle40_6 and brings triangle40_1 forward. The placement
-        ' checks below still run for triangle40_6 on the same release.
+        ' checks below do not run for triangle40_6 on the same release.
         If e.button = 2 Then
             triangle40_6.Visible = False
             triangle40_1.Visible = True
             triangle40_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a left release ends the drag. A right release leaves _mouseDown as it was.

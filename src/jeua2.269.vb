@@ -10,11 +10,12 @@ Partial Public Class jeua2
 
     Private Sub triangle41_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_1.MouseUpEvent
         ' Right button: this tile is hidden and triangle41_2 is shown in front in its place. The
-        ' placement search below still runs for every button, not only the left one.
+        ' placement search below does not run after a right release.
         If e.button = 2 Then 'example bouton droit si on utilise la fleche de droite 
             triangle41_1.Visible = False
             triangle41_2.Visible = True
             triangle41_2.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then 'bouton clique gauche relache pour clique sur le triangle 

@@ -15,12 +15,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle41_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_2.MouseUpEvent
         ' Button 2 is the right mouse button in the ActiveX mouse event convention. It swaps this
-        ' piece for triangle41_3 and brings that one to the front. The placement checks below
-        ' still run for triangle41_2 afterwards.
+        ' piece for triangle41_3 and brings that one to the front. The placement checks below do not
+        ' run for triangle41_2 afterwards.
         If e.button = 2 Then
             triangle41_2.Visible = False
             triangle41_3.Visible = True
             triangle41_3.BringToFront()
+            Return
         End If
         ' Button 1 is the left button; releasing it clears the drag flag.
         If e.button = 1 Then

@@ -7,11 +7,12 @@ Partial Public Class jeua2
         Dim nouvelle_fenetre_cal3 As calculseul
 
         ' A right button release hides this piece and shows triangle41_4 in front. The placement
-        ' logic below still runs for triangle41_3.
+        ' logic below does not run for triangle41_3.
         If e.button = 2 Then
             triangle41_3.Visible = False
             triangle41_4.Visible = True
             triangle41_4.BringToFront()
+            Exit Sub
 
         End If
         ' Only a left button release ends the drag that _mouseDown tracks.

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle41_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_4.MouseUpEvent
         ' Button 2 is the right button: this tile is hidden and triangle41_5 is shown on top in
-        ' its place. The placement code below still runs afterwards.
+        ' its place. The placement code below does not run afterwards.
         If e.button = 2 Then
             triangle41_4.Visible = False
             triangle41_5.Visible = True
             triangle41_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle41_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_5.MouseUpEvent
-        ' A right click swaps this tile for triangle41_6. The placement checks below still run for
-        ' triangle41_5 even though it is now hidden.
+        ' A right click swaps this tile for triangle41_6. The placement checks below do not run for
+        ' triangle41_5.
         If e.button = 2 Then
             triangle41_5.Visible = False
             triangle41_6.Visible = True
             triangle41_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Releasing the left button ends the drag.

@@ -12,18 +12,19 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Handles the release of tile triangle41_6. A right click swaps it for triangle41_1. On every
-    ''' release it tries to snap the tile next to a placed tile, in three ways tried in order: right
-    ''' of a tile, left of a tile, then below a tile. It opens an exercise for each touching edge
-    ''' and counts the tile. Any colour mismatch or overlap sends it back to triangle41_1's position
-    ''' and leaves the sub at once.
+    ''' other release it tries to snap the tile next to a placed tile, in three ways tried in order:
+    ''' right of a tile, left of a tile, then below a tile. It opens an exercise for each touching
+    ''' edge and counts the tile. Any colour mismatch or overlap sends it back to triangle41_1's
+    ''' position and leaves the sub at once.
     ''' </summary>
     Private Sub triangle41_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_6.MouseUpEvent
         ' Right button hides this tile and shows triangle41_1 in its place, on top of other
-        ' controls. The snap logic below still runs for this release.
+        ' controls. The snap logic below does not run for this release.
         If e.button = 2 Then
             triangle41_6.Visible = False
             triangle41_1.Visible = True
             triangle41_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

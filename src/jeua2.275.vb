@@ -14,6 +14,7 @@ Partial Public Class jeua2
             triangle42_1.Visible = False
             triangle42_2.Visible = True
             triangle42_2.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag. The placement checks below still run on every mouse-up, whatever
         ' the button.

@@ -14,6 +14,7 @@ Partial Public Class jeua2
             Me.triangle42_2.Visible = False
             Me.triangle42_3.Visible = True
             Me.triangle42_3.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag flagged by _mouseDown.
         If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' of triangle42_2 and the handler stops.
     ''' </summary>
     Private Sub triangle42_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_3.MouseUpEvent
-        ' Button 2 (right) swaps this tile for triangle42_4; the placement checks below still run
+        ' Button 2 (right) swaps this tile for triangle42_4; the placement checks below do not run
         ' for triangle42_3.
         If e.button = 2 Then
             triangle42_3.Visible = False
             triangle42_4.Visible = True
             triangle42_4.BringToFront()
+            Exit Sub
         End If
         ' Button 1 (left) ends the drag through _mouseDown.
         If e.button = 1 Then

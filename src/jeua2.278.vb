@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle42_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_4.MouseUpEvent
 
-        ' Button 2 is the right button and swaps in triangle42_5. No Exit Sub follows, so the snap
-        ' search below still runs for triangle42_4 after the swap.
+        ' Button 2 is the right button and swaps in triangle42_5. The handler leaves here, so the
+        ' snap search below does not run for triangle42_4 after the swap.
         If e.button = 2 Then
             triangle42_4.Visible = False
             triangle42_5.Visible = True
             triangle42_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown.

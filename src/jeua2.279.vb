@@ -8,13 +8,14 @@ Partial Public Class jeua2
     ''' the piece back to where triangle42_2 is.
     ''' </summary>
     Private Sub triangle42_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_5.MouseUpEvent
-        ' A right-click swaps in triangle42_6 at its own position. There is no Exit Sub here, so
-        ' the placement checks below still run for triangle42_5.
+        ' A right-click swaps in triangle42_6 at its own position. The handler leaves here, so the
+        ' placement checks below do not run for triangle42_5.
         If e.button = 2 Then
 
             triangle42_5.Visible = False
             Me.triangle42_6.Visible = True
             triangle42_6.BringToFront()
+            Exit Sub
 
         End If
         ' The left-button release ends the drag. Placement is checked for every button.

@@ -3,9 +3,9 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Handles the release of tile triangle42_6 on Panel1. A right-button release swaps it for
-    ''' triangle42_1. The method then tries three snap modes in a fixed order: beside the right
-    ''' edge of a placed tile, beside its left edge, then under it. Each later mode is tried
-    ''' only if no earlier one snapped, so at most one snap happens per release.
+    ''' triangle42_1. Otherwise the method tries three snap modes in a fixed order: beside the right
+    ''' edge of a placed tile, beside its left edge, then under it. Each later mode is tried only if
+    ''' no earlier one snapped, so at most one snap happens per release.
     ''' </summary>
     Private Sub triangle42_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_6.MouseUpEvent
         ' In the ActiveX mouse event, button 2 is the right button and 1 is the left. The swap
@@ -14,6 +14,7 @@ Partial Public Class jeua2
             triangle42_6.Visible = False
             triangle42_1.Visible = True
             triangle42_1.BringToFront()
+            Exit Sub
         End If
         ' Ending the drag here, before any snap test, means an early Exit Sub below never
         ' leaves the tile stuck to the mouse.

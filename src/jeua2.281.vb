@@ -13,11 +13,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle43_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_1.MouseUpEvent
         ' Buttons follow the ActiveX convention: 2 is the right button and 1 the left. The rest of
-        ' the handler still runs after a right click.
+        ' the handler does not run after a right click.
         If (e.button = 2) Then
             triangle43_1.Visible = False
             triangle43_2.Visible = True
             triangle43_2.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

@@ -6,11 +6,12 @@ Partial Public Class jeua2
     ''' right, left or below, checks its other contacts, and then opens one exercise window.
     ''' </summary>
     Private Sub triangle43_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_2.MouseUpEvent
-        ' A right click swaps this tile for triangle43_3 and still runs the placement logic below.
+        ' A right click swaps this tile for triangle43_3 and does not run the placement logic below.
         If e.button = 2 Then
             triangle43_2.Visible = False
             triangle43_3.Visible = True
             triangle43_3.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag, so later mouse moves no longer shift the tile.
         If e.button = 1 Then

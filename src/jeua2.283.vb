@@ -14,6 +14,7 @@ Partial Public Class jeua2
             triangle43_3.Visible = 0
             triangle43_4.Visible = 1
             triangle43_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -8,11 +8,12 @@ Partial Public Class jeua2
         ' then an anchor above. On a match it snaps and locks the piece, opens a worksheet and
         ' counts the placement. On a wrong colour or an overlap it sends the piece home.
         If e.button = vbRightButton Then
-            ' Only the visibility of the two pieces changes here. All the checks below still run
-            ' after this swap.
+            ' Only the visibility of the two pieces changes here. None of the checks below run after
+            ' this swap.
             triangle43_4.Visible = False
             triangle43_5.Visible = True
             triangle43_5.BringToFront()
+            Exit Sub
         End If
         If e.button = vbLeftButton Then
             ' Clearing _mouseDown ends the drag, so later mouse moves stop moving the piece.

@@ -3,13 +3,14 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' The right button (2) swaps this piece for triangle43_6 and brings that one to the front. The
-    ''' left button (1) ends the drag. The placement logic below runs for both buttons.
+    ''' left button (1) ends the drag. The placement logic below does not run after a right release.
     ''' </summary>
     Private Sub triangle43_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_5.MouseUpEvent
         If e.button = 2 Then
             triangle43_5.Visible = False
             triangle43_6.Visible = True
             triangle43_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

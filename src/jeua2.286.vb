@@ -8,11 +8,12 @@ Partial Public Class jeua2
     Private Sub triangle43_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_6.MouseUpEvent
 
         ' The ActiveX event passes the button as Short, hence the cast. The placement checks below
-        ' still run after a right-click swap.
+        ' do not run after a right-click swap.
         If e.button = CType(VbMouseButtonConstants.vbRightButton, Short) Then
             triangle43_6.Visible = False
             triangle43_1.Visible = True
             triangle43_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown.

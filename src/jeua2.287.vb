@@ -2,9 +2,8 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle44_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_1.MouseUpEvent
-        ' A right click swaps to the triangle44_2 image. The checks below still run on
-        ' triangle44_1's current position.
-        If e.button = 2 Then triangle44_1.Visible = False : triangle44_2.Visible = True : triangle44_2.BringToFront()
+        ' A right click swaps to the triangle44_2 image. The checks below do not run.
+        If e.button = 2 Then triangle44_1.Visible = False : triangle44_2.Visible = True : triangle44_2.BringToFront() : Exit Sub
         ' A left-button release clears the drag flag.
         If e.button = 1 Then _mouseDown = False
         ' These flags live outside this handler, so they must be cleared on every release.

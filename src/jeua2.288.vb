@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle44_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_2.MouseUpEvent
-        ' Right button swaps the visible piece to triangle44_3. The placement checks below still
+        ' Right button swaps the visible piece to triangle44_3. The placement checks below do not
         ' run for triangle44_2.
         If e.button = 2 Then
             triangle44_2.Visible = False
             triangle44_3.Visible = True
             triangle44_3.BringToFront()
+            Exit Sub
         End If
         'chiffre1 en haut à gauche chiffre2 en haut à droite chiffre3 en haut
         If e.button = 1 Then

@@ -12,10 +12,11 @@ Partial Public Class jeua2
         'Restaurer la vue initiale
         If e.button = 2 Then 'LorsqueOn appuie sur le bouton droit 
             ' A right click hides this piece and brings triangle44_4 forward in its place. The
-            ' placement checks below still run on triangle44_3 whatever button was released.
+            ' placement checks below do not run on triangle44_3 after a right release.
             triangle44_3.Visible = False
             triangle44_4.Visible = True
             triangle44_4.BringToFront()
+            Exit Sub
         End If
         'sauvergarder la position du triangle
         If e.button = 1 Then

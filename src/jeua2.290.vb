@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
 
     Private Sub triangle44_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_4.MouseUpEvent
-        ' The placement checks below still run after a right-click, and they test only
-        ' triangle44_4's position.
+        ' The placement checks below do not run after a right-click; they test only triangle44_4's
+        ' position.
         If e.button = 2 Then
             triangle44_4.Visible = False
             triangle44_5.Visible = True
             triangle44_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -15,9 +15,10 @@ Partial Public Class jeua2
         ' exclude each other.
         Dim calcul1, calcul2, calcul3 As calculseul
         ' The right button hides this control and shows triangle44_6 in front of it. The drop
-        ' handling below still runs.
+        ' handling below does not run.
         If e.button = 2 Then
             triangle44_5.Visible = False : triangle44_6.Visible = True : triangle44_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

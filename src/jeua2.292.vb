@@ -20,12 +20,13 @@ Partial Public Class jeua2
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' A right click hides this tile and brings triangle44_1 to the front. Nothing returns
-        ' here, so the snapping code below still runs for the hidden tile.
+        ' A right click hides this tile and brings triangle44_1 to the front. The handler leaves
+        ' here, so the snapping code below does not run.
         If e.button = 2 Then
             triangle44_6.Visible = False
             triangle44_1.Visible = True
             triangle44_1.BringToFront()
+            Exit Sub
         End If
 
         ' A left button release ends the drag that _mouseDown tracks.

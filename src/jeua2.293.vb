@@ -4,13 +4,14 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle45_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_1.MouseUpEvent
-        ' Button 2 is the right button. The handler does not stop here and the rest still runs
-        ' with triangle45_1 hidden.
+        ' Button 2 is the right button. The handler stops here, so the rest does not run with
+        ' triangle45_1 hidden.
         If e.button = 2 Then
             ' retourne a la position initiale
             triangle45_1.Visible = False
             triangle45_2.Visible = True
             triangle45_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle45_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_2.MouseUpEvent
         ' Button 2 is the right button and swaps in triangle45_3 at the front; button 1 is the
-        ' left button and ends the drag. The checks below run for either button.
+        ' left button and ends the drag. The checks below do not run after a right release.
         If e.button = 2 Then
             triangle45_2.Visible = False
             triangle45_3.Visible = True
             triangle45_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -7,6 +7,7 @@ Partial Public Class jeua2
             triangle45_3.Visible = False
             triangle45_4.Visible = True
             triangle45_4.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared only on a left-button release.

@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle45_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_4.MouseUpEvent
         ' Right button (2) swaps this piece for triangle45_5 and brings that one to the front. The
-        ' drop checks below still run for triangle45_4.
+        ' drop checks below do not run for triangle45_4.
         If e.button = 2 Then
             triangle45_4.Visible = False
             triangle45_5.Visible = True
             triangle45_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -20,11 +20,12 @@ Partial Public Class jeua2
 
         ' A right-button release hides this piece and shows triangle45_6 in its place.
         ' BringToFront keeps triangle45_6 from being drawn under pieces that overlap it. The fit
-        ' tests below still run against triangle45_5's position.
+        ' tests below do not run.
         If e.button = 2 Then
             triangle45_5.Visible = False
             triangle45_6.Visible = True
             triangle45_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown. A right-button release leaves it

@@ -5,19 +5,20 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Runs when the mouse is released over triangle45_6. The right button swaps it for
-    ''' triangle45_1. On any release the piece tries to anchor beside a placed piece: first to its
-    ''' right, then to its left, then below it. Once anchored, every other side touching a placed
-    ''' piece is checked too. A colour mismatch or an occupied cell sends the piece back to
+    ''' triangle45_1. On any other release the piece tries to anchor beside a placed piece: first to
+    ''' its right, then to its left, then below it. Once anchored, every other side touching a
+    ''' placed piece is checked too. A colour mismatch or an occupied cell sends the piece back to
     ''' triangle45_1's position. A successful drop opens one exercise window and adds one to the
     ''' counter.
     ''' </summary>
     Private Sub triangle45_6_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle45_6.MouseUpEvent
         ' Button codes follow the ActiveX convention: 2 is the right button and 1 is the left. The
-        ' snap logic below still runs after this swap.
+        ' snap logic below does not run after this swap.
         If e.button = 2 Then
             triangle45_6.Visible = False
             triangle45_1.Visible = True
             triangle45_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,14 +3,15 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' The right button hides this piece and shows triangle46_2 in its place, and the left button
-    ''' ends the drag. The snapping code below runs for any button, so after a right click with no
-    ''' match the hidden piece ends up at triangle46_2's position.
+    ''' ends the drag. The snapping code below does not run after a right click, so the hidden piece
+    ''' is not moved to triangle46_2's position.
     ''' </summary>
     Private Sub triangle46_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_1.MouseUpEvent
         If e.button = 2 Then
             triangle46_1.Visible = False
             triangle46_2.Visible = True
             triangle46_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle46_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_2.MouseUpEvent
         ' The right button hides this tile and shows triangle46_3 in its place. The rest of the
-        ' handler still runs afterwards.
+        ' handler does not run afterwards.
         If e.button = 2 Then
             triangle46_2.Visible = False
             triangle46_3.Visible = True
             triangle46_3.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag. _mouseDown is presumably what the move handler watches.

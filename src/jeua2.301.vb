@@ -9,12 +9,13 @@ Partial Public Class jeua2
 
     Private Sub triangle46_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_3.MouseUpEvent
         ' The right button hides this piece and shows triangle46_4, brought to the front so it is
-        ' drawn over the other pieces. The drop tests below still run for this piece, since
-        ' nothing exits here.
+        ' drawn over the other pieces. The drop tests below do not run for this piece, because the
+        ' handler leaves here.
         If e.button = 2 Then
             triangle46_3.Visible = False
             triangle46_4.Visible = True
             triangle46_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only the left button ends the drag.

@@ -9,13 +9,13 @@ Partial Public Class jeua2
     ''' counter is not changed.
     ''' </summary>
     Private Sub triangle46_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_4.MouseUpEvent
-        ' A right click hides this tile and brings triangle46_5 to the front. There is no Exit Sub
-        ' here, so the placement checks below still run on triangle46_4's position for either
-        ' button.
+        ' A right click hides this tile and brings triangle46_5 to the front. The handler leaves
+        ' here, so the placement checks below do not run after a right release.
         If e.button = 2 Then 'si clic droit
             triangle46_4.Visible = False
             triangle46_5.Visible = True
             triangle46_5.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only for the left button (1); a right click leaves it as it was.
         If e.button = 1 Then _mouseDown = False

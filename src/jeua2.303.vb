@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle46_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_5.MouseUpEvent
-        ' Button 2 hides this piece and shows triangle46_6 in front. The rest of the handler still
-        ' runs for triangle46_5.
+        ' Button 2 hides this piece and shows triangle46_6 in front. The rest of the handler does
+        ' not run for triangle46_5.
         If e.button = 2 Then
             triangle46_5.Visible = False
             triangle46_6.Visible = True
             triangle46_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then ' Check whether it is the left mouse button
             _mouseDown = False       ' Set flag

@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle46_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_6.MouseUpEvent
         If e.button = 2 Then 'clic droit
-            ' A right click swaps the visible piece to triangle46_1, but the rest of the handler
-            ' still runs for this event.
+            ' A right click swaps the visible piece to triangle46_1, and the rest of the handler
+            ' does not run for this event.
             triangle46_6.Visible = False
             triangle46_1.Visible = True
             triangle46_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button ends the drag, and other buttons leave _mouseDown unchanged.

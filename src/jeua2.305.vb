@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' the touching digits and counts the placement.
     ''' </summary>
     Private Sub triangle47_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_1.MouseUpEvent
-        ' A right-click shows triangle47_2 in front instead. The placement checks below still run
-        ' for triangle47_1, and triangle47_2's position is its return spot throughout.
+        ' A right-click shows triangle47_2 in front instead. The placement checks below do not run
+        ' for triangle47_1; triangle47_2's position is its return spot throughout.
         If e.button = 2 Then
             triangle47_1.Visible = False
             triangle47_2.Visible = True
             triangle47_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

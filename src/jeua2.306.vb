@@ -8,6 +8,7 @@ Partial Public Class jeua2
             triangle47_2.Visible = False
             triangle47_3.Visible = True
             triangle47_3.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears the drag flag. Everything after this line runs

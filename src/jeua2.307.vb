@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle47_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_3.MouseUpEvent
 
-        ' A right-button release swaps the visible control to triangle47_4. The fit checks below
-        ' still run on triangle47_3's position.
+        ' A right-button release swaps the visible control to triangle47_4. The fit checks below do
+        ' not run.
         If e.button = 2 Then
             triangle47_3.Visible = False
             triangle47_4.Visible = True
             triangle47_4.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown; a right release leaves it as it was.

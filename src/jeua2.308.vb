@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle47_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_4.MouseUpEvent
         ' The right button (2) hides this tile and shows triangle47_5 on top in its place. The
-        ' checks below still run on triangle47_4.
+        ' checks below do not run on triangle47_4.
         If e.Button = 2 Then
             triangle47_4.Visible = False
             triangle47_5.Visible = True
             triangle47_5.BringToFront()
+            Exit Sub
         End If
         ' The left button (1) ends dragging.
         If e.Button = 1 Then

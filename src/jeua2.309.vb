@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' triangle47_2's position and leaves with no window and no count.
     ''' </summary>
     Private Sub triangle47_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_5.MouseUpEvent
-        ' A right-click hides this piece and shows triangle47_6 in its place. There is no Exit Sub
-        ' here, so the snapping below still runs for the now hidden triangle47_5.
+        ' A right-click hides this piece and shows triangle47_6 in its place. The handler leaves
+        ' here, so the snapping below does not run for the now hidden triangle47_5.
         If e.button = 2 Then
             triangle47_5.Visible = False
             triangle47_6.Visible = True
             triangle47_6.BringToFront()
+            Exit Sub
         End If
         '**************************************maintien du clic gauche*****************
         If e.button = 1 Then

@@ -12,11 +12,12 @@ Partial Public Class jeua2
 
 
         ' The right button hides this piece and shows triangle1_2 in front. The snap logic below
-        ' still runs for this event.
+        ' does not run for this event.
         If e.button = 2 Then
             triangle1_1.Visible = False
             triangle1_2.Visible = True
             triangle1_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -7,12 +7,13 @@ Partial Public Class jeua2
 
     Private Sub triangle47_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_6.MouseUpEvent
         ' The right button swaps this control for triangle47_1 and brings that one to the front.
-        ' The drop checks below still run afterwards.
+        ' The drop checks below do not run afterwards.
         If e.button = 2 Then 'clique droit
             triangle47_6.Visible = False
             triangle47_1.Visible = True
 
             triangle47_1.BringToFront()
+            Exit Sub
 
         End If
 

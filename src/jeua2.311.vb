@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
     Private Sub triangle48_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_1.MouseUpEvent
 
-        ' The right button swaps the shown face to triangle48_2. The placement checks below still
-        ' run on triangle48_1's position.
+        ' The right button swaps the shown face to triangle48_2. The placement checks below do not
+        ' run.
         If e.button = 2 Then
             triangle48_1.Visible = False
             triangle48_2.Visible = True
             triangle48_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -5,7 +5,7 @@ Partial Public Class jeua2
 
 
         ' A right click swaps this tile for triangle48_3 and brings it to the front. The placement
-        ' checks below still run for triangle48_2.
+        ' checks below do not run for triangle48_2.
         If e.button = vbRightButton Then
 
 
@@ -16,6 +16,7 @@ Partial Public Class jeua2
 
 
             triangle48_3.BringToFront()
+            Exit Sub
 
         End If
 

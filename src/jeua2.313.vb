@@ -8,11 +8,12 @@ Partial Public Class jeua2 : Inherits System.Windows.Forms.Form
     ''' </summary>
     Private Sub triangle48_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_3.MouseUpEvent
         ' Button 2 hides this tile and shows triangle48_4 on top, and button 1 ends dragging. The
-        ' matching below runs for either button.
+        ' matching below does not run after a right release.
         If e.button = 2 Then
             triangle48_3.Visible = False
             triangle48_4.Visible = True
             triangle48_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

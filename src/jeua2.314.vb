@@ -11,6 +11,7 @@ Partial Public Class jeua2
             triangle48_4.Visible = False
             triangle48_5.Visible = True
             triangle48_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then

@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle48_5.Visible = False
             triangle48_6.Visible = True
             triangle48_6.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag started on mouse down.
         If e.button = 1 Then

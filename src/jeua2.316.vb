@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle48_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_6.MouseUpEvent
         ' The right button swaps which of the two pieces is shown, with triangle48_1 brought to
-        ' the front. Nothing here stops the placement checks below, so they still run for the now
+        ' the front. The handler leaves here, so the placement checks below do not run for the now
         ' hidden triangle48_6.
         If e.button = 2 Then
             triangle48_6.Visible = False
             triangle48_1.Visible = True
             triangle48_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button ends the drag.

@@ -13,12 +13,12 @@ Partial Public Class jeua2
         Dim calculypas2g As calculseul
         Dim calculypas3h As calculseul
 
-        ' The placement scans below still run after a right-button release, not only after a
-        ' left-button one.
+        ' The placement scans below do not run after a right-button release.
         If e.button = 2 Then
             triangle49_1.Visible = False
             triangle49_2.Visible = True
             triangle49_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

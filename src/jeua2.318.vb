@@ -7,12 +7,13 @@ Partial Public Class jeua2
     ''' snaps, one exercise window opens and the piece count goes up by one.
     ''' </summary>
     Private Sub triangle49_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_2.MouseUpEvent
-        ' Right button shows triangle49_3 in place of this piece. The snapping code below still
-        ' runs.
+        ' Right button shows triangle49_3 in place of this piece. The snapping code below does not
+        ' run.
         If (e.button = 2) Then
             triangle49_2.Visible = False
             triangle49_3.Visible = True
             triangle49_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If (e.button = 1) Then

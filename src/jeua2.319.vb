@@ -4,8 +4,8 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles release of triangle49_3. Right click swaps it for triangle49_4. The drop is then
-    ''' tried in three placements in order: right of a placed tile, left of one, above one. The
+    ''' Handles release of triangle49_3. Right click swaps it for triangle49_4. Otherwise the drop
+    ''' is tried in three placements in order: right of a placed tile, left of one, above one. The
     ''' first snap opens a calculseul window with the paired edge numbers and adds one to the tile
     ''' counter. If nothing snaps, the tile goes back to triangle49_2's position.
     ''' </summary>
@@ -15,6 +15,7 @@ Partial Public Class jeua2
             triangle49_3.Visible = False
             triangle49_4.Visible = True
             triangle49_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

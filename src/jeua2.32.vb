@@ -8,11 +8,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle1_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_2.MouseUpEvent
         ' The right button swaps this tile for triangle1_3 and brings it to the front. The
-        ' attachment checks below still run for this release.
+        ' attachment checks below do not run for this release.
         If e.button = 2 Then
             triangle1_2.Visible = False
             triangle1_3.Visible = True
             triangle1_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle49_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_4.MouseUpEvent
         ' A right-button release hides this triangle and shows triangle49_5 in its place. The
-        ' placement checks below still run against triangle49_4's position.
+        ' placement checks below do not run.
         If e.button = 2 Then
             triangle49_4.Visible = False
             triangle49_5.Visible = True
             triangle49_5.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag that _mouseDown tracks.
         If e.button = 1 Then

@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle49_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_5.MouseUpEvent
         ' The right button swaps this tile for triangle49_6 and brings that one to the front. The
-        ' placement checks below still run for triangle49_5 whatever button was released.
+        ' placement checks below do not run for triangle49_5 after a right release.
         If (e.button = 2) Then
             triangle49_5.Visible = False
             triangle49_6.Visible = True
             triangle49_6.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

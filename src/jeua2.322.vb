@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle49_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_6.MouseUpEvent
         ' A right click swaps this tile for triangle49_1 without moving anything. The placement
-        ' checks below still run on triangle49_6 even while it is hidden.
+        ' checks below do not run on triangle49_6 while it is hidden.
         If e.button = 2 Then
             triangle49_6.Visible = False
             triangle49_1.Visible = True
             triangle49_1.BringToFront()
+            Exit Sub
         End If
 
         ' Clearing _mouseDown ends the drag before the placement checks move the tile.

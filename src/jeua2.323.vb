@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle50_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle50_1.MouseUpEvent
         ' A right-button release (2) swaps in triangle50_2 and brings it above the other controls.
-        ' The placement checks below still run afterwards.
+        ' The placement checks below do not run afterwards.
         If e.button = 2 Then
             triangle50_1.Visible = False
             triangle50_2.Visible = True
             triangle50_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle50_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_2.MouseUpEvent
         ' The right button hides this tile and brings triangle50_3 to the front. The rest of the
-        ' handler still runs on triangle50_2's position.
+        ' handler does not run.
         If e.button = 2 Then
             triangle50_2.Visible = False
             triangle50_3.Visible = True
             triangle50_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends dragging.
         If e.button = 1 Then _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' before the counter is touched.
     ''' </summary>
     Private Sub triangle50_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_3.MouseUpEvent
-        ' With the right button, the tile is replaced on screen by triangle50_4. The checks below
-        ' still run for triangle50_3.
+        ' With the right button, the tile is replaced on screen by triangle50_4. The checks below do
+        ' not run for triangle50_3.
         If e.button = 2 Then
             triangle50_3.Visible = False
             triangle50_4.Visible = True
             triangle50_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     Private Sub triangle50_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_4.MouseUpEvent
         Dim frm2, frm3, frm4 As calculseul
         ' A right click swaps this tile for triangle50_5. BringToFront keeps the new tile drawn
-        ' over its neighbours in Panel1. The drop checks below still run for triangle50_4.
+        ' over its neighbours in Panel1. The drop checks below do not run for triangle50_4.
         If e.button = 2 Then
             triangle50_4.Visible = False
             triangle50_5.Visible = True
             triangle50_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

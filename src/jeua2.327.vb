@@ -11,12 +11,12 @@ Partial Public Class jeua2
         Dim calculmoins As calculseul
         Dim calculplus As calculseul
         Dim calculmultiplier As calculseul
-        ' Button 2 swaps to triangle50_6 but does not leave the sub, so the snap checks below
-        ' still run with triangle50_5's position.
+        ' Button 2 swaps to triangle50_6 and leaves the sub, so the snap checks below do not run.
         If e.button = 2 Then
             triangle50_5.Visible = False
             triangle50_6.Visible = True
             triangle50_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

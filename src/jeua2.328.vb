@@ -4,11 +4,12 @@ Partial Public Class jeua2
     Private Sub triangle50_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_6.MouseUpEvent
 
         ' Button 2 is the right button. It hides this piece and shows triangle50_1 in front; the
-        ' rest of the handler still runs for the hidden piece.
+        ' rest of the handler does not run.
         If e.button = 2 Then
             triangle50_6.Visible = False
             triangle50_1.Visible = True
             triangle50_1.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; releasing it ends the drag that _mouseDown tracks.

@@ -14,12 +14,13 @@ Partial Public Class jeua2
         Dim nombre_apres_triangle_template51 As calculseul
         Dim nombre_trg_triangle_template51 As calculseul
 
-        ' A right-button release hides this tile and brings triangle51_2 to the front. The
-        ' placement logic below still runs for that release.
+        ' A right-button release hides this tile and brings triangle51_2 to the front. The placement
+        ' logic below does not run for that release.
         If e.button = 2 Then
             triangle51_1.Visible = False
             triangle51_2.Visible = True
             triangle51_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown. A right-button release leaves it as it

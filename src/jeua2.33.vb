@@ -11,12 +11,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle1_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_3.MouseUpEvent
 
-        ' Button 2 hides this tile and shows triangle1_4 in its place. The code below still runs
+        ' Button 2 hides this tile and shows triangle1_4 in its place. The code below does not run
         ' for this release.
         If e.button = 2 Then
             triangle1_3.Visible = False
             triangle1_4.Visible = True
             triangle1_4.BringToFront()
+            Exit Sub
         End If
         ' Button 1 clears _mouseDown, ending the drag state for this tile.
         If e.button = 1 Then

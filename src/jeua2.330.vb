@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle51_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_2.MouseUpEvent
         ' The right button hides this piece and brings triangle51_3 to the front instead. The
-        ' placement code below still runs for triangle51_2 after this.
+        ' placement code below does not run for triangle51_2 after this.
         If e.button = 2 Then
             triangle51_2.Visible = False
             triangle51_3.Visible = True
             triangle51_3.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag state.
         If e.button = 1 Then

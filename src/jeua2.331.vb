@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle51_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_3.MouseUpEvent
-        ' A right click swaps to the triangle51_4 control. The handler does not return, so the
-        ' searches below still run for triangle51_3 at its current position.
+        ' A right click swaps to the triangle51_4 control. The handler returns, so the searches
+        ' below do not run.
         If e.button = 2 Then
             triangle51_3.Visible = False
             triangle51_4.Visible = True
             triangle51_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears the drag flag.
         If e.button = 1 Then

@@ -4,12 +4,13 @@ Partial Public Class jeua2
     Private Sub triangle51_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_4.MouseUpEvent
         Dim calculseul1, calculseul2, calculseul3 As calculseul
         ' In this control's VB6-style button value, 2 is the right button and 1 the left. A
-        ' right-click swaps this piece for triangle51_5 and brings it to the front; the rest of
-        ' the handler still runs on the hidden piece.
+        ' right-click swaps this piece for triangle51_5 and brings it to the front; the rest of the
+        ' handler does not run.
         If e.button = 2 Then
             triangle51_4.Visible = False
             triangle51_5.Visible = True
             triangle51_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only on a left-button release.

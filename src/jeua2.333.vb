@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' triangle51_2 sits.
     ''' </summary>
     Private Sub triangle51_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_5.MouseUpEvent
-        ' The right button swaps this piece for triangle51_6. The placement search below still
-        ' runs for either button and uses triangle51_5's position.
+        ' The right button swaps this piece for triangle51_6. The placement search below does not
+        ' run after a right release; after a left one it uses triangle51_5's position.
         If e.button = 2 Then
             triangle51_5.Visible = False
             triangle51_6.Visible = True
             triangle51_6.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag state held in _MouseDown.
         If e.button = 1 Then

@@ -14,11 +14,12 @@ Partial Public Class jeua2
 		Dim fil3 As calculseul
 		
 		' The right button hides this tile and shows triangle51_1 in front instead. The placement
-		' checks below still run.
+		' checks below do not run.
 		If e.button = 2 Then
 			triangle51_6.Visible = False
 			triangle51_1.Visible = True
 			triangle51_1.BringToFront()
+			Exit Sub
 		End If
 		' Releasing the left button ends the drag that _mouseDown tracks.
 		If e.button = 1 Then

@@ -7,12 +7,13 @@ Partial Public Class jeua2
     ''' when the earlier ones found no snap.
     ''' </summary>
     Private Sub triangle52_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_1.MouseUpEvent
-        ' A right click swaps in triangle52_2 and brings it to the front. The snapping checks
-        ' below still run for triangle52_1.
+        ' A right click swaps in triangle52_2 and brings it to the front. The snapping checks below
+        ' do not run for triangle52_1.
         If e.button = 2 Then
             triangle52_1.Visible = False
             triangle52_2.Visible = True
             triangle52_2.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag tracked by _mouseDown.
         If e.button = 1 Then

@@ -6,11 +6,11 @@ Partial Public Class jeua2
         'contrôle de la droite
         If e.button = 2 Then
             ' Right click (button 2) hides this piece, shows triangle52_3 and brings it to the
-            ' front. The handler does not stop here, so the snap scans below still run for
-            ' triangle52_2.
+            ' front. The handler leaves here, so the snap scans below do not run for triangle52_2.
             triangle52_2.Visible = False
             triangle52_3.Visible = True
             triangle52_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle52_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_3.MouseUpEvent
-        ' The right button hides this tile and shows triangle52_4 in its place. The placement
-        ' checks below still run for triangle52_3 whichever button was released.
+        ' The right button hides this tile and shows triangle52_4 in its place. The placement checks
+        ' below do not run for triangle52_3 after a right release.
         If e.button = 2 Then
             triangle52_3.Visible = False
             triangle52_4.Visible = True
             triangle52_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -13,11 +13,12 @@ Partial Public Class jeua2
         Dim newcalculseul3 As calculseul
 
         ' The right button swaps this piece for triangle52_5 and brings that one to the front. The
-        ' drop checks below still run for this piece.
+        ' drop checks below do not run for this piece.
         If e.button = 2 Then
             triangle52_4.Visible = False
             triangle52_5.Visible = True
             triangle52_5.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button ends the drag.

@@ -8,6 +8,7 @@ Partial Public Class jeua2
             triangle52_5.Visible = False
             triangle52_6.Visible = True
             triangle52_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button: releasing it ends the drag.
         If e.button = 1 Then

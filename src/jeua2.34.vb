@@ -14,7 +14,7 @@ Partial Public Class jeua2
     Private Sub triangle1_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_4.MouseUpEvent
 
 
-        ' The right button swaps triangle1_4 for triangle1_5. The snap logic below still runs
+        ' The right button swaps triangle1_4 for triangle1_5. The snap logic below does not run
         ' after the swap.
         If e.button = 2 Then
 
@@ -23,6 +23,7 @@ Partial Public Class jeua2
             triangle1_5.Visible = True
 
             triangle1_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle52_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_6.MouseUpEvent
 
-        ' A right-button release hides this piece and shows triangle52_1 instead. Nothing exits
-        ' here, so the snap logic below still runs for the hidden piece.
+        ' A right-button release hides this piece and shows triangle52_1 instead. The handler leaves
+        ' here, so the snap logic below does not run.
         If e.button = 2 Then
             triangle52_6.Visible = False
             triangle52_1.Visible = True
             triangle52_1.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' step sends the tile back to triangle53_2's position and leaves the handler.
     ''' </summary>
     Private Sub triangle53_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_1.MouseUpEvent
-        ' The right button (2) hides this tile and shows triangle53_2 in front of it. The
-        ' placement checks below still run for triangle53_1.
+        ' The right button (2) hides this tile and shows triangle53_2 in front of it. The placement
+        ' checks below do not run for triangle53_1.
         If e.button = 2 Then
             triangle53_1.Visible = False
             triangle53_2.Visible = True
             triangle53_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

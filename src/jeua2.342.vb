@@ -2,14 +2,15 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Neither button check returns, so the placement scan below runs after a release of either
-    ''' button. Button 2 swaps triangle53_2 for triangle53_3. Button 1 ends the drag.
+    ''' The right-button check returns, so the placement scan below does not run after a right
+    ''' release. Button 2 swaps triangle53_2 for triangle53_3. Button 1 ends the drag.
     ''' </summary>
     Private Sub triangle53_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_2.MouseUpEvent
         If e.button = 2 Then
             triangle53_2.Visible = False
             triangle53_3.Visible = True
             triangle53_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

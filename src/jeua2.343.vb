@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' one drop opens at most one window.
     ''' </summary>
     Private Sub triangle53_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_3.MouseUpEvent
-        ' A right-button release hides this piece and shows triangle53_4 in its place. The
-        ' detection below still runs for any button, not just the left one.
+        ' A right-button release hides this piece and shows triangle53_4 in its place. The detection
+        ' below does not run after a right release.
         If e.button = 2 Then
             triangle53_3.Visible = False
             triangle53_4.Visible = True
             triangle53_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -12,6 +12,7 @@ Partial Public Class jeua2
             triangle53_4.Visible = False
             triangle53_5.Visible = True
             triangle53_5.BringToFront()
+            Exit Sub
         End If
 
         If (e.button = 1) Then

@@ -24,6 +24,7 @@ Partial Public Class jeua2
             triangle53_5.Visible = False
             triangle53_6.Visible = True
             triangle53_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left release ends the drag before the snap logic below moves the tile.

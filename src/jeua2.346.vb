@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' opens.
     ''' </summary>
     Private Sub triangle53_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_6.MouseUpEvent
-        ' The right button swaps this piece for triangle53_1, but the method carries on and still
-        ' runs the placement checks below.
+        ' The right button swaps this piece for triangle53_1, and the method leaves without running
+        ' the placement checks below.
         If e.button = 2 Then
             triangle53_6.Visible = False
             triangle53_1.Visible = True
             triangle53_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -15,12 +15,13 @@ Partial Public Class jeua2
 
 
         ' Button 2 hides this tile and brings its twin triangle54_2 to the front. The position
-        ' checks further on still run for this tile.
+        ' checks further on do not run for this tile.
         If e.button = 2 Then
             triangle54_1.Visible = False
             triangle54_2.Visible = True
 
             triangle54_2.BringToFront()
+            Exit Sub
 
         End If
 

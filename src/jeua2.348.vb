@@ -11,14 +11,15 @@ Partial Public Class jeua2
 
 
 
-        ' The button codes follow the ActiveX convention: 2 is the right button, 1 the left. A
-        ' right click swaps this tile for triangle54_3, but the placement checks below still run
-        ' on triangle54_2.
+        ' The button codes follow the ActiveX convention: 2 is the right button, 1 the left. A right
+        ' click swaps this tile for triangle54_3, and the placement checks below do not run on
+        ' triangle54_2.
         If e.button = 2 Then
             triangle54_2.Visible = False
             triangle54_3.Visible = True
             ' BringToFront keeps the swapped tile drawn above the other controls in Panel1.
             triangle54_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

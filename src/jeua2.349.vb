@@ -7,12 +7,13 @@ Partial Public Class jeua2
 
     Private Sub triangle54_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_3.MouseUpEvent
 
-        ' After the swap to triangle54_4 there is no Exit Sub, so the placement checks below still
-        ' run for triangle54_3.
+        ' After the swap to triangle54_4 the handler leaves here, so the placement checks below do
+        ' not run for triangle54_3.
         If e.button = 2 Then
             triangle54_3.Visible = False
             triangle54_4.Visible = True
             triangle54_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

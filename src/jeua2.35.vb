@@ -9,12 +9,13 @@ Partial Public Class jeua2
 ''' </summary>
 Private Sub triangle1_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_5.MouseUpEvent
      
-        ' Right button swaps this piece for triangle1_6. There is no Exit Sub here, so the
-        ' placement logic below still runs for triangle1_5.
+        ' Right button swaps this piece for triangle1_6. The handler leaves here, so the placement
+        ' logic below does not run for triangle1_5.
         If e.button = 2 Then
             triangle1_5.Visible = False
             triangle1_6.Visible = True
             triangle1_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then  ' click gauche de la souris
             _mouseDown = False

@@ -2,12 +2,12 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle54_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_4.MouseUpEvent
-        ' The snapping below runs after either button is released, not only after a left-button
-        ' drag.
+        ' The snapping below does not run after a right release.
         If e.button = 2 Then
             triangle54_4.Visible = False
             triangle54_5.Visible = True
             triangle54_5.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown ends the drag started on this tile.
         If e.button = 1 Then

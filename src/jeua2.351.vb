@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' triangle54_2's position and leaves the handler.
     ''' </summary>
     Private Sub triangle54_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_5.MouseUpEvent
-        ' Button 2 hides this tile and shows triangle54_6 on top in its place. The placement
-        ' checks below still run for triangle54_5.
+        ' Button 2 hides this tile and shows triangle54_6 on top in its place. The placement checks
+        ' below do not run for triangle54_5.
         If e.button = 2 Then
             triangle54_5.Visible = False
             triangle54_6.Visible = True
             triangle54_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag started on mouse down.
         If e.button = 1 Then

@@ -2,13 +2,14 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle54_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_6.MouseUpEvent
-        ' A right-click hides the dragged copy and shows triangle54_1 in its place. Nothing exits
-        ' here, so every placement check below still runs on a right-click.
+        ' A right-click hides the dragged copy and shows triangle54_1 in its place. The handler
+        ' leaves here, so no placement check below runs on a right-click.
         If e.button = 2 Then 'clic bouton droit
 
             triangle54_6.Visible = False
             triangle54_1.Visible = True 'le triangle s'efface
             triangle54_1.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown on a left release is what ends the drag for this piece.
         If e.button = 1 Then

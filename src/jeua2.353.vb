@@ -2,11 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle55_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_1.MouseUpEvent
-        ' Right button swaps to triangle55_2. Both buttons still run the placement checks below.
+        ' Right button swaps to triangle55_2. A right release does not run the placement checks
+        ' below.
         If e.button = 2 Then
             triangle55_1.Visible = False
             triangle55_2.Visible = True
             triangle55_2.BringToFront()
+            Exit Sub
 
         End If
 

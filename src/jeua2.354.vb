@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' calculation window opens with one row per touching edge.
     ''' </summary>
     Private Sub triangle55_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_2.MouseUpEvent
-        ' The right button swaps this piece for triangle55_3, brought to the front. The rest of
-        ' the handler still runs for every button.
+        ' The right button swaps this piece for triangle55_3, brought to the front. The rest of the
+        ' handler does not run after a right release.
         If e.button = 2 Then
             triangle55_2.Visible = False
             triangle55_3.Visible = True
             triangle55_3.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag started on mouse down.

@@ -9,12 +9,13 @@ Partial Public Class jeua2
 
     Private Sub triangle55_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_3.MouseUpEvent
         ' The right button hides this tile and brings triangle55_4 to the front in its place. The
-        ' left button clears _mouseDown to end the drag. The placement checks below run for either
-        ' button.
+        ' left button clears _mouseDown to end the drag. The placement checks below do not run after
+        ' a right release.
         If (e.button = 2) Then
             triangle55_3.Visible = False
             triangle55_4.Visible = True
             triangle55_4.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

@@ -7,11 +7,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle55_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_4.MouseUpEvent
         ' A right click hides this piece and shows triangle55_5 in front. The rest of the handler
-        ' still runs for triangle55_4 afterwards.
+        ' does not run for triangle55_4 afterwards.
         If e.button = vbRightButton Then
             triangle55_4.Visible = False
             triangle55_5.Visible = True
             triangle55_5.BringToFront()
+            Exit Sub
         End If
         If e.button = vbLeftButton Then
             _mouseDown = False

@@ -15,6 +15,7 @@ Partial Public Class jeua2
             triangle55_5.Visible = False
             triangle55_6.Visible = True
             triangle55_6.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag tracked by _mouseDown.
         If e.button = 1 Then

@@ -4,11 +4,12 @@ Partial Public Class jeua2
    Private Sub triangle55_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_6.MouseUpEvent
 
       ' Button 2 is the right button. It hides this tile and brings triangle55_1 to the front, and
-      ' the snap checks below still run afterwards.
+      ' the snap checks below do not run afterwards.
       If e.button = 2 Then
          triangle55_6.Visible = False
          triangle55_1.Visible = True
          triangle55_1.BringToFront()
+         Exit Sub
       End If
 
       If (e.button = 1) Then

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle56_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_1.MouseUpEvent
         ' Button 2 is the right mouse button; it swaps this piece for triangle56_2. The placement
-        ' checks below still run afterwards, on the hidden piece.
+        ' checks below do not run afterwards.
         If e.button = 2 Then
             triangle56_1.Visible = False
             triangle56_2.Visible = True
             triangle56_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle1_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_6.MouseUpEvent
         ' Right button: triangle1_6 is hidden and triangle1_1 is shown in front in its place. The
-        ' rest of the handler still runs.
+        ' rest of the handler does not run.
         If e.button = 2 Then
             triangle1_6.Visible = False
             triangle1_1.Visible = True
             triangle1_1.BringToFront()
+            Exit Sub
 
         End If
 

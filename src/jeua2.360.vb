@@ -4,11 +4,12 @@ Partial Public Class jeua2
     Private Sub triangle56_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_2.MouseUpEvent
         ' e.button follows the VB6 mouse button codes: 1 is the left button, 2 the right.
         If e.button = 2 Then
-            ' A right release swaps this piece for triangle56_3 and brings it on top. The
-            ' placement checks below still run on triangle56_2.
+            ' A right release swaps this piece for triangle56_3 and brings it on top. The placement
+            ' checks below do not run on triangle56_2.
             triangle56_2.Visible = 0
             triangle56_3.Visible = 1
             triangle56_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left release ends the drag state held in _mouseDown.

@@ -12,12 +12,13 @@ Partial Public Class jeua2
         Dim f_calculseul As calculseul
         Dim f_calculseul2 As calculseul
         Dim f_calculseul3 As calculseul
-        ' The right button hides this tile and shows triangle56_4 in its place. No Exit Sub
-        ' follows, so the placement checks below still run for triangle56_3.
+        ' The right button hides this tile and shows triangle56_4 in its place. The handler leaves
+        ' here, so the placement checks below do not run for triangle56_3.
         If e.button = 2 Then
             triangle56_3.Visible = 0
             triangle56_4.Visible = 1
             triangle56_4.BringToFront()
+            Exit Sub
         End If
 
         ' Clearing _mouseDown records the left-button release.

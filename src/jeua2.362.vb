@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
     Private Sub triangle56_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_4.MouseUpEvent
 
-        ' A right-button release swaps in triangle56_5 for this tile. The placement checks below
-        ' still run against the position of triangle56_4.
+        ' A right-button release swaps in triangle56_5 for this tile. The placement checks below do
+        ' not run.
         If e.button = 2 Then
             triangle56_4.Visible = False
             triangle56_5.Visible = True
             triangle56_5.BringToFront()
+            Exit Sub
         End If
 
 

@@ -10,12 +10,13 @@ Partial Public Class jeua2
 
     Private Sub triangle56_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_5.MouseUpEvent
         ' The control reports buttons as 1 for left and 2 for right. A right click swaps in
-        ' triangle56_6 and brings it to the front; the placement checks below run for either
-        ' button.
+        ' triangle56_6 and brings it to the front; the placement checks below do not run after a
+        ' right release.
         If e.button = 2 Then
             triangle56_5.Visible = False
             triangle56_6.Visible = True
             triangle56_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

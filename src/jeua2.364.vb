@@ -13,12 +13,13 @@ Partial Public Class jeua2
         ' placements are tried in turn and each later one runs only if the earlier ones did not
         ' lock.
         Dim form3, form4, form5 As calculseul
-        ' Button 2 is the right button. The tile is swapped for triangle56_1 but the drop is still
+        ' Button 2 is the right button. The tile is swapped for triangle56_1 and the drop is not
         ' tested below.
         If e.button = 2 Then
             triangle56_6.Visible = False
             triangle56_1.Visible = True
             triangle56_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Button 1 is the left button. Releasing it ends the drag.

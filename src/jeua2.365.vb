@@ -15,6 +15,7 @@ Partial Public Class jeua2
             triangle57_1.Visible = False
             triangle57_2.Visible = True
             triangle57_2.BringToFront()
+            Exit Sub
         End If
 
         ' Left button ends the drag that _mouseDown tracks.

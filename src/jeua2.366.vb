@@ -14,12 +14,13 @@ Partial Public Class jeua2
         Dim calculresultat1 As calculseul
         Dim calculresultat2 As calculseul
 
-        ' Right click swaps this piece for triangle57_3. The rest of the handler still runs for
-        ' any button.
+        ' Right click swaps this piece for triangle57_3. The rest of the handler does not run after
+        ' a right release.
         If e.button = vbRightButton Then
             triangle57_2.Visible = False
             triangle57_3.Visible = True
             triangle57_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = vbLeftButton Then

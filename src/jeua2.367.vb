@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle57_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_3.MouseUpEvent
         ' The right button hides this tile and brings triangle57_4 to the front. The placement
-        ' checks below still run for triangle57_3.
+        ' checks below do not run for triangle57_3.
         If e.button = 2 Then
             triangle57_3.Visible = False
             triangle57_4.Visible = True
             triangle57_4.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown, so a right-button release leaves it unchanged.
         If e.button = 1 Then

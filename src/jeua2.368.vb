@@ -11,12 +11,13 @@ Partial Public Class jeua2
     ''' counter goes up by one.
     ''' </summary>
     Private Sub triangle57_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_4.MouseUpEvent
-        ' A right-click swaps this piece for triangle57_5. The placement tests below still run for
+        ' A right-click swaps this piece for triangle57_5. The placement tests below do not run for
         ' triangle57_4.
         If e.button = 2 Then
             triangle57_4.Visible = False
             triangle57_5.Visible = True
             triangle57_5.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag before any snapping is tested.
         If e.button = 1 Then

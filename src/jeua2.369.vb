@@ -8,11 +8,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle57_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_5.MouseUpEvent
         ' Button 2 hides this piece and shows triangle57_6 on top in its place. The snap checks
-        ' below still run for triangle57_5.
+        ' below do not run for triangle57_5.
         If e.button = 2 Then
             triangle57_5.Visible = False
             triangle57_6.Visible = True
             triangle57_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag by clearing _mouseDown.
         If e.button = 1 Then

@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle2_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_1.MouseUpEvent
-        ' Right button (2) hides triangle2_1 and shows triangle2_2 instead. There is no Exit Sub,
-        ' so the placement search below still runs on the now hidden triangle2_1.
+        ' Right button (2) hides triangle2_1 and shows triangle2_2 instead. The handler leaves here,
+        ' so the placement search below does not run on the now hidden triangle2_1.
         If e.button = 2 Then
             triangle2_1.Visible = False
             triangle2_2.Visible = True
             triangle2_2.BringToFront()
+            Exit Sub
         End If
 
         ' The drag flag is cleared only on a left-button release. A right click leaves _mouseDown

@@ -12,12 +12,13 @@ Partial Public Class jeua2
         Dim calcul1 As calculseul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
-        ' The right button swaps this piece for triangle57_1. The placement checks below still run
-        ' for both buttons.
+        ' The right button swaps this piece for triangle57_1. The placement checks below do not run
+        ' after a right release.
         If e.button = 2 Then
             triangle57_6.Visible = False
             triangle57_1.Visible = True
             triangle57_1.BringToFront()
+            Return
         End If
         If e.button = 1 Then
             _mouseDown = False

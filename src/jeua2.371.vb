@@ -8,13 +8,14 @@ Partial Public Class jeua2
     ''' position of triangle58_2.
     ''' </summary>
     Private Sub triangle58_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_1.MouseUpEvent
-        ' Button code 2 is the right button and 1 is the left. After the swap below, the rest of
-        ' the handler still runs for a right-button release.
+        ' Button code 2 is the right button and 1 is the left. After the swap below, the rest of the
+        ' handler does not run for a right-button release.
         If e.button = 2 Then            ' Démêle les événements avec clic droit de la souris 1
 
             triangle58_1.Visible = False
             triangle58_2.Visible = True
             triangle58_2.BringToFront()
+            Exit Sub
 
         End If
 

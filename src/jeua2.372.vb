@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' back at triangle58_1's position and leaves through Exit Sub before a window is opened.
     ''' </summary>
     Private Sub triangle58_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_2.MouseUpEvent
-        ' Unlike the other branches, a right release does not end here. The fit checks below still
-        ' run for any button.
+        ' Like the other branches, a right release ends here. The fit checks below do not run after
+        ' a right release.
         If e.button = vbRightButton Then
             triangle58_2.Visible = False
             triangle58_3.Visible = True
             triangle58_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = vbLeftButton Then

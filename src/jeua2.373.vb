@@ -12,12 +12,13 @@ Partial Public Class jeua2
     ''' triangle58_2's position and leaves the handler with no window and no count.
     ''' </summary>
     Private Sub triangle58_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_3.MouseUpEvent
-        ' The right button shows triangle58_4 in front instead. The rest of the handler still runs
-        ' for triangle58_3 even though it is now hidden.
+        ' The right button shows triangle58_4 in front instead. The rest of the handler does not run
+        ' for triangle58_3.
         If e.button = 2 Then
             triangle58_3.Visible = False
             triangle58_4.Visible = True
             triangle58_4.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag; the placement checks below run whichever button was
         ' released.

@@ -14,12 +14,12 @@ Partial Public Class jeua2
 
 
         ' Button 2 is the right button: it swaps this triangle for triangle58_5 and brings
-        ' that one to the front. The rest of the handler still runs on triangle58_4
-        ' afterwards.
+        ' that one to the front. The rest of the handler does not run on triangle58_4 afterwards.
         If e.button = 2 Then
             triangle58_4.Visible = False
             triangle58_5.Visible = True
             triangle58_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

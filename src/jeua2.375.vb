@@ -13,11 +13,12 @@ Partial Public Class jeua2
     Private Sub triangle58_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_5.MouseUpEvent
 
         ' Button 2 is the right button. It hides this piece and brings triangle58_6 to the front.
-        ' The placement checks below still run for triangle58_5 afterwards.
+        ' The placement checks below do not run for triangle58_5 afterwards.
         If e.button = 2 Then
             triangle58_5.Visible = False
             triangle58_6.Visible = True
             triangle58_6.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; clearing _mouseDown ends the drag.

@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' counter stays unchanged.
     ''' </summary>
     Private Sub triangle58_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_6.MouseUpEvent
-        ' The right button hides this piece and shows triangle58_1 in front. The snapping code
-        ' below still runs after a right click, since nothing here limits it to the left button.
+        ' The right button hides this piece and shows triangle58_1 in front. The snapping code below
+        ' does not run after a right click, since the handler leaves here.
         If e.button = 2 Then
             triangle58_6.Visible = False
             triangle58_1.Visible = True
             triangle58_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -17,11 +17,12 @@ Partial Public Class jeua2
         'dans ce programme numéro 1,2,3 correspond à la structure globale du triangle,en haut à gauche,à droite,en bas ,le6 chiffre au centre
 
         If e.button = 2 Then
-            ' A right click hides this tile and shows triangle59_2 in front. The rest of the
-            ' handler still runs after that.
+            ' A right click hides this tile and shows triangle59_2 in front. The rest of the handler
+            ' does not run after that.
             triangle59_1.Visible = False
             triangle59_2.Visible = True
             triangle59_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown.

@@ -14,12 +14,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle59_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_2.MouseUpEvent
 
-        ' Button 2 swaps this piece for triangle59_3. There is no Exit Sub here, so the placement
-        ' checks below still run for either button.
+        ' Button 2 swaps this piece for triangle59_3. The handler leaves here, so the placement
+        ' checks below do not run after a right release.
         If e.button = 2 Then
             triangle59_2.Visible = False
             triangle59_3.Visible = True
             triangle59_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

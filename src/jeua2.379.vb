@@ -2,10 +2,10 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the release of the dragged piece. A secondary click swaps it for triangle59_4. The
-    ''' drop is then tested against placed pieces in a fixed order: 30 pixels right of one, 30
-    ''' pixels left of one, then directly above one. The first attempt that snaps wins, and a wrong
-    ''' colour in any attempt sends the piece back.
+    ''' Handles the release of the dragged piece. A secondary click swaps it for triangle59_4.
+    ''' Otherwise the drop is tested against placed pieces in a fixed order: 30 pixels right of one,
+    ''' 30 pixels left of one, then directly above one. The first attempt that snaps wins, and a
+    ''' wrong colour in any attempt sends the piece back.
     ''' </summary>
     Private Sub triangle59_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_3.MouseUpEvent
         ' In this ActiveX mouse event's numbering, button 2 is the right button and 1 the left.
@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle59_3.Visible = False
             triangle59_4.Visible = True
             triangle59_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Releasing the left button ends the drag.

@@ -13,12 +13,13 @@ Partial Public Class jeua2
         Dim calculseul2 As calculseul
         Dim calculseul3 As calculseul
 
-        ' A right release swaps this tile for triangle2_3. The placement checks below still run
-        ' for triangle2_2, whichever button was used.
+        ' A right release swaps this tile for triangle2_3. The placement checks below do not run for
+        ' triangle2_2 after a right release.
         If e.button = 2 Then
             triangle2_2.Visible = False
             triangle2_3.Visible = True
             triangle2_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _MouseDown = False

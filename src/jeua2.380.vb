@@ -17,13 +17,14 @@ Partial Public Class jeua2
         Dim df3 As calculseul
 
         ' A right release swaps in triangle59_5 and brings it to the front so it draws over
-        ' overlapping controls in Panel1. The rest of the handler still runs against triangle59_4.
+        ' overlapping controls in Panel1. The rest of the handler does not run against triangle59_4.
         If e.button = 2 Then
 
             triangle59_4.Visible = False
             triangle59_5.Visible = True
 
             triangle59_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown; a right release leaves it as it was.

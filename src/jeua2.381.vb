@@ -4,12 +4,13 @@ Partial Public Class jeua2
     Private Sub triangle59_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_5.MouseUpEvent
 
         ' The right button swaps this piece for triangle59_6 and brings that one to the front. The
-        ' placement checks below still run on triangle59_5.
+        ' placement checks below do not run on triangle59_5.
         If e.button = 2 Then
 
             triangle59_5.Visible = False
             triangle59_6.Visible = True
             triangle59_6.BringToFront()
+            Exit Sub
 
         End If
 

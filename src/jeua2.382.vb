@@ -11,11 +11,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle59_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_6.MouseUpEvent
         ' The right button swaps this piece for triangle59_1 and brings that one to the front. The
-        ' placement checks below still run whatever button was released.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle59_6.Visible = False
             triangle59_1.Visible = True
             triangle59_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -13,11 +13,12 @@ Partial Public Class jeua2
         Dim verifgrostriangle As calculseul
         Dim verifdemitriangle As calculseul
         ' A right click swaps this tile for triangle60_2 and brings that one to the front so it is
-        ' drawn above the tiles it overlaps. The rest of the handler still runs on triangle60_1.
+        ' drawn above the tiles it overlaps. The rest of the handler does not run on triangle60_1.
         If e.button = 2 Then
             triangle60_1.Visible = False
             triangle60_2.Visible = True
             triangle60_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown; a right click leaves it as it was.
         If e.button = 1 Then

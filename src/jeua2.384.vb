@@ -12,12 +12,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle60_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_2.MouseUpEvent
 
-        ' Button 2 (right) swaps this piece for triangle60_3. The drop checks below still run
-        ' after either button.
+        ' Button 2 (right) swaps this piece for triangle60_3. The drop checks below do not run after
+        ' a right release.
         If (e.button = 2) Then
             triangle60_2.Visible = False
             triangle60_3.Visible = True
             triangle60_3.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

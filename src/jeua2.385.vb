@@ -4,8 +4,8 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Mouse-up handler for triangle60_3. A right click (button 2) swaps it for triangle60_4, and a
-    ''' left click (button 1) ends the drag. Every release then tries to attach the piece to an
-    ''' already placed triangle in three passes: to the right of one, to the left of one, then by
+    ''' left click (button 1) ends the drag. Every other release then tries to attach the piece to
+    ''' an already placed triangle in three passes: to the right of one, to the left of one, then by
     ''' height. A later pass runs only if the earlier ones found no anchor.
     ''' </summary>
     Private Sub triangle60_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_3.MouseUpEvent
@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle60_3.Visible = False
             triangle60_4.Visible = True
             triangle60_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

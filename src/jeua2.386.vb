@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' triangle60_1's position and leaves without counting.
     ''' </summary>
     Private Sub triangle60_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_4.MouseUpEvent
-        ' Button 2 shows triangle60_5 in place of this tile. The placement checks below still run
-        ' for either button.
+        ' Button 2 shows triangle60_5 in place of this tile. The placement checks below do not run
+        ' after a right release.
         If e.button = 2 Then
             triangle60_4.Visible = False
             triangle60_5.Visible = True
             triangle60_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

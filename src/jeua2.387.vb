@@ -12,11 +12,12 @@ Partial Public Class jeua2
     Private Sub triangle60_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_5.MouseUpEvent
         Dim spl1 As calculseul, spl2 As calculseul, spl3 As calculseul
         ' The right button swaps this tile for triangle60_6 and brings that one to the front. The
-        ' handler then goes on with the snap checks for triangle60_5 as well.
+        ' handler then leaves without the snap checks for triangle60_5.
         If e.button = 2 Then
             triangle60_5.Visible = False
             triangle60_6.Visible = True
             triangle60_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,11 +8,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle60_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_6.MouseUpEvent
         ' Right button hides this tile and shows triangle60_1 in front; the placement checks below
-        ' still run afterwards.
+        ' do not run afterwards.
         If e.button = 2 Then
             triangle60_6.Visible = False
             triangle60_1.Visible = True
             triangle60_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

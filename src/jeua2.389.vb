@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle61_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_1.MouseUpEvent
-        ' A right click swaps in triangle61_2 in place of this piece. The placement logic below
-        ' still runs for every button.
+        ' A right click swaps in triangle61_2 in place of this piece. The placement logic below does
+        ' not run after a right release.
         If e.button = 2 Then
             triangle61_1.Visible = False
             triangle61_2.Visible = True
             triangle61_2.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag that _mouseDown tracks.
         If e.button = 1 Then

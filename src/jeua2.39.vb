@@ -14,6 +14,7 @@ Partial Public Class jeua2
             triangle2_3.Visible = False
             triangle2_4.Visible = True
             triangle2_4.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Releasing it ends the drag, so mouse-move no longer moves
         ' the tile.

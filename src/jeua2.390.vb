@@ -10,11 +10,12 @@ Partial Public Class jeua2
     Private Sub triangle61_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_2.MouseUpEvent
 
         ' Right button (value 2) hides this piece and shows triangle61_3 on top in its place.
-        ' There is no exit here, so the rest of the method still runs for triangle61_2.
+        ' The handler leaves here, so the rest of the method does not run for triangle61_2.
         If e.button = 2 Then
             triangle61_2.Visible = False
             triangle61_3.Visible = True
             triangle61_3.BringToFront()
+            Exit Sub
         End If
 
 

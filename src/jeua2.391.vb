@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle61_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_3.MouseUpEvent
         ' Button code 2 is the right button. It swaps this piece for triangle61_4, brought to the
-        ' front so it is drawn above the other pieces. The rest of the handler still runs for
+        ' front so it is drawn above the other pieces. The rest of the handler does not run for
         ' triangle61_3.
         If e.button = 2 Then
             triangle61_3.Visible = False
             triangle61_4.Visible = True
             triangle61_4.BringToFront()
+            Exit Sub
         End If
         ' Button code 1 is the left button. Clearing _mouseDown ends the drag.
         If e.button = 1 Then

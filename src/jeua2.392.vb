@@ -12,12 +12,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle61_4_MouseUpEvent(ByVal eventSender As Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_4.MouseUpEvent
 
-        ' Right-click hides this tile and shows triangle61_5. The placement code below still
-        ' runs for triangle61_4.
+        ' Right-click hides this tile and shows triangle61_5. The placement code below does not run
+        ' for triangle61_4.
         If eventArgs.button = 2 Then
             triangle61_4.Visible = False
             triangle61_5.Visible = True
             triangle61_5.BringToFront()
+            Exit Sub
         End If
         If eventArgs.button = 1 Then
             ' Only a left release ends the drag.

@@ -12,12 +12,13 @@ Partial Public Class jeua2
         ' Each of these holds the window for one case, 1, 2 or 3; at most one is created per
         ' release.
         Dim calculseul, calculseul1, calculseul2 As calculseul
-        ' With e.button 2, triangle61_6 becomes the visible tile, but the rest of the handler
-        ' still runs for triangle61_5.
+        ' With e.button 2, triangle61_6 becomes the visible tile, and the rest of the handler does
+        ' not run for triangle61_5.
         If e.button = 2 Then
             triangle61_5.Visible = False
             triangle61_6.Visible = True
             triangle61_6.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only when e.button is 1.
         If e.button = 1 Then

@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle61_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_6.MouseUpEvent
         ' A right click hides this piece and shows triangle61_1 in its place. The placement checks
-        ' below still run for triangle61_6.
+        ' below do not run for triangle61_6.
         If e.button = 2 Then
             triangle61_6.Visible = False
 
             triangle61_1.Visible = True
             triangle61_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -12,12 +12,13 @@ Partial Public Class jeua2
         Dim chiffre_triangle2 As calculseul
         Dim chiffre_triangle3 As calculseul
 
-        ' The right button hides this tile and brings triangle2_5 to the front. The placement
-        ' checks below still run for this release.
+        ' The right button hides this tile and brings triangle2_5 to the front. The placement checks
+        ' below do not run for this release.
         If e.button = 2 Then
             triangle2_4.Visible = False
             triangle2_5.Visible = True
             triangle2_5.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag by clearing _mouseDown.

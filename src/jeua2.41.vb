@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle2_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_5.MouseUpEvent
         ' Right button (2) hides this piece and shows triangle2_6 in front of it instead. The rest
-        ' of the handler still runs on triangle2_5.
+        ' of the handler does not run on triangle2_5.
         If e.button = 2 Then
             triangle2_5.Visible = False
             triangle2_6.Visible = True
             triangle2_6.BringToFront()
+            Exit Sub
         End If
         ' Left button (1) clears _mouseDown so later mouse moves stop dragging the piece.
         If e.button = 1 Then

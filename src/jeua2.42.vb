@@ -21,6 +21,7 @@ Partial Public Class jeua2
             triangle2_6.Visible = False
             triangle2_1.Visible = True
             triangle2_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -14,12 +14,13 @@ Partial Public Class jeua2
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' Right button (2) hides this tile and shows triangle3_2 on top; the handler does not
-        ' return here and carries on with the tests below.
+        ' Right button (2) hides this tile and shows triangle3_2 on top; the handler leaves here and
+        ' skips the tests below.
         If e.button = 2 Then
             triangle3_1.Visible = False
             triangle3_2.Visible = True
             triangle3_2.BringToFront()
+            Exit Sub
         End If
         ' Left button (1) clears _mouseDown, ending the drag state.
         If e.button = 1 Then

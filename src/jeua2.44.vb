@@ -16,6 +16,7 @@ Partial Public Class jeua2
             triangle3_2.Visible = False
             triangle3_3.Visible = True
             triangle3_3.BringToFront()
+            Exit Sub
 
         End If
         ' Only a button 1 release clears _mouseDown; a right-button release leaves it as it was.

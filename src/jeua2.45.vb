@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle3_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_3.MouseUpEvent
         ' Button 2 is the right button. It hides this piece and brings triangle3_4 to the front in
-        ' its place, but the snap tests below still run for triangle3_3.
+        ' its place, and the snap tests below do not run for triangle3_3.
         If e.button = 2 Then
             triangle3_3.Visible = False
             triangle3_4.Visible = True
             triangle3_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,12 +11,13 @@ Partial Public Class jeua2
         Dim instance As calculseul
         Dim instance2 As calculseul
         Dim instance3 As calculseul
-        ' Nothing returns after either button test, so a right-button release also runs every snap
-        ' check below, on the tile that has just been hidden.
+        ' The right-button test leaves the handler, so a right-button release runs no snap check
+        ' below on the tile that has just been hidden.
         If (e.button = 2) Then
             triangle3_4.Visible = False
             triangle3_5.Visible = True
             triangle3_5.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

@@ -7,12 +7,13 @@ Partial Public Class jeua2
     Private Sub triangle3_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_5.MouseUpEvent
 
 
-        ' A right click swaps this tile for triangle3_6. It does not end the handler, so the
-        ' placement checks below still run against triangle3_5's position.
+        ' A right click swaps this tile for triangle3_6. It ends the handler, so the placement
+        ' checks below do not run.
         If e.button = 2 Then
             Me.triangle3_5.Visible = False
             Me.triangle3_6.Visible = True
             triangle3_6.BringToFront()
+            Return
         End If
 
         If e.button = 1 Then

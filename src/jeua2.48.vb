@@ -2,12 +2,13 @@ Partial Public Class jeua2
     Inherits Form
 
     Private Sub triangle3_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_6.MouseUpEvent
-        ' A right click swaps this piece for triangle3_1. The rest of the handler still runs after
+        ' A right click swaps this piece for triangle3_1. The rest of the handler does not run after
         ' a right click.
         If e.button = 2 Then
             triangle3_6.Visible = False
             triangle3_1.Visible = True
             triangle3_1.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only on a left-button release.
         If e.button = 1 Then

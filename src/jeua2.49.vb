@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' pair of numbers.
     ''' </summary>
     Private Sub triangle4_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_1.MouseUpEvent
-        ' Button 2 swaps this tile for triangle4_2 and brings it to the front. The placement
-        ' checks below still run for either button.
+        ' Button 2 swaps this tile for triangle4_2 and brings it to the front. The placement checks
+        ' below do not run after a right release.
         If e.button = 2 Then
             triangle4_1.Visible = False
             triangle4_2.Visible = True
             triangle4_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

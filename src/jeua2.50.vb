@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle4_2_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_2.MouseUpEvent
         ' Button 2 hides this piece and shows triangle4_3 in its place. The placement checks below
-        ' still run for triangle4_2 whichever button was released.
+        ' do not run for triangle4_2 after a right release.
         If (e.button = 2) Then
             triangle4_2.Visible = False
             triangle4_3.Visible = True
             triangle4_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag.
         If (e.button = 1) Then _mouseDown = False

@@ -11,11 +11,12 @@ Partial Public Class jeua2
     Private Sub triangle4_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_3.MouseUpEvent
 
         ' The right button swaps this piece for triangle4_4 and brings it to the front. The
-        ' placement checks below still run on this release whichever button was used.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle4_3.Visible = False
             triangle4_4.Visible = True
             triangle4_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

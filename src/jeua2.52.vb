@@ -10,12 +10,13 @@ Partial Public Class jeua2
     Private Sub triangle4_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_4.MouseUpEvent
 
         ' e.button follows the ActiveX mouse constants: 2 is the right button and 1 the left. The
-        ' right click swaps the visible tile for triangle4_5 but does not return, so the placement
-        ' checks below still run on the position of the now hidden triangle4_4.
+        ' right click swaps the visible tile for triangle4_5 and returns, so the placement checks
+        ' below do not run.
         If e.button = 2 Then
             triangle4_4.Visible = False
             triangle4_5.Visible = True
             triangle4_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -7,12 +7,13 @@ Partial Public Class jeua2
         Dim tabl2 As calculseul
         Dim tabl3 As calculseul
         ' Button values follow the VB6 convention, where 1 is left and 2 is right. A right click
-        ' makes triangle4_6 the visible piece, but the rest of the handler still runs for
+        ' makes triangle4_6 the visible piece, and the rest of the handler does not run for
         ' triangle4_5.
         If e.button = 2 Then
             triangle4_5.Visible = False
             triangle4_6.Visible = True
             triangle4_6.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only for the left button.
         If e.button = 1 Then _mouseDown = False

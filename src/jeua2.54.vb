@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' window and raises the counter.
     ''' </summary>
     Private Sub triangle4_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_6.MouseUpEvent
-        ' The right button hides this control and brings triangle4_1 forward in its place. The
-        ' drop checks below still run on triangle4_6's position.
+        ' The right button hides this control and brings triangle4_1 forward in its place. The drop
+        ' checks below do not run.
         If e.button = 2 Then
             triangle4_6.Visible = False
             triangle4_1.Visible = True
             triangle4_1.BringToFront()
+            Exit Sub
         End If
 
         ' The left button only ends the drag. The snap logic runs for any button.

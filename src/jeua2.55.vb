@@ -3,11 +3,11 @@ Partial Public Class jeua2
 
 
     ''' <summary>
-    ''' Runs on every button release over triangle5_1, left or right. The right-click swap does not
-    ''' leave the method, so the matching below runs for both buttons. Three placements are tried in
-    ''' a fixed order, each only if the earlier ones attached nothing, so at most one calculseul
-    ''' window opens per release. Any colour mismatch or overlap sends the tile back to the position
-    ''' of triangle5_2 and leaves with no window and no count.
+    ''' Runs on every button release over triangle5_1, left or right. The right-click swap leaves
+    ''' the method, so the matching below does not run after a right release. Three placements are
+    ''' tried in a fixed order, each only if the earlier ones attached nothing, so at most one
+    ''' calculseul window opens per release. Any colour mismatch or overlap sends the tile back to
+    ''' the position of triangle5_2 and leaves with no window and no count.
     ''' </summary>
     Private Sub triangle5_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_1.MouseUpEvent
 
@@ -18,6 +18,7 @@ Partial Public Class jeua2
             triangle5_1.Visible = False
             triangle5_2.Visible = True
             triangle5_2.BringToFront()
+            Exit Sub
 
 
         End If

@@ -9,12 +9,13 @@ Partial Public Class jeua2
     ''' window opens and the counter does not move.
     ''' </summary>
     Private Sub triangle5_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_2.MouseUpEvent
-        ' Button 2 is the right button. The hidden triangle5_2 is still run through the placement
+        ' Button 2 is the right button. The hidden triangle5_2 is not run through the placement
         ' checks below at its current position.
         If e.button = 2 Then
             triangle5_2.Visible = False
             triangle5_3.Visible = True
             triangle5_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

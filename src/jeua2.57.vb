@@ -12,12 +12,13 @@ Partial Public Class jeua2
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' A right-click swaps in triangle5_4, showing it and bringing it to the front. The
-        ' placement code below still runs for triangle5_3.
+        ' A right-click swaps in triangle5_4, showing it and bringing it to the front. The placement
+        ' code below does not run for triangle5_3.
         If e.button = 2 Then
             triangle5_3.Visible = False
             triangle5_4.Visible = True
             triangle5_4.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown; a right release leaves it as it was.

@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' matching neighbours, opens one exercise window and counts the placement.
     ''' </summary>
     Private Sub triangle5_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_4.MouseUpEvent
-        ' Button 2 is the right button. It hides this tile and shows triangle5_5 in its place, but
-        ' the placement logic below still runs on triangle5_4.
+        ' Button 2 is the right button. It hides this tile and shows triangle5_5 in its place, and
+        ' the placement logic below does not run on triangle5_4.
         If e.button = 2 Then
             triangle5_4.Visible = False
             triangle5_5.Visible = True
             triangle5_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Releasing it ends the drag.
         If e.button = 1 Then

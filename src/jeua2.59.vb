@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle5_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_5.MouseUpEvent
         ' The right button swaps in triangle5_6 in place of this piece. The placement logic below
-        ' still runs on triangle5_5.
+        ' does not run on triangle5_5.
         If e.button = 2 Then
             triangle5_5.Visible = False
             triangle5_6.Visible = True
             triangle5_6.BringToFront()
+            Exit Sub
         End If
         ' The left button release ends the drag state.
         If e.button = 1 Then

@@ -15,6 +15,7 @@ Partial Public Class jeua2
             triangle5_6.Visible = False
             triangle5_1.Visible = True
             triangle5_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

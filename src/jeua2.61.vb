@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' position and leaves without counting it.
     ''' </summary>
     Private Sub triangle6_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_1.MouseUpEvent
-        ' A right-click hides this tile and shows triangle6_2 in front of it. The drop checks
-        ' below still run for triangle6_1.
+        ' A right-click hides this tile and shows triangle6_2 in front of it. The drop checks below
+        ' do not run for triangle6_1.
         If e.button = 2 Then
             triangle6_1.Visible = False
             triangle6_2.Visible = True
             triangle6_2.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag that _mouseDown tracks.
         If e.button = 1 Then

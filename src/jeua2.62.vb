@@ -2,9 +2,9 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle6_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_2.MouseUpEvent
-        ' A right click swaps triangle6_2 for triangle6_3. The handler does not return here, so
-        ' the placement checks below still run.
-        If e.button = 2 Then triangle6_2.visible = 0 : triangle6_3.Visible = 1 : triangle6_3.BringToFront()
+        ' A right click swaps triangle6_2 for triangle6_3. The handler leaves here, so the placement
+        ' checks below do not run.
+        If e.button = 2 Then triangle6_2.visible = 0 : triangle6_3.Visible = 1 : triangle6_3.BringToFront() : Exit Sub
         If e.button = 1 Then _mouseDown = False
         ' All flags are cleared on every drop so the exercise reflects only this drop. The flags
         ' ending in 1, 2 and 3 belong to the right-of, left-of and below snap paths.

@@ -5,12 +5,13 @@ Partial Public Class jeua2
         Dim calcult As calculseul
         Dim calcultd As calculseul
         Dim calculth As calculseul
-        ' Button 2 flips the piece by swapping in triangle6_4. The placement checks below still
-        ' run for triangle6_3, even though it is now hidden.
+        ' Button 2 flips the piece by swapping in triangle6_4. The placement checks below do not run
+        ' for triangle6_3.
         If e.button = 2 Then
             triangle6_3.Visible = False
             triangle6_4.Visible = True
             triangle6_4.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' counts the tile. On any edge mismatch it sends the tile back to where triangle6_1 sits.
     ''' </summary>
     Private Sub triangle6_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_4.MouseUpEvent
-        ' A right click swaps this tile for triangle6_5. The rest of the handler still runs
-        ' afterwards, using the position of the now hidden triangle6_4.
+        ' A right click swaps this tile for triangle6_5. The rest of the handler does not run
+        ' afterwards.
         If e.button = 2 Then 'clic droit
             triangle6_4.Visible = False
             triangle6_5.Visible = True
             triangle6_5.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

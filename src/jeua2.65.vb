@@ -6,12 +6,13 @@ Partial Public Class jeua2
     Private Sub triangle6_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_5.MouseUpEvent
 
         ' A right click hides this tile and shows triangle6_6 in front. The placement code below
-        ' still runs for triangle6_5.
+        ' does not run for triangle6_5.
         If e.button = VB6.MouseButtonConstants.RightButton Then
 
             triangle6_5.Visible = False
             triangle6_6.Visible = True
             triangle6_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = VB6.MouseButtonConstants.LeftButton Then

@@ -5,12 +5,13 @@ Partial Public Class jeua2
 
     Private Sub triangle6_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_6.MouseUpEvent
 
-        ' Button 2 swaps this tile for triangle6_1 and brings that one to the front. The rest of
-        ' the handler still runs for either button.
+        ' Button 2 swaps this tile for triangle6_1 and brings that one to the front. The rest of the
+        ' handler does not run after a right release.
         If e.button = 2 Then
             triangle6_6.Visible = False
             triangle6_1.Visible = True
             triangle6_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

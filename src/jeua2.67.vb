@@ -12,6 +12,7 @@ Partial Public Class jeua2
             triangle7_1.Visible = False
             triangle7_2.Visible = True
             triangle7_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False ' variable pour bloquer le mouvement du triangle lors d'un double clic 

@@ -8,11 +8,12 @@ Partial Public Class jeua2
 	''' </summary>
 	Private Sub triangle7_2_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_2.MouseUpEvent
 		' Button 2 swaps this piece for triangle7_3 and brings that one to the front. The drop
-		' checks below still run on triangle7_2's position.
+		' checks below do not run.
 		If eventArgs.button = 2 Then
 			triangle7_2.Visible = False
 			triangle7_3.Visible = True
 			triangle7_3.BringToFront()
+			Exit Sub
 		End If
 		
 		If eventArgs.button = 1 Then

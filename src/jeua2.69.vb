@@ -10,12 +10,13 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle7_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_3.MouseUpEvent
         ' A right-button release hides this piece and shows triangle7_4 in its place, brought to
-        ' the front so no other piece covers it. The rest of the handler still runs for this
-        ' release, using triangle7_3's position.
+        ' the front so no other piece covers it. The rest of the handler does not run for this
+        ' release.
         If e.button = 2 Then
             triangle7_3.Visible = False
             triangle7_4.Visible = True
             triangle7_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then

@@ -9,11 +9,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle7_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_4.MouseUpEvent
         ' Button 2 (right) swaps this tile for triangle7_5 and brings that one to the front. The
-        ' drop checks below still run for triangle7_4.
+        ' drop checks below do not run for triangle7_4.
         If e.button = 2 Then
             triangle7_4.Visible = False
             triangle7_5.Visible = True
             triangle7_5.BringToFront()
+            Exit Sub
 
 
         End If

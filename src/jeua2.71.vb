@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle7_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_5.MouseUpEvent
         ' Button 2 is the right button. It hides this tile and shows triangle7_6 in the same
-        ' place. The placement code below still runs for triangle7_5.
+        ' place. The placement code below does not run for triangle7_5.
         If e.button = 2 Then
             triangle7_5.Visible = False
             triangle7_6.Visible = True
             triangle7_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Releasing it ends the drag that _mouseDown tracks.
         If e.button = 1 Then _mouseDown = False

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     Private Sub triangle7_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_6.MouseUpEvent
 
         ' A right click swaps this piece for triangle7_1 and brings triangle7_1 to the front. The
-        ' placement checks below still run afterwards.
+        ' placement checks below do not run afterwards.
         If (e.button = vbRightButton) Then
             triangle7_6.Visible = False
             triangle7_1.Visible = True
             triangle7_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown; other buttons leave it as it was.

@@ -15,6 +15,7 @@ Partial Public Class jeua2
             triangle8_1.Visible = False
             triangle8_2.Visible = True
             triangle8_2.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button ends the drag.

@@ -11,12 +11,12 @@ Partial Public Class jeua2
 
 
         ' Right button swaps this piece for triangle8_3. BringToFront makes the swapped piece draw
-        ' over any control it overlaps. The rest of the handler still runs on triangle8_2's
-        ' position.
+        ' over any control it overlaps. The rest of the handler does not run.
         If e.button = 2 Then
             triangle8_2.Visible = False
             triangle8_3.Visible = True
             triangle8_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -12,6 +12,7 @@ Partial Public Class jeua2
         ' top.
         If e.button = 2 Then
             triangle8_3.Visible = False : triangle8_4.Visible = True : triangle8_4.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag.
         If e.button = 1 Then _mouseDown = False

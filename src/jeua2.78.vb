@@ -14,11 +14,12 @@ Partial Public Class jeua2
         Dim calculseul4 As calculseul
 
         ' Button 2 swaps this piece for triangle8_1 and brings that one to the front. The handler
-        ' does not exit, so the placement logic below still runs.
+        ' exits, so the placement logic below does not run.
         If e.button = 2 Then
             triangle8_6.Visible = False
             triangle8_1.Visible = True
             triangle8_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

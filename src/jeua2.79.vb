@@ -2,13 +2,14 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle9_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_1.MouseUpEvent
-        ' Nothing returns after this branch, so the snap search below runs for either button. The
+        ' The handler returns here, so the snap search below does not run after a right release. The
         ' Top and Left of triangle9_2 are also the home position that every rejected drop returns
         ' to.
         If e.button = 2 Then
             triangle9_1.Visible = False
             triangle9_2.Visible = True
             triangle9_2.BringToFront()
+            Return
         End If
         If e.button = 1 Then
             _mouseDown = False

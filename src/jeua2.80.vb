@@ -13,11 +13,12 @@ Partial Public Class jeua2
 
 
         ' Button value 2 hides this tile and brings triangle9_3 to the front. The placement logic
-        ' below still runs for triangle9_2 on the same release.
+        ' below does not run for triangle9_2 on the same release.
         If e.button = 2 Then
             triangle9_2.Visible = False
             triangle9_3.Visible = True
             triangle9_3.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

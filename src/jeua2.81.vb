@@ -9,13 +9,14 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle9_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_3.MouseUpEvent
 
-        ' Button value 2 is the right button. It swaps this tile for triangle9_4, but the rest of
-        ' the handler still runs after the swap.
+        ' Button value 2 is the right button. It swaps this tile for triangle9_4, and the rest of
+        ' the handler does not run after the swap.
         If e.button = 2 Then
 
             triangle9_3.Visible = False
             triangle9_4.Visible = True
             triangle9_4.BringToFront()
+            Exit Sub
         End If
 
         ' Button value 1 is the left button, and only its release clears _mouseDown.

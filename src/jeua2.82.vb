@@ -12,11 +12,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle9_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_4.MouseUpEvent
         ' The right button hides this piece and shows triangle9_5 on top in its place. The checks
-        ' below still run for triangle9_4.
+        ' below do not run for triangle9_4.
         If e.button = 2 Then
             triangle9_4.Visible = False
             triangle9_5.Visible = True
             triangle9_5.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag by clearing _mouseDown.
         If e.button = 1 Then

@@ -16,13 +16,14 @@ Partial Public Class jeua2
         Dim calc As calculseul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
-        ' Both buttons go on to the placement checks below; a right click only swaps triangle9_5
-        ' for triangle9_6 first.
+        ' A right click does not go on to the placement checks below; it only swaps triangle9_5 for
+        ' triangle9_6.
         If e.button = 2 Then 'afficher face jaune quand clic
 
             triangle9_5.Visible = False
             triangle9_6.Visible = True
             triangle9_6.BringToFront()
+            Exit Sub
 
         End If
 

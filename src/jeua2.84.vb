@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle9_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_6.MouseUpEvent
         ' Right button: hide this piece and show triangle9_1 in front in its place. The position
-        ' checks below still run on triangle9_6.
+        ' checks below do not run on triangle9_6.
         If e.button = 2 Then
             triangle9_6.Visible = False
             triangle9_1.Visible = True
             triangle9_1.BringToFront()
+            Exit Sub
         End If
 
         ' Left button release ends the drag started elsewhere via _mouseDown.

@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' the piece back to triangle10_2's position.
     ''' </summary>
     Private Sub triangle10_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_1.MouseUpEvent
-        ' A right-button release hides this piece and brings triangle10_2 forward. There is no
-        ' Exit Sub here, so the placement checks below still run for a right-button release.
+        ' A right-button release hides this piece and brings triangle10_2 forward. The handler
+        ' leaves here, so the placement checks below do not run for a right-button release.
         If (e.button = 2) Then
             triangle10_1.Visible = False
             triangle10_2.Visible = True
             triangle10_2.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

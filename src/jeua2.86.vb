@@ -3,12 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle10_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_2.MouseUpEvent
 
-        ' Button 2 swaps in triangle10_3 at the front. The checks below still run for
-        ' triangle10_2.
+        ' Button 2 swaps in triangle10_3 at the front. The checks below do not run for triangle10_2.
         If e.button = 2 Then
             triangle10_2.Visible = False
             triangle10_3.Visible = True
             triangle10_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -6,11 +6,12 @@ Partial Public Class jeua2
     Private Sub triangle10_3_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle10_3.MouseUpEvent
 
         ' Button 2 swaps this piece for triangle10_4 and brings that one to the front. The snap
-        ' checks below still run for triangle10_3 afterwards.
+        ' checks below do not run for triangle10_3 afterwards.
         If e.button = 2 Then
             triangle10_3.Visible = False
             triangle10_4.Visible = True
             triangle10_4.BringToFront()
+            Exit Sub
         End If
         ' Button 1 clears the drag flag before the snap checks run.
         If e.button = 1 Then

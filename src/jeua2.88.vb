@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' tile home and ends the handler, so a later placement is never tried.
     ''' </summary>
     Private Sub triangle10_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_4.MouseUpEvent
-        ' The right button hides this tile and brings triangle10_5 forward in its place. The rest
-        ' of the handler still runs for triangle10_4.
+        ' The right button hides this tile and brings triangle10_5 forward in its place. The rest of
+        ' the handler does not run for triangle10_4.
         If e.button = 2 Then
             triangle10_4.Visible = False
             triangle10_5.Visible = True
             triangle10_5.BringToFront()
+            Return
         End If
 
         If e.button = 1 Then _mouseDown = False

@@ -6,11 +6,12 @@ Partial Public Class jeua2
         ' =======================
 
         If e.button = 2 Then ' clic droit
-            ' A right click swaps this tile for triangle10_6 on screen. There is no Exit Sub here,
-            ' so the placement checks below still run for triangle10_5.
+            ' A right click swaps this tile for triangle10_6 on screen. The handler leaves here, so
+            ' the placement checks below do not run for triangle10_5.
             triangle10_5.Visible = False
             triangle10_6.Visible = True
             triangle10_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then ' clic gauche de la souris

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     Private Sub triangle10_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_6.MouseUpEvent
 
         ' Button 2 hides this tile and shows triangle10_1 in its place; the placement checks below
-        ' still run.
+        ' do not run.
         If e.button = 2 Then
             triangle10_6.Visible = False
             triangle10_1.Visible = True
             triangle10_1.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 ends the drag.

@@ -3,12 +3,13 @@ Partial Public Class jeua2
 
     Private Sub triangle11_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_1.MouseUpEvent
         ' Right-click swaps this piece for triangle11_2, whose Top and Left also serve below as
-        ' the home position for every rejected drop. Execution continues into the placement checks
-        ' for either button.
+        ' the home position for every rejected drop. Execution does not continue into the placement
+        ' checks after a right click.
         If e.button = 2 Then
             triangle11_1.Visible = False
             triangle11_2.Visible = True
             triangle11_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown. A right-button release leaves it

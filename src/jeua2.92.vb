@@ -11,12 +11,13 @@ Partial Public Class jeua2
     Private Sub triangle11_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_2.MouseUpEvent
 
 
-        ' Button 2 swaps this tile for triangle11_3. The handler does not return here, so the
-        ' placement checks below still run for triangle11_2 after it has been hidden.
+        ' Button 2 swaps this tile for triangle11_3. The handler leaves here, so the placement
+        ' checks below do not run for triangle11_2 after it has been hidden.
         If e.button = 2 Then
             triangle11_2.Visible = False
             triangle11_3.Visible = True
             triangle11_3.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 ends the drag by clearing _mouseDown.

@@ -15,13 +15,14 @@ Partial Public Class jeua2
         Dim calculensemble2 As calculseul
         Dim calculensemble3 As calculseul
 
-        ' A right-click hides this control and brings triangle11_4 to the front. The handler does
-        ' not stop here, so the snap logic below still runs for triangle11_3.
+        ' A right-click hides this control and brings triangle11_4 to the front. The handler leaves
+        ' here, so the snap logic below does not run for triangle11_3.
         If e.button = 2 Then
             triangle11_3.Visible = False
             triangle11_4.Visible = True
 
             triangle11_4.BringToFront()
+            Exit Sub
 
         End If
 

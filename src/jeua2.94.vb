@@ -10,11 +10,12 @@ Partial Public Class jeua2
     ''' </summary>
     Private Sub triangle11_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_4.MouseUpEvent
         ' The right button hides this tile and shows triangle11_5 on top in its place. The drop
-        ' checks below still run for triangle11_4.
+        ' checks below do not run for triangle11_4.
         If e.button = 2 Then
             triangle11_4.Visible = False
             triangle11_5.Visible = True
             triangle11_5.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag by clearing _mouseDown.
         If e.button = 1 Then

@@ -2,10 +2,10 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the mouse release on triangle11_5. A right click swaps in triangle11_6. The piece is
-    ''' then snapped to placed neighbours whose touching colours fit, or sent back to triangle11_2's
-    ''' position. A successful drop opens one calculseul exercise row per matched side and adds one
-    ''' to the counter.
+    ''' Handles the mouse release on triangle11_5. A right click swaps in triangle11_6. Otherwise
+    ''' the piece is snapped to placed neighbours whose touching colours fit, or sent back to
+    ''' triangle11_2's position. A successful drop opens one calculseul exercise row per matched
+    ''' side and adds one to the counter.
     ''' </summary>
     Private Sub triangle11_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_5.MouseUpEvent
         'si on clic droit sur un triangle, on fait apparaitre l'autre moitié du triangle (on retrouve le quadrilatère)
@@ -13,6 +13,7 @@ Partial Public Class jeua2
             triangle11_5.Visible = False
             triangle11_6.Visible = True
             triangle11_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class jeua2
     Private Sub triangle11_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_6.MouseUpEvent
 
         ' A right button release hides triangle11_6 and shows triangle11_1 in front. The placement
-        ' checks below still run for triangle11_6.
+        ' checks below do not run for triangle11_6.
         If e.button = 2 Then
             triangle11_6.Visible = False
             triangle11_1.Visible = True
             triangle11_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

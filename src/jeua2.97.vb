@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' left edge (trg2), and its bottom edge against the h edge of a board tile below it (trg3).
     ''' </summary>
     Private Sub triangle12_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_1.MouseUpEvent
-        ' Button 2 is the right button. triangle12_2 is shown in place of this tile, and the rest
-        ' of the handler still runs.
+        ' Button 2 is the right button. triangle12_2 is shown in place of this tile, and the rest of
+        ' the handler does not run.
         If e.button = 2 Then
             triangle12_1.Visible = False
             triangle12_2.Visible = True
             triangle12_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown.

@@ -8,12 +8,13 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle12_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_2.MouseUpEvent
-        ' The right button swaps the visible piece for triangle12_3. The checks below still run
-        ' for triangle12_2.
+        ' The right button swaps the visible piece for triangle12_3. The checks below do not run for
+        ' triangle12_2.
         If e.button = 2 Then
             triangle12_2.Visible = False
             triangle12_3.Visible = True
             triangle12_3.BringToFront()
+            Exit Sub
         End If
         'Mets la variable _mouseDown a False quand le bouton gauche de la souris n'est plus enfoncé 
         If e.button = 1 Then

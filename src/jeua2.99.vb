@@ -12,11 +12,11 @@ Partial Public Class jeua2
         'Relâchement du bouton de la souris
         If e.button = 2 Then
             ' A right click hides this piece and brings triangle12_4 to the front. The handler
-            ' does not return here, so the snap tests below still run with triangle12_3's
-            ' position.
+            ' leaves here, so the snap tests below do not run.
             triangle12_3.Visible = False
             triangle12_4.Visible = True
             triangle12_4.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown; a right click leaves it as it was.

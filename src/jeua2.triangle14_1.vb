@@ -3,11 +3,12 @@ Partial Public Class jeua2
 
     Private Sub triangle14_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_1.MouseUpEvent
         ' A right click hides this tile and shows triangle14_2 in its place. The snap checks below
-        ' still run for either button.
+        ' do not run after a right release.
         If e.button = 2 Then
             triangle14_1.Visible = False
             triangle14_2.Visible = True
             triangle14_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

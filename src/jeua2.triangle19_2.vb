@@ -8,12 +8,13 @@ Partial Public Class jeua2
     ''' position and leaves before the window and the counter.
     ''' </summary>
     Private Sub triangle19_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_2.MouseUpEvent
-        ' A right click shows triangle19_3 in this tile's place. The placement logic below still
-        ' runs for triangle19_2 on either button.
+        ' A right click shows triangle19_3 in this tile's place. The placement logic below does not
+        ' run for triangle19_2 after a right release.
         If e.button = 2 Then
             triangle19_2.Visible = False
             triangle19_3.Visible = True
             triangle19_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False
