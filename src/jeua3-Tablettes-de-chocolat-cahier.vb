@@ -9,8 +9,8 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle2_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_5.MouseUpEvent
 
-        ' A right click swaps in triangle2_6 but does not leave the handler, so every snap check
-        ' below still runs for triangle2_5.
+        ' A right click swaps in triangle2_6 and leaves the handler, so no snap check below runs for
+        ' triangle2_5.
         If e.button = 2 Then
 
             triangle2_5.Visible = False
@@ -18,6 +18,7 @@ Partial Public Class jeua3
             ' BringToFront keeps the newly shown piece drawn above the other controls in the
             ' panel.
             triangle2_6.BringToFront()
+            Exit Sub
 
         End If
 

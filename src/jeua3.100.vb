@@ -5,12 +5,13 @@ Partial Public Class jeua3
 	
 	Private Sub triangle13_2_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_2.MouseUpEvent
 
-        ' Button 2 is the right button. It swaps this control for triangle13_3 but does not exit,
-        ' so the placement checks below still run for triangle13_2.
+        ' Button 2 is the right button. It swaps this control for triangle13_3 and exits, so the
+        ' placement checks below do not run for triangle13_2.
         If eventArgs.button = 2 Then
             triangle13_2.Visible = False
             triangle13_3.Visible = True
             triangle13_3.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 clears _mouseDown. The placement checks below run whatever the button.

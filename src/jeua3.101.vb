@@ -3,13 +3,14 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' The right button swaps this tile for triangle13_4, and only the left button clears
-    ''' _mouseDown. The snapping that follows runs on every release, whatever the button.
+    ''' _mouseDown. The snapping that follows does not run after a right release.
     ''' </summary>
     Private Sub triangle13_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_3.MouseUpEvent
         If e.button = 2 Then
             triangle13_3.Visible = False
             triangle13_4.Visible = True
             triangle13_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle13_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_4.MouseUpEvent
-        ' A right click swaps this piece for triangle13_5 and brings it to the front. The
-        ' placement check below still runs, using triangle13_4's position.
+        ' A right click swaps this piece for triangle13_5 and brings it to the front. The placement
+        ' check below does not run.
         If e.button = 2 Then
             triangle13_4.Visible = False
             triangle13_5.Visible = True
             triangle13_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

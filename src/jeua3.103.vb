@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' placed.
     ''' </summary>
     Private Sub triangle13_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_5.MouseUpEvent
-        ' Right button swaps in triangle13_6, but the drop logic below still runs on triangle13_5
-        ' afterwards, because nothing exits here.
+        ' Right button swaps in triangle13_6, and the drop logic below does not run on triangle13_5
+        ' afterwards, because the handler leaves here.
         If e.button = 2 Then
             triangle13_5.Visible = False
             triangle13_6.Visible = True
             triangle13_6.BringToFront()
+            Exit Sub
         End If
         ' Left button ends the drag; everything after this runs for any button.
         If e.button = 1 Then

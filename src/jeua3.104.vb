@@ -11,12 +11,12 @@ Partial Public Class jeua3
     Private Sub triangle13_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_6.MouseUpEvent
 
         ' A right-button release hides this piece and shows triangle13_1, brought to the front.
-        ' The handler does not return here, so the checks below still run on the hidden piece's
-        ' position.
+        ' The handler returns here, so the checks below do not run.
         If e.button = 2 Then
             triangle13_6.Visible = False
             triangle13_1.Visible = True
             triangle13_1.BringToFront()
+            Return
 
         End If
 

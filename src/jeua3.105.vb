@@ -11,12 +11,13 @@ Partial Public Class jeua3
     ''' Each later one runs only if every earlier one snapped nothing.
     ''' </summary>
     Private Sub triangle14_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_1.MouseUpEvent
-        ' Button 2 (right) hides triangle14_1 and brings triangle14_2 to the front. The checks
-        ' below still run on triangle14_1.
+        ' Button 2 (right) hides triangle14_1 and brings triangle14_2 to the front. The checks below
+        ' do not run on triangle14_1.
         If e.button = 2 Then
             triangle14_1.Visible = False
             triangle14_2.Visible = True
             triangle14_2.BringToFront()
+            Return
         End If
         ' Button 1 (left) clears _mouseDown before the drop is checked.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' returns to triangle14_1's position.
     ''' </summary>
     Private Sub triangle14_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_2.MouseUpEvent
-        ' Right-click hides this piece and shows triangle14_3 in front. Nothing returns here, so
-        ' the checks below still run on triangle14_2's position.
+        ' Right-click hides this piece and shows triangle14_3 in front. The handler leaves here, so
+        ' the checks below do not run.
         If e.button = 2 Then
             triangle14_2.Visible = False
             triangle14_3.Visible = True
             triangle14_3.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only when the left button is released.
         If e.button = 1 Then

@@ -13,12 +13,13 @@ Partial Public Class jeua3
         Dim calculseul22 As calculseul
         Dim calculseul33 As calculseul
 
-        ' A right click hides this tile and shows triangle14_4 in its place. The rest of the
-        ' handler still runs for this tile.
+        ' A right click hides this tile and shows triangle14_4 in its place. The rest of the handler
+        ' does not run for this tile.
         If e.button = 2 Then
             triangle14_3.Visible = False
             triangle14_4.Visible = True
             triangle14_4.BringToFront()
+            Exit Sub
         End If
 
 

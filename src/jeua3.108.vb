@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' position.
     ''' </summary>
     Private Sub triangle14_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_4.MouseUpEvent
-        ' Button 2 only swaps the visible control to triangle14_5. The placement checks below
-        ' still run for any button.
+        ' Button 2 only swaps the visible control to triangle14_5. The placement checks below do not
+        ' run after a right release.
         If e.button = 2 Then
             triangle14_4.Visible = False
             triangle14_5.Visible = True
             triangle14_5.BringToFront()
+            Return
         End If
         If e.button = 1 Then
             _mouseDown = False

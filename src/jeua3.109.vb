@@ -5,14 +5,15 @@ Partial Public Class jeua3
 	Inherits System.Windows.Forms.Form
 
 	''' <summary>
-	''' Right-click hides this tile and brings triangle14_6 to the front in its place. The rest
-	''' of the handler still runs for this tile's position.
+	''' Right-click hides this tile and brings triangle14_6 to the front in its place. The rest of
+	''' the handler does not run.
 	''' </summary>
 	Private Sub triangle14_5_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_5.MouseUpEvent
 		If eventArgs.button = 2 Then
 			triangle14_5.Visible = False
 			triangle14_6.Visible = True
 			triangle14_6.BringToFront()
+			Exit Sub
 		End If
 
 		' The placement checks below run for any button, not only after a left-button release.

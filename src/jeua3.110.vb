@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle14_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_6.MouseUpEvent
         ' Button 2 is the right button, which swaps this piece for triangle14_1 shown in front.
-        ' The snapping below still runs for either button.
+        ' The snapping below does not run after a right release.
         If e.button = 2 Then
             triangle14_6.Visible = False
             triangle14_1.Visible = True
             triangle14_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag by clearing _mouseDown.
         If e.button = 1 Then

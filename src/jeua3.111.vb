@@ -16,13 +16,13 @@ Partial Public Class jeua3
         Dim EndlessNavigation2 As calculseul
 
         ' A right release swaps this tile for its twin triangle15_2 and brings the twin to the
-        ' front so it draws over overlapping tiles. The rest of the handler still runs afterwards,
-        ' using triangle15_1's position.
+        ' front so it draws over overlapping tiles. The rest of the handler does not run afterwards.
         If e.button = 2 Then
 
             triangle15_1.Visible = False
             triangle15_2.Visible = True
             triangle15_2.BringToFront()
+            Exit Sub
 
         End If
 

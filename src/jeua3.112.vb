@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' once, so later positions are never tried and the counter is not raised.
     ''' </summary>
     Private Sub triangle15_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_2.MouseUpEvent
-        ' A right-click swaps this tile for triangle15_3. The placement checks below still run for
+        ' A right-click swaps this tile for triangle15_3. The placement checks below do not run for
         ' triangle15_2 afterwards.
         If e.button = 2 Then
             triangle15_2.Visible = False
             triangle15_3.Visible = True
             triangle15_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

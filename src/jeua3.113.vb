@@ -13,11 +13,12 @@ Partial Public Class jeua3
     Private Sub triangle15_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_3.MouseUpEvent
 
         ' Button 2 (right) swaps this piece for triangle15_4 and brings that one forward. The
-        ' handler does not return here, so the drop checks below still run for triangle15_3.
+        ' handler leaves here, so the drop checks below do not run for triangle15_3.
         If e.button = 2 Then
             triangle15_3.Visible = False
             triangle15_4.Visible = True
             triangle15_4.BringToFront()
+            Exit Sub
 
         End If
         ' Only button 1 clears the drag flag. A right-button release leaves _mouseDown unchanged.

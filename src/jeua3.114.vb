@@ -15,12 +15,13 @@ Partial Public Class jeua3
     Private Sub triangle15_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_4.MouseUpEvent
         Dim calc, calc2, calc3 As calculseul
 
-        ' Execution continues past this block, so a right-button release still runs all the
+        ' Execution leaves at the end of this block, so a right-button release runs none of the
         ' placement checks below.
         If e.button = 2 Then 'Clic droit => Affichage des réponses
             triangle15_4.Visible = False
             triangle15_5.Visible = True
             triangle15_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release ends the drag state.

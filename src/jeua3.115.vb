@@ -4,11 +4,12 @@ Partial Public Class jeua3
     Private Sub triangle15_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_5.MouseUpEvent
         ' Button 2 is the right button and button 1 the left, in the mouse-button numbering this
         ' control reports. A right release swaps this piece for triangle15_6 and brings that one
-        ' to the front. The snap logic below still runs for the now hidden triangle15_5.
+        ' to the front. The snap logic below does not run for the now hidden triangle15_5.
         If e.button = 2 Then
             triangle15_5.Visible = False
             triangle15_6.Visible = True
             triangle15_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only on a left-button release.

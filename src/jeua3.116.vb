@@ -11,11 +11,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle15_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_6.MouseUpEvent
         ' The right button hides this piece and shows triangle15_1 instead. The snap logic below
-        ' still runs afterwards.
+        ' does not run afterwards.
         If e.button = 2 Then
             triangle15_6.Visible = False
             triangle15_1.Visible = True
             triangle15_1.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag.
         If e.button = 1 Then

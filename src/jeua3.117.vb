@@ -16,11 +16,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle16_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_1.MouseUpEvent
         ' The right button swaps the visible triangle for triangle16_2. The placement checks below
-        ' still run on this release, whatever the button.
+        ' do not run after a right release.
         If e.button = 2 Then
             triangle16_1.Visible = False
             triangle16_2.Visible = True
             triangle16_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

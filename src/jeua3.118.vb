@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle16_2.Visible = False
             triangle16_3.Visible = True
             triangle16_3.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag by clearing _mouseDown.

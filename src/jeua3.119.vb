@@ -8,11 +8,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle16_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_3.MouseUpEvent
         ' The right button hides this tile and shows triangle16_4 in its place; the left button
-        ' ends the drag. The placement check below runs after either button.
+        ' ends the drag. The placement check below does not run after a right release.
         If e.button = 2 Then
             triangle16_3.Visible = False
             triangle16_4.Visible = True
             triangle16_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' triangle16_1's position and leaves without a window or a count.
     ''' </summary>
     Private Sub triangle16_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_4.MouseUpEvent
-        ' A right click swaps in triangle16_5 but does not leave the handler, so the placement
-        ' checks below still run against triangle16_4.
+        ' A right click swaps in triangle16_5 and leaves the handler, so the placement checks below
+        ' do not run against triangle16_4.
         If e.button = vbRightButton Then
             triangle16_4.Visible = False
             triangle16_5.Visible = True
             triangle16_5.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only for the left button.
         If e.button = vbLeftButton Then

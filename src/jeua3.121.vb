@@ -6,12 +6,13 @@ Partial Public Class jeua3
 
     Private Sub triangle16_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_5.MouseUpEvent
 
-        ' A right click swaps this tile for triangle16_6 and brings that one to the front. The
-        ' rest of the handler still runs for either button.
+        ' A right click swaps this tile for triangle16_6 and brings that one to the front. The rest
+        ' of the handler does not run after a right release.
         If e.button = 2 Then
             triangle16_5.Visible = False
             triangle16_6.Visible = True
             triangle16_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' All nine touch flags are cleared on every release, so a side marked as touching on an

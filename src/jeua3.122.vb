@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' no exercise and is not counted.
     ''' </summary>
     Private Sub triangle16_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_6.MouseUpEvent
-        ' A right click hides this tile and shows triangle16_1 in front instead. The placement
-        ' logic below still runs for any button.
+        ' A right click hides this tile and shows triangle16_1 in front instead. The placement logic
+        ' below does not run after a right release.
         If e.button = 2 Then
             triangle16_6.Visible = False
             triangle16_1.Visible = True
             triangle16_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

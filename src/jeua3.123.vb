@@ -13,11 +13,12 @@ Partial Public Class jeua3
 	Private Sub triangle17_1_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_1.MouseUpEvent
 		
 		' The right button hides this piece and brings triangle17_2 to the front. The placement
-		' checks below still run for every button.
+		' checks below do not run after a right release.
 		If eventArgs.button = 2 Then
 			triangle17_1.Visible = False
 			triangle17_2.Visible = True
 			triangle17_2.BringToFront()
+			Exit Sub
 		End If
 		
 		If eventArgs.button = 1 Then _mouseDown = False

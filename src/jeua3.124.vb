@@ -12,11 +12,12 @@ Partial Public Class jeua3
     Private Sub triangle17_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_2.MouseUpEvent
 
         ' Button 2 is the right button: it swaps this piece for triangle17_3 on screen. The checks
-        ' below still run on triangle17_2.
+        ' below do not run on triangle17_2.
         If e.button = 2 Then
             triangle17_2.Visible = False
             triangle17_3.Visible = True
             triangle17_3.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; clearing _mouseDown ends the drag.

@@ -11,11 +11,12 @@ Partial Public Class jeua3
     Private Sub triangle17_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_3.MouseUpEvent
 
         ' Button 2 is the right button. It hides this tile and shows triangle17_4 in its place,
-        ' brought to the front, but the checks below still run for triangle17_3.
+        ' brought to the front, and the checks below do not run for triangle17_3.
         If e.button = 2 Then
             triangle17_3.Visible = False
             triangle17_4.Visible = True
             triangle17_4.BringToFront()
+            Exit Sub
         End If
 
 

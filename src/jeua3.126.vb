@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle17_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_4.MouseUpEvent
         ' This button hides triangle17_4 and brings triangle17_5 to the front. The placement tests
-        ' below still run afterwards.
+        ' below do not run afterwards.
         If e.button = 2 Then
             triangle17_4.Visible = False
             triangle17_5.Visible = True
             triangle17_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

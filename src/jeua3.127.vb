@@ -7,12 +7,13 @@ Partial Public Class jeua3
     ''' placement.
     ''' </summary>
     Private Sub triangle17_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_5.MouseUpEvent
-        ' Button 2 is the right button, and it swaps this tile for triangle17_6. The handler keeps
-        ' running afterwards, so the placement checks below still apply to triangle17_5.
+        ' Button 2 is the right button, and it swaps this tile for triangle17_6. The handler leaves
+        ' afterwards, so the placement checks below do not apply to triangle17_5.
         If e.button = 2 Then
             triangle17_5.Visible = False
             triangle17_6.Visible = True
             triangle17_6.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag state.
         If e.button = 1 Then

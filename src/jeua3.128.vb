@@ -12,8 +12,8 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle17_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_6.MouseUpEvent
         ' All three statements belong to the single-line If, so a right click swaps this tile for
-        ' triangle17_1. The placement checks below still run for either button.
-        If e.button = vbRightButton Then triangle17_6.Visible = False : triangle17_1.Visible = True : triangle17_1.BringToFront()
+        ' triangle17_1. The placement checks below do not run after a right release.
+        If e.button = vbRightButton Then triangle17_6.Visible = False : triangle17_1.Visible = True : triangle17_1.BringToFront() : Exit Sub
 
         If e.button = vbLeftButton Then
 

@@ -11,11 +11,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle18_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle18_1.MouseUpEvent
         ' A right click hides this tile and shows triangle18_2 in its place on top of the others.
-        ' The placement checks below still run for triangle18_1.
+        ' The placement checks below do not run for triangle18_1.
         If e.button = 2 Then
             triangle18_1.Visible = False
             triangle18_2.Visible = True
             triangle18_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release ends the drag.

@@ -6,11 +6,12 @@ Partial Public Class jeua3
 
     Private Sub triangle18_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_2.MouseUpEvent
         ' The right button swaps in triangle18_3 and brings it to the front. The placement checks
-        ' below still run on triangle18_2.
+        ' below do not run on triangle18_2.
         If e.button = 2 Then
             Me.triangle18_2.Visible = False
             Me.triangle18_3.Visible = True
             Me.triangle18_3.BringToFront()
+            Exit Sub
         End If
 
         ' On a left-button release _mouseDown is cleared before any snap check runs.

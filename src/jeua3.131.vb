@@ -9,10 +9,11 @@ Partial Public Class jeua3
         ' triangle18_2's position.
         If e.button = 2 Then
             ' A right-click swaps this piece for triangle18_4 in front of it. The placement checks
-            ' below still run for triangle18_3 on the same release.
+            ' below do not run for triangle18_3 on the same release.
             triangle18_3.Visible = False
             triangle18_4.Visible = True
             triangle18_4.BringToFront() 'Le triangle18_4 passe devant
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left-button release ends the drag, so the mouse-move handling stops moving the

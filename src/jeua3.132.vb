@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle18_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_4.MouseUpEvent
         ' A right release swaps this tile for triangle18_5 and brings that one to the front. The
-        ' placement checks below still run for triangle18_4.
+        ' placement checks below do not run for triangle18_4.
         If e.button = 2 Then
 
                 triangle18_4.Visible = False
                 triangle18_5.Visible = True
                 triangle18_5.BringToFront()
+                Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

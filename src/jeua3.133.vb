@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' moves the piece to triangle18_2's position and leaves.
     ''' </summary>
     Private Sub triangle18_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_5.MouseUpEvent
-        ' Right button hides this control and shows triangle18_6 on top in its place. The
-        ' placement scans below still run against triangle18_5's current position.
+        ' Right button hides this control and shows triangle18_6 on top in its place. The placement
+        ' scans below do not run.
         If e.button = 2 Then
             triangle18_5.Visible = False
             triangle18_6.Visible = True
             triangle18_6.BringToFront()
+            Exit Sub
         End If
         ' Left button ends the drag by clearing the shared _mouseDown flag.
         If e.button = 1 Then

@@ -13,12 +13,12 @@ Partial Public Class jeua3
         Dim calcul3 As calculseul
 
         ' &H2 is the right button in the ActiveX mouse event. It swaps this tile for triangle18_1.
-        ' There is no Exit Sub, so the placement checks below still run against this tile's
-        ' position.
+        ' The handler leaves here, so the placement checks below do not run.
         If e.button = &H2 Then
             triangle18_6.Visible = False
             triangle18_1.Visible = True
             triangle18_1.BringToFront()
+            Exit Sub
 
         End If
 

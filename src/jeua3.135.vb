@@ -10,12 +10,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle19_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_1.MouseUpEvent
         ' A right release swaps to the other orientation, triangle19_2. The placement checks below
-        ' still run afterwards against triangle19_1's current position.
+        ' do not run afterwards.
         If e.button = 2 Then
             triangle19_1.Visible = False
             triangle19_2.Visible = True
             ' Brought to the front so the swapped piece is drawn above any control it overlaps.
             triangle19_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a left release clears _mouseDown; after a right release it keeps its value.

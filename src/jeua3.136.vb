@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' counts it. Any mismatch or overlap sends the piece back to triangle19_1's position.
     ''' </summary>
     Private Sub triangle19_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_2.MouseUpEvent
-        ' The right button swaps in triangle19_3. The handler does not stop here, so the placement
-        ' checks below still run for triangle19_2.
+        ' The right button swaps in triangle19_3. The handler leaves here, so the placement checks
+        ' below do not run for triangle19_2.
         If e.button = 2 Then
             triangle19_2.Visible = False
             triangle19_3.Visible = True
             triangle19_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown; a right-button release leaves it unchanged.
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle19_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_3.MouseUpEvent
         ' A right click replaces this tile with triangle19_4, brought to the front. The placement
-        ' checks below still run for triangle19_3.
+        ' checks below do not run for triangle19_3.
         If e.button = 2 Then
             triangle19_3.Visible = False
             triangle19_4.Visible = True
             triangle19_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then : _mouseDown = False
         End If

@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle19_4.Visible = False
             triangle19_5.Visible = True
             triangle19_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle19_6.Visible = True
             ' Without BringToFront the swapped piece could be drawn under overlapping controls.
             triangle19_6.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag started elsewhere through _mouseDown.
         If e.button = 1 Then

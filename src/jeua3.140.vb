@@ -18,6 +18,7 @@ Partial Public Class jeua3
             Me.triangle19_6.Visible = False
             Me.triangle19_1.Visible = True
             triangle19_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,12 +10,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle20_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle20_1.MouseUpEvent
         ' Button value 2 is the right button: the piece is swapped for triangle20_2, which is
-        ' brought to the front so other controls do not hide it. There is no return here, so the
-        ' placement checks below still run.
+        ' brought to the front so other controls do not hide it. The handler leaves here, so the
+        ' placement checks below do not run.
         If e.button = 2 Then
             triangle20_1.Visible = False
             triangle20_2.Visible = True
             triangle20_2.BringToFront()
+            Exit Sub
 
 
         End If

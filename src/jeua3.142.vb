@@ -17,6 +17,7 @@ Partial Public Class jeua3
             triangle20_2.visible = false
             triangle20_3.visible = true
             triangle20_3.bringtofront()
+            exit sub
         end if
         if e.button = 1 then
             _mousedown = false

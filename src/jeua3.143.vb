@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle20_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_3.MouseUpEvent
         ' Button codes follow the VB6 convention: 2 is the right button and 1 the left. A right
-        ' release swaps to triangle20_4 but does not return, so the placement checks below still
-        ' run for triangle20_3.
+        ' release swaps to triangle20_4 and returns, so the placement checks below do not run for
+        ' triangle20_3.
         If e.button = 2 Then
             triangle20_3.Visible = False
             triangle20_4.Visible = True
             triangle20_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

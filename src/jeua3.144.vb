@@ -3,20 +3,21 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Handles the release of tile triangle20_4. The right button swaps in triangle20_5, and every
-    ''' release then tests the drop. A drop is accepted when the tile lands within 10 px of a placed
-    ''' tile and the touching edge colours are allowed. An accepted drop snaps the tile, opens one
-    ''' exercise form and counts the tile. Any rejected drop sends the tile back to the position of
-    ''' triangle20_1.
+    ''' other release then tests the drop. A drop is accepted when the tile lands within 10 px of a
+    ''' placed tile and the touching edge colours are allowed. An accepted drop snaps the tile,
+    ''' opens one exercise form and counts the tile. Any rejected drop sends the tile back to the
+    ''' position of triangle20_1.
     ''' </summary>
     Private Sub triangle20_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_4.MouseUpEvent
 
 
-        ' The right button hides this tile and shows triangle20_5 in its place. The placement
-        ' tests below still run on triangle20_4's current position.
+        ' The right button hides this tile and shows triangle20_5 in its place. The placement tests
+        ' below do not run.
         If e.button = 2 Then
             triangle20_4.Visible = False
             triangle20_5.Visible = True
             triangle20_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button ends the drag, so a right click does not stop a drag in progress.

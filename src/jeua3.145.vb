@@ -19,11 +19,12 @@ Partial Public Class jeua3
 
 
         ' 2 is the right button: it hides this piece and brings triangle20_6 to the front. The
-        ' placement checks below still run on triangle20_5.
+        ' placement checks below do not run on triangle20_5.
         If e.button = 2 Then
             triangle20_5.Visible = False
             triangle20_6.Visible = True
             triangle20_6.BringToFront()
+            Exit Sub
         End If
 
         ' 1 is the left button. Clearing _mouseDown ends the drag before the drop is evaluated.

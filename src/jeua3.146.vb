@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle20_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_6.MouseUpEvent
         ' Right button swaps this piece for triangle20_1 and brings it to the front. The placement
-        ' checks below still run afterwards.
+        ' checks below do not run afterwards.
         If e.button = 2 Then
             Me.triangle20_6.Visible = False
             Me.triangle20_1.Visible = True
             Me.triangle20_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -4,11 +4,12 @@ Partial Public Class jeua3
     Private Sub triangle21_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_1.MouseUpEvent
 
         ' The right button hides this triangle and brings triangle21_2 to the front. The checks
-        ' below still run for triangle21_1.
+        ' below do not run for triangle21_1.
         If e.button = 2 Then
             triangle21_1.Visible = False
             triangle21_2.Visible = True
             triangle21_2.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag by clearing _mouseDown.
         If e.button = 1 Then

@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle21_2.Visible = False
             triangle21_3.Visible = True
             triangle21_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left click ends the drag state held in _mouseDown.

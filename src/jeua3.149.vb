@@ -4,12 +4,13 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle21_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_3.MouseUpEvent
-        ' After the right-click swap the handler does not return, so the placement checks below
-        ' still run for triangle21_3.
+        ' After the right-click swap the handler returns, so the placement checks below do not run
+        ' for triangle21_3.
         If e.button = 2 Then
             triangle21_3.Visible = False
             triangle21_4.Visible = True
             triangle21_4.BringToFront()
+            Exit Sub
         End If
         ' At most one of the three sheets can open per release. The side case runs only when trg1
         ' = 0, and the top case only when trg1 and trg2 are both 0.

@@ -2,8 +2,8 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the drop of triangle21_4. The snap test runs for either mouse button, so a
-    ''' right-click also tries to place the tile. If nothing matches, the tile goes back to
+    ''' Handles the drop of triangle21_4. The snap test does not run for the right mouse button, so
+    ''' a right-click does not try to place the tile. If nothing matches, the tile goes back to
     ''' triangle21_1's position. Every rejection leaves through Exit Sub before the exercise window
     ''' and the counter. So only an accepted placement opens calculseul and adds to
     ''' compteurtriangle.
@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle21_4.Visible = False
             triangle21_5.Visible = True
             triangle21_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

@@ -8,11 +8,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle21_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_5.MouseUpEvent
         ' The right button swaps in triangle21_6 and raises it above the others. The rest of the
-        ' handler still runs for triangle21_5.
+        ' handler does not run for triangle21_5.
         If e.button = 2 Then
             triangle21_5.Visible = False
             triangle21_6.Visible = True
             triangle21_6.BringToFront()
+            Exit Sub
 
         End If
 

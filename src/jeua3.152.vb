@@ -13,11 +13,12 @@ Partial Public Class jeua3
         Dim calculseul2 As calculseul
         Dim calculseul3 As calculseul
         ' The right button hides this piece and shows triangle21_1 in its place. The rest of the
-        ' handler still runs for triangle21_6 afterwards.
+        ' handler does not run for triangle21_6 afterwards.
         If e.button = 2 Then
             triangle21_6.Visible = False
             triangle21_1.Visible = True
             triangle21_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

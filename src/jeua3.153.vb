@@ -3,11 +3,11 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Handles the release of the draggable triangle22_1 piece. A right click swaps it for
-    ''' triangle22_2. The drop is then tested three ways, in this order: beside a locked piece on
-    ''' its right side, beside one on its left side, then above one. The first test that fits locks
-    ''' the piece, opens a calculseul window with one exercise per touching edge, and adds one to
-    ''' the placed-piece counter. Any rejected drop sends the piece back to triangle22_2's position,
-    ''' which serves as its home.
+    ''' triangle22_2. Otherwise the drop is tested three ways, in this order: beside a locked piece
+    ''' on its right side, beside one on its left side, then above one. The first test that fits
+    ''' locks the piece, opens a calculseul window with one exercise per touching edge, and adds one
+    ''' to the placed-piece counter. Any rejected drop sends the piece back to triangle22_2's
+    ''' position, which serves as its home.
     ''' </summary>
     Private Sub triangle22_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_1.MouseUpEvent
         Dim calculjeu4_1, calculjeu4_2, calculjeu4_3 As calculseul
@@ -17,6 +17,7 @@ Partial Public Class jeua3
             triangle22_1.Visible = False
             triangle22_2.Visible = True
             triangle22_2.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Clearing _mouseDown ends the drag before the position is
         ' tested.

@@ -12,12 +12,13 @@ Partial Public Class jeua3
         Dim calcul1 As calculseul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
-        ' The right button swaps which piece is visible. The handler still goes on with the
+        ' The right button swaps which piece is visible. The handler does not go on with the
         ' placement checks below for triangle22_2.
         If e.button = 2 Then
             triangle22_2.Visible = False
             triangle22_3.Visible = True
             triangle22_3.BringToFront()
+            Exit Sub
         End If
 
         ' The drag flag is cleared only for the left button.

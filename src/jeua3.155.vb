@@ -10,11 +10,12 @@ Partial Public Class jeua3
     Private Sub triangle22_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_3.MouseUpEvent
 
         ' With button 2 this piece is hidden and triangle22_4 is shown at the front in its
-        ' place. The placement checks below still run on triangle22_3.
+        ' place. The placement checks below do not run on triangle22_3.
         If e.button = 2 Then
             triangle22_3.Visible = False
             triangle22_4.Visible = True
             triangle22_4.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 ends the drag by clearing _mouseDown.

@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle22_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_4.MouseUpEvent
         ' A right click hides this piece and shows triangle22_5 on top. The placement checks below
-        ' still run for this piece.
+        ' do not run for this piece.
         If e.button = 2 Then 'clic droit affiche l'autre triangle
             triangle22_4.Visible = False
             triangle22_5.Visible = True
             triangle22_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class jeua3
     Private Sub triangle22_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_5.MouseUpEvent
         
         ' Button code 2 swaps in triangle22_6 and brings it to the front. The rest of the handler
-        ' still runs with triangle22_5's position, even though that piece is now hidden.
+        ' does not run.
         If e.button = 2 Then
             triangle22_5.Visible = False
             triangle22_6.Visible = True
             triangle22_6.BringToFront()
+            Exit Sub
         End If
         
         If e.button = 1 Then

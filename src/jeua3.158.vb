@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' with one number pair per touching side and counts the placed piece.
     ''' </summary>
     Private Sub triangle22_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_6.MouseUpEvent
-        ' Button 2 swaps in triangle22_1 and button 1 ends the drag. The placement checks below
-        ' still run for either button.
+        ' Button 2 swaps in triangle22_1 and button 1 ends the drag. The placement checks below do
+        ' not run after a right release.
         If e.button = 2 Then
             triangle22_6.Visible = False
             triangle22_1.Visible = True
             triangle22_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

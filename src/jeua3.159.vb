@@ -16,12 +16,13 @@ Partial Public Class jeua3
 Private Sub triangle23_1_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_1.MouseUpEvent
 		Dim Button As Short = eventArgs.button
 		
-		' A right-click swaps in triangle23_2 but does not return, so the placement search below
-		' still runs with triangle23_1 hidden.
+		' A right-click swaps in triangle23_2 and returns, so the placement search below does not
+		' run.
 		If Button = 2 Then
 			triangle23_1.Visible = False 'pour le temps d'enlever tous les cadres blancs
 			triangle23_2.Visible = True
 			triangle23_2.BringToFront()
+			Exit Sub
 		End If
 		
 		If Button = 1 Then

@@ -11,11 +11,12 @@ Partial Public Class jeua3
     Private Sub triangle23_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_2.MouseUpEvent
 
         ' The right button swaps this piece for triangle23_3 and brings that one to the front. The
-        ' placement checks below still run afterwards for triangle23_2.
+        ' placement checks below do not run afterwards for triangle23_2.
         If e.button = 2 Then
             triangle23_2.Visible = False
             triangle23_3.Visible = True
             triangle23_3.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag; _mouseDown is the shared drag flag.

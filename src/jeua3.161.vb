@@ -15,11 +15,12 @@ Partial Public Class jeua3
     Private Sub triangle23_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_3.MouseUpEvent
 
         ' Button 2 swaps the visible piece for triangle23_4 and brings it to the front. The
-        ' placement checks below run whichever button was released.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle23_3.Visible = False
             triangle23_4.Visible = True
             triangle23_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

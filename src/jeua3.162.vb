@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle23_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_4.MouseUpEvent
         ' Button 2 hides this tile and shows triangle23_5 in its place. The placement checks below
-        ' still run with triangle23_4's position.
+        ' do not run.
         If e.button = 2 Then
             triangle23_4.Visible = False
             triangle23_5.Visible = True
             triangle23_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown; a right release leaves it as it was.

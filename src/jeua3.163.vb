@@ -12,12 +12,13 @@ Partial Public Class jeua3
     Private Sub triangle23_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_5.MouseUpEvent
 
         ' In the ActiveX mouse event, button 2 is the right button. triangle23_6 replaces this
-        ' piece and is brought to the front so other pieces do not cover it. The rest of the
-        ' method still runs afterwards.
+        ' piece and is brought to the front so other pieces do not cover it. The rest of the method
+        ' does not run afterwards.
         If e.button = 2 Then
             triangle23_5.Visible = False
             triangle23_6.Visible = True
             triangle23_6.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown. Other buttons leave it as it is.
         If e.button = 1 Then

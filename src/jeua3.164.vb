@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle23_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_6.MouseUpEvent
         ' The right button hides this tile and brings triangle23_1 to the front in its place; the
-        ' left button ends the drag. The snap logic below runs for either button.
+        ' left button ends the drag. The snap logic below does not run after a right release.
         If (e.button = 2) Then
             triangle23_6.Visible = False
             triangle23_1.Visible = True
             triangle23_1.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

@@ -4,13 +4,14 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle24_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_1.MouseUpEvent
-        ' Right-click swaps this tile for triangle24_2, and the rest of the handler still runs
+        ' Right-click swaps this tile for triangle24_2, and the rest of the handler does not run
         ' afterwards. triangle24_2's Top and Left are the return position used by every rejection
         ' below.
         If e.button = 2 Then 'clic droit
             triangle24_1.Visible = False
             triangle24_2.Visible = True
             triangle24_2.BringToFront()
+            Exit Sub
         End If
         ' The left button clears _mouseDown before any snap test runs.
         If e.button = 1 Then 'move

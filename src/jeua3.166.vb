@@ -15,6 +15,7 @@ Partial Public Class jeua3
             Me.triangle24_2.Visible = False
             Me.triangle24_3.Visible = True
             Me.triangle24_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -9,12 +9,13 @@ Partial Public Class jeua3
 		' runs only when the earlier ones found no anchor.
 		Dim calcul, calcul2, calcul3 As calculseul
 		
-		' The right button hides this tile and shows triangle24_4 in its place; the placement
-		' checks below run for either button.
+		' The right button hides this tile and shows triangle24_4 in its place; the placement checks
+		' below do not run after a right release.
 		If e.button = 2 Then
 			triangle24_3.Visible = False
 			triangle24_4.Visible = True
 			triangle24_4.BringToFront()
+			Exit Sub
 		End If
 		
 		' Releasing the left button ends the drag.

@@ -8,10 +8,11 @@ Partial Public Class jeua3
         'Rotation du triangle avec clic droite
         If e.button = 2 Then
             ' Rotation hides this control and brings triangle24_5 forward in its place. The
-            ' placement scan below still runs for triangle24_4.
+            ' placement scan below does not run for triangle24_4.
             triangle24_4.Visible = False
             triangle24_5.Visible = True
             triangle24_5.BringToFront()
+            Exit Sub
         End If
 
 

@@ -8,6 +8,7 @@ Partial Public Class jeua3
             triangle24_5.Visible = False
             triangle24_6.Visible = True
             triangle24_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -12,13 +12,14 @@ Partial Public Class jeua3
 	''' </summary>
 	Private Sub triangle24_6_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_6.MouseUpEvent
 
-		' A right click hides this control and brings triangle24_1 to the front, but the drop
-		' logic below still runs.
+		' A right click hides this control and brings triangle24_1 to the front, and the drop logic
+		' below does not run.
 		If eventArgs.button = 2 Then
 
 			triangle24_6.Visible = False
 			triangle24_1.Visible = True
 			triangle24_1.BringToFront()
+			Exit Sub
 
 		End If
 

@@ -12,12 +12,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle25_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_1.MouseUpEvent
 
-        ' Button codes follow the ActiveX convention: 1 is left and 2 is right. The placement
-        ' checks below still run for either button, including a right-click.
+        ' Button codes follow the ActiveX convention: 1 is left and 2 is right. The placement checks
+        ' below do not run after a right-click.
         If e.button = 2 Then
             triangle25_1.Visible = False
             triangle25_2.Visible = True
             triangle25_2.BringToFront()
+            Exit Sub
         End If
 
         ' Clearing _mouseDown ends the drag, so the position tested below is the final drop point.

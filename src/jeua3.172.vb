@@ -11,6 +11,7 @@ Partial Public Class jeua3
             triangle25_2.Visible = False
             triangle25_3.Visible = True
             triangle25_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle25_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_3.MouseUpEvent
         ' A right click hides this tile and shows triangle25_4 in front. The placement logic below
-        ' still runs for triangle25_3.
+        ' does not run for triangle25_3.
         If e.button = 2 Then
             triangle25_3.Visible = False
             triangle25_4.Visible = True
             triangle25_4.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button clears _mouseDown.
         If e.button = 1 Then _mouseDown = False

@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' window and the counter.
     ''' </summary>
     Private Sub triangle25_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_4.MouseUpEvent
-        ' The right button swaps the visible piece for triangle25_5. The placement logic below
-        ' still runs for triangle25_4.
+        ' The right button swaps the visible piece for triangle25_5. The placement logic below does
+        ' not run for triangle25_4.
         If e.button = 2 Then
             triangle25_4.Visible = False
             triangle25_5.Visible = True
             triangle25_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown; other buttons leave it as it was.
         If e.button = 1 Then

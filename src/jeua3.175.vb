@@ -6,6 +6,7 @@ Partial Public Class jeua3
             triangle25_5.Visible = False      'ON REND INVISIBLE FIGURE
             triangle25_6.Visible = True       'ON REND VISIBLE LE DERNIER SOCLE
             triangle25_6.BringToFront()       'ON LE MET AU PREMIER PLAN
+            Exit Sub
         End If
         If e.button = 1 Then                  'on relâche bouton souris gauche
             _mouseDown = False

@@ -21,12 +21,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle25_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_6.MouseUpEvent
         Dim calcul1, calcul2, calcul3 As calculseul
-        ' The right button hides this piece and shows triangle25_1 in its place. The handler does
-        ' not stop here: the placement search below still runs.
+        ' The right button hides this piece and shows triangle25_1 in its place. The handler stops
+        ' here, so the placement search below does not run.
         If e.button = 2 Then
             triangle25_6.Visible = False
             triangle25_1.Visible = True
             triangle25_1.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag. _mouseDown is only cleared for that button.
         If e.button = 1 Then _mouseDown = False

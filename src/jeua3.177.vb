@@ -17,6 +17,7 @@ Partial Public Class jeua3
             triangle26_1.Visible = False
             triangle26_2.Visible = True
             triangle26_2.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag.
         If e.button = 1 Then

@@ -9,12 +9,12 @@ Partial Public Class jeua3
     ''' the tile goes back to triangle26_1's position and the move counter is left unchanged.
     ''' </summary>
     Private Sub triangle26_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_2.MouseUpEvent
-        ' Neither button branch exits, so the drop checks below run for right and left releases
-        ' alike.
+        ' The right-button branch exits, so the drop checks below do not run for right releases.
         If e.button = 2 Then
             triangle26_2.Visible = False
             triangle26_3.Visible = True
             triangle26_3.BringToFront()
+            Exit Sub
 
         End If
         ' Cleared before any Exit Sub below, so every left release ends with _mouseDown false.

@@ -12,11 +12,12 @@ Partial Public Class jeua3
     Private Sub triangle26_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_3.MouseUpEvent
 
         ' Right button (2) hides this tile and shows triangle26_4 in its place, on top of the
-        ' other controls. The rest of the handler still runs.
+        ' other controls. The rest of the handler does not run.
         If e.button = 2 Then
             triangle26_3.Visible = False
             triangle26_4.Visible = True
             triangle26_4.BringToFront()
+            Exit Sub
         End If
 
         ' Left button (1) ends the drag that _mouseDown tracks.

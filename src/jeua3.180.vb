@@ -2,10 +2,10 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the release of piece triangle26_4. A right-click swaps it for triangle26_5. The
-    ''' piece is then tested in three exclusive passes for a placed odd-numbered piece to lock
-    ''' against: one to its left, one to its right, or one above it. On success an exercise window
-    ''' opens and the counter goes up.
+    ''' Handles the release of piece triangle26_4. A right-click swaps it for triangle26_5.
+    ''' Otherwise the piece is tested in three exclusive passes for a placed odd-numbered piece to
+    ''' lock against: one to its left, one to its right, or one above it. On success an exercise
+    ''' window opens and the counter goes up.
     ''' </summary>
     Private Sub triangle26_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_4.MouseUpEvent
         ' In the button codes of this control, 2 is the right button and 1 is the left.
@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle26_4.Visible = False
             triangle26_5.Visible = True
             triangle26_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown; a right-click leaves it as it was.

@@ -14,11 +14,12 @@ Partial Public Class jeua3
         Dim nouvelle_fenetre3 As calculseul
 
         ' Right button hides triangle26_5 and shows triangle26_6 in front. The rest of the handler
-        ' still runs for either button.
+        ' does not run after a right release.
         If e.button = 2 Then
             triangle26_5.Visible = False
             triangle26_6.Visible = True
             triangle26_6.BringToFront()
+            Exit Sub
         End If
 
         ' Left button ends the drag state that _mouseDown tracks.

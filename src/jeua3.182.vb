@@ -11,11 +11,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle26_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_6.MouseUpEvent
         ' Button 2 is the right button. It hides this piece and shows triangle26_1 on top instead.
-        ' Nothing exits here, so the rest of the handler still runs afterwards.
+        ' The handler leaves here, so the rest of the handler does not run afterwards.
         If e.button = 2 Then
             triangle26_6.Visible = False
             triangle26_1.Visible = True
             triangle26_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Clearing _mouseDown ends the drag.
         If e.button = 1 Then

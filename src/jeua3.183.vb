@@ -4,11 +4,12 @@ Partial Public Class jeua3
     Private Sub triangle27_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_1.MouseUpEvent
 
         ' A right click hides this piece and shows triangle27_2 in its place at the front. The
-        ' placement logic below still runs on this release.
+        ' placement logic below does not run on this release.
         If e.button = 2 Then
             triangle27_1.Visible = False
             triangle27_2.Visible = True
             triangle27_2.BringToFront()
+            Exit Sub
         End If
 
         ' Clearing _mouseDown on a left release ends the drag.

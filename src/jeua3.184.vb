@@ -6,13 +6,14 @@ Partial Public Class jeua3
 	Inherits System.Windows.Forms.Form
 	''' <summary>
 	''' The right button swaps this tile for triangle27_3 and brings that one to the front. The left
-	''' button ends the drag. The placement checks below run for either button.
+	''' button ends the drag. The placement checks below do not run after a right release.
 	''' </summary>
 	Private Sub triangle27_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_2.MouseUpEvent
 		If e.button = 2 Then
 			triangle27_2.Visible = False
 			triangle27_3.Visible = True
 			triangle27_3.BringToFront()
+			Exit Sub
 		End If
 		If e.button = 1 Then
 			_mouseDown = False

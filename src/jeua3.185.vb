@@ -13,11 +13,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle27_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_3.MouseUpEvent
         ' A right-button release swaps which of triangle27_3 and triangle27_4 is visible.
-        ' Execution still falls through to the snapping checks below.
+        ' Execution does not fall through to the snapping checks below.
         If e.button = 2 Then
             triangle27_3.Visible = False
             triangle27_4.Visible = True
             triangle27_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

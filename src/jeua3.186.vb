@@ -8,11 +8,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle27_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_4.MouseUpEvent
         ' The right button swaps this piece for triangle27_5, drawn on top. The placement checks
-        ' below still run for triangle27_4 afterwards.
+        ' below do not run for triangle27_4 afterwards.
         If e.button = 2 Then
             triangle27_4.Visible = False
             triangle27_5.Visible = True
             triangle27_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' triangle27_2's position. Only a tile that stays opens a calculseul window.
     ''' </summary>
     Private Sub triangle27_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_5.MouseUpEvent
-        ' Button 2 is the right button. It swaps triangle27_5 for triangle27_6. No Exit Sub
-        ' follows, so the placement checks below still run for triangle27_5.
+        ' Button 2 is the right button. It swaps triangle27_5 for triangle27_6. The handler leaves
+        ' here, so the placement checks below do not run for triangle27_5.
         If e.button = 2 Then
             triangle27_5.Visible = False
             triangle27_6.Visible = True
             triangle27_6.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown.
         If e.button = 1 Then

@@ -17,11 +17,12 @@ Partial Public Class jeua3
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
         ' Right button: hides this piece and shows triangle27_1 in its place, in front of
-        ' overlapping controls. The placement checks below still run for triangle27_6.
+        ' overlapping controls. The placement checks below do not run for triangle27_6.
         If e.button = 2 Then
             triangle27_6.Visible = False
             triangle27_1.Visible = True
             triangle27_1.BringToFront()
+            Exit Sub
         End If
         ' The drag state is cleared only on a left-button release.
         If e.button = 1 Then

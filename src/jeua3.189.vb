@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle28_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_1.MouseUpEvent
 
-        ' A right click hides this tile and shows triangle28_2 in its place. The rest of the
-        ' handler still runs, and triangle28_2's position is the return point used throughout.
+        ' A right click hides this tile and shows triangle28_2 in its place. The rest of the handler
+        ' does not run; triangle28_2's position is the return point used throughout.
         If e.button = 2 Then
             triangle28_1.Visible = False
             triangle28_2.Visible = True
             triangle28_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

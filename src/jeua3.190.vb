@@ -8,13 +8,13 @@ Partial Public Class jeua3
 
     Private Sub triangle28_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_2.MouseUpEvent
 
-        ' Button values follow the VB6 convention: 1 is left and 2 is right. The right button
-        ' swaps this piece for triangle28_3, but the rest of the handler still runs for
-        ' triangle28_2.
+        ' Button values follow the VB6 convention: 1 is left and 2 is right. The right button swaps
+        ' this piece for triangle28_3, and the rest of the handler does not run for triangle28_2.
         If e.button = 2 Then
             triangle28_2.Visible = False
             triangle28_3.Visible = True
             triangle28_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -15,12 +15,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle28_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_3.MouseUpEvent
 
-        ' Button 2 swaps this tile for triangle28_4 and brings that one to the front. The
-        ' placement checks below still run for triangle28_3 whatever the button.
+        ' Button 2 swaps this tile for triangle28_4 and brings that one to the front. The placement
+        ' checks below do not run for triangle28_3 after a right release.
         If e.button = 2 Then
             triangle28_3.Visible = False
             triangle28_4.Visible = True
             triangle28_4.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

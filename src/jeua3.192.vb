@@ -8,11 +8,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle28_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_4.MouseUpEvent
         ' The right button hides this tile and shows triangle28_5 in front of it. The snapping
-        ' checks below still run on triangle28_4.
+        ' checks below do not run on triangle28_4.
         If (e.button = 2) Then
             triangle28_4.Visible = False
             triangle28_5.Visible = True
             triangle28_5.BringToFront()
+            Exit Sub
         End If
         ' The left button only ends the drag here. Placement is decided below on every mouse-up,
         ' whichever button was released.

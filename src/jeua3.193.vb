@@ -9,9 +9,10 @@ Partial Public Class jeua3
     Private Sub triangle28_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_5.MouseUpEvent
 
         ' Right button (2) hides this tile and brings triangle28_6 to the front in its place. The
-        ' placement checks below still run on triangle28_5.
+        ' placement checks below do not run on triangle28_5.
         If e.button = 2 Then
             triangle28_5.Visible = False : triangle28_6.Visible = True : triangle28_6.BringToFront()
+            Exit Sub
         End If
         ' Left button (1) ends the drag.
         If e.button = 1 Then

@@ -15,12 +15,13 @@ Partial Public Class jeua3
 		' at most one window opens per drop.
 		Dim calculseul2, calculseul3, calculseul4 As calculseul
 
-		' A right-button release swaps this tile for triangle28_1. The placement checks below
-		' still run, because this branch does not leave the handler.
+		' A right-button release swaps this tile for triangle28_1. The placement checks below do not
+		' run, because the handler leaves here.
 		If e.button = 2 Then
             triangle28_6.Visible = False
             triangle28_1.Visible = True
             triangle28_1.BringToFront()
+            Exit Sub
 		End If
 		
 		' A left-button release ends the drag that _mouseDown tracks.

@@ -12,12 +12,13 @@ Partial Public Class jeua3
         Dim calcul As calculseul
         Dim calcul1 As calculseul
         Dim calcul2 As calculseul
-        ' A right click swaps in triangle29_2. The snap checks below still run for triangle29_1 on
+        ' A right click swaps in triangle29_2. The snap checks below do not run for triangle29_1 on
         ' the same release.
         If e.button = 2 Then
             triangle29_1.Visible = False
             triangle29_2.Visible = True
             triangle29_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' raised.
     ''' </summary>
     Private Sub triangle29_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_2.MouseUpEvent
-        ' A right click hides this piece and brings triangle29_3 forward in its place. The
-        ' placement checks below still run for a right click.
+        ' A right click hides this piece and brings triangle29_3 forward in its place. The placement
+        ' checks below do not run for a right click.
         If e.button = 2 Then
             triangle29_2.Visible = False
             triangle29_3.Visible = True
             triangle29_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -20,11 +20,12 @@ Partial Public Class jeua3
         ' on annule le bouton droit
         If e.button = 2 Then
 
-            ' The right button swaps this piece for triangle29_4. The handler does not return
-            ' here, so the placement checks below still run for triangle29_3.
+            ' The right button swaps this piece for triangle29_4. The handler leaves here, so the
+            ' placement checks below do not run for triangle29_3.
             triangle29_3.Visible = False
             triangle29_4.Visible = True
             triangle29_4.BringToFront()
+            Exit Sub
 
         End If
         'on annule le bouton gauche

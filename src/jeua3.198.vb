@@ -11,12 +11,13 @@ Partial Public Class jeua3
     Private Sub triangle29_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_4.MouseUpEvent
 
         ' Button codes follow the ActiveX convention: 1 is left, 2 is right. A right release hides
-        ' this piece and shows triangle29_5 in front of the others. The placement logic below
-        ' still runs on triangle29_4.
+        ' this piece and shows triangle29_5 in front of the others. The placement logic below does
+        ' not run on triangle29_4.
         If e.button = 2 Then
             triangle29_4.Visible = False
             triangle29_5.Visible = True
             triangle29_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -3,13 +3,14 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Button code 2 hides this piece and brings triangle29_6 to the front in its place. The
-    ''' placement checks below still run for triangle29_5 afterwards.
+    ''' placement checks below do not run for triangle29_5 afterwards.
     ''' </summary>
     Private Sub triangle29_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_5.MouseUpEvent
         If e.button = 2 Then
             triangle29_5.Visible = False
             triangle29_6.Visible = True
             triangle29_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

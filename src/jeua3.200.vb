@@ -5,10 +5,10 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Handles the release of piece triangle29_6. A right click swaps it for triangle29_1. Any
-    ''' release then tries to snap the piece against a placed piece. Three anchor cases are tried in
-    ''' a fixed order: an anchor on its left, on its right, then above it. The first one found opens
-    ''' a calculation sheet and counts the piece. The rest of the handler runs for either mouse
-    ''' button.
+    ''' other release then tries to snap the piece against a placed piece. Three anchor cases are
+    ''' tried in a fixed order: an anchor on its left, on its right, then above it. The first one
+    ''' found opens a calculation sheet and counts the piece. The rest of the handler does not run
+    ''' after a right release.
     ''' </summary>
     Private Sub triangle29_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_6.MouseUpEvent
         ' Button 2 is the right button. It hides this piece and shows triangle29_1 in front, so
@@ -17,6 +17,7 @@ Partial Public Class jeua3
             triangle29_6.Visible = False
             triangle29_1.Visible = True
             triangle29_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Clearing _mouseDown ends the drag.
         If e.button = 1 Then

@@ -4,13 +4,14 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle30_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_1.MouseUpEvent
-        ' Right button swaps to triangle30_2 and brings it to the front. The placement checks
-        ' below still run for triangle30_1. triangle30_2's position is also where every rejected
-        ' drop sends triangle30_1 back.
+        ' Right button swaps to triangle30_2 and brings it to the front. The placement checks below
+        ' do not run for triangle30_1. triangle30_2's position is also where every rejected drop
+        ' sends triangle30_1 back.
         If e.button = 2 Then
             triangle30_1.Visible = False
             triangle30_2.Visible = True
             triangle30_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' without counting it.
     ''' </summary>
     Private Sub triangle30_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_2.MouseUpEvent
-        ' A right-click swaps this tile for triangle30_3, but there is no Exit Sub, so the
-        ' placement checks below still run for triangle30_2.
+        ' A right-click swaps this tile for triangle30_3, and the handler leaves here, so the
+        ' placement checks below do not run for triangle30_2.
         If e.button = 2 Then
             triangle30_2.Visible = False
             triangle30_3.Visible = True
             triangle30_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,13 +11,14 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle30_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_3.MouseUpEvent
 
-        ' The right button hides this tile and brings triangle30_4 forward. There is no Exit Sub
-        ' here, so the placement checks below still run for triangle30_3.
+        ' The right button hides this tile and brings triangle30_4 forward. The handler leaves here,
+        ' so the placement checks below do not run for triangle30_3.
         If e.button = 2 Then  'bouton droit de la souris : retourner le triangle trouvé à son emplacement initial
 
             triangle30_3.Visible = False
             triangle30_4.Visible = True
             triangle30_4.BringToFront()
+            Exit Sub
 
         End If
         ' Only the left button clears _mouseDown.

@@ -3,20 +3,21 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Handles the release of piece triangle30_4. A right-button release swaps it for triangle30_5.
-    ''' Every release then tries three anchors in turn: a placed piece to the left, then one to the
-    ''' right, then one above. The first anchor found snaps the piece, checks its other two sides
-    ''' and opens one exercise window. Any mismatch or overlap sends the piece back to where
+    ''' Every other release then tries three anchors in turn: a placed piece to the left, then one
+    ''' to the right, then one above. The first anchor found snaps the piece, checks its other two
+    ''' sides and opens one exercise window. Any mismatch or overlap sends the piece back to where
     ''' triangle30_1 sits and leaves through one of the labels 1 to 12 at the end.
     ''' </summary>
     Private Sub triangle30_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_4.MouseUpEvent
         If e.button = 2 Then
 
 
-            ' Right-button release hides this piece and shows triangle30_5 in front; the snap
-            ' logic below still runs for triangle30_4.
+            ' Right-button release hides this piece and shows triangle30_5 in front; the snap logic
+            ' below does not run for triangle30_4.
             triangle30_4.Visible = 0
             triangle30_5.Visible = 1
             triangle30_5.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

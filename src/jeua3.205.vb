@@ -10,12 +10,13 @@ Partial Public Class jeua3
     ''' early.
     ''' </summary>
     Private Sub triangle30_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_5.MouseUpEvent
-        ' Button 2 is the right button. The piece is hidden and triangle30_6 is shown in front,
-        ' but the snap checks below still run for triangle30_5.
+        ' Button 2 is the right button. The piece is hidden and triangle30_6 is shown in front, and
+        ' the snap checks below do not run for triangle30_5.
         If e.button = 2 Then
             triangle30_5.Visible = False
             triangle30_6.Visible = True
             triangle30_6.BringToFront()
+            Exit Sub
         End If
         ' Only the left button drags, so only it clears _mouseDown.
         If e.button = 1 Then

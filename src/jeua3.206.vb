@@ -9,11 +9,12 @@ Partial Public Class jeua3
         Dim calcul2 As calculseul
         Dim calcul1 As calculseul
         ' In this ActiveX mouse event, 1 is the left button and 2 the right. A right click swaps
-        ' this tile for triangle30_1 but does not return, so the placement checks below still run.
+        ' this tile for triangle30_1 and returns, so the placement checks below do not run.
         If e.button = 2 Then
             triangle30_6.Visible = False
             triangle30_1.Visible = True
             triangle30_1.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag. The position checked below is wherever the tile
         ' was let go.

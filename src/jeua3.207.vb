@@ -9,12 +9,12 @@ Partial Public Class jeua3
     ''' window and no count.
     ''' </summary>
     Private Sub triangle31_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_1.MouseUpEvent
-        ' The right button swaps in triangle31_2 but does not return, so the snap search below
-        ' still runs with triangle31_1's current position.
+        ' The right button swaps in triangle31_2 and returns, so the snap search below does not run.
         If e.button = 2 Then '//bouton droit de la souris enfonce
             triangle31_1.Visible = False
             triangle31_2.Visible = True
             triangle31_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then '//bouton gauche de la souris enfonce
             _mouseDown = False

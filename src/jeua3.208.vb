@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' triangle31_1's position and exits before the counter is raised.
     ''' </summary>
     Private Sub triangle31_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_2.MouseUpEvent
-        ' The right button hides this piece and shows triangle31_3 in its place, then still runs
+        ' The right button hides this piece and shows triangle31_3 in its place, then leaves without
         ' the drop checks below.
         If e.button = 2 Then
             triangle31_2.Visible = False
             triangle31_3.Visible = True
             triangle31_3.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag by clearing _mouseDown.
         If e.button = 1 Then

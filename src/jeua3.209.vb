@@ -4,11 +4,12 @@ Partial Public Class jeua3
 
     Private Sub triangle31_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_3.MouseUpEvent
         ' A right-button release swaps this piece for triangle31_4 and brings that one to the
-        ' front. The rest of the handler still runs for triangle31_3.
+        ' front. The rest of the handler does not run for triangle31_3.
         If e.button = 2 Then
             triangle31_3.Visible = False
             triangle31_4.Visible = True
             triangle31_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left-button release ends the drag, so later mouse moves no longer carry the piece.

@@ -2,13 +2,14 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle31_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_4.MouseUpEvent
-        ' Button 2 is the right button. It swaps visibility to triangle31_5, and the handler
-        ' carries on afterwards.
+        ' Button 2 is the right button. It swaps visibility to triangle31_5, and the handler leaves
+        ' afterwards.
         If e.button = 2 Then
             triangle31_4.Visible = False
             triangle31_5.Visible = True
             ' BringToFront keeps triangle31_5 drawn above the other pieces in Panel1.
             triangle31_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Releasing it ends the drag state.
         If e.button = 1 Then

@@ -15,11 +15,12 @@ Partial Public Class jeua3
         Handles triangle31_5.MouseUpEvent
 
         ' Button 2 is the right button: this control is hidden and triangle31_6 is shown in front.
-        ' The snap logic below still runs for triangle31_5.
+        ' The snap logic below does not run for triangle31_5.
         If (e.button = 2) Then
             triangle31_5.Visible = False
             triangle31_6.Visible = True
             triangle31_6.BringToFront()
+            Return
         End If
 
         If (e.button = 1) Then

@@ -6,11 +6,12 @@ Partial Public Class jeua3
 
         'bouton droit
         If e.button = 2 Then
-            ' A right click swaps this tile for triangle31_1. There is no Exit Sub, so the
-            ' placement checks below still run for either button.
+            ' A right click swaps this tile for triangle31_1. The handler leaves here, so the
+            ' placement checks below do not run after a right release.
             triangle31_6.Visible = False
             triangle31_1.Visible = True
             triangle31_1.BringToFront()
+            Exit Sub
 
 
         End If

@@ -10,12 +10,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle32_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_1.MouseUpEvent
         Dim calcul1, calcul2, calcul3 As calculseul
-        ' A right click hides triangle32_1 and shows triangle32_2 in front. The handler does not
-        ' stop here, so the drop checks below still run for triangle32_1 at its current position.
+        ' A right click hides triangle32_1 and shows triangle32_2 in front. The handler leaves here,
+        ' so the drop checks below do not run.
         If e.button = 2 Then
             triangle32_1.Visible = False
             triangle32_2.Visible = True
             triangle32_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

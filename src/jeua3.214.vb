@@ -17,12 +17,13 @@ Partial Public Class jeua3
 		Dim affichedroite As calculseul
 		Dim affichehaut As calculseul
 		
-		' A right click swaps in triangle32_3 in place of this tile, but the rest of the handler
-		' still runs against triangle32_2's coordinates.
+		' A right click swaps in triangle32_3 in place of this tile, and the rest of the handler
+		' does not run.
 		If e.button = 2 Then
 			triangle32_2.Visible = False
 			triangle32_3.Visible = True
 			triangle32_3.BringToFront()
+			Exit Sub
 		End If
 		
 		' Releasing the left button ends the drag tracked by _mouseDown.

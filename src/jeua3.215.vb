@@ -15,12 +15,13 @@ Partial Public Class jeua3
 		Dim m5t As calculseul
 		Dim m7t As calculseul
 		
-		' A right button release swaps the visible piece to triangle32_4. The drop checks below
-		' still run on triangle32_3.
+		' A right button release swaps the visible piece to triangle32_4. The drop checks below do
+		' not run on triangle32_3.
 		If e.button = 2 Then
 			triangle32_3.Visible = False
 			triangle32_4.Visible = True
 			triangle32_4.BringToFront()
+			Exit Sub
 		End If
 		
 		If e.button = 1 Then

@@ -7,12 +7,13 @@ Partial Public Class jeua3
     ''' overlaps. It then opens one calculseul window with the digit pairs and counts the piece.
     ''' </summary>
     Private Sub triangle32_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_4.MouseUpEvent
-        ' The right button swaps this piece for triangle32_5, but the placement checks below still
-        ' run for triangle32_4 whichever button was released.
+        ' The right button swaps this piece for triangle32_5, and the placement checks below do not
+        ' run for triangle32_4 after a right release.
         If e.button = 2 Then
             triangle32_4.Visible = False
             triangle32_5.Visible = True
             triangle32_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,12 +11,13 @@ Partial Public Class jeua3
         Dim calc As calculseul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
-        ' Button 2 is the right button. It hides this piece and shows triangle32_6 in its place,
-        ' but the placement checks below still run on triangle32_5's position.
+        ' Button 2 is the right button. It hides this piece and shows triangle32_6 in its place, and
+        ' the placement checks below do not run.
         If e.button = 2 Then
             triangle32_5.Visible = False
             triangle32_6.Visible = True
             triangle32_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button, and clearing _mouseDown ends the drag.
         If e.button = 1 Then

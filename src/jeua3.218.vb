@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle32_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_6.MouseUpEvent
 
-        ' A right-click hides this piece and shows triangle32_1 in front of it. The placement
-        ' checks below still run after either button.
+        ' A right-click hides this piece and shows triangle32_1 in front of it. The placement checks
+        ' below do not run after a right release.
         If e.button = 2 Then
             triangle32_6.Visible = False
             triangle32_1.Visible = True
             triangle32_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

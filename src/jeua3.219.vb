@@ -15,12 +15,13 @@ Partial Public Class jeua3
 	''' </summary>
 	Private Sub triangle33_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_1.MouseUpEvent
 
-		' The right button hides this piece and shows triangle33_2 on top. The handler does not
-		' stop here, so the drop checks below still run for triangle33_1.
+		' The right button hides this piece and shows triangle33_2 on top. The handler leaves here,
+		' so the drop checks below do not run for triangle33_1.
 		If e.button = 2 Then
 			triangle33_1.Visible = False
 			triangle33_2.Visible = True
 			triangle33_2.BringToFront()
+			Exit Sub
 		End If
 
 		If e.button = 1 Then

@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle33_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_2.MouseUpEvent
-        ' The right button swaps this tile for triangle33_3 shown in front. There is no return
-        ' here, so the placement checks below still run for triangle33_2.
+        ' The right button swaps this tile for triangle33_3 shown in front. The handler leaves here,
+        ' so the placement checks below do not run for triangle33_2.
         If e.button = 2 Then
             triangle33_2.Visible = False
             triangle33_3.Visible = True
             triangle33_3.BringToFront()
+            Exit Sub
         End If
 
 

@@ -11,12 +11,13 @@ Partial Public Class jeua3
     ''' handler without counting it.
     ''' </summary>
     Private Sub triangle33_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_3.MouseUpEvent
-        ' The right button hides this tile and shows triangle33_4 in its place. The placement
-        ' checks below still run on triangle33_3.
+        ' The right button hides this tile and shows triangle33_4 in its place. The placement checks
+        ' below do not run on triangle33_3.
         If e.button = 2 Then
             triangle33_3.Visible = 0
             triangle33_4.Visible = 1
             triangle33_4.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then

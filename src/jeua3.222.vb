@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle33_4.Visible = False
             triangle33_5.Visible = True
             triangle33_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

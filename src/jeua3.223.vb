@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle33_5.Visible = False
             triangle33_6.Visible = True
             triangle33_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle33_6.Visible = False
             triangle33_1.Visible = True
             triangle33_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,13 +10,14 @@ Partial Public Class jeua3
     ''' position, with no window and no count.
     ''' </summary>
     Private Sub triangle34_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_1.MouseUpEvent
-        ' Button 2 swaps in the other orientation of this tile. Nothing returns here, so the
-        ' placement checks below still run for triangle34_1 after either button.
+        ' Button 2 swaps in the other orientation of this tile. The handler leaves here, so the
+        ' placement checks below do not run for triangle34_1 after a right release.
         If e.button = 2 Then
             ' pivoter le triangle
             triangle34_1.Visible = False
             triangle34_2.Visible = True
             triangle34_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

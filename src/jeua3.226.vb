@@ -10,12 +10,13 @@ Partial Public Class jeua3
     ''' position of triangle34_1 and exits before the counter.
     ''' </summary>
     Private Sub triangle34_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_2.MouseUpEvent
-        ' A right click hides this piece and shows triangle34_3 in its place, on top. There is no
-        ' Exit Sub, so the placement checks below still run for triangle34_2.
+        ' A right click hides this piece and shows triangle34_3 in its place, on top. The handler
+        ' leaves here, so the placement checks below do not run for triangle34_2.
         If e.button = 2 Then
             triangle34_2.Visible = False
             triangle34_3.Visible = True
             triangle34_3.BringToFront()
+            Exit Sub
         End If
         ' Clears _mouseDown only on a left-button release. The placement checks below run for any
         ' button.

@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle34_3.Visible = False
             triangle34_4.Visible = True
             triangle34_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown; a right click leaves it as it was.
         If e.button = 1 Then _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle34_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_4.MouseUpEvent
 
-        ' The right button swaps this tile for triangle34_5. The handler does not stop here, so
-        ' the placement checks below still run against triangle34_4's position.
+        ' The right button swaps this tile for triangle34_5. The handler leaves here, so the
+        ' placement checks below do not run.
         If e.button = 2 Then
             triangle34_4.Visible = False
             triangle34_5.Visible = True
             triangle34_5.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only for the left button.
         If e.button = 1 Then

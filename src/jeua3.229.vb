@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle34_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_5.MouseUpEvent
-        ' Button 2 swaps this piece for triangle34_6, but the placement code below still runs for
+        ' Button 2 swaps this piece for triangle34_6, and the placement code below does not run for
         ' triangle34_5 afterwards.
         If e.button = 2 Then
             Me.triangle34_5.Visible = False
             Me.triangle34_6.Visible = True
             Me.triangle34_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

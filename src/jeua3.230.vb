@@ -3,12 +3,13 @@ Partial Public Class jeua3
 
     Private Sub triangle34_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_6.MouseUpEvent
 
-        ' Button 2 is the right button. It hides this piece and shows triangle34_1 in its place
-        ' and on top, but the snap logic below still runs.
+        ' Button 2 is the right button. It hides this piece and shows triangle34_1 in its place and
+        ' on top, and the snap logic below does not run.
         If e.button = 2 Then
             triangle34_6.Visible = False
             triangle34_1.Visible = True
             triangle34_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Clearing _mouseDown ends the drag before the drop is
         ' evaluated.

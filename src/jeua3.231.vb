@@ -7,11 +7,12 @@ Partial Public Class jeua3
         Dim calculh As calculseul
 
         ' The right button swaps this piece for triangle35_2 and brings that one to the front. The
-        ' placement checks below still run for the same event.
+        ' placement checks below do not run for the same event.
         If e.button = 2 Then
             triangle35_1.Visible = False
             triangle35_2.Visible = True
             triangle35_2.BringToFront()
+            Exit Sub
         End If
 
 

@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle35_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_2.MouseUpEvent
-        ' A right-button release swaps this piece for triangle35_3. The snap search below still
-        ' runs for either button.
+        ' A right-button release swaps this piece for triangle35_3. The snap search below does not
+        ' run after a right release.
         If e.button = 2 Then
             triangle35_2.Visible = False
             triangle35_3.Visible = True
             triangle35_3.BringToFront()
+            Exit Sub
         End If
 
 

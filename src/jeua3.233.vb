@@ -3,12 +3,13 @@ Partial Public Class jeua3
 
     Private Sub triangle35_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_3.MouseUpEvent
         ' On a right click, triangle35_4 takes this piece's place on screen. The placement checks
-        ' below still run for triangle35_3.
+        ' below do not run for triangle35_3.
         If e.button = 2 Then
 
             triangle35_3.Visible = False
             triangle35_4.Visible = True
             triangle35_4.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -12,13 +12,13 @@ Partial Public Class jeua3
         Dim calculseulhaut1 As calculseul
         Dim calculseulhaut2 As calculseul
 
-        ' A right click swaps this piece for triangle35_5, but the handler does not return here.
-        ' All the placement logic below still runs against triangle35_4's position, even though
-        ' that piece is now hidden.
+        ' A right click swaps this piece for triangle35_5, and the handler leaves here. None of the
+        ' placement logic below runs against triangle35_4's position.
         If e.button = 2 Then
             triangle35_4.Visible = False
             triangle35_5.Visible = True
             triangle35_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

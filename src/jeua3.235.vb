@@ -2,17 +2,18 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Right-click swaps this piece for triangle35_6; left release ends the drag. On every release
-    ''' the handler then tries to attach the piece to a placed piece: first to its right, then to
-    ''' its left, then above it. Each successful snap opens one calculseul exercise window.
+    ''' Right-click swaps this piece for triangle35_6; left release ends the drag. On every other
+    ''' release the handler then tries to attach the piece to a placed piece: first to its right,
+    ''' then to its left, then above it. Each successful snap opens one calculseul exercise window.
     ''' </summary>
     Private Sub triangle35_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_5.MouseUpEvent
         ' Right button: hide this piece and show triangle35_6 in its place, on top of the other
-        ' controls. The placement checks below still run afterwards.
+        ' controls. The placement checks below do not run afterwards.
         If CInt(e.button) = 2 Then
             triangle35_5.Visible = False
             triangle35_6.Visible = True
             triangle35_6.BringToFront()
+            Exit Sub
         End If
         ' Left button release clears _mouseDown, so MouseMove stops dragging the piece.
         If CInt(e.button) = 1 Then

@@ -11,10 +11,11 @@ Partial Public Class jeua3
         'si on effectue un clic droit,le triangle revient à sa place
         If e.button = 2 Then
             ' Right button: this copy is hidden and triangle35_1 is shown again and brought in
-            ' front of overlapping controls. The rest of the handler still runs after this block.
+            ' front of overlapping controls. The rest of the handler does not run after this block.
             triangle35_6.Visible = False
             triangle35_1.Visible = True
             triangle35_1.BringToFront()
+            Exit Sub
         End If
 
         'si le bouton gauche de la souris est relâché

@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle36_1.Visible = False
             triangle36_2.Visible = True
             triangle36_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown. The placement checks below run for either
         ' button.

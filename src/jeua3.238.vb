@@ -4,12 +4,13 @@ Partial Public Class jeua3
     Private Sub triangle36_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_2.MouseUpEvent
 
         ' Button 1 is the left button and 2 the right one. A right release shows triangle36_3 in
-        ' place of this piece and brings it to the front of Panel1. The rest of the method still
-        ' runs for either button.
+        ' place of this piece and brings it to the front of Panel1. The rest of the method does not
+        ' run after a right release.
         If e.button = 2 Then
             triangle36_2.Visible = False
             triangle36_3.Visible = True
             triangle36_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' trg*, trd* and trh* keep their values between calls, and they decide below whether a

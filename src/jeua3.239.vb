@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle36_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_3.MouseUpEvent
         ' The right button swaps this piece for triangle36_4 wherever triangle36_4 already is,
-        ' without moving it. The rest of the handler still runs afterwards for any button.
+        ' without moving it. The rest of the handler does not run after a right release.
         If e.button = 2 Then
             triangle36_3.Visible = False
             triangle36_4.Visible = True
             triangle36_4.BringToFront()
+            Exit Sub
 
         End If
 

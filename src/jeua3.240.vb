@@ -9,13 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle36_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_4.MouseUpEvent
 
-        ' A right click swaps in triangle36_5 but does not return. The placement logic below still
-        ' runs with triangle36_4's position.
+        ' A right click swaps in triangle36_5 and leaves. The placement logic below does not run.
         If e.button = 2 Then
 
             triangle36_4.Visible = False
             triangle36_5.Visible = True
             triangle36_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

@@ -10,8 +10,8 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle36_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_5.MouseUpEvent
 
-        ' Button 2 hides this piece and shows triangle36_6 in front; the placement checks below
-        ' still run for triangle36_5.
+        ' Button 2 hides this piece and shows triangle36_6 in front; the placement checks below do
+        ' not run for triangle36_5.
         If e.button = 2 Then
 
             triangle36_5.Visible = False
@@ -19,6 +19,7 @@ Partial Public Class jeua3
             triangle36_6.Visible = True
 
             triangle36_6.BringToFront()
+            Exit Sub
 
         End If
 

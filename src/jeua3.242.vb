@@ -3,14 +3,15 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Handles the release of tile triangle36_6. A right-button release hides this tile and brings
-    ''' triangle36_1 to the front. The handler then tries to place the tile against already placed
-    ''' tiles, opens the exercise window for the touching numbers and counts the placement.
+    ''' triangle36_1 to the front. Otherwise the handler tries to place the tile against already
+    ''' placed tiles, opens the exercise window for the touching numbers and counts the placement.
     ''' </summary>
     Private Sub triangle36_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_6.MouseUpEvent
         If e.button = 2 Then
             triangle36_6.Visible = False
             triangle36_1.Visible = True
             triangle36_1.BringToFront()
+            Return
         End If
         If e.button = 1 Then
             _mouseDown = False

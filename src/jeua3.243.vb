@@ -18,13 +18,14 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle37_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_1.MouseUpEvent
 
-        ' Button 2 shows the triangle37_2 tile in place of this one. The drop checks below still
+        ' Button 2 shows the triangle37_2 tile in place of this one. The drop checks below do not
         ' run on triangle37_1.
         If (e.button = 2) Then
 
             triangle37_1.Visible = False
             triangle37_2.Visible = True
             triangle37_2.BringToFront()
+            Exit Sub
 
         End If
 

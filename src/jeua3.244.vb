@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle37_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_2.MouseUpEvent
         ' A right-click hides this tile and brings triangle37_3 forward. The rest of the handler
-        ' still runs for triangle37_2 at its current position.
+        ' does not run.
         If e.button = 2 Then
             triangle37_2.Visible = False
             triangle37_3.Visible = True
             triangle37_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

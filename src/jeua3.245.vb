@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' of triangle37_2 and leaves the handler at once.
     ''' </summary>
     Private Sub triangle37_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_3.MouseUpEvent
-        ' A right click hides this tile and shows triangle37_4 in front of it. The placement
-        ' checks below still run for triangle37_3.
+        ' A right click hides this tile and shows triangle37_4 in front of it. The placement checks
+        ' below do not run for triangle37_3.
         If e.button = 2 Then
             triangle37_3.Visible = False
             triangle37_4.Visible = True
             triangle37_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -13,11 +13,12 @@ Partial Public Class jeua3
         Dim calcul1, calcul2, calcul3 As calculseul
 
         ' Button 2 is the right button. It swaps this piece for triangle37_5 and brings that one
-        ' to the front. The rest of the handler still runs after the swap.
+        ' to the front. The rest of the handler does not run after the swap.
         If e.button = 2 Then
             triangle37_4.Visible = False
             triangle37_5.Visible = True
             triangle37_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button. Clearing the flag ends the drag.

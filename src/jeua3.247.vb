@@ -15,11 +15,12 @@ Partial Public Class jeua3
 
 
         ' A right click hides this piece and brings triangle37_6 to the front. The rest of the
-        ' handler still runs for triangle37_5.
+        ' handler does not run for triangle37_5.
         If (e.button = 2) Then
             triangle37_5.Visible = False
             triangle37_6.Visible = True
             triangle37_6.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

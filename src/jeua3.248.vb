@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' count changes.
     ''' </summary>
     Private Sub triangle37_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_6.MouseUpEvent
-        ' The right button does not drop the piece. It swaps it for triangle37_1, which is shown
-        ' and brought to the front, and then the drop checks still run.
+        ' The right button does not drop the piece. It swaps it for triangle37_1, which is shown and
+        ' brought to the front, and then the drop checks do not run.
         If e.button = 2 Then
             triangle37_6.Visible = False
             triangle37_1.Visible = True
             triangle37_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then _mouseDown = False

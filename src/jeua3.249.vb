@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle38_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_1.MouseUpEvent
         ' A right-button release swaps in triangle38_2 instead of this tile. The placement checks
-        ' below still run on triangle38_1's coordinates.
+        ' below do not run.
         If e.button = 2 Then
             triangle38_1.Visible = False
             triangle38_2.Visible = True
             triangle38_2.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag started on mouse down.
         If e.button = 1 Then

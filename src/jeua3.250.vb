@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle38_2.Visible = False
             triangle38_3.Visible = True
             triangle38_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These flags are shared fields, not locals, so they are cleared on every drop. A 1 left

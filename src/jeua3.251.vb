@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' for each touching pair.
     ''' </summary>
     Private Sub triangle38_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_3.MouseUpEvent
-' After the right-button swap to triangle38_4, the snap logic below still runs for triangle38_3.
+' After the right-button swap to triangle38_4, the snap logic below does not run for triangle38_3.
 If e.button = 2 Then
 triangle38_3.Visible = False
 triangle38_4.Visible = True
 triangle38_4.BringToFront()
+Exit Sub
 End If
 If e.button = 1 Then 'if left button
 _mouseDown = False

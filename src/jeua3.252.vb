@@ -3,17 +3,18 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Handles the release of piece triangle38_4. A right release swaps in triangle38_5. Every
-    ''' release then tries to attach the piece to a placed piece, in a fixed order: to its right,
-    ''' else to its left, else below it. Every touching edge must pass the colour test. A successful
-    ''' drop opens one calculation window and adds one to the counter.
+    ''' other release then tries to attach the piece to a placed piece, in a fixed order: to its
+    ''' right, else to its left, else below it. Every touching edge must pass the colour test. A
+    ''' successful drop opens one calculation window and adds one to the counter.
     ''' </summary>
     Private Sub triangle38_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_4.MouseUpEvent
-        ' Button 2 hides this piece and brings triangle38_5 to the front. The snap logic below
-        ' still runs for triangle38_4 after this.
+        ' Button 2 hides this piece and brings triangle38_5 to the front. The snap logic below does
+        ' not run for triangle38_4 after this.
         If e.button = 2 Then
             triangle38_4.Visible = False
             triangle38_5.Visible = True
             triangle38_5.BringToFront()
+            Exit Sub
         End If
         ' Only button 1 clears _mouseDown.
         If e.button = 1 Then

@@ -8,6 +8,7 @@ Partial Public Class jeua3
             triangle38_5.Visible = False
             triangle38_6.Visible = True
             triangle38_6.BringToFront()
+            Exit Sub
         End If
         ' A left release clears _mouseDown. The placement checks below run whichever button was
         ' released.

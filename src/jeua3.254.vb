@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle38_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_6.MouseUpEvent
         ' Right button (2) swaps this piece for triangle38_1. Every rejection below sends the
-        ' piece back to that piece's position. The rest of the handler still runs after the swap.
+        ' piece back to that piece's position. The rest of the handler does not run after the swap.
         If e.button = 2 Then
             triangle38_6.Visible = False
             triangle38_1.Visible = True
             triangle38_1.BringToFront()
+            Exit Sub
         End If
         ' Left button (1) ends the drag. The flag is cleared here and nowhere else in this
         ' handler.

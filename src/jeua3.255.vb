@@ -15,12 +15,13 @@ Partial Public Class jeua3
     ''' leaves through Exit Sub, so no calculation window opens and the counter does not change.
     ''' </summary>
     Private Sub triangle39_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle39_1.MouseUpEvent
-        ' The right button swaps the visible image to triangle39_2. The snap checks below still
-        ' run on triangle39_1's current position.
+        ' The right button swaps the visible image to triangle39_2. The snap checks below do not
+        ' run.
         If e.button = 2 Then
             triangle39_1.Visible = False
             triangle39_2.Visible = True
             triangle39_2.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

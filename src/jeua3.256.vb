@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle39_2.Visible = False
             triangle39_3.Visible = True
             triangle39_3.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag.
         If e.button = 1 Then

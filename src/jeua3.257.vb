@@ -12,12 +12,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle39_3_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle39_3.MouseUpEvent
 
-        ' The right button swaps this piece for triangle39_4. The placement checks below still
-        ' run for any button, because neither branch exits.
+        ' The right button swaps this piece for triangle39_4. The placement checks below do not run
+        ' after a right release, because the handler leaves here.
         If e.button = 2 Then
             Me.triangle39_3.Visible = False
             Me.triangle39_4.Visible = True
             Me.triangle39_4.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag. _mouseDown is only cleared here, not for other

@@ -9,12 +9,13 @@ Partial Public Class jeua3
 	''' </summary>
 	Private Sub triangle39_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_4.MouseUpEvent
         Dim fenetre1, fenetre2, fenetre3 As calculseul
-        ' A right-click hides this control and shows triangle39_5 in front. The rest of the
-        ' handler still runs afterwards.
+        ' A right-click hides this control and shows triangle39_5 in front. The rest of the handler
+        ' does not run afterwards.
         If e.button = 2 Then
             triangle39_4.Visible = False
             triangle39_5.Visible = True
             triangle39_5.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' to the position of triangle39_2.
     ''' </summary>
     Private Sub triangle39_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_5.MouseUpEvent
-        ' The right button (2) hides this piece and brings triangle39_6 to the front. The
-        ' placement checks below still run for triangle39_5.
+        ' The right button (2) hides this piece and brings triangle39_6 to the front. The placement
+        ' checks below do not run for triangle39_5.
         If e.button = 2 Then
             triangle39_5.Visible = False
             triangle39_6.Visible = True
             triangle39_6.BringToFront()
+            Exit Sub
         End If
         ' Only the left button (1) clears _mouseDown.
         If e.button = 1 Then _mouseDown = False

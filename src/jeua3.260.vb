@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' to triangle39_1's position and ends the handler without counting.
     ''' </summary>
     Private Sub triangle39_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_6.MouseUpEvent
-        ' Button 2 is the right button. There is no Exit Sub here, so the placement checks below
-        ' still run after the piece is hidden.
+        ' Button 2 is the right button. The handler leaves here, so the placement checks below do
+        ' not run after the piece is hidden.
         If e.button = 2 Then 'clic droit
             triangle39_6.Visible = False
             triangle39_1.Visible = True
             triangle39_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; _mouseDown is cleared on release whatever the checks below
         ' decide.

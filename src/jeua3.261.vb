@@ -6,12 +6,13 @@ Partial Public Class jeua3
     Private Sub triangle40_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) _
     Handles triangle40_1.MouseUpEvent
 
-        ' Right button swaps in triangle40_2. The placement checks below still run for
-        ' triangle40_1 afterwards.
+        ' Right button swaps in triangle40_2. The placement checks below do not run for triangle40_1
+        ' afterwards.
         If e.button = 2 Then
             triangle40_1.Visible = False
             triangle40_2.Visible = True
             triangle40_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -11,11 +11,12 @@ Partial Public Class jeua3
 
 
         ' The right button swaps this piece for triangle40_3 and brings that one to the front. The
-        ' drop tests below still run for triangle40_2.
+        ' drop tests below do not run for triangle40_2.
         If e.button = 2 Then
             triangle40_2.Visible = False
             triangle40_3.Visible = True
             triangle40_3.BringToFront()
+            Exit Sub
 
         End If
 

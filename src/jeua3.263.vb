@@ -12,11 +12,12 @@ Partial Public Class jeua3
 
 
         ' The right button hides this tile and shows triangle40_4 on top in its place. The drop
-        ' checks below still run for triangle40_3.
+        ' checks below do not run for triangle40_3.
         If e.button = 2 Then
             triangle40_3.Visible = False
             triangle40_4.Visible = True
             triangle40_4.BringToFront()
+            Exit Sub
         End If
 
 

@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' triangle40_1's position and leaves at once, with no window and no count.
     ''' </summary>
     Private Sub triangle40_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_4.MouseUpEvent
-        ' Right button shows triangle40_5 in place of this tile. The placement checks below still
-        ' run whatever button was released.
+        ' Right button shows triangle40_5 in place of this tile. The placement checks below do not
+        ' run after a right release.
         If e.button = 2 Then
             triangle40_4.Visible = False
             triangle40_5.Visible = True
             triangle40_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

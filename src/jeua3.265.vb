@@ -11,12 +11,12 @@ Partial Public Class jeua3
         Dim calculseuleur1 As calculseul
         Dim calculseuleur2 As calculseul
 
-        ' After a right click the handler still goes on with the checks below, using
-        ' triangle40_5's position.
+        ' After a right click the handler does not go on with the checks below.
         If e.button = 2 Then 'on retourne le triangle qui a été cliqué droit
             triangle40_5.Visible = False
             triangle40_6.Visible = True
             triangle40_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then 'on met notre bouton de la souris en fonction

@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle40_6.Visible = False
             triangle40_1.Visible = True
             triangle40_1.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag.

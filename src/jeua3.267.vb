@@ -9,13 +9,14 @@ Partial Public Class jeua3
 
     Private Sub triangle41_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_1.MouseUpEvent
         Dim calcul1, calcul2, calcul3 As calculseul
-        ' Right click swaps to the tile stacked behind. The matching logic below still runs for
-        ' any button.
+        ' Right click swaps to the tile stacked behind. The matching logic below does not run after
+        ' a right release.
         If e.button = 2 Then ' si on appuie sur le clic droit de la souris c'est pour activer le triangle juste derrière celui que l'on a bougé
 
             triangle41_1.Visible = False
             triangle41_2.Visible = True
             triangle41_2.BringToFront()
+            Exit Sub
 
         End If
         ' Only a left-button release ends the drag state.

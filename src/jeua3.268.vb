@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle41_2.Visible = False
             triangle41_3.Visible = True
             triangle41_3.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag, so later mouse moves no longer move the tile.
         If (e.button = 1) Then

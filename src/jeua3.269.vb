@@ -16,13 +16,13 @@ Partial Public Class jeua3
         Dim frmcalculseul2 As calculseul
         Dim frmcalculseul3 As calculseul
         ' The right button swaps this piece for triangle41_4, and BringToFront draws it above
-        ' overlapping controls in the panel. The checks below still run on triangle41_3's
-        ' position.
+        ' overlapping controls in the panel. The checks below do not run.
         If e.button = 2 Then
             triangle41_3.Visible = False
             triangle41_4.Visible = True
 
             triangle41_4.BringToFront()
+            Exit Sub
         End If
 
 

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' triangle41_1 and leaves the counter unchanged.
     ''' </summary>
     Private Sub triangle41_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_4.MouseUpEvent
-        ' Right button hides this piece and shows triangle41_5 in front, but there is no Exit Sub,
-        ' so the placement tests below still run with this piece's coordinates.
+        ' Right button hides this piece and shows triangle41_5 in front, and the handler leaves
+        ' here, so the placement tests below do not run.
         If e.button = 2 Then
             triangle41_4.Visible = False
             triangle41_5.Visible = True
             triangle41_5.BringToFront()
+            Exit Sub
 
 
         End If

@@ -2,18 +2,19 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the release of triangle41_5. Button 2 swaps it for triangle41_6, but the rest of the
-    ''' handler still runs using triangle41_5's position. Button 1 ends the drag. The tile is then
-    ''' tried in up to three passes, each running only if the earlier ones found no anchor: a placed
-    ''' tile to its left, then one to its right, then one below it. On success the tile is snapped
-    ''' and locked with Enabled = False, the counter goes up by one, and an exercise window opens.
-    ''' Any rejection sends the tile back to triangle41_2's position.
+    ''' Handles the release of triangle41_5. Button 2 swaps it for triangle41_6, and the rest of the
+    ''' handler does not run. Button 1 ends the drag. The tile is then tried in up to three passes,
+    ''' each running only if the earlier ones found no anchor: a placed tile to its left, then one
+    ''' to its right, then one below it. On success the tile is snapped and locked with Enabled =
+    ''' False, the counter goes up by one, and an exercise window opens. Any rejection sends the
+    ''' tile back to triangle41_2's position.
     ''' </summary>
     Private Sub triangle41_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_5.MouseUpEvent
         If e.button = 2 Then
             triangle41_5.Visible = False
             triangle41_6.Visible = True
             triangle41_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     Private Sub triangle41_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_6.MouseUpEvent
 
         ' The control reports 1 for the left button and 2 for the right. A right click swaps this
-        ' tile for triangle41_1, brought to the front. The placement logic below still runs for
-        ' either button.
+        ' tile for triangle41_1, brought to the front. The placement logic below does not run after
+        ' a right release.
         If e.button = 2 Then
             triangle41_6.Visible = False
             triangle41_1.Visible = True
             triangle41_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -2,12 +2,12 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle42_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_1.MouseUpEvent
-        ' Button 2 swaps this piece for triangle42_2. The rest of the handler still runs on the
-        ' hidden piece.
+        ' Button 2 swaps this piece for triangle42_2. The rest of the handler does not run.
         If e.button = 2 Then
             triangle42_1.Visible = False
             triangle42_2.Visible = True
             triangle42_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only for button 1.

@@ -18,12 +18,13 @@ Partial Class jeua3
         Dim x3 As calculseul
         Dim x4 As calculseul
 
-        ' The right button swaps the visible tile for triangle42_3, but the rest of the handler
-        ' still runs for triangle42_2.
+        ' The right button swaps the visible tile for triangle42_3, and the rest of the handler does
+        ' not run for triangle42_2.
         If e.button = 2 Then
             triangle42_2.Visible = False
             triangle42_3.Visible = True
             triangle42_3.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

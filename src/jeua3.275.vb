@@ -14,12 +14,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle42_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_3.MouseUpEvent
 
-        ' In the ActiveX mouse-event convention, 1 is the left button and 2 the right. No Exit Sub
-        ' follows, so after a right click the placement checks below still run for triangle42_3.
+        ' In the ActiveX mouse-event convention, 1 is the left button and 2 the right. Exit Sub
+        ' follows, so after a right click the placement checks below do not run for triangle42_3.
         If e.button = 2 Then
             triangle42_3.Visible = False
             triangle42_4.Visible = True
             triangle42_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class jeua3
 
 
         ' The right button shows triangle42_5 instead and brings it to the front so it draws over
-        ' the panel's other controls. The placement checks below still run for triangle42_4.
+        ' the panel's other controls. The placement checks below do not run for triangle42_4.
         If e.button = 2 Then
             triangle42_4.Visible = False
             triangle42_5.Visible = True
             triangle42_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

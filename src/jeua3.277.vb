@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle42_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_5.MouseUpEvent
-        ' Button 2 swaps in triangle42_6 and brings it to the front. The placement checks below
-        ' still run for triangle42_5 whichever button was released.
+        ' Button 2 swaps in triangle42_6 and brings it to the front. The placement checks below do
+        ' not run for triangle42_5 after a right release.
         If e.button = 2 Then
             triangle42_5.Visible = False
             triangle42_6.Visible = True
             triangle42_6.BringToFront()
+            Exit Sub
         End If
 
 

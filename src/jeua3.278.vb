@@ -6,11 +6,12 @@ Partial Public Class jeua3
     Private Sub triangle42_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_6.MouseUpEvent
 
         ' Button code 2 is the right button and 1 the left. Right-click swaps this piece for
-        ' triangle42_1, and the snap logic below still runs on triangle42_6's position.
+        ' triangle42_1, and the snap logic below does not run.
         If e.button = 2 Then
             triangle42_6.Visible = False
             triangle42_1.Visible = True
             triangle42_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle43_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_1.MouseUpEvent
 
-        ' The right button swaps the visible image to triangle43_2. The placement logic below
-        ' still runs after a right click, because nothing here leaves the Sub.
+        ' The right button swaps the visible image to triangle43_2. The placement logic below does
+        ' not run after a right click, because the handler leaves here.
         If e.button = 2 Then
             triangle43_1.Visible = False
             triangle43_2.Visible = True
             triangle43_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag. Any other button leaves _mouseDown as it was.
         If e.button = 1 Then

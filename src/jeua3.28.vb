@@ -19,9 +19,9 @@ Partial Public Class jeua3
 
 
         ' A right click swaps this piece for its rotated twin triangle1_2. BringToFront keeps the
-        ' twin drawn above overlapping controls. The rest of the handler still runs for either
-        ' button.
-        If e.button = 2 Then triangle1_1.Visible = False : triangle1_2.Visible = True : triangle1_2.BringToFront()
+        ' twin drawn above overlapping controls. The rest of the handler does not run after a right
+        ' release.
+        If e.button = 2 Then triangle1_1.Visible = False : triangle1_2.Visible = True : triangle1_2.BringToFront() : Exit Sub
         If e.button = 1 Then _mouseDown = False
         ' All nine match flags are cleared on every drop so a match from an earlier attempt cannot
         ' open a window or raise the counter now. The digit 1/2/3 in each name is the attachment

@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle43_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_2.MouseUpEvent
         ' Button 2 brings triangle43_3 to the front in place of this tile, and button 1 ends
-        ' the drag. The placement checks below run whichever button was released.
+        ' the drag. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle43_2.Visible = False
             triangle43_3.Visible = True
             triangle43_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

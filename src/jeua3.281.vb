@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle43_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_3.MouseUpEvent
         ' The right button swaps this tile for triangle43_4 and brings that one to the front. The
-        ' snap checks below still run for triangle43_3.
+        ' snap checks below do not run for triangle43_3.
         If e.button = 2 Then
             triangle43_3.Visible = False
             triangle43_4.Visible = True
             triangle43_4.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag.
         If e.button = 1 Then

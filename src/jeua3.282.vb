@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle43_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_4.MouseUpEvent
         ' A right click swaps this tile for triangle43_5 and brings that tile to the front. The
-        ' placement checks below still run for every button.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle43_4.Visible = False
             triangle43_5.Visible = True
 
             triangle43_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
 

@@ -5,12 +5,13 @@ Partial Public Class jeua3
 
     Private Sub triangle43_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_5.MouseUpEvent
 
-        ' After the swap to triangle43_6, the handler goes on and runs all the placement checks
+        ' After the swap to triangle43_6, the handler leaves and runs none of the placement checks
         ' against triangle43_5's position.
         If e.button = 2 Then
             triangle43_5.Visible = False
             triangle43_6.Visible = True
             triangle43_6.BringToFront()
+            Exit Sub
         End If
 
         ' cette ligne sert a verifier que la souris ne reste pas cliquer

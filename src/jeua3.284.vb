@@ -12,12 +12,13 @@ Partial Public Class jeua3
         Dim Frmcalc As calculseul
         Dim Frmcalc2 As calculseul
         Dim Frmcalc3 As calculseul
-        ' Right button (2) hides this piece and brings triangle43_1 to the front. Placement is
-        ' still tried below for either button.
+        ' Right button (2) hides this piece and brings triangle43_1 to the front. Placement is not
+        ' tried below after a right release.
         If e.button = 2 Then
             triangle43_6.Visible = False
             triangle43_1.Visible = True
             triangle43_1.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button (1) release clears _mouseDown; a right-button release leaves it as it
         ' was.

@@ -3,13 +3,14 @@ Partial Public Class jeua3
 
     Private Sub triangle44_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_1.MouseUpEvent
 
-        ' A right click swaps this piece for triangle44_2 but does not leave the handler, so the
-        ' snap logic below still runs for that release.
+        ' A right click swaps this piece for triangle44_2 and leaves the handler, so the snap logic
+        ' below does not run for that release.
         If e.button = 2 Then
 
             triangle44_1.Visible = False
             triangle44_2.Visible = True
             triangle44_2.BringToFront()
+            Exit Sub
 
         End If
 

@@ -8,6 +8,7 @@ Partial Public Class jeua3
             triangle44_2.Visible = False
             triangle44_3.Visible = True
             triangle44_3.BringToFront()
+            Exit Sub
         End If
 
         ' Only button 1 ends the drag. The placement code below runs for either button.

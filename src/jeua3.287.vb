@@ -15,12 +15,13 @@ Partial Public Class jeua3
         Dim calculcase As calculseul
         Dim calculcase3 As calculseul
 
-        ' The right button swaps the shown piece for triangle44_4; the placement checks below
-        ' still run for either button.
+        ' The right button swaps the shown piece for triangle44_4; the placement checks below do not
+        ' run after a right release.
         If eventArgs.button = 2 Then
             triangle44_3.Visible = False
             triangle44_4.Visible = True
             triangle44_4.BringToFront()
+            Exit Sub
         End If
 
         If eventArgs.button = 1 Then

@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle44_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_5.MouseUpEvent
         ' The right button swaps this tile for triangle44_6, brought in front of the other
-        ' controls. The rest of the handler still runs for this release.
+        ' controls. The rest of the handler does not run for this release.
         If e.button = 2 Then
             triangle44_5.Visible = False
             triangle44_6.Visible = True
             triangle44_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -4,11 +4,12 @@ Partial Public Class jeua3
     Private Sub triangle44_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_6.MouseUpEvent
         If e.button = 2 Then 'Clic droit
 
-            ' No Exit Sub follows the swap, so all the placement checks below still run for
-            ' triangle44_6 after it has been hidden.
+            ' The handler leaves here, so none of the placement checks below run for triangle44_6
+            ' after it has been hidden.
             triangle44_6.Visible = False
             triangle44_1.Visible = True
             triangle44_1.BringToFront()
+            Exit Sub
 
         End If
 

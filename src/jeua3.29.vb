@@ -4,13 +4,14 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Right button hides this piece and shows triangle1_3 in front in its place. Left button ends
-    ''' the drag. The placement checks below run for either button.
+    ''' the drag. The placement checks below do not run after a right release.
     ''' </summary>
     Private Sub triangle1_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_2.MouseUpEvent
         If e.button = 2 Then
             Me.triangle1_2.Visible = False
             Me.triangle1_3.Visible = True
             Me.triangle1_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle45_1.Visible = False
             triangle45_2.Visible = True
             triangle45_2.BringToFront()
+            Return
         End If
 
         '-----------------------------------------Action effectuée sur bouton gauche de la souris----------------------------

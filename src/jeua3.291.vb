@@ -7,12 +7,13 @@ Partial Public Class jeua3
     ''' touching edges, opens a calculseul window for the touching numbers, and counts the piece.
     ''' </summary>
     Private Sub triangle45_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_2.MouseUpEvent
-        ' A right click swaps this piece for the triangle45_3 control. There is no Exit Sub, so
-        ' the placement checks below run for every button.
+        ' A right click swaps this piece for the triangle45_3 control. The handler leaves here, so
+        ' the placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle45_2.Visible = False
             triangle45_3.Visible = True
             triangle45_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -11,11 +11,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle45_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_3.MouseUpEvent
         ' Button 2 hides this piece and brings triangle45_4 to the front. The rest of the handler
-        ' still runs on triangle45_3's current position.
+        ' does not run.
         If e.button = 2 Then
             triangle45_3.Visible = False
             triangle45_4.Visible = True
             triangle45_4.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared only for button 1.

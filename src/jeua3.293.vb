@@ -10,11 +10,12 @@ Partial Public Class jeua3
     Private Sub triangle45_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_4.MouseUpEvent
         Dim monFormulaire, monFormulaire2, monFormulaire3 As calculseul
         ' Right button swaps this tile for triangle45_5 and brings it to the front. The placement
-        ' checks below still run for every button.
+        ' checks below do not run after a right release.
         If e.button = 2 Then
             triangle45_4.Visible = False
             triangle45_5.Visible = True
             triangle45_5.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

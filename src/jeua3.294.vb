@@ -5,12 +5,13 @@ Partial Public Class jeua3
     Private Sub triangle45_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_5.MouseUpEvent
         Dim feuille As calculseul, feuille2 As calculseul, feuille3 As calculseul
 
-        ' The right button swaps this piece for triangle45_6. No Exit Sub follows, so the snap
-        ' tests below still run for triangle45_5 after it is hidden.
+        ' The right button swaps this piece for triangle45_6. The handler leaves here, so the snap
+        ' tests below do not run for triangle45_5 after it is hidden.
         If e.button = 2 Then
             triangle45_5.Visible = False
             triangle45_6.Visible = True
             triangle45_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

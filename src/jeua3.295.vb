@@ -14,12 +14,13 @@ Partial Public Class jeua3
     ''' a calculseul window with one sum per touching edge and adds one to the tile counter.
     ''' </summary>
     Private Sub triangle45_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_6.MouseUpEvent
-        ' Right button: hide this tile and show triangle45_1 in front. The placement checks below
-        ' still run afterwards.
+        ' Right button: hide this tile and show triangle45_1 in front. The placement checks below do
+        ' not run afterwards.
         If e.button = 2 Then
             triangle45_6.Visible = False
             triangle45_1.Visible = True
             triangle45_1.BringToFront()
+            Exit Sub
         End If
 
         ' Left button ends the drag, so later mouse moves no longer carry the tile.

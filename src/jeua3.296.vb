@@ -11,11 +11,12 @@ Partial Public Class jeua3
     Private Sub triangle46_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_1.MouseUpEvent
 
         ' The right button swaps this piece for triangle46_2 and brings that one to the front. The
-        ' placement checks below still run.
+        ' placement checks below do not run.
         If e.button = 2 Then
             triangle46_1.Visible = False
             triangle46_2.Visible = True
             triangle46_2.BringToFront()
+            Exit Sub
         End If
         ' The left button only clears _mouseDown, which ends the drag for this piece.
         If e.button = 1 Then

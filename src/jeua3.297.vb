@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' changes.
     ''' </summary>
     Private Sub triangle46_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_2.MouseUpEvent
-        ' Button 2 swaps triangle46_2 for triangle46_3. The snapping code below still runs
-        ' afterwards, whatever button was released.
+        ' Button 2 swaps triangle46_2 for triangle46_3. The snapping code below does not run after a
+        ' right release.
         If e.button = 2 Then
             triangle46_2.Visible = False
             triangle46_3.Visible = True
             triangle46_3.BringToFront()
+            Exit Sub
 
         End If
 

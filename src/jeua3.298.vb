@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle46_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_3.MouseUpEvent
         ' The right button hides this tile and shows triangle46_4 on top. The rest of the handler
-        ' still runs for any button, on triangle46_3, even after it has been hidden.
+        ' does not run on triangle46_3 after a right release.
         If e.button = 2 Then
             triangle46_3.Visible = False
             triangle46_4.Visible = True
             triangle46_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -13,12 +13,13 @@ Partial Public Class jeua3
         Dim fensilisse As calculseul
         Dim fensilisse2 As calculseul
         Dim fensilisse3 As calculseul
-        ' A right-click swaps this tile for triangle46_5. The rest of the handler still runs for
+        ' A right-click swaps this tile for triangle46_5. The rest of the handler does not run for
         ' triangle46_4 after the swap.
         If eventArgs.button = 2 Then
             triangle46_4.Visible = False
             triangle46_5.Visible = True
             triangle46_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If eventArgs.button = 1 Then

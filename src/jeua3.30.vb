@@ -9,12 +9,12 @@ Partial Public Class jeua3
     ''' counted.
     ''' </summary>
     Private Sub triangle1_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_3.MouseUpEvent
-        ' Button 2 hides this tile and brings triangle1_4 to the front. The checks below still run
-        ' against triangle1_3's position.
+        ' Button 2 hides this tile and brings triangle1_4 to the front. The checks below do not run.
         If e.button = 2 Then
             triangle1_3.Visible = False
             triangle1_4.Visible = True
             triangle1_4.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 ends the drag.

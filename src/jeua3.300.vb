@@ -11,12 +11,13 @@ Partial Public Class jeua3
         Dim f1 As calculseul
         Dim f2 As calculseul
         Dim f3 As calculseul
-        ' triangle46_6 is shown in place of this piece, but there is no Exit Sub, so the placement
-        ' search below still runs.
+        ' triangle46_6 is shown in place of this piece, and the handler leaves here, so the
+        ' placement search below does not run.
         If e.button = 2 Then
             triangle46_5.Visible = False
             triangle46_6.Visible = True
             triangle46_6.BringToFront()
+            Exit Sub
         End If
         ' The drag ends here, and the search below uses the spot where the piece was released.
         If e.button = 1 Then

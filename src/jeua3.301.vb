@@ -4,11 +4,12 @@ Partial Public Class jeua3
     Private Sub triangle46_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_6.MouseUpEvent
         ' Button 2 is the right button. It swaps this piece for triangle46_1, which stays at its
         ' own position and is brought to the front so it draws over the pieces around it. The
-        ' placement code below still runs for triangle46_6.
+        ' placement code below does not run for triangle46_6.
         If e.button = 2 Then
             triangle46_6.Visible = False
             triangle46_1.Visible = True
             triangle46_1.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button. Clearing _mouseDown ends the drag state for this piece.

@@ -13,12 +13,13 @@ Partial Public Class jeua3
     ''' counter goes up.
     ''' </summary>
     Private Sub triangle47_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_1.MouseUpEvent
-        ' Button 2 swaps in triangle47_2. There is no Exit Sub, so the placement checks below
-        ' still run for the now hidden piece.
+        ' Button 2 swaps in triangle47_2. The handler leaves here, so the placement checks below do
+        ' not run.
         If e.button = 2 Then
             triangle47_1.Visible = False
             triangle47_2.Visible = True
             triangle47_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

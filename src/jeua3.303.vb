@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle47_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_2.MouseUpEvent
         ' Button 2 hides this piece and shows triangle47_3 in its place, brought to the front. The
-        ' rest of the handler still runs for triangle47_2.
+        ' rest of the handler does not run for triangle47_2.
         If e.button = 2 Then
             triangle47_2.Visible = False
             triangle47_3.Visible = True
             triangle47_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -10,12 +10,13 @@ Partial Public Class jeua3
     ''' counter unchanged.
     ''' </summary>
     Private Sub triangle47_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_3.MouseUpEvent
-        ' Button 2 is the right button. It swaps in triangle47_4 and hides this control, but the
-        ' handler does not return here, so the placement checks below still run on triangle47_3.
+        ' Button 2 is the right button. It swaps in triangle47_4 and hides this control, and the
+        ' handler returns here, so the placement checks below do not run on triangle47_3.
         If e.button = 2 Then
             triangle47_3.Visible = False
             triangle47_4.Visible = True
             triangle47_4.BringToFront()
+            Exit Sub
         End If
 
 

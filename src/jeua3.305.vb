@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle47_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_4.MouseUpEvent
         ' Right-click hides this tile and shows triangle47_5 in its place. The placement checks
-        ' below still run for triangle47_4 afterwards.
+        ' below do not run for triangle47_4 afterwards.
         If e.button = 2 Then
             triangle47_4.Visible = False
             triangle47_5.Visible = True
             triangle47_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -13,13 +13,14 @@ Partial Public Class jeua3
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' The right button swaps this face for triangle47_6. The rest of the handler still runs
+        ' The right button swaps this face for triangle47_6. The rest of the handler does not run
         ' for triangle47_5 after the swap.
         If e.button = 2 Then
 
             triangle47_5.Visible = False
             triangle47_6.Visible = True
             triangle47_6.BringToFront()
+            Exit Sub
 
         End If
 

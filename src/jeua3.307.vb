@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle47_6.Visible = False
             triangle47_1.Visible = True
             triangle47_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag by clearing _mouseDown.
         If e.button = 1 Then

@@ -5,11 +5,12 @@ Partial Public Class jeua3
     Private Sub triangle48_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_1.MouseUpEvent
 
         ' A right click swaps to triangle48_2, the other orientation of the same tile. The rest of
-        ' the handler still runs on triangle48_1 afterwards.
+        ' the handler does not run on triangle48_1 afterwards.
         If e.button = 2 Then 'Right-click
             triangle48_1.Visible = False
             triangle48_2.Visible = True
             triangle48_2.BringToFront()
+            Exit Sub
         End If
         ' A left release only clears the drag flag. Snapping and checking below run for either
         ' button.

@@ -8,12 +8,13 @@ Partial Public Class jeua3
         Dim calculspgauche As calculseul
         Dim calculspdroit As calculseul
         Dim calculsphaut As calculseul
-        ' A right-button release swaps this piece for triangle48_3. Nothing returns here, so the
-        ' rest of the handler still runs afterwards.
+        ' A right-button release swaps this piece for triangle48_3. The handler leaves here, so the
+        ' rest of the handler does not run afterwards.
         If e.button = 2 Then
             triangle48_2.Visible = False
             triangle48_3.Visible = True
             triangle48_3.BringToFront()
+            Exit Sub
         End If
         '------------------------------------------------------------------------------------------------------------------------------------------------------------------
         '                                                   lâche deniere tranche fin--------------------------------------------------------------------

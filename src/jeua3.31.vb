@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle1_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_4.MouseUpEvent
         ' Right button (2) swaps this piece for triangle1_5 and brings that one to the front. The
-        ' rest of the handler still runs on triangle1_4 after the swap.
+        ' rest of the handler does not run on triangle1_4 after the swap.
         If e.button = 2 Then
             triangle1_4.Visible = False
             triangle1_5.Visible = True
             triangle1_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,6 +8,7 @@ Partial Public Class jeua3
             triangle48_3.Visible = False
             triangle48_4.Visible = True
             triangle48_4.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag by clearing _mouseDown. Everything below runs on either

@@ -5,11 +5,12 @@ Partial Public Class jeua3
 
     Private Sub triangle48_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_4.MouseUpEvent
         ' Right button swaps this piece for triangle48_5 and brings that one to the front. The
-        ' placement checks below still run for triangle48_4.
+        ' placement checks below do not run for triangle48_4.
         If e.button = 2 Then
             triangle48_4.Visible = False
             triangle48_5.Visible = True
             triangle48_5.BringToFront()
+            Exit Sub
 
         End If
         ' Left button clears _mouseDown before placement is checked.

@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle48_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_5.MouseUpEvent
         ' The right button hides this tile and brings triangle48_6 to the front in its place. The
-        ' placement checks below still run for triangle48_5 on this same release.
+        ' placement checks below do not run for triangle48_5 on this same release.
         If e.button = 2 Then
             triangle48_5.Visible = False
             triangle48_6.Visible = True
             triangle48_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown, but the placement logic below runs whichever

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle48_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_6.MouseUpEvent
 
-        ' The right button swaps this control for triangle48_1. The snap search below still runs
-        ' afterwards on the hidden control.
+        ' The right button swaps this control for triangle48_1. The snap search below does not run
+        ' afterwards.
         If e.button = 2 Then ' click droit handles
             triangle48_6.Visible = False
             triangle48_1.Visible = True
             triangle48_1.BringToFront()
+            Exit Sub
         End If
 
 

@@ -15,11 +15,12 @@ Partial Public Class jeua3
         Dim choix2 As calculseul
         Dim choix3 As calculseul
         ' The right button hides this tile and shows triangle49_2 in its place; the drop checks
-        ' below still run for triangle49_1.
+        ' below do not run for triangle49_1.
         If e.button = 2 Then
             triangle49_1.Visible = False
             triangle49_2.Visible = True
             triangle49_2.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle49_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_2.MouseUpEvent
         ' The right button hides this control and shows triangle49_3 in its place. The placement
-        ' check below still runs for triangle49_2 on the same release.
+        ' check below does not run for triangle49_2 on the same release.
         If e.button = 2 Then
             triangle49_2.Visible = False
             triangle49_3.Visible = True
             triangle49_3.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag by clearing _mouseDown.

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle49_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_3.MouseUpEvent
         Dim calc, calc2, calc3 As calculseul
-        ' The right button swaps in triangle49_4 but does not leave the method, so the snapping
-        ' below still runs for this tile.
+        ' The right button swaps in triangle49_4 and leaves the method, so the snapping below does
+        ' not run for this tile.
         If e.button = 2 Then
             triangle49_3.Visible = False
             triangle49_4.Visible = True
             triangle49_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' trg1, trg2 and trg3 record which pass found an anchor. trd and trh record whether a

@@ -8,6 +8,7 @@ Partial Public Class jeua3
             triangle49_4.Visible = False
             Me.triangle49_5.Visible = True
             Me.triangle49_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; releasing it clears _mouseDown.
         If e.button = 1 Then

@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle49_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_5.MouseUpEvent
         ' e.button uses the ActiveX values: 1 is the left button and 2 the right. A right click
-        ' swaps this piece for triangle49_6, and the snap search below still runs afterwards.
+        ' swaps this piece for triangle49_6, and the snap search below does not run afterwards.
         If e.button = 2 Then
             triangle49_5.Visible = False
             triangle49_6.Visible = True
             triangle49_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

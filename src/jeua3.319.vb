@@ -15,11 +15,12 @@ Partial Public Class jeua3
         Dim resultat2 As calculseul
         Dim resultat3 As calculseul
         ' The right button hides this piece and brings triangle49_1 to the front in its place. The
-        ' drop logic below still runs for triangle49_6 afterwards.
+        ' drop logic below does not run for triangle49_6 afterwards.
         If e.button = 2 Then
             triangle49_6.Visible = False
             triangle49_1.Visible = True
             triangle49_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' All nine flags are cleared on every release. The rows shown and the counter then depend

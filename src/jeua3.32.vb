@@ -12,12 +12,13 @@ Partial Public Class jeua3
         Dim calc As calculseul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
-        ' A right click swaps the visible control to triangle1_6, but the rest of this handler
-        ' still runs against triangle1_5's position.
+        ' A right click swaps the visible control to triangle1_6, and the rest of this handler does
+        ' not run.
         If e.button = 2 Then
             triangle1_5.Visible = False
             triangle1_6.Visible = True
             triangle1_6.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -8,11 +8,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle50_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_1.MouseUpEvent
         ' A right-click swaps this tile for triangle50_2, brought to the front so it is the one
-        ' under the cursor. The snap checks below still run for either button.
+        ' under the cursor. The snap checks below do not run after a right release.
         If e.button = 2 Then
             triangle50_1.Visible = False
             triangle50_2.Visible = True
             triangle50_2.BringToFront()
+            Exit Sub
 
         End If
 

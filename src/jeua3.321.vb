@@ -5,12 +5,12 @@ Partial Public Class jeua3
 
     Private Sub triangle50_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_2.MouseUpEvent
         ' Button 2 is the right button, which swaps triangle50_2 for triangle50_3. The handler
-        ' does not return here, so the placement checks below still run against triangle50_2's
-        ' position.
+        ' leaves here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle50_2.Visible = False
             triangle50_3.Visible = True
             triangle50_3.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown. A right release leaves it unchanged.

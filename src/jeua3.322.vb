@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' adds one to the counter. Otherwise the piece goes back to where triangle50_2 sits.
     ''' </summary>
     Private Sub triangle50_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_3.MouseUpEvent
-        ' A right click shows triangle50_4 in place of this piece. There is no early return, so
-        ' the placement checks below still run for both buttons.
+        ' A right click shows triangle50_4 in place of this piece. The handler leaves here, so the
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle50_3.Visible = False
             triangle50_4.Visible = True
             triangle50_4.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle50_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_4.MouseUpEvent
         ' A right click swaps this tile for triangle50_5 and brings that one to the front. The
-        ' attachment checks below still run on triangle50_4.
+        ' attachment checks below do not run on triangle50_4.
         If e.button = 2 Then
             triangle50_4.Visible = False
             triangle50_5.Visible = True
             triangle50_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left release ends the drag. A right release leaves _mouseDown as it was.
         If e.button = 1 Then

@@ -19,6 +19,7 @@ Partial Public Class jeua3
             triangle50_5.Visible = False
             triangle50_6.Visible = True
             triangle50_6.BringToFront()
+            Exit Sub
 
         End If
 

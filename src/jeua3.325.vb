@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle50_6.Visible = False
             triangle50_1.Visible = True
             triangle50_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -16,12 +16,13 @@ Partial Public Class jeua3
 		Dim calculseul1_F1 As calculseul
 		Dim calculseul2_F2 As calculseul
 		Dim calculseul3_F3 As calculseul
-		' Button 2 is the right button. It swaps in triangle51_2, but the drop logic below still
-		' runs. Button 1, the left button, ends the drag.
+		' Button 2 is the right button. It swaps in triangle51_2, and the drop logic below does not
+		' run. Button 1, the left button, ends the drag.
 		If e.button = 2 Then
 			triangle51_1.Visible = False
 			triangle51_2.Visible = True
 			triangle51_2.BringToFront()
+			Exit Sub
 		End If
 		If e.button = 1 Then
 			_mouseDown = False

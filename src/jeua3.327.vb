@@ -13,12 +13,13 @@ Partial Public Class jeua3
     Private Sub triangle51_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_2.MouseUpEvent
 
 
-        ' The right button hides this piece and brings triangle51_3 forward. The rest of the
-        ' handler still runs for every button, not only the left one.
+        ' The right button hides this piece and brings triangle51_3 forward. The rest of the handler
+        ' does not run after a right release.
         If (e.button = 2) Then
             triangle51_2.Visible = False
             triangle51_3.Visible = True
             triangle51_3.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False 'used for triangle displacement

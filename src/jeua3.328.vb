@@ -10,11 +10,12 @@ Partial Public Class jeua3
     Private Sub triangle51_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_3.MouseUpEvent
 
         ' Button 2 hides this piece and brings triangle51_4 to the front. The rest of the handler
-        ' still runs for this piece afterwards.
+        ' does not run for this piece afterwards.
         If e.button = 2 Then
             triangle51_3.Visible = False
             triangle51_4.Visible = True
             triangle51_4.BringToFront()
+            Exit Sub
         End If
 
 

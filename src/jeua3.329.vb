@@ -9,13 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle51_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_4.MouseUpEvent
 
-        ' Button 2 is the right button. It hides this piece and shows triangle51_5 in front, but
-        ' the handler does not stop, so the placement checks below still run on triangle51_4's
-        ' position.
+        ' Button 2 is the right button. It hides this piece and shows triangle51_5 in front, and the
+        ' handler stops, so the placement checks below do not run.
         If e.button = 2 Then
             triangle51_4.Visible = 0
             triangle51_5.Visible = 1
             Call triangle51_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; its release ends the drag.

@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle1_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_6.MouseUpEvent
         ' A right click hides this piece and shows triangle1_1 in front instead. The placement
-        ' checks below still run after the swap.
+        ' checks below do not run after the swap.
         If e.button = 2 Then
             triangle1_6.Visible = False
             triangle1_1.Visible = True
             triangle1_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

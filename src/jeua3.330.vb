@@ -6,12 +6,13 @@ Partial Public Class jeua3
         Dim calc As calculseul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
-        ' A right-button release swaps this tile for triangle51_6. The placement checks below
-        ' still run for any button.
+        ' A right-button release swaps this tile for triangle51_6. The placement checks below do not
+        ' run after a right release.
         If e.button = 2 Then
             triangle51_5.Visible = False
             triangle51_6.Visible = True
             triangle51_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only for the left button.

@@ -11,12 +11,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle51_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_6.MouseUpEvent
         ' A right click shows triangle51_1 in place of triangle51_6 and brings it above the other
-        ' controls. The handler does not return after either button, so the fit checks below run
-        ' in both cases.
+        ' controls. The handler returns after the right button, so the fit checks below do not run
+        ' in that case.
         If e.button = 2 Then
             triangle51_6.Visible = False
             triangle51_1.Visible = True
             triangle51_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -16,12 +16,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle52_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_1.MouseUpEvent
 
-        ' A right-button release shows triangle52_2 in front instead. Nothing returns here, so the
-        ' placement checks below still run for triangle52_1.
+        ' A right-button release shows triangle52_2 in front instead. The handler leaves here, so
+        ' the placement checks below do not run for triangle52_1.
         If e.button = 2 Then
             triangle52_1.Visible = False
             triangle52_2.Visible = True
             triangle52_2.BringToFront()
+            Exit Sub
 
         End If
 

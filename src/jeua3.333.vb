@@ -11,11 +11,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle52_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_2.MouseUpEvent
         ' The right button swaps this tile for triangle52_3 and brings that one to the front. The
-        ' placement checks below still run for that release.
+        ' placement checks below do not run for that release.
         If e.button = 2 Then
             triangle52_2.Visible = False
             triangle52_3.Visible = True
             triangle52_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle52_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_3.MouseUpEvent
         ' In the ActiveX mouse convention, 1 is the left button and 2 the right. A right click
-        ' hides this piece and shows triangle52_4 in front of it. The rest of the handler still
-        ' runs for triangle52_3.
+        ' hides this piece and shows triangle52_4 in front of it. The rest of the handler does not
+        ' run for triangle52_3.
         If (e.button = 2) Then
             triangle52_3.Visible = False
             triangle52_4.Visible = True
             triangle52_4.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

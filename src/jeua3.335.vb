@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' to the spot of triangle52_1.
     ''' </summary>
     Private Sub triangle52_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_4.MouseUpEvent
-        ' Button 2 swaps this piece for triangle52_5. The snap checks below still run on
-        ' triangle52_4's position, whatever the button.
+        ' Button 2 swaps this piece for triangle52_5. The snap checks below do not run after a right
+        ' release.
         If e.button = 2 Then
             triangle52_4.Visible = False
             triangle52_5.Visible = True : triangle52_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These flags are not local, so they still hold the previous drop's results. Clearing them

@@ -7,6 +7,7 @@ Partial Public Class jeua3
             Me.triangle52_5.Visible = False
             Me.triangle52_6.Visible = True
             Me.triangle52_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' All flags are cleared on every release. trg1, trg2 and trg3 mark which placement

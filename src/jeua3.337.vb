@@ -11,7 +11,7 @@ Partial Public Class jeua3
     Private Sub triangle52_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_6.MouseUpEvent
         ' Button 2 is the right button. It swaps this piece for triangle52_1, and BringToFront
         ' keeps that piece above the others on the panel.
-        If e.button = 2 Then Me.triangle52_6.Visible = False : Me.triangle52_1.Visible = 1 : Me.triangle52_1.BringToFront()
+        If e.button = 2 Then Me.triangle52_6.Visible = False : Me.triangle52_1.Visible = 1 : Me.triangle52_1.BringToFront() : Exit Sub
         ' Button 1 is the left button. Clearing _mouseDown ends the drag.
         If e.button = 1 Then _mouseDown = False
         ' All nine placement flags are cleared on every drop, so a flag from an earlier drop

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' counter. Any rejection moves the tile to triangle53_2's position.
     ''' </summary>
     Private Sub triangle53_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle53_1.MouseUpEvent
-        ' Button code 2 is the right button. It hides this tile and shows triangle53_2 in front,
-        ' but the placement logic below still runs on triangle53_1.
+        ' Button code 2 is the right button. It hides this tile and shows triangle53_2 in front, and
+        ' the placement logic below does not run on triangle53_1.
         If e.button = 2 Then
             Me.triangle53_1.Visible = False
             Me.triangle53_2.Visible = True
             Me.triangle53_2.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag started on mouse down.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' triangle53_1 sits.
     ''' </summary>
     Private Sub triangle53_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_2.MouseUpEvent
-        ' The right button swaps this piece for triangle53_3 by visibility. The snapping code
-        ' below still runs for triangle53_2.
+        ' The right button swaps this piece for triangle53_3 by visibility. The snapping code below
+        ' does not run for triangle53_2.
         If e.button = 2 Then
             triangle53_2.Visible = False
             triangle53_3.Visible = True
             triangle53_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag state.
         If e.button = 1 Then _mouseDown = False

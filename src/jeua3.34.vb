@@ -15,11 +15,12 @@ Partial Public Class jeua3
 
 
         ' The right button swaps to the alternate piece triangle2_2 by visibility. The rest of the
-        ' handler still runs afterwards.
+        ' handler does not run afterwards.
         If e.button = 2 Then
             triangle2_1.Visible = False
             triangle2_2.Visible = True
             triangle2_2.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only for the left button. A right-button release leaves it as it
         ' was.

@@ -19,6 +19,7 @@ Partial Public Class jeua3
             triangle53_4.Visible = True
 
             triangle53_4.BringToFront()
+            Exit Sub
 
 
         End If

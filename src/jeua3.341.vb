@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' checked, and a calculseul window is filled with one exercise for each touching edge.
     ''' </summary>
     Private Sub triangle53_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_4.MouseUpEvent
-        ' A right click swaps the visible piece to triangle53_5. The placement checks below still
+        ' A right click swaps the visible piece to triangle53_5. The placement checks below do not
         ' run for triangle53_4.
         If e.button = 2 Then
             triangle53_4.Visible = False
             triangle53_5.Visible = True
             triangle53_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Clearing _mouseDown ends the drag.

@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle53_5_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle53_5.MouseUpEvent
         ' Right button (2) hides this piece and shows triangle53_6 on top in its place. The
-        ' placement search below still runs, using the position of triangle53_5.
+        ' placement search below does not run.
         If e.button = 2 Then
             triangle53_5.Visible = False
             triangle53_6.Visible = True
             triangle53_6.BringToFront()
+            Exit Sub
         End If
         ' Left button (1) ends the drag, so later mouse moves no longer carry the piece.
         If e.button = 1 Then

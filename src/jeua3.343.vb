@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle53_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_6.MouseUpEvent
         ' Button 2 is the right button: this tile is hidden, and triangle53_1 is shown and raised
-        ' in its place. The placement logic below still runs for this tile afterwards.
+        ' in its place. The placement logic below does not run for this tile afterwards.
         If e.button = 2 Then
             triangle53_6.Visible = False
             triangle53_1.Visible = True
             triangle53_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

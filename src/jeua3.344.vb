@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle54_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_1.MouseUpEvent
         ' Button 2 is the right button: it hides this piece and shows its twin triangle54_2 in
-        ' front. The code below then runs for the left-button release as well as this one.
+        ' front. The code below then runs for the left-button release but not for this one.
         If e.button = 2 Then
             triangle54_1.Visible = False
             triangle54_2.Visible = True
             triangle54_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

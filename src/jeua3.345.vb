@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle54_2.Visible = False
             triangle54_3.Visible = True
             triangle54_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -16,11 +16,12 @@ Partial Public Class jeua3
     Private Sub triangle54_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_3.MouseUpEvent
 
         ' A right click hides this tile and brings triangle54_4 to the front in its place. The
-        ' placement checks below still run.
+        ' placement checks below do not run.
         If e.button = 2 Then
             triangle54_3.Visible = False
             triangle54_4.Visible = True
             triangle54_4.BringToFront()
+            Exit Sub
         End If
 
         ' A left release ends the drag.

@@ -3,12 +3,13 @@ Partial Public Class jeua3
 
     Private Sub triangle54_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_4.MouseUpEvent
         ' The right button swaps this piece for triangle54_5 and brings it to the front. The snap
-        ' logic below still runs for triangle54_4.
+        ' logic below does not run for triangle54_4.
         If e.button = 2 Then
 
             triangle54_4.Visible = False
             triangle54_5.Visible = True
             triangle54_5.BringToFront()
+            Exit Sub
 
         End If
         ' Clearing _mouseDown on left release ends the drag.

@@ -13,11 +13,12 @@ Partial Public Class jeua3
 
 
         ' The right button hides this piece and brings triangle54_6 to the front. The snap logic
-        ' below still runs for triangle54_5.
+        ' below does not run for triangle54_5.
         If e.button = 2 Then
             triangle54_5.Visible = False
             triangle54_6.Visible = True
             triangle54_6.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle54_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_6.MouseUpEvent
         ' The right button swaps this piece for triangle54_1 and brings that one forward. The
-        ' placement checks below still run for either button.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle54_6.Visible = False
             triangle54_1.Visible = True
             triangle54_1.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -6,14 +6,15 @@ Partial Public Class jeua3
     ''' placed triangle, to its left, then below it. Each later attempt runs only if the earlier
     ''' ones attached nothing. An accepted drop snaps and disables the piece, opens one calculseul
     ''' window and adds one to the counter. A colour mismatch or an occupied square sends the piece
-    ''' back to the position of triangle2_1. The scan runs for both mouse buttons, including right
-    ''' after a right-click has hidden this piece.
+    ''' back to the position of triangle2_1. The scan does not run for the right mouse button, which
+    ''' only hides this piece.
     ''' </summary>
     Private Sub triangle2_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_2.MouseUpEvent
         'on rend invisible le triangle2_2
         If e.button = 2 Then : triangle2_2.Visible = False
             'l'état du triangle2_3 change (visible)
             triangle2_3.Visible = True : triangle2_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then : _mouseDown = False : End If
         ' These flags are not declared in this method, so they are cleared here or the last drop's

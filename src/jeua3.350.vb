@@ -3,12 +3,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle55_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_1.MouseUpEvent
-        ' A right click swaps in triangle55_2 and brings it to the front. The snap logic below
-        ' still runs on the same event.
+        ' A right click swaps in triangle55_2 and brings it to the front. The snap logic below does
+        ' not run on the same event.
         If e.button = 2 Then
             triangle55_1.Visible = False
             triangle55_2.Visible = True
             triangle55_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only for the left button.

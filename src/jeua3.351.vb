@@ -13,6 +13,7 @@ Partial Public Class jeua3
             triangle55_2.Visible = False
             triangle55_3.Visible = True
             triangle55_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

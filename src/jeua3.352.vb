@@ -12,11 +12,12 @@ Partial Public Class jeua3
 
 
         ' Button 2 is the right mouse button. It hides this piece and shows triangle55_4 in its
-        ' place, and the drop checks below still run for triangle55_3.
+        ' place, and the drop checks below do not run for triangle55_3.
         If e.button = 2 Then
             triangle55_3.Visible = False
             triangle55_4.Visible = True
             triangle55_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -18,12 +18,13 @@ Partial Public Class jeua3
 		Dim Form19 As calculseul
 		Dim Form20 As calculseul
 		
-		' Right button swaps this tile for triangle55_5. The rest of the handler still runs after
+		' Right button swaps this tile for triangle55_5. The rest of the handler does not run after
 		' the swap.
 		If e.button = 2 Then
 			triangle55_4.Visible = False
 			triangle55_5.Visible = True
 			triangle55_5.BringToFront()
+			Exit Sub
 		End If
 		
 		

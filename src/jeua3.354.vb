@@ -3,12 +3,13 @@ Partial Public Class jeua3
 
 #Region "Triangle 55_5"
     Private Sub triangle55_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_5.MouseUpEvent
-        ' The right button swaps in triangle55_6 and brings it to the front. The rest of the
-        ' handler still runs for either button.
+        ' The right button swaps in triangle55_6 and brings it to the front. The rest of the handler
+        ' does not run after a right release.
         If e.button = 2 Then
             triangle55_5.Visible = False
             triangle55_6.Visible = True
             triangle55_6.BringToFront()
+            Exit Sub
         End If
 
    

@@ -11,12 +11,13 @@ Partial Public Class jeua3
         Dim calculseul1 As calculseul
         Dim calculseul2 As calculseul
         Dim calculseul3 As calculseul
-        ' A right click hides this tile and shows triangle55_1 in front of it. The drop below is
-        ' still evaluated for triangle55_6.
+        ' A right click hides this tile and shows triangle55_1 in front of it. The drop below is not
+        ' evaluated for triangle55_6.
         If e.button = 2 Then
             triangle55_6.Visible = False
             triangle55_1.Visible = True
             triangle55_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -4,12 +4,13 @@ Partial Public Class jeua3
   Inherits Form
 
   Private Sub triangle56_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_1.MouseUpEvent
-    ' The right button swaps in triangle56_2 for this tile. The snapping below still runs for
-    ' triangle56_1 whichever button was released.
+    ' The right button swaps in triangle56_2 for this tile. The snapping below does not run for
+    ' triangle56_1 after a right release.
     If e.button = 2 Then
       triangle56_1.Visible = False
       triangle56_2.Visible = True
       triangle56_2.BringToFront()
+      Exit Sub
     End If
     If e.button = 1 Then
       _mouseDown = False

@@ -2,12 +2,12 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle56_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_2.MouseUpEvent
-        ' No Exit Sub follows the right-button swap, so the placement checks below still run on
-        ' triangle56_2.
+        ' The handler leaves here, so the placement checks below do not run on triangle56_2.
         If e.button = 2 Then
             triangle56_2.Visible = False
             triangle56_3.Visible = True
             triangle56_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle56_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_3.MouseUpEvent
         ' Button 2 is the right button, which swaps this tile for triangle56_4. The rest of the
-        ' handler still runs for either button.
+        ' handler does not run after a right release.
         If e.button = 2 Then
             triangle56_3.Visible = False
             triangle56_4.Visible = True
             triangle56_4.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown; a right-button release leaves it

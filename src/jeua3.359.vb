@@ -10,12 +10,13 @@ Partial Public Class jeua3
     Private Sub triangle56_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_4.MouseUpEvent
 
 
-        ' The right button swaps this piece for triangle56_5. The handler does not return here, so
-        ' the placement checks below still run against triangle56_4.
+        ' The right button swaps this piece for triangle56_5. The handler leaves here, so the
+        ' placement checks below do not run against triangle56_4.
         If e.button = 2 Then
             triangle56_4.Visible = False
             triangle56_5.Visible = True
             triangle56_5.BringToFront()
+            Exit Sub
         End If
 
         ' The left button clears _mouseDown. This happens before any early return below, so a

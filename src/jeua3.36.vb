@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle2_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_3.MouseUpEvent
         ' A right-button release swaps this tile for triangle2_4 and brings that one to the front.
-        ' The snapping code below still runs.
+        ' The snapping code below does not run.
         If e.button = 2 Then
             triangle2_3.Visible = False
             triangle2_4.Visible = True
             triangle2_4.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag. A right-button release leaves _mouseDown unchanged.
         If e.button = 1 Then _mouseDown = False

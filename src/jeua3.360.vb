@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle56_5.Visible = False
             triangle56_6.Visible = True
             triangle56_6.BringToFront()
+            Exit Sub
         End If
 
 

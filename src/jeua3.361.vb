@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle56_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_6.MouseUpEvent
-        ' Right-click hides this variant and shows triangle56_1 in front. The handler does not
-        ' return after the swap, so the checks below still run on triangle56_6's position.
+        ' Right-click hides this variant and shows triangle56_1 in front. The handler returns after
+        ' the swap, so the checks below do not run.
         If e.button = 2 Then
             triangle56_6.Visible = False
             triangle56_1.Visible = True
             triangle56_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -4,11 +4,12 @@ Partial Public Class jeua3
     Private Sub triangle57_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_1.MouseUpEvent
 
         ' A right click swaps in triangle57_2 and brings it to the front. The rest of the handler
-        ' still runs afterwards.
+        ' does not run afterwards.
         If e.button = 2 Then
             triangle57_1.Visible = False
             triangle57_2.Visible = True
             triangle57_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -18,11 +18,12 @@ Partial Public Class jeua3
 		Dim calcultroisieme As calculseul
 		
 		' The right button hides this piece and brings triangle57_3 to the front. The snap checks
-		' below still run for triangle57_2.
+		' below do not run for triangle57_2.
 		If eventArgs.button = 2 Then
 			triangle57_2.Visible = False
 			triangle57_3.Visible = True
 			triangle57_3.BringToFront()
+			Exit Sub
 		End If
 		If eventArgs.button = 1 Then
 			_mouseDown = False

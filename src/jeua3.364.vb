@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle57_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_3.MouseUpEvent
-        ' A right click swaps this piece for triangle57_4, but the handler keeps going, so the
-        ' snap tests below still run on the now hidden triangle57_3.
+        ' A right click swaps this piece for triangle57_4, and the handler leaves, so the snap tests
+        ' below do not run on the now hidden triangle57_3.
         If e.button = 2 Then
             triangle57_3.Visible = False
             triangle57_4.Visible = True
             triangle57_4.BringToFront()
+            Exit Sub
 
         End If
 

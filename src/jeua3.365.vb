@@ -19,6 +19,7 @@ Partial Public Class jeua3
             triangle57_4.Visible = False
             triangle57_5.Visible = True
             triangle57_5.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 ends the drag so later mouse moves no longer move the piece.

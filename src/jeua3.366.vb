@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle57_5.Visible = False
             triangle57_6.Visible = True
             triangle57_6.BringToFront()
+            Exit Sub
         End If
         ' Button value 1 is the left button. Clearing _mouseDown ends the drag.
         If e.button = 1 Then

@@ -11,11 +11,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle57_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_6.MouseUpEvent
         ' The right button swaps this piece for triangle57_1 and brings it to the front. The snap
-        ' logic below still runs for this piece.
+        ' logic below does not run for this piece.
         If e.button = 2 Then
             triangle57_6.Visible = False
             triangle57_1.Visible = True
             triangle57_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,11 +8,12 @@ Partial Public Class jeua3
 
     Private Sub triangle58_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_1.MouseUpEvent
         ' A right click swaps triangle58_1 for triangle58_2 and brings that one to the front. The
-        ' rest of the handler still runs afterwards.
+        ' rest of the handler does not run afterwards.
         If e.button = vbRightButton Then
             triangle58_1.Visible = False
             triangle58_2.Visible = True
             triangle58_2.BringToFront()
+            Exit Sub
 
         End If
 

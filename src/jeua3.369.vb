@@ -3,12 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle58_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_2.MouseUpEvent
         ' A right click hides this piece and shows triangle58_3 in front of it. The snap checks
-        ' below still run after this swap, and they measure triangle58_2 even though it is now
-        ' hidden.
+        ' below do not run after this swap, so they do not measure triangle58_2 while it is hidden.
         If e.button = 2 Then
             triangle58_2.Visible = False
             triangle58_3.Visible = True
             triangle58_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class jeua3
 			triangle2_4.Visible = False
 			triangle2_5.Visible = True
 			triangle2_5.BringToFront()
+			Exit Sub
 		End If
 		If e.button = 1 Then
 			_mouseDown = False

@@ -7,12 +7,13 @@ Partial Public Class jeua3
     ''' rejection sends it back to the position of triangle58_2.
     ''' </summary>
     Private Sub triangle58_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_3.MouseUpEvent
-        ' A right click swaps to triangle58_4. The placement logic below still runs for every
-        ' button, including right clicks.
+        ' A right click swaps to triangle58_4. The placement logic below does not run for right
+        ' clicks.
         If e.button = 2 Then
             triangle58_3.Visible = False
             triangle58_4.Visible = True
             triangle58_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False 'événement que l'on aimerait BLOQUER

@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle58_4.Visible = False
             triangle58_5.Visible = True
             triangle58_5.BringToFront()
+            Return
         End If
         If e.button = 1 Then
             _mouseDown = False

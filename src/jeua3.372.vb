@@ -8,7 +8,7 @@ Partial Public Class jeua3
         Dim calc3 As calculseul
 
         ' Button value 2 swaps this tile for triangle58_6, brought to the front. The rest of the
-        ' handler still runs for triangle58_5.
+        ' handler does not run for triangle58_5.
         If e.button = 2 Then
 
             triangle58_5.Visible = False
@@ -16,6 +16,7 @@ Partial Public Class jeua3
             triangle58_6.Visible = True
 
             triangle58_6.BringToFront()
+            Exit Sub
 
 
         End If

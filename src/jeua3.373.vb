@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle58_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_6.MouseUpEvent
-        ' Right button: triangle58_1 is shown in front and this tile is hidden. The placement
-        ' logic below still runs for this tile.
+        ' Right button: triangle58_1 is shown in front and this tile is hidden. The placement logic
+        ' below does not run for this tile.
         If e.button = 2 Then
             triangle58_6.Visible = False
             triangle58_1.Visible = True
             triangle58_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button ends the drag.

@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' triangle59_1 back at triangle59_2's Top and Left.
     ''' </summary>
     Private Sub triangle59_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_1.MouseUpEvent
-        ' No Exit Sub follows, so a right click still runs every placement check below against
-        ' triangle59_1's current position.
+        ' Exit Sub follows, so a right click runs no placement check below against triangle59_1's
+        ' current position.
         If (e.button = 2) Then 'click droit
             triangle59_1.Visible = False
             triangle59_2.Visible = True
             triangle59_2.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then 'click gauche dela souris
             _mouseDown = False

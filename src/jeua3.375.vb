@@ -11,11 +11,12 @@ Partial Public Class jeua3
     Private Sub triangle59_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_2.MouseUpEvent
 
         ' Button 2 is the right button. It swaps in triangle59_3 and brings it to the front. The
-        ' drop checks below still run for triangle59_2.
+        ' drop checks below do not run for triangle59_2.
         If e.button = 2 Then
             triangle59_2.Visible = False
             triangle59_3.Visible = True
             triangle59_3.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Releasing it ends the drag.
         If e.button = 1 Then

@@ -9,12 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle59_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_3.MouseUpEvent
         ' The right button swaps triangle59_3 for triangle59_4 and brings it to the front. The
-        ' method does not return here, so the placement checks below still run on triangle59_3 at
-        ' its current position.
+        ' method returns here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle59_3.Visible = False
             triangle59_4.Visible = True
             triangle59_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only on a left release.

@@ -12,12 +12,13 @@ Partial Public Class jeua3
         Dim calculdroite As calculseul
         Dim calculhaut As calculseul
         ' Button codes follow the ActiveX convention: 2 is the right button and 1 is the left. A
-        ' right-click swaps this piece for triangle59_5 and brings that one to the front. The
-        ' checks below still run for triangle59_4.
+        ' right-click swaps this piece for triangle59_5 and brings that one to the front. The checks
+        ' below do not run for triangle59_4.
         If e.button = 2 Then
             triangle59_4.Visible = False
             triangle59_5.Visible = True
             triangle59_5.BringToFront()
+            Exit Sub
         End If
 
 

@@ -15,12 +15,13 @@ Partial Public Class jeua3
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
         ' With this ActiveX control, button 2 is the right button and 1 is the left. A right
-        ' release swaps this piece for triangle59_6 and brings that one to the front. The
-        ' placement checks below still run for triangle59_5 on either button.
+        ' release swaps this piece for triangle59_6 and brings that one to the front. The placement
+        ' checks below do not run for triangle59_5 after a right release.
         If e.button = 2 Then
             triangle59_5.Visible = False
             triangle59_6.Visible = True
             triangle59_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle59_6.Visible = False
             triangle59_1.Visible = True
             triangle59_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left-button release ends the drag before the snap tests run on the final position.

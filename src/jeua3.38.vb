@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' row per touching edge, and counts the piece as laid.
     ''' </summary>
     Private Sub triangle2_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_6.MouseUpEvent
-        ' A right click swaps this piece for triangle2_1, which becomes the visible one. The rest
-        ' of the handler still runs for triangle2_6.
+        ' A right click swaps this piece for triangle2_1, which becomes the visible one. The rest of
+        ' the handler does not run for triangle2_6.
         If e.button = 2 Then
             triangle2_6.Visible = False
             triangle2_1.Visible = True
             triangle2_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle60_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_1.MouseUpEvent
         ' A right-button release hides triangle60_1 and brings triangle60_2 to the front. The
-        ' placement checks below still run for this same release.
+        ' placement checks below do not run for this same release.
         If (e.button = 2) Then
             triangle60_1.Visible = False
             triangle60_2.Visible = True
             triangle60_2.BringToFront()
+            Exit Sub
         End If
 
 

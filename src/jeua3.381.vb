@@ -15,12 +15,13 @@ Partial Public Class jeua3
         Dim s2 As calculseul
         Dim s3 As calculseul
 
-        ' Right click swaps this piece for triangle60_3. Nothing exits here, so the placement
-        ' checks below still run after a right click.
+        ' Right click swaps this piece for triangle60_3. The handler leaves here, so the placement
+        ' checks below do not run after a right click.
         If e.button = 2 Then
             triangle60_2.Visible = 0
             triangle60_3.Visible = 1
             triangle60_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -7,8 +7,8 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' This runs on every release over triangle60_3. The placement logic below runs for either
-    ''' button, not only the left one.
+    ''' This runs on every release over triangle60_3. The placement logic below does not run after a
+    ''' right release.
     ''' </summary>
     Private Sub triangle60_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_3.MouseUpEvent
         'bouton droit pour echanger les triangles
@@ -18,6 +18,7 @@ Partial Public Class jeua3
             triangle60_3.Visible = False
             triangle60_4.Visible = True
             triangle60_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,6 +9,7 @@ Partial Public Class jeua3
             triangle60_4.Visible = False
             triangle60_5.Visible = True
             triangle60_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,12 +3,13 @@ Partial Public Class jeua3
 
     'fin de carré
     Private Sub triangle60_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_5.MouseUpEvent
-        ' Button 2 is the right button, which swaps this tile for triangle60_6. No Exit Sub
-        ' follows, so the code below still runs against triangle60_5's current position.
+        ' Button 2 is the right button, which swaps this tile for triangle60_6. The handler leaves
+        ' here, so the code below does not run.
         If e.button = 2 Then
             triangle60_5.Visible = False
             triangle60_6.Visible = True
             triangle60_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -2,13 +2,14 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle60_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_6.MouseUpEvent
-        ' Right button swaps the visible piece for triangle60_1. There is no Exit Sub, so the
-        ' placement checks below still run for triangle60_6.
+        ' Right button swaps the visible piece for triangle60_1. The handler leaves here, so the
+        ' placement checks below do not run for triangle60_6.
         If e.button = 2 Then
             triangle60_6.Visible = False
             triangle60_1.Visible = True
 
             triangle60_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

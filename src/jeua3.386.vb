@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' tile.
     ''' </summary>
     Private Sub triangle61_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_1.MouseUpEvent
-        ' A right click swaps this tile for triangle61_2 and brings that one to the front. The
-        ' drop checks below still run for triangle61_1.
+        ' A right click swaps this tile for triangle61_2 and brings that one to the front. The drop
+        ' checks below do not run for triangle61_1.
         If e.button = vbRightButton Then
             triangle61_1.Visible = False
             triangle61_2.Visible = True
             triangle61_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = vbLeftButton Then _mouseDown = False

@@ -8,11 +8,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle61_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_2.MouseUpEvent
         ' The right button swaps this tile for triangle61_3 and brings that one to the front. The
-        ' rest of the handler still runs for either button.
+        ' rest of the handler does not run after a right release.
         If e.button = 2 Then
             triangle61_2.Visible = False
             triangle61_3.Visible = True
             triangle61_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle61_3.Visible = False
             triangle61_4.Visible = True
             triangle61_4.BringToFront()
+            Exit Sub
 
         End If
 

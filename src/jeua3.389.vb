@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle61_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_4.MouseUpEvent
         ' Right button hides this piece and shows triangle61_5 in its place. The placement check
-        ' below still runs for either button.
+        ' below does not run after a right release.
         If e.button = 2 Then
             triangle61_4.Visible = False
             triangle61_5.Visible = True
             triangle61_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' Every drop starts with no neighbours found. trg1, trg2 and trg3 mark which anchor branch

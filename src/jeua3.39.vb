@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle3_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_1.MouseUpEvent
-        ' Button 2 is the right button. It hides this piece and brings triangle3_2 to the front,
-        ' but the placement checks below still run for triangle3_1.
+        ' Button 2 is the right button. It hides this piece and brings triangle3_2 to the front, and
+        ' the placement checks below do not run for triangle3_1.
         If e.button = 2 Then
             triangle3_1.Visible = False
             triangle3_2.Visible = True
             triangle3_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then

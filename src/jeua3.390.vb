@@ -10,12 +10,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle61_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_5.MouseUpEvent
 
-        ' Button 2 hides this tile and brings triangle61_6 to the front in its place. The
-        ' placement checks below still run for triangle61_5.
+        ' Button 2 hides this tile and brings triangle61_6 to the front in its place. The placement
+        ' checks below do not run for triangle61_5.
         If e.button = 2 Then
             triangle61_5.Visible = False
             triangle61_6.Visible = True
             triangle61_6.BringToFront
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

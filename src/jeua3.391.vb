@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' Any refused colour sends it back to triangle61_1's position.
     ''' </summary>
     Private Sub triangle61_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_6.MouseUpEvent
-        ' The drop checks below still run after this swap, on the now hidden triangle61_6.
+        ' The drop checks below do not run after this swap, on the now hidden triangle61_6.
         If e.button = 2 Then 'click droit de la souris
             triangle61_6.Visible = False
             triangle61_1.Visible = True
             triangle61_1.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag before the position is tested.
         If e.button = 1 Then

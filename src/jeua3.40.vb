@@ -4,12 +4,13 @@ Partial Public Class jeua3
 
 
     Private Sub triangle3_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_2.MouseUpEvent
-        ' The right button swaps triangle3_2 for triangle3_3 and brings it forward. The rest of
-        ' the handler still runs for triangle3_2.
+        ' The right button swaps triangle3_2 for triangle3_3 and brings it forward. The rest of the
+        ' handler does not run for triangle3_2.
         If e.button = 2 Then
             triangle3_2.Visible = False
             triangle3_3.Visible = True
             triangle3_3.BringToFront()
+            Exit Sub
         End If
 
 

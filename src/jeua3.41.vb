@@ -2,14 +2,15 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Button 2 hides this tile and brings triangle3_4 to the front in its place. The handler does
-    ''' not stop here, so the placement checks below still run for triangle3_3.
+    ''' Button 2 hides this tile and brings triangle3_4 to the front in its place. The handler
+    ''' leaves here, so the placement checks below do not run for triangle3_3.
     ''' </summary>
     Private Sub triangle3_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_3.MouseUpEvent
         If e.button = 2 Then
             triangle3_3.Visible = False
             triangle3_4.Visible = True
             triangle3_4.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag by clearing _mouseDown.
         If e.button = 1 Then

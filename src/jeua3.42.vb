@@ -11,10 +11,11 @@ Partial Public Class jeua3
         'clic droit
         If e.button = 2 Then
             ' A right click hides this piece and brings triangle3_5 in its place. The drop logic
-            ' below still runs for triangle3_4.
+            ' below does not run for triangle3_4.
             triangle3_4.Visible = False
             triangle3_5.Visible = True
             triangle3_5.BringToFront()
+            Exit Sub
         End If
 
 

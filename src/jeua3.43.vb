@@ -15,11 +15,12 @@ Partial Public Class jeua3
 
 
         ' A right-button release hides this piece and brings triangle3_6 to the front in its
-        ' place. The rest of the handler still runs for triangle3_5 afterwards.
+        ' place. The rest of the handler does not run for triangle3_5 afterwards.
         If (e.button = 2) Then
             triangle3_5.Visible = False
             triangle3_6.Visible = True
             triangle3_6.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared only on a left-button release; a right-button release leaves it

@@ -11,12 +11,13 @@ Partial Public Class jeua3
         If e.button = 2 Then
 
             ' Button 2 is the right button. It swaps this tile for triangle3_1, and the placement
-            ' checks below still run for the hidden tile.
+            ' checks below do not run.
             triangle3_6.Visible = False
 
             triangle3_1.Visible = True
 
             triangle3_1.BringToFront()
+            Exit Sub
 
         End If
 

@@ -16,11 +16,12 @@ Partial Public Class jeua3
         Dim ab As calculseul
         Dim ac As calculseul
         ' Button 2 is the right button: triangle4_2 is shown in front instead of triangle4_1.
-        ' Processing still goes on afterwards using triangle4_1's position.
+        ' Processing does not go on afterwards with triangle4_1's position.
         If e.button = 2 Then
             triangle4_1.Visible = False
             triangle4_2.Visible = True
             triangle4_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -12,12 +12,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle4_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_2.MouseUpEvent
 
-        ' Button 2 is the right button. It swaps this piece for triangle4_3 but does not return,
-        ' so the placement checks below still run.
+        ' Button 2 is the right button. It swaps this piece for triangle4_3 and returns, so the
+        ' placement checks below do not run.
         If e.button = 2 Then
             triangle4_2.Visible = False
             triangle4_3.Visible = True
             triangle4_3.BringToFront()
+            Exit Sub
         End If
 
 

@@ -3,12 +3,13 @@ Partial Public Class jeua3
 
     Private Sub triangle4_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_3.MouseUpEvent
         ' Button 2 is the right button: this tile is hidden and triangle4_4 is shown at the front
-        ' in its place. No Exit Sub follows, so the placement checks below also run after a right
+        ' in its place. Exit Sub follows, so the placement checks below do not run after a right
         ' click.
         If e.button = 2 Then
             triangle4_3.Visible = False
             triangle4_4.Visible = True
             triangle4_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle4_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_4.MouseUpEvent
         ' The right button hides this piece and shows triangle4_5 in front. The placement checks
-        ' below still run for triangle4_4 whichever button was released.
+        ' below do not run for triangle4_4 after a right release.
         If e.button = 2 Then
             triangle4_4.Visible = False
             triangle4_5.Visible = True
             triangle4_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button ends the drag.

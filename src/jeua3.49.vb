@@ -14,6 +14,7 @@ Partial Public Class jeua3
             Me.triangle4_5.Visible = False
             Me.triangle4_6.Visible = True
             Me.triangle4_6.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then _mouseDown = False

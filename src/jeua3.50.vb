@@ -16,6 +16,7 @@ Private Sub triangle4_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransP
             Me.triangle4_6.Visible = False
             Me.triangle4_1.Visible = True
             Me.triangle4_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = vbLeftButton Then

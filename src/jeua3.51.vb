@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle5_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_1.MouseUpEvent
         ' With the VB-style button codes used here, 2 is the right button and 1 the left. A right
-        ' click swaps this tile for triangle5_2, and the rest of the handler still runs.
+        ' click swaps this tile for triangle5_2, and the rest of the handler does not run.
         If e.button = 2 Then
             triangle5_1.Visible = False
             triangle5_2.Visible = True
             triangle5_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

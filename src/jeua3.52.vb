@@ -15,6 +15,7 @@ Partial Public Class jeua3
             triangle5_2.Visible = False
             triangle5_3.Visible = True
             triangle5_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' All nine flags must start at zero on every drop. Later blocks test them to choose the

@@ -2,7 +2,7 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Right button hides this tile and shows triangle5_4 on top; the snap checks below still run
+    ''' Right button hides this tile and shows triangle5_4 on top; the snap checks below do not run
     ''' for triangle5_3.
     ''' </summary>
     Private Sub triangle5_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_3.MouseUpEvent
@@ -10,6 +10,7 @@ Partial Public Class jeua3
             triangle5_3.Visible = False
             triangle5_4.Visible = True
             triangle5_4.BringToFront()
+            Exit Sub
         End If
         ' Left button release ends the drag state; other buttons leave _mouseDown as it was.
         If e.button = 1 Then

@@ -7,11 +7,12 @@ Partial Public Class jeua3
     Private Sub triangle5_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_4.MouseUpEvent
         ' In these mouse events 1 is the left button and 2 the right.
         If e.button = 2 Then
-            ' A right click swaps the visible tile for triangle5_5. The checks below still run for
+            ' A right click swaps the visible tile for triangle5_5. The checks below do not run for
             ' triangle5_4.
             Me.triangle5_4.Visible = False
             Me.triangle5_5.Visible = True
             Me.triangle5_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag; a right release leaves _mouseDown unchanged.
         If e.button = 1 Then _mouseDown = False

@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' are never tried.
     ''' </summary>
     Private Sub triangle5_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_5.MouseUpEvent
-        ' The right button hides this tile and shows triangle5_6 in front. The placement logic
-        ' below still runs for triangle5_5.
+        ' The right button hides this tile and shows triangle5_6 in front. The placement logic below
+        ' does not run for triangle5_5.
         If e.button = 2 Then
             triangle5_5.Visible = False
             triangle5_6.Visible = True
             triangle5_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown.

@@ -7,11 +7,12 @@ Partial Public Class jeua3
     ''' for the touching edges, and updates the placed-tile counter.
     ''' </summary>
     Private Sub triangle5_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_6.MouseUpEvent
-        ' The handler carries on after the swap, so the searches below still run on triangle5_6.
+        ' The handler leaves after the swap, so the searches below do not run on triangle5_6.
         If e.button = vbRightButton Then 'from cam from clique droit
             triangle5_6.Visible = False
             triangle5_1.Visible = True
             triangle5_1.BringToFront()
+            Exit Sub
         End If
         If e.button = vbLeftButton Then
             _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' an accepted drop reaches the counter at the end.
     ''' </summary>
     Private Sub triangle6_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_1.MouseUpEvent
-        ' Button 2 swaps which of the two controls is shown. The snap checks below still run for
-        ' any button.
+        ' Button 2 swaps which of the two controls is shown. The snap checks below do not run after
+        ' a right release.
         If e.button = 2 Then
             triangle6_1.Visible = False
             triangle6_2.Visible = True
             triangle6_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -7,6 +7,7 @@ Partial Class jeua3
             triangle6_2.Visible = False
             triangle6_3.Visible = True
             triangle6_3.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If (e.button = 1) Then

@@ -2,10 +2,10 @@ Partial Public Class jeua3
     Inherits Form
 
     ''' <summary>
-    ''' Release handler for triangle6_3. A right release swaps it for triangle6_4. Every release
-    ''' then tries to dock the tile against tiles already placed on Panel1. On success it opens a
-    ''' calculseul window and raises the placed-tile counter. A refused or blocked dock puts the
-    ''' tile back at triangle6_2's position.
+    ''' Release handler for triangle6_3. A right release swaps it for triangle6_4. Every other
+    ''' release then tries to dock the tile against tiles already placed on Panel1. On success it
+    ''' opens a calculseul window and raises the placed-tile counter. A refused or blocked dock puts
+    ''' the tile back at triangle6_2's position.
     ''' </summary>
     Private Sub triangle6_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_3.MouseUpEvent
         ' Button 2 swaps visibility so triangle6_4 takes this tile's place, and brings it to the
@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle6_3.Visible = False
             triangle6_4.Visible = True
             triangle6_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears the drag flag.
         If e.button = 1 Then

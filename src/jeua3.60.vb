@@ -10,6 +10,7 @@ Partial Public Class jeua3
             triangle6_4.Visible = False
             triangle6_5.Visible = True
             triangle6_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle6_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_5.MouseUpEvent
-        ' The right button swaps this piece for triangle6_6 and brings it to the front. The
-        ' matching below still runs for both buttons.
+        ' The right button swaps this piece for triangle6_6 and brings it to the front. The matching
+        ' below does not run after a right release.
         If e.button = 2 Then
             triangle6_5.Visible = False
             triangle6_6.Visible = True
             triangle6_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle6_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_6.MouseUpEvent
-        ' Button 2 is the right button. It hides this piece and shows triangle6_1 in its place,
-        ' but the snap logic below still runs for either button.
+        ' Button 2 is the right button. It hides this piece and shows triangle6_1 in its place, and
+        ' the snap logic below does not run after a right release.
         If e.button = 2 Then
             triangle6_6.Visible = False 'ON REBOUCHE TRIANGLE BLANC
             triangle6_1.Visible = True
             triangle6_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Clearing the flag ends the drag started on mouse down.

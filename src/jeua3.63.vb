@@ -14,11 +14,12 @@ Partial Public Class jeua3
 	Private Sub triangle7_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_1.MouseUpEvent
 		
 		' The right button brings triangle7_2 to the front in place of triangle7_1. The placement
-		' search below still runs for triangle7_1.
+		' search below does not run for triangle7_1.
 		If e.button = 2 Then
 			triangle7_1.Visible = False
 			triangle7_2.Visible = True
 			triangle7_2.BringToFront()
+			Return
 		End If 
 		
 		

@@ -1,11 +1,12 @@
 Partial Public Class jeua3
     Private Sub triangle7_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_2.MouseUpEvent
 
-        ' A right click swaps in triangle7_3, but the drop checks below still run for triangle7_2.
+        ' A right click swaps in triangle7_3, and the drop checks below do not run for triangle7_2.
         If e.button = 2 Then
             triangle7_2.Visible = False
             triangle7_3.Visible = True
             triangle7_3.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag, whatever the snapping below decides.
         If e.button = 1 Then

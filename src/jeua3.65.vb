@@ -12,12 +12,13 @@ Partial Public Class jeua3
 	''' </summary>
 	Private Sub triangle7_3_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_3.MouseUpEvent
 		Dim button As Integer = eventArgs.button
-		' The right button swaps this tile for triangle7_4. The placement logic below still runs
+		' The right button swaps this tile for triangle7_4. The placement logic below does not run
 		' for triangle7_3 afterwards.
 		If button = 2 Then
 			triangle7_3.Visible = False
 			triangle7_4.Visible = True
 			triangle7_4.BringToFront()
+			Return
 		End If
 		If button = 1 Then
 			_mouseDown = False

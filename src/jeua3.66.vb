@@ -10,14 +10,15 @@ Partial Public Class jeua3
 
         Dim fenetre2 As calculseul
 
-        ' A right click swaps in triangle7_5. The handler does not return here, so all the
-        ' neighbour checks below still run on triangle7_4's position.
+        ' A right click swaps in triangle7_5. The handler leaves here, so none of the neighbour
+        ' checks below run.
         If e.button = 2 Then
             triangle7_4.Visible = False
 
             triangle7_5.Visible = True
 
             triangle7_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

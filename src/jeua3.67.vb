@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' sends the piece back to triangle7_2's position and ends the drop.
     ''' </summary>
     Private Sub triangle7_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_5.MouseUpEvent
-        ' Button 2 is the right button. It swaps in triangle7_6 in front of this piece, and the
-        ' drop checks below still run for triangle7_5.
+        ' Button 2 is the right button. It swaps in triangle7_6 in front of this piece, and the drop
+        ' checks below do not run for triangle7_5.
         If e.button = 2 Then
             triangle7_5.Visible = False
             triangle7_6.Visible = True
             triangle7_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown.

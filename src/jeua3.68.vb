@@ -7,12 +7,13 @@ Partial Public Class jeua3
     ''' checked and which numbers fill the exercise window.
     ''' </summary>
     Private Sub triangle7_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_6.MouseUpEvent
-        ' Right button swaps the visible piece for triangle7_1. The placement logic below still
-        ' runs for every button.
+        ' Right button swaps the visible piece for triangle7_1. The placement logic below does not
+        ' run after a right release.
         If e.button = 2 Then
             triangle7_6.Visible = False
             triangle7_1.Visible = True
             triangle7_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then

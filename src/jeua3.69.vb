@@ -13,12 +13,13 @@ Partial Public Class jeua3
         Dim calculstriangle As calculseul
         Dim calculstriangle2 As calculseul
         Dim calculstriangle3 As calculseul
-        ' Button 2 is the right button. It swaps triangle8_1 for triangle8_2, but the handler
-        ' still goes on and tries a snap afterwards.
+        ' Button 2 is the right button. It swaps triangle8_1 for triangle8_2, and the handler leaves
+        ' without trying a snap afterwards.
         If e.button = 2 Then
             triangle8_1.Visible = False
             triangle8_2.Visible = True
             triangle8_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' All nine flags are cleared on every drop, so a value left over from an earlier drop can

@@ -9,14 +9,15 @@ Partial Public Class jeua3
     ''' opening anything or counting. Only one window opens per release.
     ''' </summary>
     Private Sub triangle8_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_2.MouseUpEvent
-        ' The right button (2) swaps this tile for triangle8_3. The rest of the handler still runs
-        ' afterwards, with triangle8_2 hidden.
+        ' The right button (2) swaps this tile for triangle8_3. The rest of the handler does not run
+        ' afterwards.
         If e.button = 2 Then
             triangle8_2.Visible = False
             triangle8_3.Visible = True
             ' Brought to front so triangle8_3 is not drawn behind overlapping controls in the
             ' panel.
             triangle8_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then

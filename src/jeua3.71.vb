@@ -3,12 +3,13 @@ Partial Public Class jeua3
 
     Private Sub triangle8_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_3.MouseUpEvent
         ' A right-button release hides this tile and shows triangle8_4 in its place. The placement
-        ' checks below still run on triangle8_3.
+        ' checks below do not run on triangle8_3.
         If e.button = 2 Then
 
             triangle8_3.Visible = False
             triangle8_4.Visible = True
             triangle8_4.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -4,12 +4,14 @@ Partial Public Class jeua3
     Private Sub triangle8_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) _
         Handles triangle8_4.MouseUpEvent
 
-        ' Neither branch leaves the handler, so the fit checks below run on every button release.
-        ' That includes the right click that has just hidden this piece and shown triangle8_5.
+        ' The right-button branch leaves the handler, so the fit checks below do not run on a
+        ' right-button release. That is the right click that has just hidden this piece and shown
+        ' triangle8_5.
         If (e.button = 2) Then '' rotation du triangle si clic droit
             triangle8_4.Visible = False
             triangle8_5.Visible = True
             triangle8_5.BringToFront()
+            Exit Sub
         End If
 
         If (e.button = 1) Then

@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle8_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_5.MouseUpEvent
         ' A right-button release hides this piece and shows triangle8_6, brought to the front so
-        ' it is drawn and clicked on top. The placement checks below still run for triangle8_5.
+        ' it is drawn and clicked on top. The placement checks below do not run for triangle8_5.
         If e.button = 2 Then
             triangle8_5.Visible = False
             triangle8_6.Visible = True
             triangle8_6.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag tracked by _mouseDown.
         If e.button = 1 Then

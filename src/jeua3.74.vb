@@ -16,6 +16,7 @@ Partial Public Class jeua3
             triangle8_6.Visible = False
             triangle8_1.Visible = True
             triangle8_1.BringToFront()
+            Exit Sub
 
         End If
         ' 1 is the left button; releasing it ends the drag.

@@ -12,12 +12,13 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle9_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_1.MouseUpEvent
         ' In the VB mouse-button codes used by this event, 2 is the right button; it swaps the
-        ' visible tile to triangle9_2. There is no Exit Sub here, so the placement logic below
-        ' still runs after a right click.
+        ' visible tile to triangle9_2. The handler leaves here, so the placement logic below does
+        ' not run after a right click.
         If e.button = 2 Then
             triangle9_1.Visible = False
             triangle9_2.Visible = True
             triangle9_2.BringToFront()
+            Exit Sub
         End If
         ' Button 1 (left) clears _mouseDown on release.
         If e.button = 1 Then

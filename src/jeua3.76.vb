@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits Form
 
     Private Sub triangle9_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_2.MouseUpEvent
-        ' The right button swaps this tile for triangle9_3, but the placement logic below still
-        ' runs for either button.
+        ' The right button swaps this tile for triangle9_3, and the placement logic below does not
+        ' run after a right release.
         If e.button = 2 Then
             triangle9_2.Visible = False
             triangle9_3.Visible = True
             triangle9_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown; a right-button release leaves it unchanged.
         If e.button = 1 Then

@@ -3,13 +3,14 @@ Partial Public Class jeua3
 
     Private Sub triangle9_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_3.MouseUpEvent
         ' In the ActiveX button codes, 2 is the right button and 1 is the left button. The rest of
-        ' the handler runs for either button.
+        ' the handler does not run after a right release.
         If e.button = 2 Then
             ' A right click replaces this piece with triangle9_4 and brings that piece to the
             ' front so it is drawn above the others.
             triangle9_3.Visible = False
             triangle9_4.Visible = True
             triangle9_4.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only when the left button is released.
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle9_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_4.MouseUpEvent
         ' Button 2 hides this piece and shows triangle9_5 in its place. The placement logic below
-        ' still runs on triangle9_4's position.
+        ' does not run.
         If e.button = 2 Then
             triangle9_4.Visible = False
             triangle9_5.Visible = True
             triangle9_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag.
         If e.button = 1 Then

@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle9_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_5.MouseUpEvent
         ' Button 2 (the right button) hides this tile and shows triangle9_6 in front of the other
-        ' controls. The placement logic below still runs afterwards.
+        ' controls. The placement logic below does not run afterwards.
         If e.button = 2 Then
             triangle9_5.Visible = False
             triangle9_6.Visible = True
             triangle9_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 (the left button) ends the drag.
         If e.button = 1 Then

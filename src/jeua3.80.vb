@@ -7,9 +7,9 @@ Partial Public Class jeua3
     ''' other sides at exact offsets. One exercise window opens per accepted drop.
     ''' </summary>
     Private Sub triangle9_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_6.MouseUpEvent
-        ' The right button swaps this tile for triangle9_1. The rest of the handler still runs for
-        ' either button.
-        If e.button = 2 Then triangle9_6.Visible = False : triangle9_1.Visible = True : triangle9_1.BringToFront()
+        ' The right button swaps this tile for triangle9_1. The rest of the handler does not run
+        ' after a right release.
+        If e.button = 2 Then triangle9_6.Visible = False : triangle9_1.Visible = True : triangle9_1.BringToFront() : Exit Sub
 
         If e.button = 1 Then _mouseDown = False
 

@@ -13,7 +13,7 @@ Partial Public Class jeua3
     Private Sub triangle10_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_1.MouseUpEvent
 
         'clic droit de la souris pour bon calcul
-        If e.button = 2 Then triangle10_1.Visible = False : triangle10_2.Visible = True : triangle10_2.BringToFront()
+        If e.button = 2 Then triangle10_1.Visible = False : triangle10_2.Visible = True : triangle10_2.BringToFront() : Exit Sub
         ' The right button swaps this tile for triangle10_2. The handler then runs the full
         ' placement search for either button, so a right click can still snap the tile or open a
         ' question.

@@ -2,13 +2,14 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle10_2_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_2.MouseUpEvent
-        ' A right click hides this tile and brings Triangle10_3 to the front in its place. The
-        ' rest of the handler still runs afterwards, so the position checks below are still made
-        ' on triangle10_2.
+        ' A right click hides this tile and brings Triangle10_3 to the front in its place. The rest
+        ' of the handler does not run afterwards, so the position checks below are not made on
+        ' triangle10_2.
         If e.button = 2 Then
             triangle10_2.Visible = False
             Triangle10_3.Visible = True
             Triangle10_3.BringToFront()
+            Exit Sub
         End If
         ' A left release clears _mouseDown, which ends the drag.
         If e.button = 1 Then

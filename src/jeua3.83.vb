@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle10_3.Visible = False
             triangle10_4.Visible = True
             triangle10_4.BringToFront()
+            Exit Sub
 
         End If
         ' Only button 1 clears _mouseDown. The placement logic below runs for either button.

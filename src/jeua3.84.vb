@@ -14,6 +14,7 @@ Partial Public Class jeua3
             triangle10_4.Visible = False
             triangle10_5.Visible = True
             triangle10_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,11 +9,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle10_5_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle10_5.MouseUpEvent
         ' Right button hides this piece and shows triangle10_6 in its place. The placement checks
-        ' below still run.
+        ' below do not run.
         If e.button = 2 Then
             triangle10_5.Visible = False
             triangle10_6.Visible = True
             triangle10_6.BringToFront()
+            Exit Sub
         End If
 
         ' Left button ends the drag by clearing _mouseDown.

@@ -9,7 +9,7 @@ Partial Public Class jeua3
 	''' Handles the drop of triangle10_6. The piece is tried beside a placed piece first on one
 	''' side, then on the other side, then below one. A successful snap opens one exercise window
 	''' and adds one to the counter. A rejected drop sends the piece back to triangle10_1's
-	''' position. The rest of the handler runs after either mouse button.
+	''' position. The rest of the handler does not run after a right release.
 	''' </summary>
 	Private Sub triangle10_6_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_6.MouseUpEvent
 		
@@ -20,6 +20,7 @@ Partial Public Class jeua3
 			triangle10_6.Visible = False
 			triangle10_1.Visible = True
 			triangle10_1.BringToFront()
+			Exit Sub
 		End If
 		
 		If eventArgs.button = 1 Then 'permet deplacement triangle 

@@ -10,12 +10,12 @@ Partial Public Class jeua3
 
 
         ' Right button (2) hides this piece and shows its companion triangle11_2 in front. The
-        ' handler does not exit here, so the snap checks below still run with this piece's current
-        ' position.
+        ' handler leaves here, so the snap checks below do not run.
         If e.button = 2 Then
             triangle11_1.Visible = False
             triangle11_2.Visible = True
             triangle11_2.BringToFront()
+            Exit Sub
         End If
         ' Left button (1) ends the drag by clearing the _mouseDown flag.
         If e.button = 1 Then

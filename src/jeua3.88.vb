@@ -3,13 +3,14 @@ Partial Public Class jeua3
 
     Private Sub triangle11_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_2.MouseUpEvent
 
-        ' The right button hides this control and brings triangle11_3 to the front. The drop
-        ' checks below still run for this control.
+        ' The right button hides this control and brings triangle11_3 to the front. The drop checks
+        ' below do not run for this control.
         If e.button = 2 Then
 
             triangle11_2.Visible = False
             triangle11_3.Visible = True
             triangle11_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,11 +3,12 @@ Partial Public Class jeua3
 
     Private Sub triangle11_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_3.MouseUpEvent
         ' The right button hides this tile and brings triangle11_4 to the front. The left button
-        ' ends the drag. Everything after this block runs for both buttons.
+        ' ends the drag. Nothing after this block runs for the right button.
         If e.button = 2 Then
             triangle11_3.Visible = False
             triangle11_4.Visible = True
             triangle11_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

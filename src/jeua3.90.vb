@@ -3,12 +3,13 @@ Partial Class jeua3
 
     Private Sub triangle11_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_4.MouseUpEvent
 
-        ' Right button hides this piece and brings triangle11_5 to the front. Nothing returns
-        ' here, so the placement checks below still run for triangle11_4 after a right click.
+        ' Right button hides this piece and brings triangle11_5 to the front. The handler leaves
+        ' here, so the placement checks below do not run for triangle11_4 after a right click.
         If e.button = 2 Then
             triangle11_4.Visible = False
             triangle11_5.Visible = True
             triangle11_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then

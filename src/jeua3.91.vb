@@ -8,12 +8,13 @@ Partial Public Class jeua3
     ''' returns to triangle11_2's position and nothing is counted.
     ''' </summary>
     Private Sub triangle11_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_5.MouseUpEvent
-        ' Button 2 is the right button here. It swaps the visible piece for triangle11_6, but the
-        ' placement checks below still run for triangle11_5 whichever button was released.
+        ' Button 2 is the right button here. It swaps the visible piece for triangle11_6, and the
+        ' placement checks below do not run for triangle11_5 after a right release.
         If e.button = 2 Then
             triangle11_5.Visible = False
             triangle11_6.Visible = True
             triangle11_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -16,12 +16,13 @@ Partial Public Class jeua3
 Dim calcul1 As calculseul
 Dim calcul2 As calculseul
 Dim calcul3 As calculseul
-' Button 2 is the right button and swaps in triangle11_1; the rest of the handler still runs
+' Button 2 is the right button and swaps in triangle11_1; the rest of the handler does not run
 ' afterwards.
 If e.button = 2 Then
 triangle11_6.Visible = False
 triangle11_1.Visible = True
 triangle11_1.BringToFront()
+Exit Sub
 End If
 If e.button = 1 Then
 _mouseDown = False

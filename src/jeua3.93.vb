@@ -7,6 +7,7 @@ Partial Public Class jeua3
             triangle12_1.Visible = 0
             triangle12_2.Visible = 1
             triangle12_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -2,12 +2,13 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle12_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_2.MouseUpEvent
-        ' A right click swaps the visible piece, but the handler does not stop here: all the
-        ' placement checks below still run for triangle12_2.
+        ' A right click swaps the visible piece, and the handler stops here, so none of the
+        ' placement checks below run for triangle12_2.
         If e.button = 2 Then
             triangle12_2.Visible = False
             triangle12_3.Visible = True
             triangle12_3.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release ends the drag state. A right click leaves _mouseDown as it

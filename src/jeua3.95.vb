@@ -9,12 +9,13 @@ Partial Public Class jeua3
     ''' back to triangle12_2's position.
     ''' </summary>
     Private Sub triangle12_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_3.MouseUpEvent
-        ' Button 2 (right) hides this piece and shows triangle12_4 in its place. The placement
-        ' scans below still run for triangle12_3.
+        ' Button 2 (right) hides this piece and shows triangle12_4 in its place. The placement scans
+        ' below do not run for triangle12_3.
         If e.button = 2 Then
             triangle12_3.Visible = False
             triangle12_4.Visible = True
             triangle12_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag. A right click leaves _mouseDown as it was.
         If e.button = 1 Then _mouseDown = False

@@ -8,11 +8,12 @@ Partial Public Class jeua3
     ''' </summary>
     Private Sub triangle12_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_4.MouseUpEvent
         ' Right button hides this tile and shows triangle12_5 on top in its place. The drop checks
-        ' below still run for triangle12_4.
+        ' below do not run for triangle12_4.
         If e.button = 2 Then
             triangle12_4.Visible = False
             triangle12_5.Visible = True
             triangle12_5.BringToFront()
+            Exit Sub
         End If
         ' Left button ends the drag.
         If e.button = 1 Then

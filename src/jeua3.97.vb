@@ -17,11 +17,12 @@ Partial Public Class jeua3
 		Dim calcule As calculseul
 		
 		' The right button swaps visibility to triangle12_6 without moving anything. The placement
-		' checks below still act on triangle12_5.
+		' checks below do not act on triangle12_5.
 		If Button = 2 Then
 			triangle12_5.Visible = False
 			triangle12_6.Visible = True
 			triangle12_6.BringToFront()
+			Exit Sub
 		End If
 		If Button = 1 Then
 			' Releasing the left button ends the drag, so the snap logic below works on the final

@@ -14,12 +14,13 @@ Partial Public Class jeua3
         Dim calc As calculseul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
-        ' Button 2 is the right button. It hides this tile and shows triangle12_1 on top, but
-        ' there is no exit, so the placement checks below still run for triangle12_6.
+        ' Button 2 is the right button. It hides this tile and shows triangle12_1 on top, and the
+        ' handler leaves here, so the placement checks below do not run for triangle12_6.
         If e.button = 2 Then 'click droit
             triangle12_6.Visible = False
             triangle12_1.Visible = True
             triangle12_1.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears the drag state.
         If e.button = 1 Then

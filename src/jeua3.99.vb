@@ -15,12 +15,13 @@ Partial Public Class jeua3
 		Dim calculseul2 As calculseul
 		Dim calculseul3 As calculseul
 		
-		' A right click hides the piece and shows triangle13_2 in front, but the placement checks
-		' below still run.
+		' A right click hides the piece and shows triangle13_2 in front, and the placement checks
+		' below do not run.
 		If e.button = 2 Then
 			triangle13_1.Visible = False 'jeu terminé
 			triangle13_2.Visible = True
 			triangle13_2.BringToFront()
+			Exit Sub
 		End If
 		
 		If e.button = 1 Then
