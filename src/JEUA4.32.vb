@@ -9,12 +9,12 @@ Partial Public Class jeua4
     ''' mismatch or overlap puts the tile back on triangle1_1's spot and ends the handler.
     ''' </summary>
     Private Sub triangle1_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_6.MouseUpEvent
-        ' The placement checks below run whichever button was released, including after the
-        ' right-button swap.
+        ' The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle1_6.Visible = False
             triangle1_1.Visible = True
             triangle1_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' counter does not move.
     ''' </summary>
     Private Sub triangle13_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_2.MouseUpEvent
-        ' The right button swaps in triangle13_3 and brings it to the front. The rest of the
-        ' handler still runs for triangle13_2.
+        ' The right button swaps in triangle13_3 and brings it to the front. The rest of the handler
+        ' does not run for triangle13_2.
         If e.button = 2 Then
             triangle13_2.Visible = False
             triangle13_3.Visible = True
             triangle13_3.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only for the left button.
         If e.button = 1 Then

@@ -12,11 +12,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle13_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_3.MouseUpEvent
         ' Button 2 hides this tile and brings triangle13_4 to the front in its place. The rest of
-        ' the handler still runs for triangle13_3.
+        ' the handler does not run for triangle13_3.
         If e.button = 2 Then
             triangle13_3.Visible = False
             triangle13_4.Visible = True
             triangle13_4.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag state kept in _mouseDown.
         If e.button = 1 Then

@@ -11,12 +11,13 @@ Partial Public Class jeua4
     Private Sub triangle13_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_4.MouseUpEvent
 
 
-        ' The right button swaps the shown piece for triangle13_5, but the snap checks below still
+        ' The right button swaps the shown piece for triangle13_5, and the snap checks below do not
         ' run against triangle13_4.
         If e.button = 2 Then
             triangle13_4.Visible = False
             triangle13_5.Visible = True
             triangle13_5.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button clears the drag flag.

@@ -19,6 +19,7 @@ Partial Public Class jeua4
             triangle13_6.Visible = True 'on fait apparaitre le triangle 5 avec ses deux couleurs
             ' BringToFront keeps triangle13_6 drawn above any piece it overlaps in Panel1.
             triangle13_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -7,12 +7,13 @@ Partial Public Class jeua4
     ''' snap. Every accepted edge adds a row to a single calculseul window.
     ''' </summary>
     Private Sub triangle13_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_6.MouseUpEvent
-        ' The right button swaps this piece for triangle13_1. The placement code below still runs
+        ' The right button swaps this piece for triangle13_1. The placement code below does not run
         ' after the swap.
         If e.button = 2 Then
             triangle13_6.Visible = False
             triangle13_1.Visible = True
             triangle13_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' All nine flags restart at zero on every release. The window rows and the counter depend

@@ -17,6 +17,7 @@ Partial Public Class jeua4
             triangle14_1.Visible = False
             triangle14_2.Visible = True
             triangle14_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,12 +3,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle14_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_2.MouseUpEvent
-        ' A right-click swaps in triangle14_3 as the flipped piece. The placement checks below
-        ' still run for triangle14_2's current position.
+        ' A right-click swaps in triangle14_3 as the flipped piece. The placement checks below do
+        ' not run.
         If e.button = 2 Then
             triangle14_2.Visible = False
             triangle14_3.Visible = True
             triangle14_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag.
         If e.button = 1 Then _mouseDown = False

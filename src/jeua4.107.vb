@@ -3,13 +3,14 @@ Partial Public Class jeua4
 
     Private Sub triangle14_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_3.MouseUpEvent
         ' Right click swaps this tile for triangle14_4 and brings that one to the front. The
-        ' placement checks below still run afterwards.
+        ' placement checks below do not run afterwards.
         If e.button = vbRightButton Then
             triangle14_3.Visible = False
 
             triangle14_4.Visible = True
 
             triangle14_4.BringToFront()
+            Exit Sub
         ElseIf e.button = vbLeftButton Then
             _mouseDown = False
         End If

@@ -7,12 +7,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle14_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_4.MouseUpEvent
         ' Button codes follow the VB6 convention: 1 is the left button and 2 the right. The right
-        ' click swaps in triangle14_5 but does not leave the handler, so the placement scans below
-        ' still run.
+        ' click swaps in triangle14_5 and leaves the handler, so the placement scans below do not
+        ' run.
         If e.button = 2 Then
             triangle14_4.Visible = False
             triangle14_5.Visible = True
             triangle14_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -10,6 +10,7 @@ Partial Public Class jeua4
             triangle14_5.Visible = False
             triangle14_6.Visible = True
             triangle14_6.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag that _mouseDown tracks.
         If e.button = 1 Then

@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle14_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_6.MouseUpEvent
         ' The right button swaps this piece for triangle14_1. Every rejected drop sends the piece
-        ' back to triangle14_1's position. The rest of the handler still runs after the swap.
+        ' back to triangle14_1's position. The rest of the handler does not run after the swap.
         If e.button = 2 Then
             triangle14_6.Visible = False
             triangle14_1.Visible = True
             triangle14_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
 

@@ -8,12 +8,13 @@ Partial Public Class jeua4
         Dim calcul As calculseul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
-        ' Button 2 swaps in triangle15_2 but does not leave the handler, so the placement checks
-        ' below still run.
+        ' Button 2 swaps in triangle15_2 and leaves the handler, so the placement checks below do
+        ' not run.
         If (e.button = 2) Then
             triangle15_1.Visible = False
             triangle15_2.Visible = True
             triangle15_2.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

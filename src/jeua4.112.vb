@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' refusal puts the tile back at triangle15_1's position and leaves the counter unchanged.
     ''' </summary>
     Private Sub triangle15_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_2.MouseUpEvent
-        ' The right button (2) hides this tile and shows triangle15_3 on top in its place. There
-        ' is no return here, so the placement tests below still run for triangle15_2.
+        ' The right button (2) hides this tile and shows triangle15_3 on top in its place. The
+        ' handler leaves here, so the placement tests below do not run for triangle15_2.
         If e.button = 2 Then
             triangle15_2.Visible = False
             triangle15_3.Visible = True
             triangle15_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' sends the tile back to the position of triangle15_2.
     ''' </summary>
     Private Sub triangle15_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_3.MouseUpEvent
-        ' After the swap to triangle15_4 the handler does not exit, so the snap logic below still
-        ' runs for triangle15_3.
+        ' After the swap to triangle15_4 the handler exits, so the snap logic below does not run for
+        ' triangle15_3.
         If e.button = 2 Then
             triangle15_3.Visible = False
             triangle15_4.Visible = True
             triangle15_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a release of button 1 clears _mouseDown; button 2 leaves it as it was.

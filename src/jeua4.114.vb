@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle15_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_4.MouseUpEvent
         ' The right button only hides this tile and brings triangle15_5 to the front in its place.
-        ' Nothing below depends on the button, so the placement checks still run.
+        ' The handler leaves here, so the placement checks below do not run.
         If (e.button = 2) Then
 
             triangle15_4.Visible = False
             triangle15_5.Visible = True
             triangle15_5.BringToFront()
+            Exit Sub
 
         End If
         ' Releasing the left button ends the drag that _mouseDown tracks.

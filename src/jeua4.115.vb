@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle15_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_5.MouseUpEvent
         ' A right-button release hides this tile and shows triangle15_6 in front of it. The snap
-        ' logic below still runs for triangle15_5 afterwards.
+        ' logic below does not run for triangle15_5 afterwards.
         If e.button = 2 Then
             triangle15_5.Visible = False
             triangle15_6.Visible = True
             triangle15_6.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown on a left release ends the drag, so later mouse moves no longer move
         ' the tile.

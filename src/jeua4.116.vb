@@ -9,15 +9,15 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle15_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_6.MouseUpEvent
 
-        ' A right-button release hides this variant and shows triangle15_1 in its place. The
-        ' handler does not return here, so the snap logic below still runs for a right-button
-        ' release.
+        ' A right-button release hides this variant and shows triangle15_1 in its place. The handler
+        ' leaves here, so the snap logic below does not run for a right-button release.
         If e.button = 2 Then
 
             triangle15_6.Visible = False
             triangle15_1.Visible = True
             ' Without BringToFront, triangle15_1 could be drawn behind tiles that overlap it.
             triangle15_1.BringToFront()
+            Exit Sub
 
         End If
 

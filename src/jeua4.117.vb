@@ -11,11 +11,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle16_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_1.MouseUpEvent
         ' Button 2 is the right button: the piece is hidden and triangle16_2 is shown on top in
-        ' its place. The placement checks below still run.
+        ' its place. The placement checks below do not run.
         If e.button = 2 Then
             triangle16_1.Visible = False
             triangle16_2.Visible = True
             triangle16_2.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then _mouseDown = False

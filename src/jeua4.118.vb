@@ -9,13 +9,14 @@ Partial Public Class jeua4
     ''' window opens and the counter does not move.
     ''' </summary>
     Private Sub triangle16_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_2.MouseUpEvent
-        ' Button 2 swaps the visible control to triangle16_3. The placement checks below still run
+        ' Button 2 swaps the visible control to triangle16_3. The placement checks below do not run
         ' afterwards for triangle16_2.
         If e.button = 2 Then
             'L'extremité droite est en haut
             triangle16_2.Visible = False
             triangle16_3.Visible = True
             triangle16_3.BringToFront()
+            Exit Sub
         End If
         ' Only button 1 clears _mouseDown; a button-2 release leaves it as it was.
         If e.button = 1 Then _mouseDown = False

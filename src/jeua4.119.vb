@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle16_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_3.MouseUpEvent
 
-        ' The right button hides this tile and shows triangle16_4 in its place. The placement
-        ' checks below still run for triangle16_3.
+        ' The right button hides this tile and shows triangle16_4 in its place. The placement checks
+        ' below do not run for triangle16_3.
         If e.button = 2 Then
             triangle16_3.Visible = False
             triangle16_4.Visible = True
             triangle16_4.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

@@ -13,7 +13,7 @@ Partial Public Class jeua4
 
 
         ' In these ActiveX mouse events button 2 is the right button and 1 the left. The placement
-        ' logic below runs for both buttons, since neither branch leaves the handler.
+        ' logic below does not run for the right button, since its branch leaves the handler.
         If e.button = 2 Then
 
 
@@ -23,6 +23,7 @@ Partial Public Class jeua4
             ' Bringing triangle16_5 to the front keeps it from being drawn under overlapping
             ' controls in Panel1.
             triangle16_5.BringToFront()
+            Exit Sub
 
         End If
 

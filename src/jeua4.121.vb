@@ -2,12 +2,13 @@ Partial Public Class jeua4
     Inherits Form
 
     Private Sub triangle16_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_5.MouseUpEvent
-        ' Right button (2) swaps in triangle16_6, yet the drop handling below still runs for
+        ' Right button (2) swaps in triangle16_6, and the drop handling below does not run for
         ' triangle16_5. Left button (1) ends the drag.
         If e.button = 2 Then
             triangle16_5.Visible = False
             triangle16_6.Visible = True
             triangle16_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,18 +3,19 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Handles the end of a drag of triangle16_6. It swaps the tile's orientation on a right click
-    ''' and ends the drag on a left click. It then tries three placements in a fixed order: to the
-    ''' right of a placed tile, to its left, or below it. A snap that matches colours opens a
-    ''' calculation window and counts one move. Any mismatch or overlap sends the tile back to
-    ''' triangle16_1's position without counting a move.
+    ''' and ends the drag on a left click. On a left click it then tries three placements in a fixed
+    ''' order: to the right of a placed tile, to its left, or below it. A snap that matches colours
+    ''' opens a calculation window and counts one move. Any mismatch or overlap sends the tile back
+    ''' to triangle16_1's position without counting a move.
     ''' </summary>
     Private Sub triangle16_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_6.MouseUpEvent
-        ' The right button swaps this tile for triangle16_1. The handler does not return here, so
-        ' both buttons go on to the placement checks below.
+        ' The right button swaps this tile for triangle16_1. The handler leaves here, so a right
+        ' click does not go on to the placement checks below.
         If e.button = 2 Then
             triangle16_6.Visible = False
             triangle16_1.Visible = True
             triangle16_1.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag that _mouseDown tracks.
         If e.button = 1 Then

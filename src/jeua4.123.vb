@@ -9,6 +9,7 @@ Partial Public Class jeua4
 
             triangle17_2.Visible = True
             triangle17_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears the drag flag.
         If e.button = 1 Then _mouseDown = False

@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle17_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_2.MouseUpEvent
         ' The right button hides this piece and shows triangle17_3 in front. The drop checks below
-        ' still run for triangle17_2 on the same release.
+        ' do not run for triangle17_2 on the same release.
         If e.button = 2 Then
             triangle17_2.Visible = False
             triangle17_3.Visible = True
             triangle17_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

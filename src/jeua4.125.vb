@@ -10,6 +10,7 @@ Partial Public Class jeua4
             triangle17_3.Visible = False
             triangle17_4.Visible = True
             triangle17_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown. The placement checks below run for any button,
         ' including the right click that just swapped the tile.

@@ -12,12 +12,13 @@ Partial Public Class jeua4
 
 
         ' Button 2 is the right button. The piece is swapped for triangle17_5, which is brought to
-        ' the front so other controls do not cover it. The snapping code below still runs after
-        ' the swap, whichever button was released.
+        ' the front so other controls do not cover it. The snapping code below does not run after a
+        ' right release.
         If e.button = 2 Then
             triangle17_4.Visible = False
             triangle17_5.Visible = True
             triangle17_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button, and clearing _mouseDown ends the drag.

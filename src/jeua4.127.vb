@@ -5,12 +5,13 @@ Partial Public Class jeua4
         Dim form As calculseul
         Dim form2 As calculseul
         Dim form3 As calculseul
-        ' The right button swaps this piece for triangle17_6. The placement checks below still run
+        ' The right button swaps this piece for triangle17_6. The placement checks below do not run
         ' for triangle17_5 afterwards.
         If e.button = 2 Then
             triangle17_5.Visible = False
             triangle17_6.Visible = True
             triangle17_6.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown on left release ends the drag before the drop position is checked.
         If e.button = 1 Then

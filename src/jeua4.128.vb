@@ -19,12 +19,13 @@ Partial Public Class jeua4
 
 
         ' Button 2 is the right button and 1 the left, as in the ActiveX mouse events. A right
-        ' click swaps this piece for triangle17_1, raised above overlapping controls. The
-        ' placement tests below still run for both buttons.
+        ' click swaps this piece for triangle17_1, raised above overlapping controls. The placement
+        ' tests below do not run after a right release.
         If e.button = 2 Then
             triangle17_6.Visible = False
             triangle17_1.Visible = True
             triangle17_1.BringToFront()
+            Exit Sub
         End If
 
 

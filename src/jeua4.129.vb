@@ -7,12 +7,13 @@ Partial Public Class jeua4
     ''' placed-tile counter goes up.
     ''' </summary>
     Private Sub triangle18_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_1.MouseUpEvent
-        ' The right button swaps which tile of the pair is visible. The rest of the handler still
-        ' runs afterwards.
+        ' The right button swaps which tile of the pair is visible. The rest of the handler does not
+        ' run afterwards.
         If e.button = 2 Then
             triangle18_1.Visible = False
             triangle18_2.Visible = True
             triangle18_2.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

@@ -10,14 +10,14 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle18_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_2.MouseUpEvent
         ' Button codes follow the ActiveX convention: 2 is the right button and 1 the left. After
-        ' the swap to triangle18_3 the handler does not return, so the placement checks below
-        ' still run.
+        ' the swap to triangle18_3 the handler returns, so the placement checks below do not run.
         If e.button = 2 Then
             triangle18_2.Visible = False
             triangle18_3.Visible = True
             ' Brings triangle18_3 to the front so it is drawn above any tile it overlaps in
             ' Panel1.
             triangle18_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class jeua4
         If e.button = 2 Then
             triangle18_3.Visible = False
             triangle18_4.Visible = True : triangle18_4.BringToFront()
+            EXIT SUB
         End If
 
 REM Maintien d'un triangle par clique gauche avec la souris pour le manipuler

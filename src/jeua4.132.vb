@@ -3,15 +3,16 @@ Partial Public Class jeua4
 
 #Region "jeu simplifie"
     ''' <summary>
-    ''' Placement runs on every button release. Button 2 swaps this piece for triangle18_5 and
-    ''' button 1 ends the drag, but either way the search below uses triangle18_4's current
-    ''' position.
+    ''' Placement runs on every button release but a right one. Button 2 swaps this piece for
+    ''' triangle18_5 and button 1 ends the drag; after button 1 the search below uses triangle18_4's
+    ''' current position.
     ''' </summary>
     Private Sub triangle18_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_4.MouseUpEvent
         If e.button = 2 Then
             triangle18_4.Visible = False
             triangle18_5.Visible = True
             triangle18_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -7,11 +7,13 @@ Partial Public Class jeua4
 
     Private Sub triangle18_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_5.MouseUpEvent
         ' The right button hides this piece, shows triangle18_6 and brings it to the front. The
-        ' left button only ends the drag. The placement code below runs for either button.
+        ' left button only ends the drag. The placement code below does not run after a right
+        ' release.
         If e.button = 2 Then
             Me.triangle18_5.Visible = False
             Me.triangle18_6.Visible = True
             Me.triangle18_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,11 +10,12 @@ Partial Public Class jeua4
         ' placed tile, to its left, then below it. The first one that snaps opens one worksheet,
         ' and any rejected drop returns the tile to where triangle18_1 sits.
         If e.button = 2 Then
-            ' Button 2 is the right button. It swaps this tile for triangle18_1, and the drop
-            ' logic below still runs afterwards.
+            ' Button 2 is the right button. It swaps this tile for triangle18_1, and the drop logic
+            ' below does not run afterwards.
             triangle18_6.Visible = False
             triangle18_1.Visible = True
             triangle18_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only on a left-button release.

@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle19_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_1.MouseUpEvent
         ' The right button hides this tile and brings triangle19_2 to the front. The placement
-        ' checks below still run on triangle19_1.
+        ' checks below do not run on triangle19_1.
         If e.button = 2 Then
             triangle19_1.Visible = False
             triangle19_2.Visible = True
             triangle19_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown; a right release leaves it unchanged.
         If e.button = 1 Then

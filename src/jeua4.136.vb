@@ -8,13 +8,14 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle19_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_2.MouseUpEvent
 
-        ' Button 2 is the right button and 1 the left. A right click does not end the handler, so
-        ' the placement checks below still run.
+        ' Button 2 is the right button and 1 the left. A right click ends the handler, so the
+        ' placement checks below do not run.
         If e.button = 2 Then 'clic droit
 
             triangle19_2.Visible = False 'on affiche le triangle source
             triangle19_3.Visible = True
             triangle19_3.BringToFront()
+            Exit Sub
 
         End If
 

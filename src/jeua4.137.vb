@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle19_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_3.MouseUpEvent
 
-        ' A right-click hides this piece and brings triangle19_4 to the front in its place. The
-        ' snap logic below still runs for triangle19_3.
+        ' A right-click hides this piece and brings triangle19_4 to the front in its place. The snap
+        ' logic below does not run for triangle19_3.
         If e.button = 2 Then
             triangle19_3.Visible = False
             triangle19_4.Visible = True
             triangle19_4.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' counter.
     ''' </summary>
     Private Sub triangle19_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_4.MouseUpEvent
-        ' Button 2 (right) swaps in triangle19_5 in front of this tile. The handler does not exit,
-        ' so the drop logic below still runs for triangle19_4.
+        ' Button 2 (right) swaps in triangle19_5 in front of this tile. The handler exits, so the
+        ' drop logic below does not run for triangle19_4.
         If e.button = 2 Then
             triangle19_4.Visible = False
             triangle19_5.Visible = True
             triangle19_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag.
         If e.button = 1 Then _mouseDown = False

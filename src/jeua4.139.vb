@@ -8,11 +8,12 @@ Partial Public Class jeua4
     Private Sub triangle19_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_5.MouseUpEvent
 
         ' Button 2 swaps this tile for triangle19_6 and brings that one to the front. Button 1
-        ' ends the drag. The placement checks below run whichever button was released.
+        ' ends the drag. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle19_5.Visible = False
             triangle19_6.Visible = True
             triangle19_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -5,12 +5,13 @@ Partial Public Class jeua4
 
    Private Sub triangle19_6_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle19_6.MouseUpEvent
         ' The right button swaps this piece for triangle19_1: this one is hidden, the other is
-        ' shown and brought to the front so no other control covers it. The handler does not stop
-        ' here, so the placement checks below still run on this release.
+        ' shown and brought to the front so no other control covers it. The handler returns here, so
+        ' the placement checks below do not run on this release.
         If e.button = 2 Then
             triangle19_6.Visible = False
             triangle19_1.Visible = True
             triangle19_1.BringToFront()
+            Return
         End If
         If e.button = 1 Then
             ' The left button ends the drag by clearing _mouseDown. The checks below run whichever

@@ -13,12 +13,13 @@ Partial Public Class jeua4
 
 
         ' Right button swaps the visible face: triangle20_1 is hidden and triangle20_2 is shown in
-        ' front. The rest of the handler still runs for triangle20_1 after the swap.
+        ' front. The rest of the handler does not run for triangle20_1 after the swap.
         If e.button = 2 Then
             triangle20_1.Visible = False
             triangle20_2.Visible = True
 
             triangle20_2.BringToFront()
+            Exit Sub
 
         End If
 

@@ -5,7 +5,7 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
     Private Sub triangle20_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_2.MouseUpEvent
         ' The right button swaps in triangle20_3 and brings it in front, and the left button ends
-        ' the drag. The placement checks below run in both cases.
+        ' the drag. The placement checks below do not run after a right release.
         If e.button = 2 Then
 
 
@@ -13,6 +13,7 @@ Partial Public Class jeua4
 
             triangle20_3.Visible = True
             triangle20_3.BringToFront()
+            Exit Sub
 
 
         End If

@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle20_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_3.MouseUpEvent
         ' The right button swaps this tile for triangle20_4 at the front. The rest of the handler
-        ' still runs for triangle20_3 even though it is now hidden.
+        ' does not run for triangle20_3.
         If e.button = 2 Then
             triangle20_3.Visible = False
             triangle20_4.Visible = True
             triangle20_4.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag state.
         If e.button = 1 Then

@@ -8,6 +8,7 @@ Partial Public Class jeua4
             triangle20_4.Visible = False
             triangle20_5.Visible = True
             triangle20_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -8,6 +8,7 @@ Partial Public Class jeua4
             triangle20_5.Visible = False
             triangle20_6.Visible = True
             triangle20_6.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only for button 1, so only a left release ends the drag flag.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' leaves through Exit Sub.
     ''' </summary>
     Private Sub triangle20_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_6.MouseUpEvent
-        ' A right click hides this tile and shows triangle20_1 in its place. There is no Exit Sub
-        ' here, so the snapping code below still runs for a right click.
+        ' A right click hides this tile and shows triangle20_1 in its place. The handler leaves
+        ' here, so the snapping code below does not run for a right click.
         If e.button = 2 Then
             triangle20_6.Visible = False
             triangle20_1.Visible = True
             triangle20_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle21_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle21_1.MouseUpEvent
 
-        ' Button 2 swaps the visible tile to triangle21_2. The placement code below still runs for
-        ' either button.
+        ' Button 2 swaps the visible tile to triangle21_2. The placement code below does not run
+        ' after a right release.
         If e.button = 2 Then
             triangle21_1.Visible = False
             triangle21_2.Visible = True
             triangle21_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle21_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_2.MouseUpEvent
 
-        ' Button code 2 hides this variant and shows triangle21_3 in its place. The placement
-        ' checks below still run afterwards.
+        ' Button code 2 hides this variant and shows triangle21_3 in its place. The placement checks
+        ' below do not run afterwards.
         If e.button = 2 Then
             triangle21_2.Visible = False
             triangle21_3.Visible = True
             triangle21_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle21_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_3.MouseUpEvent 'lorsque le bouton de la souris est relâché
         ' The right button swaps this piece for triangle21_4: this one is hidden and the other is
-        ' shown and brought to the front. The rest of the handler still runs for triangle21_3.
+        ' shown and brought to the front. The rest of the handler does not run for triangle21_3.
         If e.button = 2 Then
             triangle21_3.Visible = False
             triangle21_4.Visible = True
             triangle21_4.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag. The fit checks below run whichever button was
         ' released.

@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle21_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_4.MouseUpEvent
         ' Right button hides this triangle and brings triangle21_5 to the front in its place. The
-        ' placement logic below still runs afterwards for either button.
+        ' placement logic below does not run after a right release.
         If e.button = 2 Then
             triangle21_4.Visible = False
             triangle21_5.Visible = True
             triangle21_5.BringToFront()
+            Exit Sub
         End If
         ' Left button ends the drag so later mouse moves no longer drag the triangle.
         If e.button = 1 Then

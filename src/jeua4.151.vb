@@ -2,12 +2,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle21_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_5.MouseUpEvent
-        ' Button 2 swaps the visible tile to triangle21_6, but the placement logic below still
-        ' runs on triangle21_5.
+        ' Button 2 swaps the visible tile to triangle21_6, and the placement logic below does not
+        ' run on triangle21_5.
         If e.button = 2 Then
             triangle21_5.Visible = False
             triangle21_6.Visible = True
             triangle21_6.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 clears _mouseDown, which ends the drag state before the tile is checked.

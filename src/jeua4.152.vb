@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' triangle21_1's position and leaves the counter unchanged.
     ''' </summary>
     Private Sub triangle21_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_6.MouseUpEvent
-        ' A right release hides this piece and shows triangle21_1 in front of it. The matching
-        ' below still runs, whichever button was released.
+        ' A right release hides this piece and shows triangle21_1 in front of it. The matching below
+        ' does not run after a right release.
         If e.button = 2 Then
             triangle21_6.Visible = False
             triangle21_1.Visible = True
             triangle21_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

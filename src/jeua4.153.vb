@@ -9,12 +9,13 @@ Partial Public Class jeua4
 	
 	Private Sub triangle22_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_1.MouseUpEvent
 		
-		' Right button swaps to triangle22_2. The rest of the handler still runs on the now hidden
+		' Right button swaps to triangle22_2. The rest of the handler does not run on the now hidden
 		' triangle22_1.
 		If e.button = 2 Then
 			triangle22_1.Visible = False
 			triangle22_2.Visible = True
 			triangle22_2.BringToFront()
+			Exit Sub
 		End If
 		
 		If e.button = 1 Then

@@ -2,12 +2,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle22_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_2.MouseUpEvent
-        ' The right button hides this piece and shows triangle22_3 in its place. The checks below
-        ' still run for triangle22_2 whichever button was released.
+        ' The right button hides this piece and shows triangle22_3 in its place. The checks below do
+        ' not run for triangle22_2 after a right release.
         If e.button = 2 Then
             triangle22_2.Visible = False
             triangle22_3.Visible = True
             triangle22_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

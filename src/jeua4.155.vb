@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' triangle22_2.
     ''' </summary>
     Private Sub triangle22_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_3.MouseUpEvent
-        ' A right-button release hides this tile and shows triangle22_4 in front of it. The
-        ' snapping checks below still run for this tile on that release.
+        ' A right-button release hides this tile and shows triangle22_4 in front of it. The snapping
+        ' checks below do not run for this tile on that release.
         If e.button = 2 Then
             Me.triangle22_3.Visible = False
             Me.triangle22_4.Visible = True
             Me.triangle22_4.BringToFront()
+            Exit Sub
         End If
         ' The snapping logic below runs for either button. Only the left button clears _mouseDown.
         If e.button = 1 Then

@@ -3,14 +3,15 @@ Partial Public Class jeua4
 
     Private Sub triangle22_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_4.MouseUpEvent
 
-        ' The handler does not return after the swap, so the placement checks below still run on
-        ' triangle22_4 even though it is now hidden.
+        ' The handler returns after the swap, so the placement checks below do not run on
+        ' triangle22_4.
         If (e.button = 2) Then  'clic droit
 
             triangle22_4.Visible = False
             triangle22_5.Visible = True
 
             triangle22_5.BringToFront()
+            Exit Sub
 
         End If
 

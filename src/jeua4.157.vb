@@ -3,13 +3,14 @@ Partial Public Class jeua4
 
     Private Sub triangle22_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_5.MouseUpEvent
 
-        ' Button 2 hides this tile and brings triangle22_6 to the front. The placement checks
-        ' below still run with triangle22_5's position.
+        ' Button 2 hides this tile and brings triangle22_6 to the front. The placement checks below
+        ' do not run.
         If e.button = 2 Then
 
             triangle22_5.Visible = False
             triangle22_6.Visible = True
             triangle22_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag by clearing _mouseDown.
         If e.button = 1 Then _mouseDown = False

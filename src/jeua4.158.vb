@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle22_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_6.MouseUpEvent
         ' A right-button release swaps this piece for triangle22_1, whose Top/Left is also the
-        ' spot every rejected drop returns to. The placement checks below still run afterwards.
+        ' spot every rejected drop returns to. The placement checks below do not run afterwards.
         If e.button = 2 Then
             triangle22_6.Visible = False
             triangle22_1.Visible = True
             triangle22_1.BringToFront()
+            Exit Sub
         End If
 
         ' On a left-button release the drag ends here, and the drop is judged below from where the

@@ -8,11 +8,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle23_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_1.MouseUpEvent
         ' A right click hides this piece and brings its alternate, triangle23_2, to the front. The
-        ' rest of the handler still runs afterwards.
+        ' rest of the handler does not run afterwards.
         If e.button = 2 Then
             triangle23_1.Visible = False
             triangle23_2.Visible = True
             triangle23_2.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag started elsewhere through _mouseDown.
         If e.button = 1 Then

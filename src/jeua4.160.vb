@@ -10,12 +10,13 @@ Partial Public Class jeua4
         Dim w As calculseul
         Dim x As calculseul
         Dim y As calculseul
-        ' The right button hides this piece and shows triangle23_3 in front, yet the snap search
-        ' below still runs for triangle23_2.
+        ' The right button hides this piece and shows triangle23_3 in front, and the snap search
+        ' below does not run for triangle23_2.
         If e.button = 2 Then
             triangle23_2.Visible = False
             triangle23_3.Visible = True
             triangle23_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class jeua4
         Dim jeu4 As calculseul
 
 
-        ' A right-button release hides this tile and shows triangle23_4 on top. The handler does
-        ' not return here, so the placement checks below still run.
+        ' A right-button release hides this tile and shows triangle23_4 on top. The handler leaves
+        ' here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle23_3.Visible = False
             triangle23_4.Visible = True
             triangle23_4.BringToFront()
+            Exit Sub
 
         End If
 

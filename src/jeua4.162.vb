@@ -3,12 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle23_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_4.MouseUpEvent
         ' The right button swaps this piece for triangle23_5 and brings that one to the front. The
-        ' left button ends the drag. The snap search below runs on every release, whichever button
-        ' was used.
+        ' left button ends the drag. The snap search below does not run after a right release.
         If e.button = 2 Then
             triangle23_4.Visible = False
             triangle23_5.Visible = True
             triangle23_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

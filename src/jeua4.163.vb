@@ -2,12 +2,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle23_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_5.MouseUpEvent
-        ' A right release swaps in triangle23_6, but the handler carries on. The hidden
-        ' triangle23_5 is still tested and may snap.
+        ' A right release swaps in triangle23_6, and the handler leaves. The hidden triangle23_5 is
+        ' not tested and cannot snap.
         If e.button = vbRightButton Then
             triangle23_5.Visible = False
             triangle23_6.Visible = True
             triangle23_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown; a right release leaves it as it was.

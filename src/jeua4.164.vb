@@ -7,6 +7,7 @@ Partial Public Class jeua4
             triangle23_6.Visible = 0
             triangle23_1.Visible = 1
             triangle23_1.BringToFront()
+            Exit Sub
         End If
 
 

@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle24_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_1.MouseUpEvent
         ' Button 2 is the right mouse button. It swaps this piece for its twin triangle24_2 and
-        ' brings the twin to the front. The drop logic below still runs afterwards.
+        ' brings the twin to the front. The drop logic below does not run afterwards.
         If e.button = 2 Then
             triangle24_1.Visible = False
             triangle24_2.Visible = True
             triangle24_2.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 is the left mouse button. Releasing it clears _mouseDown, which ends the drag.

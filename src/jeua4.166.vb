@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle24_2_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle24_2.MouseUpEvent
         Dim calcul, calcul2, calcul3 As calculseul
-        ' Button 2 is the right button. The piece is swapped for triangle24_3, yet the placement
-        ' scan below still runs on triangle24_2.
+        ' Button 2 is the right button. The piece is swapped for triangle24_3, and the placement
+        ' scan below does not run on triangle24_2.
         If e.button = 2 Then
             triangle24_2.Visible = False
             triangle24_3.Visible = True
             triangle24_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,14 +9,15 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle24_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_3.MouseUpEvent
 
-        ' triangle24_4 is shown where it already is; this handler does not move it. The checks
-        ' below still run after the swap.
+        ' triangle24_4 is shown where it already is; this handler does not move it. The checks below
+        ' do not run after the swap.
         If e.button = 2 Then
 
             ' a droite
             triangle24_3.Visible = False
             triangle24_4.Visible = True
             triangle24_4.BringToFront()
+            Return
 
         End If
 

@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle24_4.Visible = False
             triangle24_5.Visible = True
             triangle24_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown; a right-button release leaves it as it

@@ -6,11 +6,12 @@ Partial Public Class jeua4
         ' most one window opens per release.
         Dim calculseul1, calculseul2, calculseul3 As calculseul
         ' Button 2 is the right button. It hides this piece and brings triangle24_6 to the front,
-        ' yet the drop checks below still run for triangle24_5.
+        ' and the drop checks below do not run for triangle24_5.
         If e.button = 2 Then
             triangle24_5.Visible = False
             triangle24_6.Visible = True
             triangle24_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button, and clearing _mouseDown ends the drag.
         If e.button = 1 Then

@@ -8,8 +8,8 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle24_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_6.MouseUpEvent
         ' A right click hides this piece and shows triangle24_1 in its place. The rest of the
-        ' handler still runs.
-        If e.button = 2 Then triangle24_6.Visible = False : triangle24_1.Visible = True : triangle24_1.BringToFront()
+        ' handler does not run.
+        If e.button = 2 Then triangle24_6.Visible = False : triangle24_1.Visible = True : triangle24_1.BringToFront() : Exit Sub
         If e.button = 1 Then _mouseDown = False
         ' These flags outlive the call, so they are cleared before every drop. Each later test of
         ' a flag must see 1 only for a link found during this drop.

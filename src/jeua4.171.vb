@@ -2,13 +2,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle25_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_1.MouseUpEvent
-        ' There is no Exit Sub here, so after a right-click swap the placement tests below still
-        ' run against triangle25_1's current position.
+        ' The handler leaves here, so after a right-click swap the placement tests below do not run.
         If e.button = vbRightButton Then
 
             triangle25_1.Visible = False
             triangle25_2.Visible = True
             triangle25_2.BringToFront()
+            Exit Sub
 
         End If
 

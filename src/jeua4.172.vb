@@ -13,12 +13,13 @@ Partial Public Class jeua4
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' Button 2 is the right mouse button. The tile is swapped for triangle25_3, but the rest
-        ' of the handler still runs for triangle25_2.
+        ' Button 2 is the right mouse button. The tile is swapped for triangle25_3, and the rest of
+        ' the handler does not run for triangle25_2.
         If e.button = 2 Then
             triangle25_2.Visible = False
             triangle25_3.Visible = True
             triangle25_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle25_3.Visible = False
             triangle25_4.Visible = True
             triangle25_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

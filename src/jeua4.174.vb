@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' then opens one exercise sheet and counts the piece.
     ''' </summary>
     Private Sub triangle25_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_4.MouseUpEvent
-        ' A right click swaps this piece for triangle25_5 and shows it on top. The handler does
-        ' not stop here, so the placement tests below still run on triangle25_4.
+        ' A right click swaps this piece for triangle25_5 and shows it on top. The handler leaves
+        ' here, so the placement tests below do not run on triangle25_4.
         If e.button = 2 Then
             triangle25_4.Visible = False
             triangle25_5.Visible = True
             triangle25_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -12,11 +12,12 @@ Partial Public Class jeua4
         Dim f2 As calculseul
         Dim f3 As calculseul
         ' The right button hides this piece and shows triangle25_6 on top in its place. The
-        ' placement checks below still run for triangle25_5.
+        ' placement checks below do not run for triangle25_5.
         If e.button = 2 Then
             triangle25_5.Visible = False
             triangle25_6.Visible = True
             triangle25_6.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

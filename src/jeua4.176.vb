@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle25_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_6.MouseUpEvent
         ' A right-button release hides this piece and shows triangle25_1 in its place. The snap
-        ' checks below still run on triangle25_6 for either button.
+        ' checks below do not run on triangle25_6 after a right release.
         If e.button = 2 Then
             triangle25_6.Visible = False
             triangle25_1.Visible = True
             triangle25_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -17,6 +17,7 @@ Partial Public Class jeua4
             triangle26_1.Visible = False
             triangle26_2.Visible = True
             triangle26_2.BringToFront()
+            Exit Sub
         End If
         ' Only button 1 clears the drag flag. The placement logic below runs whichever button is
         ' released.

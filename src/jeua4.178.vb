@@ -4,11 +4,12 @@ Partial Public Class jeua4
 
     Private Sub triangle26_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_2.MouseUpEvent
         ' On a right-button release, this tile is hidden and triangle26_3 is shown in front. The
-        ' placement detection below still runs for triangle26_2.
+        ' placement detection below does not run for triangle26_2.
         If e.button = 2 Then
             triangle26_2.Visible = False
             triangle26_3.Visible = True
             triangle26_3.BringToFront()
+            Exit Sub
 
         End If
 

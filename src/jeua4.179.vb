@@ -10,12 +10,13 @@ Partial Public Class jeua4
     Private Sub triangle26_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_3.MouseUpEvent
 
 
-        ' Right button (2) swaps this piece for triangle26_4. The rest of the handler still runs
+        ' Right button (2) swaps this piece for triangle26_4. The rest of the handler does not run
         ' for the now-hidden triangle26_3.
         If e.button = 2 Then
             triangle26_3.Visible = False
             triangle26_4.Visible = True
             triangle26_4.BringToFront()
+            Exit Sub
 
 
         End If

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle26_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_4.MouseUpEvent
         ' Button codes follow the VB convention: 1 is left and 2 is right. Right-click shows
-        ' triangle26_5 in place of this piece, and the rest of the handler still runs for
+        ' triangle26_5 in place of this piece, and the rest of the handler does not run for
         ' triangle26_4.
         If e.button = 2 Then
             triangle26_4.Visible = False
             triangle26_5.Visible = True
             triangle26_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle26_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_5.MouseUpEvent
 
-        ' The right button (code 2) swaps to triangle26_6 and brings it to the front. The snap
-        ' logic below still runs on triangle26_5 for either button.
+        ' The right button (code 2) swaps to triangle26_6 and brings it to the front. The snap logic
+        ' below does not run on triangle26_5 after a right release.
         If e.button = 2 Then
             triangle26_5.Visible = False
             triangle26_6.Visible = True
             triangle26_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
 

@@ -26,6 +26,7 @@ Partial Public Class jeua4
 			Me.triangle26_6.Visible = False
 			Me.triangle26_1.Visible = True
 			Me.triangle26_1.BringToFront()
+			Exit Sub
 		End If
 		
 		' Button 1 is the left button. Clearing _mouseDown ends the drag, so later mouse moves no

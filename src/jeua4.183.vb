@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle27_1_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_1.MouseUpEvent
         ' Button 2 is the right button: it hides triangle27_1, shows triangle27_2 and brings that
-        ' one to the front. The placement checks below still run.
+        ' one to the front. The placement checks below do not run.
         If e.button = 2 Then
             triangle27_1.Visible = False
             triangle27_2.Visible = True
             triangle27_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown; a right-button release leaves it as it

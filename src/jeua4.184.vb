@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle27_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_2.MouseUpEvent
 
-        ' The right button hides this control and brings triangle27_3 to the front. The rest of
-        ' the method still runs with triangle27_2's position.
+        ' The right button hides this control and brings triangle27_3 to the front. The rest of the
+        ' method does not run.
         If e.button = vbRightButton Then
             triangle27_2.Visible = False
             triangle27_3.Visible = True
             triangle27_3.BringToFront()
+            Exit Sub
         End If
         ' Button value 1 is the left button, which ends the drag.
         If e.button = 1 Then

@@ -11,12 +11,13 @@ Partial Public Class jeua4
     Private Sub triangle27_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_3.MouseUpEvent
 
 
-        ' The right button hides this tile and shows triangle27_4 in its place. The placement
-        ' checks below still run for every button, not only the left one.
+        ' The right button hides this tile and shows triangle27_4 in its place. The placement checks
+        ' below do not run after a right release.
         If e.button = 2 Then 'clic droit
             triangle27_3.Visible = False
             triangle27_4.Visible = True
             triangle27_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

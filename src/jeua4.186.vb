@@ -12,11 +12,12 @@ Partial Public Class jeua4
 
 
         ' The right button swaps this piece for triangle27_5 and brings that one to the front. The
-        ' snap logic below still runs for triangle27_4.
+        ' snap logic below does not run for triangle27_4.
         If e.button = 2 Then
             triangle27_4.Visible = 0
             triangle27_5.Visible = 1
             triangle27_5.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button ends the drag.

@@ -3,12 +3,13 @@ Partial Public Class jeua4
 
 
     Private Sub triangle27_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_5.MouseUpEvent
-        ' On a right click, triangle27_6 is shown in place of this piece. The handler does not
-        ' return here, so the drop checks below still run on triangle27_5.
+        ' On a right click, triangle27_6 is shown in place of this piece. The handler leaves here,
+        ' so the drop checks below do not run on triangle27_5.
         If e.button = 2 Then
             Me.triangle27_5.Visible = False
             Me.triangle27_6.Visible = True
             Me.triangle27_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             Me._MouseDown = False

@@ -11,11 +11,12 @@ Partial Public Class jeua4
     Private Sub triangle27_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_6.MouseUpEvent
 
         ' A right click swaps this piece for triangle27_1 and brings that one to the front. The
-        ' handler does not return here, so the placement checks below still run.
+        ' handler leaves here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle27_6.Visible = False
             triangle27_1.Visible = True
             triangle27_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears the drag flag.

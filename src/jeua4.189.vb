@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle28_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_1.MouseUpEvent
         ' Button code 2 is the right button. The numbered tile is hidden and its blank twin
-        ' triangle28_2 is shown in front. Processing does not stop here.
+        ' triangle28_2 is shown in front. Processing stops here.
         If e.button = 2 Then
             triangle28_1.Visible = False
             triangle28_2.Visible = True
             triangle28_2.BringToFront()
+            Exit Sub
         End If
 
 

@@ -3,17 +3,18 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Handles the release of the dragged tile. Right button swaps in triangle28_3 and left button
-    ''' ends the drag. Every release, whatever the button, then tries three placements in order: 30
-    ''' px right of a placed tile, 30 px left, then 53 px below. Later cases run only if earlier
-    ''' ones did not snap.
+    ''' ends the drag. Every release but a right one then tries three placements in order: 30 px
+    ''' right of a placed tile, 30 px left, then 53 px below. Later cases run only if earlier ones
+    ''' did not snap.
     ''' </summary>
     Private Sub triangle28_2_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_2.MouseUpEvent
-        ' Right button hides this tile and shows triangle28_3 in its place. The snapping code
-        ' below still runs afterwards on triangle28_2.
+        ' Right button hides this tile and shows triangle28_3 in its place. The snapping code below
+        ' does not run afterwards on triangle28_2.
         If e.button = 2 Then
             triangle28_2.Visible = False
             triangle28_3.Visible = True
             triangle28_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -7,11 +7,12 @@ Partial Public Class jeua4
     Private Sub triangle28_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_3.MouseUpEvent
 
         ' A right release hides this piece and brings triangle28_4 to the front. The rest of the
-        ' handler still runs for triangle28_3 afterwards.
+        ' handler does not run for triangle28_3 afterwards.
         If e.button = 2 Then
             triangle28_3.Visible = False
             triangle28_4.Visible = True
             triangle28_4.BringToFront()
+            Exit Sub
         End If
 
 

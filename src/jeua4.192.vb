@@ -16,12 +16,13 @@ Partial Public Class jeua4
         ' One form variable per placement case. At most one case snaps per drop, so at most one of
         ' these is created.
         Dim calculseul1, calculseul2, calculseul3 As calculseul
-        ' Button 2 hides this tile and shows triangle28_5 in front in its place. No Exit Sub
-        ' follows, so the rest of the handler still runs for triangle28_4.
+        ' Button 2 hides this tile and shows triangle28_5 in front in its place. The handler leaves
+        ' here, so the rest of the handler does not run for triangle28_4.
         If e.button = 2 Then
             triangle28_4.Visible = False
             triangle28_5.Visible = True
             triangle28_5.BringToFront()
+            Exit Sub
         End If
         ' Only button 1 clears the drag flag; other buttons leave _mouseDown as it was.
         If e.button = 1 Then

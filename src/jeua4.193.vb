@@ -5,13 +5,14 @@ Partial Public Class jeua4
     Private Sub triangle28_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_5.MouseUpEvent
 
 
-        ' Right button swaps this piece for triangle28_6. The placement checks below still run for
-        ' any button, including right after the swap.
+        ' Right button swaps this piece for triangle28_6. The placement checks below do not run
+        ' right after the swap.
         If e.button = 2 Then
 
             triangle28_5.Visible = False
             triangle28_6.Visible = True
             triangle28_6.BringToFront()
+            Exit Sub
         End If
 
 

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' position and leaves without a window or count.
     ''' </summary>
     Private Sub triangle28_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_6.MouseUpEvent
-        ' Button 2 is the right mouse button. It shows triangle28_1 in place of this piece, but
-        ' the placement search below still runs afterwards.
+        ' Button 2 is the right mouse button. It shows triangle28_1 in place of this piece, and the
+        ' placement search below does not run afterwards.
         If e.button = 2 Then
             triangle28_6.Visible = False
             triangle28_1.Visible = True
             triangle28_1.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag started elsewhere through _mouseDown.
         If e.button = 1 Then

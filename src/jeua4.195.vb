@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle29_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_1.MouseUpEvent
         ' Button 2 is the right button. triangle29_1 is hidden and triangle29_2 is shown in front,
-        ' but the placement checks below still run.
+        ' and the placement checks below do not run.
         If e.button = 2 Then
             triangle29_1.Visible = False
             triangle29_2.Visible = True
             triangle29_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown.
         If e.button = 1 Then

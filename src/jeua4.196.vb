@@ -12,13 +12,13 @@ Partial Public Class jeua4
         Dim calculseul2 As calculseul
         Dim calculseul1 As calculseul
         Dim calculseul3 As calculseul
-        ' Button values follow the VB convention: 1 is left, 2 is right. The handler does not
-        ' return after the swap, so the placement checks below still run on the now hidden
-        ' triangle29_2.
+        ' Button values follow the VB convention: 1 is left, 2 is right. The handler returns after
+        ' the swap, so the placement checks below do not run on the now hidden triangle29_2.
         If e.button = 2 Then
             triangle29_2.Visible = False
             triangle29_3.Visible = True
             triangle29_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,10 +9,11 @@ Partial Public Class jeua4
 
         If e.button = 2 Then ' bouton droit active rotation
             ' The right button swaps which copy is visible: triangle29_3 is hidden and
-            ' triangle29_4 is shown on top. The placement checks below still run on triangle29_3.
+            ' triangle29_4 is shown on top. The placement checks below do not run on triangle29_3.
             triangle29_3.Visible = False ' on masque le triangle mobile
             triangle29_4.Visible = True 'on affiche le triangle fixe
             triangle29_4.BringToFront() ' on remet le triangle fixe au dessus
+            Exit Sub
 
         End If
 

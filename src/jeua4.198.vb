@@ -18,6 +18,7 @@ Partial Public Class jeua4
             triangle29_4.Visible = False
             triangle29_5.Visible = True
             triangle29_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown; other buttons leave the drag flag as it

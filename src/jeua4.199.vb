@@ -14,12 +14,13 @@ Partial Public Class jeua4
 
 
         ' The control reports the button as 1 for left and 2 for right. A right click hides this
-        ' tile and shows triangle29_6 in front, but the rest of the handler still runs on
+        ' tile and shows triangle29_6 in front, and the rest of the handler does not run on
         ' triangle29_5.
         If e.button = 2 Then
             triangle29_5.Visible = False
             triangle29_6.Visible = True
             triangle29_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' or a count.
     ''' </summary>
     Private Sub triangle29_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_6.MouseUpEvent
-        ' The right button hides this piece and shows triangle29_1 on top. There is no Exit Sub
-        ' here, so the snap logic below still runs on triangle29_6 afterwards.
+        ' The right button hides this piece and shows triangle29_1 on top. The handler leaves here,
+        ' so the snap logic below does not run on triangle29_6 afterwards.
         If e.button = 2 Then
             triangle29_6.Visible = False
             triangle29_1.Visible = True
             triangle29_1.BringToFront()
+            Exit Sub
 
         End If
 

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' tile. Any rejection sends the tile back to where triangle30_2 sits.
     ''' </summary>
     Private Sub triangle30_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_1.MouseUpEvent
-        ' There is no Exit Sub after the right-button swap, so the placement search below also
-        ' runs after a right click.
+        ' An Exit Sub follows the right-button swap, so the placement search below does not run
+        ' after a right click.
         If e.button = 2 Then
             triangle30_1.Visible = False
             triangle30_2.Visible = True
             triangle30_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown. A right release leaves it as it was.

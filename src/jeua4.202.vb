@@ -9,12 +9,13 @@ Partial Class jeua4
     ''' position and ends the handler.
     ''' </summary>
     Private Sub triangle30_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_2.MouseUpEvent
-        ' The right button swaps this piece for triangle30_3. The handler does not return here, so
-        ' the placement checks below still run after a right click.
+        ' The right button swaps this piece for triangle30_3. The handler leaves here, so the
+        ' placement checks below do not run after a right click.
         If e.button = 2 Then
             triangle30_2.Visible = False '/// cache le triangle sélectionné
             triangle30_3.Visible = True
             triangle30_3.BringToFront()
+            Exit Sub
         End If
 
 

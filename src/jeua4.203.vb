@@ -10,13 +10,14 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle30_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_3.MouseUpEvent
         Dim fenetre As calculseul
-        ' The right button swaps in triangle30_4 at the front. The rest of the handler still runs
+        ' The right button swaps in triangle30_4 at the front. The rest of the handler does not run
         ' for triangle30_3 afterwards.
         If e.button = 2 Then
 
             triangle30_3.Visible = False
             triangle30_4.Visible = True
             triangle30_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

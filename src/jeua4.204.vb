@@ -8,6 +8,7 @@ Partial Public Class jeua4
             triangle30_4.Visible = False
             triangle30_5.Visible = True
             triangle30_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; releasing it ends the drag.

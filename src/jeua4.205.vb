@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' touching edge, or an occupied slot, sends the piece back to triangle30_2's position.
     ''' </summary>
     Private Sub triangle30_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_5.MouseUpEvent
-        ' The right button swaps this control for triangle30_6. Nothing here exits the handler, so
-        ' the snap checks below still run on triangle30_5's position.
+        ' The right button swaps this control for triangle30_6. The handler leaves here, so the snap
+        ' checks below do not run.
         If e.button = 2 Then
             triangle30_5.Visible = False
             triangle30_6.Visible = True
             triangle30_6.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag.
         If e.button = 1 Then

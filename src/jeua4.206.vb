@@ -11,11 +11,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle30_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_6.MouseUpEvent
         ' A right click hides this piece and shows triangle30_1 in front of the other controls.
-        ' The placement checks below still run afterwards.
+        ' The placement checks below do not run afterwards.
         If e.button = 2 Then 'clic droit
             triangle30_6.Visible = False
             triangle30_1.Visible = True
             triangle30_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

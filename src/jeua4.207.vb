@@ -6,9 +6,9 @@ Partial Public Class jeua4
     ''' neighbours, then opens one calculseul exercise window for the adjoining sides.
     ''' </summary>
     Private Sub triangle31_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_1.MouseUpEvent
-        ' The right button only swaps in triangle31_2. The rest of the handler still runs
+        ' The right button only swaps in triangle31_2. The rest of the handler does not run
         ' afterwards; it is not a separate path.
-        If e.button = 2 Then triangle31_1.Visible = False : triangle31_2.Visible = True : triangle31_2.BringToFront()
+        If e.button = 2 Then triangle31_1.Visible = False : triangle31_2.Visible = True : triangle31_2.BringToFront() : Exit Sub
         If e.button = 1 Then _mouseDown = False
         ' Clears the attachment flags from the previous drop. chiffre1g, chiffre1d and chiffre1b
         ' are this piece's own side numbers (left, right, bottom), which the exercises pair with

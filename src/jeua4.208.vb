@@ -15,6 +15,7 @@ Partial Public Class jeua4
             triangle31_2.Visible = False
             triangle31_3.Visible = True
             triangle31_3.BringToFront()
+            Exit Sub
         End If
 
         ' A left-button release ends the drag tracked by _mouseDown.

@@ -2,13 +2,14 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
     ''' <summary>
     ''' A right-button release swaps this piece for triangle31_4 and brings that one forward; the
-    ''' placement checks below still run for triangle31_3. A left-button release ends the drag.
+    ''' placement checks below do not run for triangle31_3. A left-button release ends the drag.
     ''' </summary>
     Private Sub triangle31_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_3.MouseUpEvent
         If e.button = 2 Then
             triangle31_3.Visible = False
             triangle31_4.Visible = True
             triangle31_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

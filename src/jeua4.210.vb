@@ -4,20 +4,21 @@ Partial Public Class jeua4
     Inherits Form
 
     ''' <summary>
-    ''' Handles the release of triangle31_4. The right button swaps it for triangle31_5. Every
+    ''' Handles the release of triangle31_4. The right button swaps it for triangle31_5. Every other
     ''' release then tries three snap positions against placed pieces, in a fixed order: to the
-    ''' right of one, to the left of one, then below one. A later attempt runs only if the
-    ''' earlier ones found no anchor in range. A colour mismatch or an overlap sends the piece
-    ''' back to triangle31_1's position and leaves before any sheet opens or the counter moves.
+    ''' right of one, to the left of one, then below one. A later attempt runs only if the earlier
+    ''' ones found no anchor in range. A colour mismatch or an overlap sends the piece back to
+    ''' triangle31_1's position and leaves before any sheet opens or the counter moves.
     ''' </summary>
     Private Sub triangle31_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_4.MouseUpEvent
-        ' The right button hides this piece and shows triangle31_5 in front. The snap tests
-        ' below still run on triangle31_4's position.
+        ' The right button hides this piece and shows triangle31_5 in front. The snap tests below do
+        ' not run.
         If e.button = 2 Then
             triangle31_4.Visible = False
 
             triangle31_5.Visible = True
             triangle31_5.BringToFront()
+            Exit Sub
 
         End If
         ' The left button ends the drag started on mouse down, so the piece stops following

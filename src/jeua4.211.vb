@@ -2,19 +2,20 @@ Partial Public Class jeua4
     Inherits Form
 
     ''' <summary>
-    ''' Handles the release of tile triangle31_5. A right click swaps it for triangle31_6. Any
+    ''' Handles the release of tile triangle31_5. A right click swaps it for triangle31_6. Any other
     ''' release then tries to snap the tile to a placed neighbour in one of three ways, rejects
     ''' colour clashes and occupied spots, opens a calculseul window with the sums for each matched
     ''' edge, and counts the tile.
     ''' </summary>
     Private Sub triangle31_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_5.MouseUpEvent
         ' Button 2 is the right button in the ActiveX mouse convention. This tile is hidden and
-        ' triangle31_6 is shown on top in its place, but the rest of the method still runs on
+        ' triangle31_6 is shown on top in its place, and the rest of the method does not run on
         ' triangle31_5.
         If e.button = 2 Then
             triangle31_5.Visible = False
             triangle31_6.Visible = True
             triangle31_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release ends the drag state. A right release leaves _mouseDown as it was.

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle31_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_6.MouseUpEvent
 
-        ' A right-click hides this tile and shows triangle31_1 in its place. The rest of the
-        ' handler still runs for a right-click, using triangle31_6's position.
+        ' A right-click hides this tile and shows triangle31_1 in its place. The rest of the handler
+        ' does not run for a right-click.
         If e.button = 2 Then
             triangle31_6.Visible = False
             triangle31_1.Visible = True
             triangle31_1.BringToFront()
+            Exit Sub
 
 
         End If

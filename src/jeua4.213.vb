@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' the piece back to triangle32_2's position and leaves the handler.
     ''' </summary>
     Private Sub triangle32_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_1.MouseUpEvent
-        ' Right button hides this piece and brings triangle32_2 to the front. The drop checks
-        ' below still run afterwards, because nothing here leaves the handler.
+        ' Right button hides this piece and brings triangle32_2 to the front. The drop checks below
+        ' do not run afterwards, because the handler leaves here.
         If e.button = 2 Then
             triangle32_1.Visible = False
             triangle32_2.Visible = True
             triangle32_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False 'Stop triangle moving

@@ -9,6 +9,7 @@ Partial Public Class jeua4
             triangle32_3.Visible = True
             ' BringToFront draws the shown piece above the others on the panel.
             triangle32_3.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button. Releasing it ends the drag.

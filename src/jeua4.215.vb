@@ -8,6 +8,7 @@ Partial Public Class jeua4
             triangle32_3.Visible = False
             triangle32_4.Visible = True
             triangle32_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

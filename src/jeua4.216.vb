@@ -2,12 +2,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle32_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_4.MouseUpEvent
-        ' Right button (2) hides this piece and shows triangle32_5 on top. The placement logic
-        ' below still runs with triangle32_4's position.
+        ' Right button (2) hides this piece and shows triangle32_5 on top. The placement logic below
+        ' does not run.
         If (e.button = 2) Then
             triangle32_4.Visible = False
             triangle32_5.Visible = True
             triangle32_5.BringToFront()
+            Exit Sub
         End If
         ' Left button (1) ends the drag. Everything below runs for any button.
         If (e.button = 1) Then

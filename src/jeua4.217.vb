@@ -3,13 +3,14 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Releasing the right button hides this piece and brings triangle32_6 to the front. The
-    ''' snapping logic below still runs for triangle32_5.
+    ''' snapping logic below does not run for triangle32_5.
     ''' </summary>
     Private Sub triangle32_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_5.MouseUpEvent
         If e.button = 2 Then
             triangle32_5.Visible = False
             triangle32_6.Visible = True
             triangle32_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These flags persist between drops. They must be cleared here, or a previous drop's flags

@@ -12,12 +12,12 @@ Partial Public Class jeua4
         Dim calcul3 As calculseul
         Dim calcul4 As calculseul
         ' Button 2 (right button) swaps this tile for triangle32_1 at that tile's own position.
-        ' The handler does not return here, so every check below still runs on a right-button
-        ' release.
+        ' The handler leaves here, so no check below runs on a right-button release.
         If e.button = 2 Then
             Me.triangle32_6.Visible = False
             Me.triangle32_1.Visible = True
             Me.triangle32_1.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 (left button) ends the drag that _mouseDown tracks.

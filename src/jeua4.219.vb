@@ -9,13 +9,14 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle33_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_1.MouseUpEvent
 
-        ' Button 2 is the right button. It swaps this piece for triangle33_2. The handler does not
-        ' stop here, so the snapping checks below still run against triangle33_1's position.
+        ' Button 2 is the right button. It swaps this piece for triangle33_2. The handler leaves
+        ' here, so the snapping checks below do not run.
         If e.button = 2 Then
 
             triangle33_1.Visible = False
             triangle33_2.Visible = True
             triangle33_2.BringToFront()
+            Exit Sub
 
 
         End If

@@ -13,6 +13,7 @@ Partial Public Class jeua4
             triangle33_2.Visible = False
             triangle33_3.Visible = True
             triangle33_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

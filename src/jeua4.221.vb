@@ -10,12 +10,13 @@ Partial Public Class jeua4
 
 
         ' In the mouse event arguments, 2 is the right button and 1 the left. Right-click swaps in
-        ' triangle33_4. There is no Exit Sub, so the snap logic below still runs for the now
+        ' triangle33_4. The handler leaves here, so the snap logic below does not run for the now
         ' hidden triangle33_3.
         If e.button = 2 Then
             triangle33_3.Visible = False
             triangle33_4.Visible = True
             triangle33_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -8,13 +8,13 @@ Partial Public Class jeua4
     ''' triangle33_1's position and skips the counter.
     ''' </summary>
     Private Sub triangle33_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_4.MouseUpEvent
-        ' The right-button branch does not return, so the placement checks below still run for
-        ' triangle33_4 after the swap. 1 is the left button and 2 the right in the ActiveX mouse
-        ' convention.
+        ' The right-button branch returns, so the placement checks below do not run for triangle33_4
+        ' after the swap. 1 is the left button and 2 the right in the ActiveX mouse convention.
         If (e.button = 2) Then
             triangle33_4.Visible = False
             triangle33_5.Visible = True
             triangle33_5.BringToFront()
+            Return
         End If
         If (e.button = 1) Then
             _mouseDown = False

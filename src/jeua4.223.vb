@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle33_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_5.MouseUpEvent
 
-        ' Right-click swaps this tile for its twin triangle33_6. The placement checks below still
-        ' run for every button.
+        ' Right-click swaps this tile for its twin triangle33_6. The placement checks below do not
+        ' run after a right release.
         If e.button = 2 Then
             triangle33_5.Visible = 0
             triangle33_6.Visible = 1
             triangle33_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -15,10 +15,11 @@ Partial Public Class jeua4
         Dim calculseul3 As calculseul
         'clique droit
         If e.button = 2 Then
-            ' The rest of the handler still runs after this swap; there is no Exit Sub here.
+            ' The rest of the handler does not run after this swap; there is no Exit Sub here.
             triangle33_6.Visible = False
             triangle33_1.Visible = True
             triangle33_1.BringToFront()
+            Exit Sub
         End If
         'relâchement du bouton de la sourie
         If e.button = 1 Then _mouseDown = False

@@ -9,6 +9,7 @@ Partial Public Class jeua4
             triangle34_1.Visible = False
             triangle34_2.Visible = True
             triangle34_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
 

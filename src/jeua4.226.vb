@@ -10,6 +10,7 @@ Partial Public Class jeua4
             triangle34_2.Visible = False
             triangle34_3.Visible = True
             triangle34_3.BringToFront()
+            Exit Sub
         End If
 
 

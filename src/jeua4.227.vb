@@ -8,11 +8,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle34_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_3.MouseUpEvent
         ' The right button swaps this piece for triangle34_4 and brings that one to the front. The
-        ' placement checks below still run for any button.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle34_3.Visible = False
             triangle34_4.Visible = True
             triangle34_4.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag.
         If e.button = 1 Then

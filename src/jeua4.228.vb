@@ -7,12 +7,13 @@ Partial Public Class jeua4
     ''' Any colour mismatch or occupied slot sends the tile back to triangle34_1's position.
     ''' </summary>
     Private Sub triangle34_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_4.MouseUpEvent
-        ' Right button: triangle34_5 is shown in place of this tile. The placement checks below
-        ' still run on any button release.
+        ' Right button: triangle34_5 is shown in place of this tile. The placement checks below do
+        ' not run on a right-button release.
         If e.button = 2 Then
             triangle34_4.Visible = False
             triangle34_5.Visible = True
             triangle34_5.BringToFront()
+            Exit Sub
         End If
 
         ' Left button ends the drag that _mouseDown tracks.

@@ -12,11 +12,12 @@ Partial Public Class jeua4
 	''' </summary>
 	Private Sub triangle34_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_5.MouseUpEvent
 		' Right button swaps this tile for triangle34_6, shown and raised in front. The placement
-		' checks below still run afterwards.
+		' checks below do not run afterwards.
 		If e.button = 2 Then
 			triangle34_5.Visible = False
 			triangle34_6.Visible = True
 			triangle34_6.BringToFront()
+			Exit Sub
 		End If
 		If e.button = 1 Then
 			_mouseDown = False

@@ -4,12 +4,13 @@ Partial Public Class jeua4
     Private Sub triangle34_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_6.MouseUpEvent
         Dim calculs1, calculs2, calculs3 As calculseul
 
-        ' The right button hides this piece and brings triangle34_1 to the front. The handler does
-        ' not return here, so the snapping checks below still run on triangle34_6.
+        ' The right button hides this piece and brings triangle34_1 to the front. The handler leaves
+        ' here, so the snapping checks below do not run on triangle34_6.
         If e.button = 2 Then
             triangle34_6.Visible = False
             triangle34_1.Visible = True
             triangle34_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' triangle35_2's position and leaves without counting.
     ''' </summary>
     Private Sub triangle35_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_1.MouseUpEvent
-        ' Right button swaps this orientation for triangle35_2. The checks below still run for
-        ' every button, not only after a left-button drag.
+        ' Right button swaps this orientation for triangle35_2. The checks below do not run after a
+        ' right release.
         If e.button = 2 Then
             triangle35_1.Visible = False
             triangle35_2.Visible = True
             triangle35_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle35_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_2.MouseUpEvent
         ' Button 2 is the right button in this event: it swaps the visible piece for triangle35_3.
-        ' There is no Exit Sub here, so the placement checks below still run for triangle35_2 on
-        ' the same release.
+        ' The handler leaves here, so the placement checks below do not run for triangle35_2 on the
+        ' same release.
         If e.button = 2 Then
             triangle35_2.Visible = False
             triangle35_3.Visible = True
             triangle35_3.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; clearing _mouseDown ends the drag.

@@ -9,12 +9,13 @@ Partial Public Class jeua4
         Dim calcul6 As calculseul
 
         ' A right release hides this piece and shows triangle35_4 wherever that control already
-        ' is; no position is copied. The placement logic below still runs for this release on the
+        ' is; no position is copied. The placement logic below does not run for this release on the
         ' now hidden triangle35_3.
         If (e.button = 2) Then
             triangle35_3.Visible = False
             triangle35_4.Visible = True
             triangle35_4.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears the drag flag.

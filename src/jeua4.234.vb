@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle35_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_4.MouseUpEvent
         ' Button 2 is the right button in this ActiveX event, as in VB6. It hides this tile and
-        ' brings triangle35_5 to the front in its place. The rest of the handler still runs for
+        ' brings triangle35_5 to the front in its place. The rest of the handler does not run for
         ' triangle35_4.
         If e.button = 2 Then
             triangle35_4.Visible = False
             triangle35_5.Visible = True
             triangle35_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; releasing it ends the drag.

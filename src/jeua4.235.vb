@@ -12,11 +12,12 @@ Partial Public Class jeua4
 
 
         ' A right click swaps this piece for triangle35_6, brought to the front so it is drawn
-        ' over the pieces around it. The rest of the handler still runs after the swap.
+        ' over the pieces around it. The rest of the handler does not run after the swap.
         If e.button = 2 Then
             triangle35_5.Visible = False
             triangle35_6.Visible = True
             triangle35_6.BringToFront()
+            Exit Sub
         End If
 
 

@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle35_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_6.MouseUpEvent
         ' The right button swaps in triangle35_1 and brings it to the front. The rest of this
-        ' handler still runs for triangle35_6 after the swap.
+        ' handler does not run for triangle35_6 after the swap.
         If e.button = 2 Then
             triangle35_6.Visible = False
             triangle35_1.Visible = True
             triangle35_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

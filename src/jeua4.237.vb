@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle36_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_1.MouseUpEvent
         ' Right button hides this tile and shows triangle36_2 in its place. The placement checks
-        ' below still run afterwards.
+        ' below do not run afterwards.
         If e.button = 2 Then
             triangle36_1.Visible = False
             triangle36_2.Visible = True
             triangle36_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

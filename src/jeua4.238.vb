@@ -9,12 +9,13 @@ Partial Public Class jeua4
 
    
     Private Sub triangle36_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_2.MouseUpEvent
-        ' Button 2 swaps in triangle36_3 and brings it to the front. The placement checks below
-        ' still run on triangle36_2's position.
+        ' Button 2 swaps in triangle36_3 and brings it to the front. The placement checks below do
+        ' not run.
         If e.button = 2 Then
             triangle36_2.Visible = False
             triangle36_3.Visible = True
             triangle36_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,12 +3,13 @@ Partial Public Class jeua4
 
     Private Sub triangle36_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_3.MouseUpEvent
 
-        ' The right button swaps to triangle36_4 but does not leave the handler, so the snap
-        ' search below still runs for triangle36_3.
+        ' The right button swaps to triangle36_4 and leaves the handler, so the snap search below
+        ' does not run for triangle36_3.
         If e.button = 2 Then
             triangle36_3.Visible = False
             triangle36_4.Visible = True
             triangle36_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

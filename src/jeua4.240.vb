@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle36_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_4.MouseUpEvent
 
-        ' Button 2 swaps this piece for triangle36_5, brought to the front. The placement code
-        ' below still runs for triangle36_4 whichever button was released.
+        ' Button 2 swaps this piece for triangle36_5, brought to the front. The placement code below
+        ' does not run for triangle36_4 after a right release.
         If e.button = 2 Then
             triangle36_4.Visible = False
             triangle36_5.Visible = True
             triangle36_5.BringToFront()
+            Exit Sub
         End If
 
 

@@ -8,11 +8,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle36_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_5.MouseUpEvent
         ' Button 2 is the right button. It swaps this piece for triangle36_6. The rest of the
-        ' handler still runs afterwards, on the now hidden triangle36_5.
+        ' handler does not run afterwards, on the now hidden triangle36_5.
         If e.button = 2 Then
             triangle36_5.Visible = False
             triangle36_6.Visible = True
             triangle36_6.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 is the left button. Clearing _mouseDown ends the drag.

@@ -8,6 +8,7 @@ Partial Public Class jeua4
             triangle36_6.Visible = False
             triangle36_1.Visible = True
             triangle36_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle37_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_1.MouseUpEvent
 
-        ' A right-button release hides this tile and shows triangle37_2 in front of it. The
-        ' handler does not return here, so the snap logic below still runs.
+        ' A right-button release hides this tile and shows triangle37_2 in front of it. The handler
+        ' leaves here, so the snap logic below does not run.
         If e.button = 2 Then
             triangle37_1.Visible = False
             triangle37_2.Visible = True
             triangle37_2.BringToFront()
+            Exit Sub
         End If
 
         ' A left-button release only clears _mouseDown. The placement checks below run for either

@@ -7,6 +7,7 @@ Partial Public Class jeua4
             triangle37_2.Visible = False
             triangle37_3.Visible = True
             triangle37_3.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

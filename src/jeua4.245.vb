@@ -3,13 +3,14 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Right button (2) hides this piece and brings triangle37_4 to the front in its place. Left
-    ''' button (1) ends the drag. The snap logic below runs for any button.
+    ''' button (1) ends the drag. The snap logic below does not run after a right release.
     ''' </summary>
     Private Sub triangle37_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_3.MouseUpEvent
         If e.button = 2 Then
             triangle37_3.Visible = False
             triangle37_4.Visible = True
             triangle37_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' the counter is reached.
     ''' </summary>
     Private Sub triangle37_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_4.MouseUpEvent
-        ' After the swap to triangle37_5, the rest of this method still runs with triangle37_4's
+        ' After the swap to triangle37_5, the rest of this method does not run with triangle37_4's
         ' position.
         If e.button = 2 Then
             triangle37_4.Visible = False
             triangle37_5.Visible = True
             triangle37_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then

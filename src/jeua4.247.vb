@@ -11,11 +11,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle37_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_5.MouseUpEvent
         ' The right button hides this piece and brings triangle37_6 to the front instead. The
-        ' placement checks below still run for this piece afterwards.
+        ' placement checks below do not run for this piece afterwards.
         If e.button = 2 Then
             triangle37_5.Visible = False
             triangle37_6.Visible = True
             triangle37_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

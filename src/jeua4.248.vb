@@ -5,12 +5,13 @@ Partial Public Class jeua4
         ' At most one of these forms is shown per drop. Pass two runs only when pass one did not
         ' snap, and pass three only when neither did.
         Dim calculseul1, calculseul2, calculseul3 As calculseul
-        ' The right button hides this tile and shows its triangle37_1 variant in front. The rest
-        ' of the handler still runs for triangle37_6.
+        ' The right button hides this tile and shows its triangle37_1 variant in front. The rest of
+        ' the handler does not run for triangle37_6.
         If e.button = 2 Then
             triangle37_6.Visible = False
             triangle37_1.Visible = True
             triangle37_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

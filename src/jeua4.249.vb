@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle38_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_1.MouseUpEvent
         ' A right-button release swaps this piece for triangle38_2 and brings that one to the
-        ' front. The placement checks below still run for either button.
+        ' front. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle38_1.Visible = False
             triangle38_2.Visible = True
             triangle38_2.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag.
         If e.button = 1 Then

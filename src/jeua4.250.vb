@@ -19,6 +19,7 @@ Partial Public Class jeua4
 			triangle38_2.Visible = False
 			triangle38_3.Visible = True
 			triangle38_3.BringToFront()
+			Exit Sub
 		End If
 		
 		' Cleared before any Exit Sub below, so every way out of this handler ends the drag.

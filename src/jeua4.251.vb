@@ -12,12 +12,13 @@ Partial Public Class jeua4
         Dim fenetre As calculseul
         Dim fenetre1 As calculseul
         Dim fenetre2 As calculseul
-        ' Button 2 swaps the visible piece for triangle38_4. The drop logic below still runs after
-        ' this, for either button.
+        ' Button 2 swaps the visible piece for triangle38_4. The drop logic below does not run after
+        ' a right release.
         If e.button = 2 Then
             triangle38_3.Visible = False
             triangle38_4.Visible = True
             triangle38_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag state kept in _mouseDown.
         If e.button = 1 Then

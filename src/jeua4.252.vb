@@ -8,6 +8,7 @@ Partial Public Class jeua4
             triangle38_4.Visible = False
             triangle38_5.Visible = True
             triangle38_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then

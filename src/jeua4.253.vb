@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' leaves the handler, with no exercise window and no count.
     ''' </summary>
     Private Sub triangle38_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_5.MouseUpEvent
-        ' The right button swaps this tile for triangle38_6. The placement checks below still run
+        ' The right button swaps this tile for triangle38_6. The placement checks below do not run
         ' afterwards.
         If e.button = 2 Then
             triangle38_5.Visible = False
             triangle38_6.Visible = True
             triangle38_6.BringToFront()
+            Exit Sub
 
 
         End If

@@ -7,12 +7,13 @@ Partial Public Class jeua4
     ''' case is tried only if the earlier ones placed nothing.
     ''' </summary>
     Private Sub triangle38_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_6.MouseUpEvent
-        ' A right click swaps this control for triangle38_1. There is no Exit Sub here, so the
-        ' drop checks below run for either button.
+        ' A right click swaps this control for triangle38_1. The handler leaves here, so the drop
+        ' checks below do not run after a right release.
         If e.button = 2 Then
             triangle38_6.Visible = False
             triangle38_1.Visible = True
             triangle38_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

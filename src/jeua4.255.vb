@@ -7,6 +7,7 @@ Partial Public Class jeua4
             triangle39_1.Visible = False
             triangle39_2.Visible = True
             triangle39_2.BringToFront() 'Dessus
+            Exit Sub
         End If
 
         If e.button = 1 Then ' Clique gauche

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' exercise window is filled from the edge numbers, and the counter goes up.
     ''' </summary>
     Private Sub triangle39_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_2.MouseUpEvent
-        ' The right button swaps in triangle39_3 and brings it forward. Neither branch exits,
-        ' so the placement checks below still run on triangle39_2.
+        ' The right button swaps in triangle39_3 and brings it forward. The right-button branch
+        ' exits, so the placement checks below do not run on triangle39_2.
         If e.button = 2 Then
             triangle39_2.Visible = False
             triangle39_3.Visible = True
             triangle39_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

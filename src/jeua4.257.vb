@@ -16,6 +16,7 @@ Partial Public Class jeua4
             triangle39_3.Visible = False
             triangle39_4.Visible = True
             triangle39_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -14,10 +14,11 @@ Partial Public Class jeua4
         'bouton droit de la souris
         If e.button = 2 Then
             ' A right click swaps this tile for triangle39_5 and raises it above the other
-            ' controls. The placement logic below still runs for either button.
+            ' controls. The placement logic below does not run after a right release.
             triangle39_4.Visible = False
             triangle39_5.Visible = True
             triangle39_5.BringToFront()
+            Exit Sub
         End If
         'bouton gauche de la souris
         If e.button = 1 Then

@@ -8,9 +8,9 @@ Partial Public Class jeua4
     ''' sits and leaves before the counter is touched.
     ''' </summary>
     Private Sub triangle39_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_5.MouseUpEvent
-        ' A right-button release swaps this piece for triangle39_6. The rest of the handler still
-        ' runs using triangle39_5's position.
-        If e.button = 2 Then triangle39_5.Visible = False : triangle39_6.Visible = True : triangle39_6.BringToFront()
+        ' A right-button release swaps this piece for triangle39_6. The rest of the handler does not
+        ' run.
+        If e.button = 2 Then triangle39_5.Visible = False : triangle39_6.Visible = True : triangle39_6.BringToFront() : Exit Sub
         If e.button = 1 Then _mouseDown = False
         ' Every flag is cleared on each release so a pair found on an earlier drop cannot reach
         ' this drop's sheet or the counter.

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle39_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_6.MouseUpEvent
-        ' The right button swaps in triangle39_1 and shows it on top. The placement checks below
-        ' still run after this.
+        ' The right button swaps in triangle39_1 and shows it on top. The placement checks below do
+        ' not run after this.
         If e.button = 2 Then
             triangle39_6.Visible = False
             triangle39_1.Visible = True
             triangle39_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

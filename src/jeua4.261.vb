@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle40_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_1.MouseUpEvent
 
-        ' A right-button release swaps the visible piece to triangle40_2. The placement logic
-        ' below still runs whatever the button was.
+        ' A right-button release swaps the visible piece to triangle40_2. The placement logic below
+        ' does not run after a right release.
         If e.button = 2 Then
             triangle40_1.Visible = False
             triangle40_2.Visible = True
             triangle40_2.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag so the piece stops following the mouse.
         If e.button = 1 Then

@@ -3,12 +3,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle40_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_2.MouseUpEvent
-        ' A right click swaps in triangle40_3 in the same place. The drop checks below still run
-        ' for either button.
+        ' A right click swaps in triangle40_3 in the same place. The drop checks below do not run
+        ' after a right release.
         If e.button = 2 Then
             triangle40_2.Visible = False
             triangle40_3.Visible = True
             triangle40_3.BringToFront()
+            Exit Sub
 
         End If
         ' Releasing the left button ends the drag.

@@ -11,11 +11,12 @@ Partial Public Class jeua4
     Private Sub triangle40_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_3.MouseUpEvent
         'gauche
         If e.button = 2 Then 'bouton droit de la souris
-            ' A right click swaps triangle40_3 for triangle40_4 on screen, but the rest of the
-            ' handler still runs for triangle40_3.
+            ' A right click swaps triangle40_3 for triangle40_4 on screen, and the rest of the
+            ' handler does not run for triangle40_3.
             triangle40_3.Visible = False
             triangle40_4.Visible = True
             triangle40_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' _mouseDown is cleared only for the left button.

@@ -6,11 +6,12 @@ Partial Public Class jeua4
 
     Private Sub triangle40_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_4.MouseUpEvent
         ' The right button swaps this tile for triangle40_5 and brings that one to the front. The
-        ' code below still runs for triangle40_4.
+        ' code below does not run for triangle40_4.
         If e.button = 2 Then
             triangle40_4.Visible = False
             triangle40_5.Visible = True
             triangle40_5.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag, so later mouse moves no longer carry the tile.
         If e.button = 1 Then

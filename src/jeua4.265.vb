@@ -4,13 +4,14 @@ Partial Public Class jeua4
     Private Sub triangle40_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_5.MouseUpEvent
 
 
-        ' Button 2 is the right button. The piece is swapped for triangle40_6, but the handler
-        ' does not return, so the snap logic below still runs for triangle40_5.
+        ' Button 2 is the right button. The piece is swapped for triangle40_6, and the handler
+        ' returns, so the snap logic below does not run for triangle40_5.
         If e.button = 2 Then
 
             triangle40_5.Visible = False
             triangle40_6.Visible = True
             triangle40_6.BringToFront()
+            Exit Sub
 
         End If
 

@@ -2,11 +2,11 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the release of triangle40_6. A right click swaps it for triangle40_1. Any release
-    ''' then tries three snap attempts in a fixed order: beside a neighbour's d edge, else beside a
-    ''' neighbour's g edge, else below a neighbour's b edge. A drop that snaps opens one calculseul
-    ''' sheet and adds one to the placed count. A drop that conflicts sends the tile back to
-    ''' triangle40_1's position.
+    ''' Handles the release of triangle40_6. A right click swaps it for triangle40_1. Any other
+    ''' release then tries three snap attempts in a fixed order: beside a neighbour's d edge, else
+    ''' beside a neighbour's g edge, else below a neighbour's b edge. A drop that snaps opens one
+    ''' calculseul sheet and adds one to the placed count. A drop that conflicts sends the tile back
+    ''' to triangle40_1's position.
     ''' </summary>
     Private Sub triangle40_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_6.MouseUpEvent
         ' The button codes follow the ActiveX convention, where 2 is the right button and 1 the
@@ -15,6 +15,7 @@ Partial Public Class jeua4
             triangle40_6.Visible = False
             triangle40_1.Visible = True
             triangle40_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release clears _mouseDown; a right release leaves it as it was.

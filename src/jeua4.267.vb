@@ -7,10 +7,11 @@ Partial Public Class jeua4
         If e.button = (MouseButtons.Right / &H100000) Then
 
             ' A right release hides triangle41_1 and brings triangle41_2 forward. The placement
-            ' checks below still run on triangle41_1 afterwards.
+            ' checks below do not run on triangle41_1 afterwards.
             triangle41_1.Visible = False
             triangle41_2.Visible = True
             triangle41_2.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared only on a left release.

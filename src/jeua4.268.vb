@@ -10,13 +10,14 @@ Partial Public Class jeua4
     Private Sub triangle41_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_2.MouseUpEvent
 
         ' In the ActiveX mouse event, 2 is the right button and 1 the left. A right click swaps
-        ' this tile for triangle41_3 in front. The placement checks below still run for either
-        ' button.
+        ' this tile for triangle41_3 in front. The placement checks below do not run after a right
+        ' release.
         If e.button = 2 Then
 
             triangle41_2.Visible = False
             triangle41_3.Visible = True
             triangle41_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,11 +8,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle41_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_3.MouseUpEvent
         ' The right button swaps in triangle41_4 and brings it to the front. The placement check
-        ' below still runs for triangle41_3.
+        ' below does not run for triangle41_3.
         If e.button = 2 Then
             Me.triangle41_3.Visible = False
             Me.triangle41_4.Visible = True
             Me.triangle41_4.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' counter changes. An accepted drop opens a calculseul window and adds one to the counter.
     ''' </summary>
     Private Sub triangle1_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_1.MouseUpEvent
-        ' The right button swaps the visible tile for triangle1_2. The handler does not return
-        ' here, so the placement checks below still run for this release.
+        ' The right button swaps the visible tile for triangle1_2. The handler leaves here, so the
+        ' placement checks below do not run for this release.
         If e.button = 2 Then
             triangle1_1.Visible = False
             triangle1_2.Visible = True
             triangle1_2.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle41_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_4.MouseUpEvent
         ' Right release hides this tile and shows triangle41_5 on top instead. The rest of the
-        ' handler still runs for triangle41_4 whichever button was released.
+        ' handler does not run for triangle41_4 after a right release.
         If e.button = 2 Then
             triangle41_4.Visible = False
             triangle41_5.Visible = True
             triangle41_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -11,12 +11,12 @@ Partial Public Class jeua4
     Private Sub triangle41_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_5.MouseUpEvent
 
         ' In the VB6 mouse-button convention, button 2 is the right button; it swaps this tile for
-        ' triangle41_6. The placement checks below run for every button, not only for a
-        ' left-button release.
+        ' triangle41_6. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle41_5.Visible = False
             triangle41_6.Visible = True
             triangle41_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

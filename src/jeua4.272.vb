@@ -2,11 +2,12 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle41_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_6.MouseUpEvent
-        ' The placement logic below runs whichever button was released, including after this swap.
+        ' The placement logic below does not run after a right release.
         If e.button = 2 Then
             triangle41_6.Visible = False
             triangle41_1.Visible = True
             triangle41_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

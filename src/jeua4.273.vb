@@ -11,11 +11,12 @@ Partial Public Class jeua4
 
 
         ' Button code 2 hides this piece and shows triangle42_2 in front. The rest of the handler
-        ' still runs for triangle42_1.
+        ' does not run for triangle42_1.
         If e.button = 2 Then
             triangle42_1.Visible = False
             triangle42_2.Visible = True
             triangle42_2.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -7,6 +7,7 @@ Partial Public Class jeua4
             triangle42_2.Visible = False
             triangle42_3.Visible = True
             triangle42_3.BringToFront()
+            Exit Sub
         End If
         ' Left button (1) ends the drag.
         If e.button = 1 Then

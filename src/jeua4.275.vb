@@ -7,6 +7,7 @@ Partial Public Class jeua4
             Me.triangle42_3.Visible = False
             Me.triangle42_4.Visible = True
             Me.triangle42_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a left-button release clears _mouseDown.

@@ -16,6 +16,7 @@ Partial Public Class jeua4
             triangle42_4.Visible = False
             triangle42_5.Visible = True
             triangle42_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

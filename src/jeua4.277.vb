@@ -11,6 +11,7 @@ Partial Public Class jeua4
         ' and BringToFront keeps that one drawn above the others in the panel.
         If e.button = 2 Then
             triangle42_5.Visible = False : triangle42_6.Visible = True : triangle42_6.BringToFront() 'rotation du triangle
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown. A right click leaves it as it was.
         If e.button = 1 Then _mouseDown = False

@@ -18,11 +18,12 @@ Partial Public Class jeua4
 		
 		'UPGRADE_NOTE: Button était utilisé conjointement à la propriété Click. Cliquez ICI pour plus d'informations. 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="93EEA46B-B8E1-48D9-8757-CAC6504C545C"'
 		If eventArgs.button = 2 Then
-			' Right button swaps this piece for triangle42_1. The handler does not return here, so
-			' the attachment checks below still run for the hidden piece.
+			' Right button swaps this piece for triangle42_1. The handler leaves here, so the
+			' attachment checks below do not run.
 			triangle42_6.Visible = False
 			triangle42_1.Visible = True
 			triangle42_1.BringToFront()
+			Exit Sub
 		End If
 		'UPGRADE_NOTE: Button était utilisé conjointement à la propriété Click. Cliquez ICI pour plus d'informations. 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="93EEA46B-B8E1-48D9-8757-CAC6504C545C"'
 		If eventArgs.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle43_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_1.MouseUpEvent
         ' The right button swaps the visible piece for triangle43_2 and brings that to the front.
-        ' The position checks below still run afterwards.
+        ' The position checks below do not run afterwards.
         If e.button = 2 Then
             Me.triangle43_1.Visible = False
             Me.triangle43_2.Visible = True
             Me.triangle43_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class jeua4
     Private Sub triangle1_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_2.MouseUpEvent
 
         ' The right button hides this piece and shows triangle1_3 on top. The rest of the handler
-        ' still runs for triangle1_2.
+        ' does not run for triangle1_2.
         If e.button = 2 Then
             triangle1_2.Visible = False
             triangle1_3.Visible = True
             triangle1_3.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release ends the drag.

@@ -12,6 +12,7 @@ Partial Public Class jeua4
             triangle43_2.Visible = False
             triangle43_3.Visible = True
             triangle43_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown.
         If e.button = 1 Then

@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle43_3.Visible = False
             triangle43_4.Visible = True
             triangle43_4.BringToFront()
+            Exit Sub
         End If
 
 

@@ -18,11 +18,12 @@ Partial Public Class jeua4
 
 
         ' Button value 2 hides this tile and shows triangle43_5 in its place. The placement checks
-        ' below still run after this.
+        ' below do not run after this.
         If e.button = 2 Then
             triangle43_4.Visible = False
             triangle43_5.Visible = True
             triangle43_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button value 1 ends the drag by clearing _mouseDown.

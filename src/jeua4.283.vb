@@ -8,12 +8,13 @@ Partial Class jeua4
     ''' a colour mismatch or an occupied spot it sends the piece back to triangle43_2's position.
     ''' </summary>
     Private Sub triangle43_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_5.MouseUpEvent
-        ' Button 2 is the right button. This piece is hidden and triangle43_6 is shown in front,
-        ' but the rest of the handler still runs for triangle43_5.
+        ' Button 2 is the right button. This piece is hidden and triangle43_6 is shown in front, and
+        ' the rest of the handler does not run for triangle43_5.
         If e.button = 2 Then
             triangle43_5.Visible = False
             triangle43_6.Visible = True
             triangle43_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

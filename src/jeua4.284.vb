@@ -7,12 +7,13 @@ Partial Public Class jeua4
     ''' and at most one exercise window opens.
     ''' </summary>
     Private Sub triangle43_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_6.MouseUpEvent
-        ' The right button swaps this piece for triangle43_1. The rest of the handler still runs
+        ' The right button swaps this piece for triangle43_1. The rest of the handler does not run
         ' against the now hidden piece.
         If e.button = 2 Then
             triangle43_6.Visible = False
             triangle43_1.Visible = True
             triangle43_1.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag tracked by _mouseDown.
         If e.button = 1 Then

@@ -3,12 +3,13 @@ Partial Public Class jeua4
 
     Private Sub triangle44_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_1.MouseUpEvent
 
-        ' There is no Exit Sub after the swap, so releasing the right button also runs the whole
-        ' placement search below.
+        ' An Exit Sub follows the swap, so releasing the right button does not run the placement
+        ' search below.
         If (e.button = 2) Then
             triangle44_1.Visible = False
             triangle44_2.Visible = True
             triangle44_2.BringToFront()
+            Exit Sub
         End If
 
         If (e.button = 1) Then

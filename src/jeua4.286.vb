@@ -2,12 +2,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle44_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_2.MouseUpEvent
-        ' The right button swaps triangle44_2 for triangle44_3 and brings it to the front. The
-        ' rest of the handler still runs afterwards, positioned by triangle44_2.
+        ' The right button swaps triangle44_2 for triangle44_3 and brings it to the front. The rest
+        ' of the handler does not run afterwards, positioned by triangle44_2.
         If e.button = 2 Then
             triangle44_2.Visible = False
             triangle44_3.Visible = True
             triangle44_3.BringToFront()
+            Exit Sub
         End If
 
 

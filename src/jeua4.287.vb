@@ -4,11 +4,12 @@ Partial Public Class jeua4
     Private Sub triangle44_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_3.MouseUpEvent
 
         ' The right button swaps this piece for triangle44_4 and brings that one to the front. The
-        ' snap scan below still runs on triangle44_3 afterwards.
+        ' snap scan below does not run on triangle44_3 afterwards.
         If e.button = 2 Then
             triangle44_3.Visible = False
             triangle44_4.Visible = True
             triangle44_4.BringToFront()
+            Exit Sub
 
 
         End If

@@ -14,11 +14,12 @@ Partial Public Class jeua4
         Dim calculseul3 As calculseul
 
         ' Right button swaps this tile for triangle44_5 and brings that one to the front. The
-        ' placement logic below still runs for triangle44_4.
+        ' placement logic below does not run for triangle44_4.
         If e.button = 2 Then
             triangle44_4.Visible = False
             triangle44_5.Visible = True
             triangle44_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

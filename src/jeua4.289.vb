@@ -3,13 +3,14 @@ Partial Public Class jeua4
 
     Private Sub triangle44_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_5.MouseUpEvent
 
-        ' Button 2 swaps triangle44_5 for triangle44_6. The rest of the handler still checks and
-        ' positions triangle44_5 after the swap.
+        ' Button 2 swaps triangle44_5 for triangle44_6. The rest of the handler does not check or
+        ' position triangle44_5 after the swap.
         If e.button = 2 Then
             triangle44_5.Visible = False
 
             triangle44_6.Visible = True
             triangle44_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag by clearing _mouseDown, which the placement checks below do not
         ' read.

@@ -16,6 +16,7 @@ Partial Public Class jeua4
             triangle1_3.Visible = False
             triangle1_4.Visible = True
             triangle1_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -17,6 +17,7 @@ Partial Public Class jeua4
             triangle44_6.Visible = False
             triangle44_1.Visible = True
             triangle44_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown. The placement checks below run for either
         ' button.

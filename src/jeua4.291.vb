@@ -2,8 +2,8 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Right click (button 2) hides this tile and shows triangle45_2 in front. It does not leave
-    ''' the handler, so the placement scan below still runs for triangle45_1. Its position is also
+    ''' Right click (button 2) hides this tile and shows triangle45_2 in front. It leaves the
+    ''' handler, so the placement scan below does not run for triangle45_1. Its position is also
     ''' where the tile returns whenever a drop is rejected.
     ''' </summary>
     Private Sub triangle45_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_1.MouseUpEvent
@@ -11,6 +11,7 @@ Partial Public Class jeua4
             triangle45_1.Visible = False
             triangle45_2.Visible = True
             triangle45_2.BringToFront()
+            Exit Sub
         End If
         ' Left button release ends the drag that _mouseDown tracks. The placement logic below runs
         ' for any button.

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' triangle45_1's position and leaves before any window opens or the counter moves.
     ''' </summary>
     Private Sub triangle45_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_2.MouseUpEvent
-        ' Button 2 is the right button. It swaps in triangle45_3, but the placement search below
-        ' still runs for triangle45_2.
+        ' Button 2 is the right button. It swaps in triangle45_3, and the placement search below
+        ' does not run for triangle45_2.
         If (e.button = 2) Then
             triangle45_2.Visible = False
             triangle45_3.Visible = True
             triangle45_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

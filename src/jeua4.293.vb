@@ -6,11 +6,12 @@ Partial Public Class jeua4
 	
 	Private Sub triangle45_3_MouseUpEvent(eventSender As Object, eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_3.MouseUpEvent
 		' The right button swaps this tile for triangle45_4, and the left button ends the drag.
-		' The placement check below runs for either button.
+		' The placement check below does not run after a right release.
 		If eventArgs.button = 2 Then
 			triangle45_3.Visible = False
 			triangle45_4.Visible = True
 			triangle45_4.BringToFront()
+			Exit Sub
 		End If
 		If eventArgs.button = 1 Then
 			_mouseDown = False

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' the matching edge numbers.
     ''' </summary>
     Private Sub triangle45_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_4.MouseUpEvent
-        ' The right button hides this piece and shows triangle45_5 in front. No return follows, so
-        ' the placement tests below still run for triangle45_4.
+        ' The right button hides this piece and shows triangle45_5 in front. The handler leaves
+        ' here, so the placement tests below do not run for triangle45_4.
         If e.button = 2 Then
             triangle45_4.Visible = False
             triangle45_5.Visible = True
             triangle45_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -12,11 +12,12 @@ Partial Public Class jeua4
 
 
         ' The right button swaps this tile for triangle45_6 and brings that one to the front. The
-        ' placement checks below still run on triangle45_5's position.
+        ' placement checks below do not run.
         If e.button = 2 Then
             triangle45_5.Visible = False
             triangle45_6.Visible = True
             triangle45_6.BringToFront()
+            Exit Sub
 
         End If
         ' The left button ends the drag by clearing _mouseDown.

@@ -18,13 +18,14 @@ Partial Public Class jeua4
         Dim vue3 As calculseul
 
 
-        ' Right button shows triangle45_1 in this piece's place. The placement checks below still
-        ' run for either button.
+        ' Right button shows triangle45_1 in this piece's place. The placement checks below do not
+        ' run after a right release.
         If e.button = 2 Then
 
             triangle45_6.Visible = False
             triangle45_1.Visible = True
             triangle45_1.BringToFront()
+            Exit Sub
 
         End If
 

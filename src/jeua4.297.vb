@@ -20,6 +20,7 @@ Partial Public Class jeua4
             triangle46_1.Visible = False
             triangle46_2.Visible = True
             triangle46_2.BringToFront()
+            Exit Sub
         End If
         ' Left button ends the drag. The placement checks below run for either button.
         If e.button = 1 Then

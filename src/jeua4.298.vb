@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle46_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_2.MouseUpEvent
         ' The right button hides this piece and shows triangle46_3 above the other controls. The
-        ' placement checks below still run for triangle46_2.
+        ' placement checks below do not run for triangle46_2.
         If e.button = 2 Then
 
             triangle46_2.Visible = False
             triangle46_3.Visible = True
             triangle46_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

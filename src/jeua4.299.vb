@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' placed-piece counter. A rejected drop sends the piece back to where triangle46_2 sits.
     ''' </summary>
     Private Sub triangle46_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As __TransPictureCtl_MouseUpEvent) Handles triangle46_3.MouseUpEvent
-        ' The right button hides this piece and shows triangle46_4 in front instead. The snap
-        ' logic below still runs for triangle46_3 whichever button was released.
+        ' The right button hides this piece and shows triangle46_4 in front instead. The snap logic
+        ' below does not run for triangle46_3 after a right release.
         If e.button = 2 Then
             triangle46_3.Visible = False
             triangle46_4.Visible = True
             triangle46_4.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then _mouseDown = False

@@ -11,11 +11,12 @@ Partial Public Class jeua4
     Private Sub triangle1_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_4.MouseUpEvent
 
         ' Right button hides this tile and shows triangle1_5 in its place. The rest of the handler
-        ' still runs for triangle1_4.
+        ' does not run for triangle1_4.
         If e.button = 2 Then
             triangle1_4.Visible = False
             triangle1_5.Visible = True
             triangle1_5.BringToFront()
+            Exit Sub
         End If
         ' Left button clears _mouseDown, which ends the drag.
         If e.button = 1 Then

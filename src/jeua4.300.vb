@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle46_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_4.MouseUpEvent
         ' Right button: this tile is hidden and triangle46_5 is shown on top in its place. The
-        ' placement checks below still run after this.
+        ' placement checks below do not run after this.
         If e.button = 2 Then
             triangle46_4.Visible = False
             triangle46_5.Visible = True
             triangle46_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left-button release ends the drag.

@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle46_5.Visible = False
             triangle46_6.Visible = True
             triangle46_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle46_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_6.MouseUpEvent
         ' Right button swaps this tile for triangle46_1 and shows that one on top. The rest of the
-        ' handler still runs for this release.
+        ' handler does not run for this release.
         If e.button = 2 Then
             triangle46_6.Visible = False
             triangle46_1.Visible = True
             triangle46_1.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag state.
         If e.button = 1 Then

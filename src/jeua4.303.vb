@@ -5,11 +5,12 @@ Partial Public Class jeua4
 
 
         ' Button 2 is the right button and swaps in triangle47_2 for this piece. Button 1 ends the
-        ' drag. The placement checks below run whatever the button.
+        ' drag. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle47_1.Visible = False
             triangle47_2.Visible = True
             triangle47_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

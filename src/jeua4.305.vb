@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' overlap sends the piece back to triangle47_2's position.
     ''' </summary>
     Private Sub triangle47_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_3.MouseUpEvent
-        ' A right click hides this piece and shows triangle47_4 in front. The placement check
-        ' below still runs afterwards.
+        ' A right click hides this piece and shows triangle47_4 in front. The placement check below
+        ' does not run afterwards.
         If e.button = 2 Then
             triangle47_3.Visible = False
             triangle47_4.Visible = True
             triangle47_4.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag.
         If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' for an accepted drop.
     ''' </summary>
     Private Sub triangle47_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_4.MouseUpEvent
-        ' The right button (2) hides this tile and brings triangle47_5 to the front. The drop
-        ' checks that follow still work on triangle47_4.
+        ' The right button (2) hides this tile and brings triangle47_5 to the front. The drop checks
+        ' that follow do not work on triangle47_4.
         If e.button = 2 Then
             triangle47_4.Visible = False
             triangle47_5.Visible = True
             triangle47_5.BringToFront()
+            Exit Sub
         End If
 
         ' The left button (1) clears _MouseDown.

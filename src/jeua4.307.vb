@@ -10,10 +10,11 @@ Partial Public Class jeua4
     Private Sub triangle47_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_5.MouseUpEvent
         If e.button = 2 Then
             ' Right click hides this piece and brings triangle47_6 to the front. The placement
-            ' checks below still run for triangle47_5.
+            ' checks below do not run for triangle47_5.
             triangle47_5.Visible = False
             triangle47_6.Visible = True
             triangle47_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Left release ends the drag.

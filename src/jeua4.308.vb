@@ -12,6 +12,7 @@ Partial Public Class jeua4
             triangle47_6.Visible = False
             triangle47_1.Visible = True
             triangle47_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown. The placement checks below run after a release
         ' of either button.

@@ -11,12 +11,13 @@ Partial Public Class jeua4
     Private Sub triangle48_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_1.MouseUpEvent
 
         ' In these mouse codes 2 is the right button and 1 the left. A right click swaps this
-        ' control for triangle48_2, and the placement checks below still run afterwards.
+        ' control for triangle48_2, and the placement checks below do not run afterwards.
         If e.button = 2 Then
 
             triangle48_1.Visible = False
             triangle48_2.Visible = True
             triangle48_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

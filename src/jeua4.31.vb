@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' leaves before the counter, so only accepted placements open an exercise and count.
     ''' </summary>
     Private Sub triangle1_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_5.MouseUpEvent
-        ' The right button hides this tile and shows triangle1_6 in front, but the method does not
-        ' return. The snapping logic below still runs for triangle1_5 on every button.
+        ' The right button hides this tile and shows triangle1_6 in front, and the method returns.
+        ' The snapping logic below does not run for triangle1_5 after a right release.
         If e.button = 2 Then
             triangle1_5.Visible = False
             triangle1_6.Visible = True
             triangle1_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

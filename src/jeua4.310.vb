@@ -4,11 +4,12 @@ Partial Public Class jeua4
     Private Sub triangle48_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_2.MouseUpEvent
 
         ' Button 2 (right) swaps this tile for triangle48_3, shown on top. The placement checks
-        ' below still run afterwards against triangle48_2's position.
+        ' below do not run afterwards.
         If e.button = 2 Then
             triangle48_2.Visible = False
             triangle48_3.Visible = True
             triangle48_3.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 (left) ends the drag by clearing _mouseDown.

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle48_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_3.MouseUpEvent
         ' Button values 2 and 1 are the right and left mouse buttons. A right click brings
-        ' triangle48_4 to the front, but there is no Exit Sub, so the placement checks below still
-        ' run for triangle48_3.
+        ' triangle48_4 to the front, and the handler leaves here, so the placement checks below do
+        ' not run for triangle48_3.
         If e.button = 2 Then
             triangle48_3.Visible = False
             triangle48_4.Visible = True
             Call triangle48_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

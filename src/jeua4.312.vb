@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle48_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_4.MouseUpEvent
         ' A right-button release hides this piece and brings triangle48_5 to the front. The snap
-        ' logic below still runs on triangle48_4's position.
+        ' logic below does not run.
         If e.button = 2 Then
             triangle48_4.Visible = False
             triangle48_5.Visible = True
             triangle48_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown; a right-button release leaves it
         ' unchanged.

@@ -13,12 +13,13 @@ Partial Public Class jeua4
     Private Sub triangle48_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_5.MouseUpEvent
 
         ' A right-button release hides this tile and shows triangle48_6 in its place. Processing
-        ' then carries on with this tile's current position.
+        ' then stops instead of carrying on with this tile's current position.
         If e.button = 2 Then
 
             triangle48_5.Visible = False
             triangle48_6.Visible = True
             triangle48_6.BringToFront()
+            Exit Sub
         End If
 
 

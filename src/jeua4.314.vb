@@ -17,6 +17,7 @@ Partial Public Class jeua4
             triangle48_6.Visible = False
             triangle48_1.Visible = True
             triangle48_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

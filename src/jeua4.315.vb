@@ -14,11 +14,12 @@ Partial Public Class jeua4
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' A right-button release swaps in triangle49_2, and the placement checks below still run.
+        ' A right-button release swaps in triangle49_2, and the placement checks below do not run.
         If e.button = 2 Then
             triangle49_1.Visible = False
             triangle49_2.Visible = True
             triangle49_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

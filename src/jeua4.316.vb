@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle49_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_2.MouseUpEvent
         ' Button 2 swaps this tile for triangle49_3 and brings that one to the front. Button 1
-        ' ends the drag. The placement checks below run after either button.
+        ' ends the drag. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle49_2.Visible = False
             triangle49_3.Visible = True
             triangle49_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -14,12 +14,13 @@ Partial Public Class jeua4
     Private Sub triangle49_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_3.MouseUpEvent
 
         ' On a right click this tile is hidden and triangle49_4 is shown in front in its place.
-        ' The placement checks below still run against triangle49_3.
+        ' The placement checks below do not run against triangle49_3.
         If e.button = 2 Then
 
             triangle49_3.Visible = False
             triangle49_4.Visible = True
             triangle49_4.BringToFront()
+            Return
 
         End If
 

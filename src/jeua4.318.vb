@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' placed-piece counter. A rejected drop sends the piece back to the position of triangle49_1.
     ''' </summary>
     Private Sub triangle49_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_4.MouseUpEvent
-        ' Button 2 is the right button. The piece is swapped for triangle49_5, but the rest of
-        ' this handler still runs for triangle49_4 after the swap.
+        ' Button 2 is the right button. The piece is swapped for triangle49_5, and the rest of this
+        ' handler does not run for triangle49_4 after the swap.
         If e.button = 2 Then
             triangle49_4.Visible = False
             triangle49_5.Visible = True
             triangle49_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

@@ -2,9 +2,9 @@ Partial Public Class jeua4
     Inherits Form
 
     Private Sub triangle49_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_5.MouseUpEvent
-        ' The right button shows triangle49_6 in its place. The rest of the handler still runs for
+        ' The right button shows triangle49_6 in its place. The rest of the handler does not run for
         ' triangle49_5.
-        If e.button = 2 Then triangle49_5.Visible = False : triangle49_6.Visible = True : triangle49_6.BringToFront()
+        If e.button = 2 Then triangle49_5.Visible = False : triangle49_6.Visible = True : triangle49_6.BringToFront() : Exit Sub
 
         ' Only the left button clears _mouseDown; other buttons leave it unchanged.
         If e.button = 1 Then _mouseDown = False

@@ -5,12 +5,13 @@ Partial Public Class jeua4
 
     Private Sub triangle49_6_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_6.MouseUpEvent
 
-        ' Right-click swaps this piece for triangle49_1. The placement checks below still run on
-        ' every button release, right-click included.
+        ' Right-click swaps this piece for triangle49_1. The placement checks below do not run on a
+        ' right-button release.
         If eventArgs.button = 2 Then
             triangle49_6.Visible = False
             triangle49_1.Visible = True
             triangle49_1.BringToFront()
+            Exit Sub
         End If
 
         ' Left release ends the drag.

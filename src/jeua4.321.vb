@@ -14,11 +14,12 @@ Partial Public Class jeua4
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
         ' A right click swaps this piece for triangle50_2, brought to the front. The drop handling
-        ' below still runs for that click.
+        ' below does not run for that click.
         If e.button = 2 Then
             triangle50_1.Visible = False
             triangle50_2.Visible = True
             triangle50_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then

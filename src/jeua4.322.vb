@@ -7,13 +7,14 @@ Partial Public Class jeua4
     ''' one calculseul exercise window or returns the piece to triangle50_1's position.
     ''' </summary>
     Private Sub triangle50_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_2.MouseUpEvent
-        ' A right-click hides triangle50_2 and shows triangle50_3. The placement checks below
-        ' still run after it, because only button 1 clears _mouseDown.
+        ' A right-click hides triangle50_2 and shows triangle50_3. The placement checks below do not
+        ' run after it; only button 1 clears _mouseDown.
         If e.button = 2 Then
             Me.triangle50_2.Visible = False
             Me.triangle50_3.Visible = True
 
             triangle50_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     Private Sub triangle50_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_3.MouseUpEvent
         Dim calculseul1, calculseul2, calculseul3 As calculseul
         ' The right button (2) swaps to triangle50_4 and brings it to the front, and the left
-        ' button (1) ends the drag. The rest of the handler runs for any button and tests
-        ' triangle50_3's current position.
+        ' button (1) ends the drag. The rest of the handler does not run for the right button; for
+        ' the left one it tests triangle50_3's current position.
         If e.button = 2 Then
             triangle50_3.Visible = False
             triangle50_4.Visible = True
             triangle50_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False ' flag la souris est relevée

@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' rejection puts the tile back at triangle50_1's position.
     ''' </summary>
     Private Sub triangle50_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_4.MouseUpEvent
-        ' A right click swaps in triangle50_5. The checks below still run afterwards.
+        ' A right click swaps in triangle50_5. The checks below do not run afterwards.
         If e.button = 2 Then
             triangle50_4.Visible = False
             triangle50_5.Visible = True
             triangle50_5.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag.
         If e.button = 1 Then

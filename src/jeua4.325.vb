@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle50_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_5.MouseUpEvent
         ' Right button 2 swaps this piece for triangle50_6 at its own position and brings that one
-        ' to the front. The fit checks below still run for triangle50_5.
+        ' to the front. The fit checks below do not run for triangle50_5.
         If e.button = 2 Then
             triangle50_5.Visible = False
             triangle50_6.Visible = True
             triangle50_6.BringToFront()
+            Exit Sub
         End If
         ' Left button 1 ends the drag that _mouseDown tracks.
         If e.button = 1 Then

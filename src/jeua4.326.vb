@@ -11,11 +11,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle50_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_6.MouseUpEvent
         ' A right release hides this tile and brings triangle50_1 to the front. The rest of the
-        ' handler still runs afterwards.
+        ' handler does not run afterwards.
         If e.button = 2 Then
             triangle50_6.Visible = False
             triangle50_1.Visible = True
             triangle50_1.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown. A right release leaves it as it was.
         If e.button = 1 Then

@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle51_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_1.MouseUpEvent
         ' The right button hides this tile and brings triangle51_2 to the front in its place. The
-        ' code below still runs afterwards.
+        ' code below does not run afterwards.
         If e.button = 2 Then
             triangle51_1.Visible = False
             triangle51_2.Visible = True
             triangle51_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

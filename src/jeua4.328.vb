@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' Exit Sub, so no sheet opens and the counter is not raised.
     ''' </summary>
     Private Sub triangle51_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_2.MouseUpEvent
-        ' Right button hides this piece and shows triangle51_3 in front of it. The placement
-        ' checks below still run.
+        ' Right button hides this piece and shows triangle51_3 in front of it. The placement checks
+        ' below do not run.
         If e.button = 2 Then
             triangle51_2.Visible = False
             triangle51_3.Visible = True
             triangle51_3.BringToFront()
+            Exit Sub
 
         End If
 

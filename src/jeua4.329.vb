@@ -13,14 +13,14 @@ Partial Public Class jeua4
     ''' it puts the tile back at triangle51_2.
     ''' </summary>
     Private Sub triangle51_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_3.MouseUpEvent
-        ' A right-button release only swaps the visible tile. The docking checks below still run
-        ' for triangle51_3 at its current position.
+        ' A right-button release only swaps the visible tile. The docking checks below do not run.
         If e.button = 2 Then
             triangle51_3.Visible = False
             triangle51_4.Visible = True
             ' Brought to the front so the newly shown tile is not hidden behind tiles placed
             ' since.
             triangle51_4.BringToFront()
+            Return
         End If
 
         If e.button = 1 Then

@@ -17,6 +17,7 @@ Partial Public Class jeua4
             triangle2_1.Visible = False
             triangle2_2.Visible = True
             triangle2_2.BringToFront()
+            Exit Sub
 
 
         End If

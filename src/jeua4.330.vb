@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle51_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_4.MouseUpEvent
         ' The right button hides this tile and brings triangle51_5 to the front in its place. The
-        ' placement checks below still run for either button.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle51_4.Visible = False
             triangle51_5.Visible = True
             triangle51_5.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -7,11 +7,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle51_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_5.MouseUpEvent
         ' A right-click swaps this piece for triangle51_6 and brings that one to the front. The
-        ' placement checks below still run for either button.
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle51_5.Visible = False
             triangle51_6.Visible = True
             triangle51_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Clearing _mouseDown on left release ends the drag.

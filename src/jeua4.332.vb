@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle51_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_6.MouseUpEvent
         ' Button 2 is the right button, and it swaps this piece for triangle51_1. The placement
-        ' checks below still run afterwards.
+        ' checks below do not run afterwards.
         If e.button = 2 Then
             triangle51_6.Visible = False
             triangle51_1.Visible = True
             triangle51_1.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button, and it ends the drag.

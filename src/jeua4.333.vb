@@ -11,13 +11,14 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle52_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle52_1.MouseUpEvent
 
-        ' A right click swaps to the other orientation. The rest of the handler still runs for
+        ' A right click swaps to the other orientation. The rest of the handler does not run for
         ' this piece afterwards.
         If e.button = 2 Then
             triangle52_1.Visible = False
             triangle52_2.Visible = True
             ' Brought to front so the swapped-in piece draws above the pieces it overlaps.
             triangle52_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release ends the drag. A right-click swap leaves _mouseDown as it

@@ -5,11 +5,12 @@ Partial Public Class jeua4
     Private Sub triangle52_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_2.MouseUpEvent
 
         ' Right button (2) hides this tile and brings triangle52_3 to the front. The rest of the
-        ' handler still runs for this tile.
+        ' handler does not run for this tile.
         If e.button = 2 Then
             triangle52_2.Visible = False
             triangle52_3.Visible = True
             triangle52_3.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared only for the left button (1).

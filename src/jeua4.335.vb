@@ -6,11 +6,12 @@ Partial Public Class jeua4
 
     Private Sub triangle52_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_3.MouseUpEvent
         ' The right button hides this piece and shows triangle52_4 in front of it. The placement
-        ' logic below still runs for either button.
+        ' logic below does not run after a right release.
         If e.button = 2 Then
             triangle52_3.Visible = False
             triangle52_4.Visible = True
             triangle52_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle52_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_4.MouseUpEvent
 
-        ' Button 2 swaps this tile for triangle52_5. The placement passes below still run after a
-        ' right click, using triangle52_4's current position.
+        ' Button 2 swaps this tile for triangle52_5. The placement passes below do not run after a
+        ' right click.
         If e.button = 2 Then
             triangle52_4.Visible = False
             triangle52_5.Visible = True
             triangle52_5.BringToFront()
+            Exit Sub
 
         End If
         ' Only a button 1 release clears _mouseDown. A right release leaves it as it was.

@@ -11,11 +11,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle52_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_5.MouseUpEvent
         ' The right button swaps to triangle52_6 and brings it to the top of the z-order. The
-        ' placement checks below still run on triangle52_5's position for either button.
+        ' placement checks below do not run after a right release.
         If (e.button = 2) Then
             triangle52_5.Visible = False
             triangle52_6.Visible = True
             triangle52_6.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If (e.button = 1) Then

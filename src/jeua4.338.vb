@@ -11,6 +11,7 @@ Partial Public Class jeua4
             triangle52_6.Visible = False
             triangle52_1.Visible = True
             triangle52_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,11 +11,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle53_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_1.MouseUpEvent
         ' Right button hides this piece and shows triangle53_2 in front. The placement code below
-        ' still runs for either button.
+        ' does not run after a right release.
         If e.button = 2 Then
             triangle53_1.Visible = False
             triangle53_2.Visible = True
             triangle53_2.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag state.
         If e.button = 1 Then

@@ -15,11 +15,12 @@ Partial Public Class jeua4
         Dim calculquatre As calculseul
 
         ' A right click hides this piece and shows triangle2_3 in its place. The snap logic below
-        ' still runs for triangle2_2.
+        ' does not run for triangle2_2.
         If e.button = 2 Then
             triangle2_2.Visible = False
             triangle2_3.Visible = True
             triangle2_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left release ends the drag.
         If e.button = 1 Then

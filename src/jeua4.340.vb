@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' never tried.
     ''' </summary>
     Private Sub triangle53_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_2.MouseUpEvent
-        ' Button 2 hides this card and shows triangle53_3 in front. There is no return here, so
-        ' the placement checks below run for every button.
+        ' Button 2 hides this card and shows triangle53_3 in front. The handler leaves here, so the
+        ' placement checks below do not run after a right release.
         If e.button = 2 Then
             Me.triangle53_2.Visible = False
             Me.triangle53_3.Visible = True
             Me.triangle53_3.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag that was started on mouse down.
         If e.button = 1 Then

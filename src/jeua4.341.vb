@@ -13,6 +13,7 @@ Partial Public Class jeua4
             triangle53_3.Visible = False
             triangle53_4.Visible = True
             triangle53_4.BringToFront()
+            Exit Sub
 
         End If
 

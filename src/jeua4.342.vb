@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle53_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_4.MouseUpEvent
         ' The right button hides this piece and shows and raises triangle53_5. The placement logic
-        ' below still runs for triangle53_4 whichever button was released.
+        ' below does not run for triangle53_4 after a right release.
         If e.button = 2 Then
             triangle53_4.Visible = False
             triangle53_5.Visible = True
             triangle53_5.BringToFront()
+            Return
         End If
         ' Only the left button clears _mouseDown; a right-button release leaves it as it was.
         If e.button = 1 Then

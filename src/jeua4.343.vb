@@ -12,12 +12,13 @@ Partial Public Class jeua4
     Private Sub triangle53_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_5.MouseUpEvent
 
 
-        ' Button 2 hides this tile and shows triangle53_6 in front. There is no Exit Sub here, so
-        ' the placement passes below still run for triangle53_5 after the swap.
+        ' Button 2 hides this tile and shows triangle53_6 in front. The handler leaves here, so the
+        ' placement passes below do not run for triangle53_5 after the swap.
         If e.button = 2 Then
             triangle53_5.Visible = False
             triangle53_6.Visible = True
             triangle53_6.BringToFront()
+            Exit Sub
         End If
 
 

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle53_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_6.MouseUpEvent
         ' The right button hides this piece and shows triangle53_1. Every rejected drop also
-        ' returns the piece to triangle53_1's position. The placement checks below run whichever
-        ' button was released.
+        ' returns the piece to triangle53_1's position. The placement checks below do not run after
+        ' a right release.
         If e.button = 2 Then
             triangle53_6.Visible = False
             triangle53_1.Visible = True
             triangle53_1.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only for the left button.
         If e.button = 1 Then

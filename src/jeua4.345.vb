@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle54_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_1.MouseUpEvent
         ' Right button swaps this tile for triangle54_2 and raises it. Left button ends the drag.
-        ' The placement checks below run for either button.
+        ' The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle54_1.Visible = False
             triangle54_2.Visible = True
             triangle54_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

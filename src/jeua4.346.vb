@@ -8,6 +8,7 @@ Partial Public Class jeua4
             triangle54_2.Visible = False
             triangle54_3.Visible = True
             triangle54_3.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag state; other buttons leave _mouseDown unchanged.
         If e.button = 1 Then

@@ -11,10 +11,11 @@ Partial Public Class jeua4
         If e.button = 2 Then
 
             ' A right click (button 2) brings triangle54_4 to the front in place of this tile. The
-            ' snap checks below still run for triangle54_3.
+            ' snap checks below do not run for triangle54_3.
             triangle54_3.Visible = False
             triangle54_4.Visible = True
             triangle54_4.BringToFront()
+            Exit Sub
         End If
 
         'fin clic droit 

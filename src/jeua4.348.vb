@@ -12,11 +12,12 @@ Partial Public Class jeua4
         Dim calcul2 As calculseul
 
         ' A right click hides this tile and brings triangle54_5 to the front. The placement checks
-        ' below still run for either button.
+        ' below do not run after a right release.
         If e.button = 2 Then
             Me.triangle54_4.Visible = False
             Me.triangle54_5.Visible = True
             Me.triangle54_5.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown ends the drag for the left button.
         If e.button = 1 Then

@@ -9,6 +9,7 @@ Partial Public Class jeua4
             triangle54_5.Visible = False
             triangle54_6.Visible = True
             triangle54_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -16,6 +16,7 @@ Partial Public Class jeua4
             triangle2_3.Visible = False
             triangle2_4.Visible = True
             triangle2_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -2,12 +2,13 @@ Partial Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle54_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_6.MouseUpEvent
-            ' The right button hides this tile and shows triangle54_1 on top. There is no Exit
-            ' Sub, so the placement checks below still run.
+            ' The right button hides this tile and shows triangle54_1 on top. The handler leaves
+            ' here, so the placement checks below do not run.
             If e.button = 2 Then
                 triangle54_6.Visible = False
                 triangle54_1.Visible = True
                 triangle54_1.BringToFront()
+                Exit Sub
             End If
 
             ' Only the left button clears _mouseDown; a right click leaves it as it was.

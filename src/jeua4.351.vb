@@ -18,6 +18,7 @@ Partial Public Class jeua4
 			triangle55_1.Visible = False
 			triangle55_2.Visible = True
 			triangle55_2.BringToFront()
+			Exit Sub
 
 		End If
 		If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle55_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_2.MouseUpEvent
 
-        ' A right click swaps in triangle55_3 and hides this control, but the placement code below
-        ' still runs for triangle55_2.
+        ' A right click swaps in triangle55_3 and hides this control, and the placement code below
+        ' does not run for triangle55_2.
         If e.button = 2 Then
             triangle55_2.Visible = False
             triangle55_3.Visible = True
             triangle55_3.BringToFront()
+            Exit Sub
 
         End If
         ' Only the left button ends the drag tracked by _mouseDown.

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' the piece back to the position of triangle55_2 and leaves the counter unchanged.
     ''' </summary>
     Private Sub triangle55_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_3.MouseUpEvent
-        ' Button 2 hides this piece and shows triangle55_4 instead. The placement logic below
-        ' still runs for triangle55_3 whichever button was released.
+        ' Button 2 hides this piece and shows triangle55_4 instead. The placement logic below does
+        ' not run for triangle55_3 after a right release.
         If e.button = 2 Then
             Me.triangle55_3.Visible = False
             Me.triangle55_4.Visible = True
             Me.triangle55_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

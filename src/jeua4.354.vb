@@ -8,11 +8,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle55_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_4.MouseUpEvent
         ' A right click hides this tile and brings triangle55_5 to the front. The rest of the
-        ' handler still runs for triangle55_4.
+        ' handler does not run for triangle55_4.
         If e.button = 2 Then
             triangle55_4.Visible = False
             triangle55_5.Visible = True
             triangle55_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag; a right click leaves _mouseDown as it was.
         If e.button = 1 Then _mouseDown = False

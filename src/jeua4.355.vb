@@ -7,12 +7,13 @@ Partial Public Class jeua4
     ''' triangle55_2 sits and leaves the handler.
     ''' </summary>
     Private Sub triangle55_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_5.MouseUpEvent
-        ' Button 2 is the right button: this tile is hidden and triangle55_6 is shown on top in
-        ' its place, and the placement checks below still run.
+        ' Button 2 is the right button: this tile is hidden and triangle55_6 is shown on top in its
+        ' place, and the placement checks below do not run.
         If e.button = 2 Then
             triangle55_5.Visible = False
             triangle55_6.Visible = True
             triangle55_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button, which ends the drag.
         If e.button = 1 Then

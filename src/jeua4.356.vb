@@ -12,12 +12,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle55_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_6.MouseUpEvent
 
-        ' The right button swaps in triangle55_1 and brings it to front. The handler does not stop
-        ' there; the checks below still run for triangle55_6.
+        ' The right button swaps in triangle55_1 and brings it to front. The handler stops there, so
+        ' the checks below do not run for triangle55_6.
         If e.button = 2 Then
             triangle55_6.Visible = False
             triangle55_1.Visible = True
             triangle55_1.BringToFront()
+            Return
         End If
 
         If e.button = 1 Then

@@ -14,12 +14,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle56_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_1.MouseUpEvent
 
-        ' Right button: hides this piece and shows triangle56_2 in its place. The handler does not
-        ' return here, so the fitting checks below still run for triangle56_1.
+        ' Right button: hides this piece and shows triangle56_2 in its place. The handler leaves
+        ' here, so the fitting checks below do not run for triangle56_1.
         If e.button = 2 Then 'forcer à deplacer le triangle
             triangle56_1.Visible = False
             triangle56_2.Visible = True
             triangle56_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

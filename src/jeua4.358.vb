@@ -16,6 +16,7 @@ Partial Public Class jeua4
             triangle56_2.Visible = False
             triangle56_3.Visible = True
             triangle56_3.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag; a right-button release instead hides this piece and
         ' shows triangle56_3 in front. The placement tests below still run for this piece in both

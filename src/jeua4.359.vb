@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle56_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_3.MouseUpEvent
         ' The right button swaps this tile for triangle56_4 and brings it to the front. The
-        ' placement checks below still run for triangle56_3.
+        ' placement checks below do not run for triangle56_3.
         If e.button = 2 Then
             triangle56_3.Visible = False
             triangle56_4.Visible = True
             triangle56_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle2_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_4.MouseUpEvent
         Dim prs As calculseul
-        ' The right button swaps this tile for triangle2_5; the rest of the handler still runs
+        ' The right button swaps this tile for triangle2_5; the rest of the handler does not run
         ' against triangle2_4.
         If e.button = 2 Then
             triangle2_4.Visible = False
             triangle2_5.Visible = True
             triangle2_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then ' clic gauche
 

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' touching edge and counts the placement.
     ''' </summary>
     Private Sub triangle56_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_4.MouseUpEvent
-        ' Button 2 is the right button. triangle56_5 is shown on top in place of this piece, and
-        ' the rest of the handler still runs for triangle56_4.
+        ' Button 2 is the right button. triangle56_5 is shown on top in place of this piece, and the
+        ' rest of the handler does not run for triangle56_4.
         If e.button = 2 Then
             triangle56_4.Visible = False
             triangle56_5.Visible = True
             triangle56_5.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -5,12 +5,12 @@ Partial Public Class jeua4
     Private Sub triangle56_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_5.MouseUpEvent
 
         ' Button 2 is the right button in this ActiveX mouse event. It hides this tile and shows
-        ' triangle56_6 on top. The handler does not stop here, so the placement checks below still
-        ' run against triangle56_5's current position.
+        ' triangle56_6 on top. The handler leaves here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle56_5.Visible = False
             triangle56_6.Visible = True
             triangle56_6.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; releasing it ends the drag.

@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle56_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_6.MouseUpEvent
         ' Button 2 hides this piece and shows triangle56_1 in its place. The placement tests below
-        ' still run afterwards.
+        ' do not run afterwards.
         If e.button = 2 Then
             triangle56_6.Visible = False
             triangle56_1.Visible = True
             triangle56_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag by clearing _mouseDown. The tests below run whichever button was
         ' released.

@@ -16,11 +16,12 @@ Partial Public Class jeua4
 
         Dim retenue, retenue2, retenue3 As calculseul
         ' The right button hides triangle57_1 and brings triangle57_2 to the front in its place.
-        ' The checks below still use triangle57_1's position.
+        ' The checks below do not run after a right release.
         If Button = 2 Then
             triangle57_1.Visible = False
             triangle57_2.Visible = True
             triangle57_2.BringToFront()
+            Exit Sub
 
 
         End If

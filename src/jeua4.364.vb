@@ -16,11 +16,12 @@ Partial Public Class jeua4
     Handles triangle57_2.MouseUpEvent
 
         ' A right-button release swaps this tile for triangle57_3 and brings that one to the
-        ' front. The placement checks below still run for every button, not only the left one.
+        ' front. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle57_2.Visible = False
             triangle57_3.Visible = True
             triangle57_3.BringToFront()
+            Exit Sub
         End If
 
         ' A left-button release ends the drag that _mouseDown tracks.

@@ -11,10 +11,11 @@ Partial Public Class jeua4
     Private Sub triangle57_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_3.MouseUpEvent
         If e.button = 2 Then 'clic droit pour retourner le triangle
             ' A right click swaps this tile for triangle57_4 and brings that one to the front. The
-            ' placement checks below still run for triangle57_3.
+            ' placement checks below do not run for triangle57_3.
             triangle57_3.Visible = False
             triangle57_4.Visible = True
             triangle57_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -6,12 +6,13 @@ Partial Public Class jeua4
 
     Private Sub triangle57_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_4.MouseUpEvent
 
-' A right-click hides this piece and brings triangle57_5 to the front. The rest of the handler
-' still runs for triangle57_4 while it is hidden.
+' A right-click hides this piece and brings triangle57_5 to the front. The rest of the handler does
+' not run for triangle57_4.
 If e.button = 2 Then
 triangle57_4.Visible = False
 triangle57_5.Visible = True
 triangle57_5.BringToFront()
+Exit Sub
 End If
 
 

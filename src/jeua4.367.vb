@@ -15,12 +15,13 @@ Partial Public Class jeua4
         ' One form variable per attempt. The attempts exclude each other, so a single drop opens
         ' at most one window.
         Dim calcul1, calcul2, calcul3 As calculseul
-        ' The method does not return after the right-button swap, so the placement checks below
-        ' still run for triangle57_5.
+        ' The method returns after the right-button swap, so the placement checks below do not run
+        ' for triangle57_5.
         If e.button = 2 Then
             triangle57_5.Visible = False
             triangle57_6.Visible = True
             triangle57_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

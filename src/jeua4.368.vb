@@ -13,6 +13,7 @@ Partial Public Class jeua4
             triangle57_6.Visible = False
             triangle57_1.Visible = True
             triangle57_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,11 +9,12 @@ Partial Public Class jeua4
     Private Sub triangle58_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_1.MouseUpEvent
 
         ' Button 2 is the right button. It swaps in the twin control triangle58_2 and brings it to
-        ' the front, but the placement logic below still runs for this release.
+        ' the front, and the placement logic below does not run for this release.
         If e.button = 2 Then
             triangle58_1.Visible = False
             triangle58_2.Visible = True
             triangle58_2.BringToFront()
+            Exit Sub
 
         End If
 

@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle2_5.Visible = False
             triangle2_6.Visible = True
             triangle2_6.BringToFront()
+            Return
         End If
 
         ' Only the left button clears _mouseDown. The placement checks below run for every button,

@@ -9,11 +9,12 @@ Partial Public Class jeua4
 
     Private Sub triangle58_2_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle58_2.MouseUpEvent
         ' A right click swaps in triangle58_3 in front of the other controls. The placement checks
-        ' below still run for this release.
+        ' below do not run for this release.
         If e.button = 2 Then ' fait apparaître l all clear holder en cliquant sur le bouton droit de la souris
             triangle58_2.Visible = False
             triangle58_3.Visible = True
             triangle58_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

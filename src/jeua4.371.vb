@@ -19,6 +19,7 @@ Partial Public Class jeua4
             triangle58_3.Visible = False
             triangle58_4.Visible = True
             triangle58_4.BringToFront()
+            Exit Sub
 
         End If
 

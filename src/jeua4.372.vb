@@ -3,9 +3,9 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Handles the release of triangle58_4. A right click swaps it for triangle58_5. The placement
-    ''' checks below run on every release, whatever the button. A drop is tried against three snap
-    ''' rules in fixed order: to the right of a placed piece, to its left, then below it. The first
-    ''' rule that matches skips the others.
+    ''' checks below do not run after a right release. A drop is tried against three snap rules in
+    ''' fixed order: to the right of a placed piece, to its left, then below it. The first rule that
+    ''' matches skips the others.
     ''' </summary>
     Private Sub triangle58_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_4.MouseUpEvent
         ' A right click hides this piece and shows triangle58_5 in its place. BringToFront keeps
@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle58_4.Visible = False
             triangle58_5.Visible = True
             triangle58_5.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag that sets _mouseDown.
         If e.button = vbLeftButton Then

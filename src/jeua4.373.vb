@@ -5,9 +5,9 @@ Partial Public Class jeua4
 
     Private Sub triangle58_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_5.MouseUpEvent
 
-        ' A right click hides this tile and brings its sibling triangle58_6 to the front. The
-        ' checks below still run on triangle58_5.
-        If e.button = 2 Then triangle58_5.Visible = False : triangle58_6.Visible = True : triangle58_6.BringToFront()
+        ' A right click hides this tile and brings its sibling triangle58_6 to the front. The checks
+        ' below do not run on triangle58_5.
+        If e.button = 2 Then triangle58_5.Visible = False : triangle58_6.Visible = True : triangle58_6.BringToFront() : Exit Sub
         ' Only the left button ends the drag state.
         If e.button = 1 Then _mouseDown = False
 

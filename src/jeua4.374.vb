@@ -7,12 +7,13 @@ Partial Public Class jeua4
     ''' snaps opens a calculseul window, and the counter rises at most once per drop.
     ''' </summary>
     Private Sub triangle58_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_6.MouseUpEvent
-        ' A right click swaps this tile for triangle58_1. Nothing returns here, so the snapping
-        ' below still runs for triangle58_6.
+        ' A right click swaps this tile for triangle58_1. The handler leaves here, so the snapping
+        ' below does not run for triangle58_6.
         If e.button = 2 Then
             triangle58_6.Visible = False
             triangle58_1.Visible = True
             triangle58_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

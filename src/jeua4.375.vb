@@ -4,11 +4,12 @@ Partial Public Class jeua4
 
     Private Sub triangle59_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_1.MouseUpEvent
         ' Right button (2) hides this piece and brings triangle59_2 to the front. The placement
-        ' checks below still run afterwards.
+        ' checks below do not run afterwards.
         If e.button = 2 Then
             triangle59_1.Visible = False
             triangle59_2.Visible = True
             triangle59_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -2,12 +2,13 @@ Partial Public Class jeua4
     Inherits Form
 
     Private Sub triangle59_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_2.MouseUpEvent
-        ' In these mouse events 2 is the right button and 1 the left. The drop checks below run
-        ' after either button.
+        ' In these mouse events 2 is the right button and 1 the left. The drop checks below do not
+        ' run after a right release.
         If e.button = 2 Then
             triangle59_2.Visible = False
             triangle59_3.Visible = True
             triangle59_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -18,13 +18,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle59_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_3.MouseUpEvent
         ' Button codes follow the ActiveX mouse event: 1 is the left button, 2 the right. A right
-        ' click does not leave the handler, so the placement checks below still run for the now
-        ' hidden tile.
+        ' click leaves the handler, so the placement checks below do not run.
         If e.button = 2 Then
 
             triangle59_3.Visible = False
             triangle59_4.Visible = True
             triangle59_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a left release clears _mouseDown; a right click leaves it as it was.

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' placement counter.
     ''' </summary>
     Private Sub triangle59_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_4.MouseUpEvent
-        ' The right button swaps this piece for triangle59_5. The rest of the handler still runs
-        ' afterwards, with triangle59_4's own position.
+        ' The right button swaps this piece for triangle59_5. The rest of the handler does not run
+        ' afterwards.
         If e.button = 2 Then
             triangle59_4.Visible = False
             triangle59_5.Visible = True
             triangle59_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

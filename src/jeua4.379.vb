@@ -11,11 +11,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle59_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_5.MouseUpEvent
         ' Right button swaps this tile for triangle59_6 and brings that one to the front. The
-        ' placement logic below still runs for triangle59_5.
+        ' placement logic below does not run for triangle59_5.
         If e.button = 2 Then
             triangle59_5.Visible = False
             triangle59_6.Visible = True
             triangle59_6.BringToFront()
+            Exit Sub
         End If
         ' Left button ends the drag.
         If e.button = 1 Then

@@ -14,6 +14,7 @@ Private Sub triangle2_6_MouseUpEvent(sender As Object, e As AxTransPicture.__Tra
             triangle2_6.Visible = False
             triangle2_1.Visible = True
             triangle2_1.BringToFront()
+            Exit Sub
         End If
         ' A left-button release clears _mouseDown, which ends the drag.
         If e.button = 1 Then

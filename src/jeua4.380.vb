@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' triangle59_1's position and leaves without counting it.
     ''' </summary>
     Private Sub triangle59_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_6.MouseUpEvent
-        ' Button 2 swaps this piece for triangle59_1. The rest of the handler still runs
+        ' Button 2 swaps this piece for triangle59_1. The rest of the handler does not run
         ' afterwards, with triangle59_6 now hidden.
         If e.button = 2 Then
             triangle59_6.Visible = False
             triangle59_1.Visible = True
             triangle59_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These nine flags are fields, not locals, so they must be cleared on every drop.

@@ -5,13 +5,13 @@ Partial Public Class jeua4
     'Code choisissant le triangle à poser au moment où l'enfant lâche le triangle et faisant subir les différents test et modification de l'affichage
     Private Sub triangle60_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_1.MouseUpEvent 'Lorsque l'enfant lâche le triangle
         Dim calculseul1, calculseul2, calculseul3 As calculseul
-        ' The right button swaps to triangle60_2 and brings it to the front. The handler does not
-        ' return here, so all placement checks below still run with triangle60_1's current
-        ' position.
+        ' The right button swaps to triangle60_2 and brings it to the front. The handler leaves
+        ' here, so none of the placement checks below run.
         If e.button = 2 Then
             triangle60_1.Visible = False
             triangle60_2.Visible = True
             triangle60_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False 'Empéche le triangle de bouger

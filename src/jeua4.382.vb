@@ -10,12 +10,13 @@ Partial Public Class jeua4
     Private Sub triangle60_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_2.MouseUpEvent
 
         ' The right button swaps in triangle60_3 in place of triangle60_2. The placement checks
-        ' below still run on triangle60_2.
+        ' below do not run on triangle60_2.
         If e.button = 2 Then
 
             triangle60_2.Visible = False
             triangle60_3.Visible = True
             triangle60_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -3,15 +3,16 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Release handler for tile triangle60_3. Right button (2) swaps it for triangle60_4, and left
-    ''' button (1) ends the drag. It then tries three ways of attaching: to the right of a placed
-    ''' tile, to its left, or above it. Each later way is tried only when the earlier ones found
-    ''' nothing.
+    ''' button (1) ends the drag. After a left release it tries three ways of attaching: to the
+    ''' right of a placed tile, to its left, or above it. Each later way is tried only when the
+    ''' earlier ones found nothing.
     ''' </summary>
     Private Sub triangle60_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_3.MouseUpEvent
         If e.button = 2 Then
             triangle60_3.Visible = False
             triangle60_4.Visible = True
             triangle60_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -16,6 +16,7 @@ Partial Public Class jeua4
       triangle60_4.Visible = False
       triangle60_5.Visible = True
       triangle60_5.BringToFront()
+      Exit Sub
     End If
     If e.button = 1 Then _mouseDown = False
     ' These flags record which neighbours were found. They are cleared on every drop because each

@@ -4,12 +4,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle60_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_5.MouseUpEvent
-        ' The right button hides this piece and shows triangle60_6 in front. The handler does not
-        ' stop here, so the placement checks below still run on triangle60_5.
+        ' The right button hides this piece and shows triangle60_6 in front. The handler leaves
+        ' here, so the placement checks below do not run on triangle60_5.
         If e.button = 2 Then
             triangle60_5.Visible = False
             triangle60_6.Visible = True
             triangle60_6.BringToFront()
+            Exit Sub
         End If
         'quitter la souris
         If e.button = 1 Then

@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle60_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_6.MouseUpEvent
         ' A right click swaps to triangle60_1, whose position is also the home spot every rejected
-        ' drop returns to. The rest of the handler still runs after a right click.
+        ' drop returns to. The rest of the handler does not run after a right click.
         If 2 = e.button Then
             triangle60_6.Visible = False
             triangle60_1.Visible = True
             triangle60_1.BringToFront()
+            Exit Sub
 
         End If
         ' Button code 1 is the left button; clearing _mouseDown ends the drag.

@@ -9,12 +9,13 @@ Partial Public Class jeua4
 
     Private Sub triangle61_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_1.MouseUpEvent
 
-        ' A right click hides this piece and shows triangle61_2 in front. The placement checks
-        ' below still run for triangle61_1 afterwards.
+        ' A right click hides this piece and shows triangle61_2 in front. The placement checks below
+        ' do not run for triangle61_1 afterwards.
         If e.button = 2 Then
             triangle61_1.Visible = False
             triangle61_2.Visible = True
             triangle61_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag state.
         If e.button = 1 Then _mouseDown = False

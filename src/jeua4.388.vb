@@ -10,13 +10,14 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle61_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_2.MouseUpEvent
 
-        ' Button 2 is the right mouse button. It swaps the visible piece for triangle61_3. The
-        ' rest of the handler still works on triangle61_2's position.
+        ' Button 2 is the right mouse button. It swaps the visible piece for triangle61_3. The rest
+        ' of the handler does not work.
         If e.button = 2 Then
 
             triangle61_2.Visible = False
             triangle61_3.Visible = True
             triangle61_3.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 is the left mouse button, which ends the drag. Other buttons leave _mouseDown

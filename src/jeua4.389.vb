@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' counting it.
     ''' </summary>
     Private Sub triangle61_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_3.MouseUpEvent
-        ' In this ActiveX event, button 1 is the left mouse button and 2 is the right. The
-        ' placement checks below run after either button, not only after a left release.
+        ' In this ActiveX event, button 1 is the left mouse button and 2 is the right. The placement
+        ' checks below do not run after a right release.
         If (e.button = 2) Then
             triangle61_3.Visible = False
             triangle61_4.Visible = True
             triangle61_4.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

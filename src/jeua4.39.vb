@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' earlier ones locked nothing.
     ''' </summary>
     Private Sub triangle3_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_1.MouseUpEvent
-        ' Button 2 is the right button. It swaps this piece for its other orientation,
-        ' triangle3_2, but the placement checks below still run for triangle3_1.
+        ' Button 2 is the right button. It swaps this piece for its other orientation, triangle3_2,
+        ' and the placement checks below do not run for triangle3_1.
         If e.button = 2 Then
             triangle3_1.Visible = False
             triangle3_2.Visible = True
             triangle3_2.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag, so later mouse moves no longer carry the piece.
         If e.button = 1 Then _mouseDown = False

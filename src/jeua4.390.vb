@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle61_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_4.MouseUpEvent
 
-        ' A right click hides this piece and shows triangle61_5 on top. Its position is not
-        ' changed here, and the checks below still run for triangle61_4.
+        ' A right click hides this piece and shows triangle61_5 on top. Its position is not changed
+        ' here, and the checks below do not run for triangle61_4.
         If e.button = 2 Then
             triangle61_4.Visible = False
             triangle61_5.Visible = True
             triangle61_5.BringToFront()
+            Exit Sub
 
         End If
 

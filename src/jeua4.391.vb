@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle61_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_5.MouseUpEvent
         ' Button codes follow the VB convention: 1 is left, 2 is right. A right click hides this
-        ' tile and shows triangle61_6 on top, but the placement code below still runs for
+        ' tile and shows triangle61_6 on top, and the placement code below does not run for
         ' triangle61_5.
         If e.button = 2 Then
             triangle61_5.Visible = False
             triangle61_6.Visible = True
             triangle61_6.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag tracked by _mouseDown.
         If e.button = 1 Then

@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle61_6.Visible = False
             triangle61_1.Visible = True
             triangle61_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Releasing it ends the drag that _mouseDown tracks.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' position of triangle3_1, and only an accepted drop increases the counter.
     ''' </summary>
     Private Sub triangle3_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_2.MouseUpEvent
-        ' Right button swaps the piece for triangle3_3. The rest of the handler still runs
-        ' afterwards, with triangle3_2 hidden.
+        ' Right button swaps the piece for triangle3_3. The rest of the handler does not run
+        ' afterwards.
         If e.button = 2 Then
             triangle3_2.Visible = False
             triangle3_3.Visible = True
             triangle3_3.BringToFront()
+            Exit Sub
 
         End If
         ' Left button ends the drag that _mouseDown keeps going.

@@ -6,7 +6,7 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' For this control, button 1 is the left button and 2 is the right one. A right click hides
-    ''' this tile and brings triangle3_4 to the front, and the placement checks below still run for
+    ''' this tile and brings triangle3_4 to the front, and the placement checks below do not run for
     ''' triangle3_3.
     ''' </summary>
     Private Sub triangle3_3_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle3_3.MouseUpEvent
@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle3_3.Visible = False
             triangle3_4.Visible = True
             triangle3_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' The drag flag is cleared only on a left-button release.

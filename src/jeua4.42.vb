@@ -12,12 +12,13 @@ Partial Public Class jeua4
     ''' leaves early, with no exercise window and no counter change.
     ''' </summary>
     Private Sub triangle3_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_4.MouseUpEvent
-        ' Button 2 swaps this tile for triangle3_5. The rest of the handler still runs for
-        ' triangle3_4, even though it is now hidden.
+        ' Button 2 swaps this tile for triangle3_5. The rest of the handler does not run for
+        ' triangle3_4.
         If e.button = 2 Then
             triangle3_4.Visible = False
             triangle3_5.Visible = True
             triangle3_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

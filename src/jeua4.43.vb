@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' position and returns before the counter is touched.
     ''' </summary>
     Private Sub triangle3_5_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle3_5.MouseUpEvent
-        ' Button 2 swaps the visible piece for triangle3_6. Nothing returns here, so the snap
-        ' search below still runs on triangle3_5's position.
+        ' Button 2 swaps the visible piece for triangle3_6. The handler leaves here, so the snap
+        ' search below does not run.
         If e.button = 2 Then
             triangle3_5.Visible = False
             triangle3_6.Visible = True
             triangle3_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

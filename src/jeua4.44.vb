@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle3_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_6.MouseUpEvent
 
-        ' A right-button release swaps this piece for triangle3_1. The checks below still run on
+        ' A right-button release swaps this piece for triangle3_1. The checks below do not run on
         ' triangle3_6 afterwards.
         If e.button = 2 Then
             triangle3_6.Visible = False
             triangle3_1.Visible = True
             triangle3_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release ends the drag, so a right click does not stop a drag in

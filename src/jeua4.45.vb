@@ -10,12 +10,13 @@ Partial Public Class jeua4
 
         Dim f1, f2, f3 As calculseul
 
-        ' The right button hides this piece and brings triangle4_2 forward. The search below still
-        ' runs after it.
+        ' The right button hides this piece and brings triangle4_2 forward. The search below does
+        ' not run after it.
         If e.button = 2 Then
             triangle4_1.Visible = False
             triangle4_2.Visible = True
             triangle4_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only the left button ends the drag state.

@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' contact sends the tile back to triangle4_1's position and leaves the count unchanged.
     ''' </summary>
     Private Sub triangle4_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_2.MouseUpEvent
-        ' A right click swaps in triangle4_3 but does not end the handler. The snap logic below
-        ' still runs for the now hidden triangle4_2.
+        ' A right click swaps in triangle4_3 and ends the handler. The snap logic below does not run
+        ' for the now hidden triangle4_2.
         If e.button = 2 Then
             triangle4_2.Visible = False
             triangle4_3.Visible = True
             triangle4_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These flags are not local and persist between calls, so each drop clears them. The later

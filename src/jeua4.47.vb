@@ -11,11 +11,12 @@ Partial Public Class jeua4
         ' Button value 1 is the left button and 2 the right.
         If (e.button = 2) Then
 
-            ' The swapped-in piece is brought to the front. The placement checks below still run
+            ' The swapped-in piece is brought to the front. The placement checks below do not run
             ' for triangle4_3.
             triangle4_3.Visible = False
             triangle4_4.Visible = True
             triangle4_4.BringToFront()
+            Exit Sub
 
         End If
         If (e.button = 1) Then

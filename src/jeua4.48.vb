@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' piece.
     ''' </summary>
     Private Sub triangle4_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_4.MouseUpEvent
-        ' The right button (2) hides this piece and shows triangle4_5 in front. The rest of
-        ' the handler still runs.
+        ' The right button (2) hides this piece and shows triangle4_5 in front. The rest of the
+        ' handler does not run.
         If e.button = 2 Then
             triangle4_4.Visible = False
             triangle4_5.Visible = True
             triangle4_5.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -2,19 +2,21 @@ Partial Public Class jeua4
     Inherits Form
 
     ''' <summary>
-    ''' Mouse-up for tile triangle4_5. It first handles the button, then tries to snap the tile next
-    ''' to a placed tile. It tries, in this order: to the right of a placed tile, to its left, then
-    ''' above it. At most one of these placements happens per release. A successful placement opens
-    ''' a calculseul exercise window and bumps the tile counter. A colour mismatch or an occupied
-    ''' slot sends the tile back to triangle4_2's position and leaves without counting.
+    ''' Mouse-up for tile triangle4_5. It first handles the button, then, unless it was the right
+    ''' one, tries to snap the tile next to a placed tile. It tries, in this order: to the right of
+    ''' a placed tile, to its left, then above it. At most one of these placements happens per
+    ''' release. A successful placement opens a calculseul exercise window and bumps the tile
+    ''' counter. A colour mismatch or an occupied slot sends the tile back to triangle4_2's position
+    ''' and leaves without counting.
     ''' </summary>
     Private Sub triangle4_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_5.MouseUpEvent
         ' Button 2 (right) swaps this tile for triangle4_6 and brings that one to the front. The
-        ' drop logic below still runs for triangle4_5.
+        ' drop logic below does not run for triangle4_5.
         If e.button = 2 Then
             triangle4_5.Visible = False
             triangle4_6.Visible = True
             triangle4_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 (left) ends the drag, so a later mouse move stops carrying the tile.
         If e.button = 1 Then

@@ -15,11 +15,12 @@ Partial Public Class jeua4
     Private Sub triangle4_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_6.MouseUpEvent
 
         ' Button 2 is the right button. The piece is swapped for triangle4_1, and the rest of the
-        ' handler still runs for triangle4_6.
+        ' handler does not run for triangle4_6.
         If e.button = 2 Then
             triangle4_6.Visible = False
             triangle4_1.Visible = True
             triangle4_1.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button. This ends the drag.

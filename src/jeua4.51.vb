@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle5_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_1.MouseUpEvent
         ' The right button hides this piece and brings triangle5_2 to the front. The placement
-        ' checks below still run afterwards.
+        ' checks below do not run afterwards.
         If (e.button = 2) Then
             triangle5_1.Visible = False
             triangle5_2.Visible = True
             triangle5_2.BringToFront()
+            Exit Sub
         End If
 
         If (e.button = 1) Then

@@ -2,13 +2,14 @@ Partial Public Class jeua4
     Inherits Form
 
     Private Sub triangle5_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_2.MouseUpEvent
-        ' A right click swaps the piece for triangle5_3. The sub does not return here, so the
-        ' placement checks below still run against triangle5_2.
+        ' A right click swaps the piece for triangle5_3. The sub returns here, so the placement
+        ' checks below do not run against triangle5_2.
         If e.button = 2 Then
 
             triangle5_2.Visible = 0
             triangle5_3.Visible = 1
             triangle5_3.BringToFront()
+            Exit Sub
 
         End If
         ' A left click clears _mouseDown, which ends the drag.

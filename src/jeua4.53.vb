@@ -10,12 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle5_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_3.MouseUpEvent
         ' A right click shows triangle5_4 in place of this piece and brings it to the front so it
-        ' is drawn above overlapping pieces. The matching below still runs on triangle5_3's
-        ' position.
+        ' is drawn above overlapping pieces. The matching below does not run.
         If e.button = 2 Then
             triangle5_3.Visible = False
             triangle5_4.Visible = True
             triangle5_4.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

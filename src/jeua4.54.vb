@@ -8,11 +8,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle5_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_4.MouseUpEvent
         ' Button 2 is the right button: the piece is swapped for triangle5_5, which is brought to
-        ' the front. The snap checks below still run for triangle5_4.
+        ' the front. The snap checks below do not run for triangle5_4.
         If e.button = 2 Then
             triangle5_4.Visible = False
             triangle5_5.Visible = True
             triangle5_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle5_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_5.MouseUpEvent
         ' Button 2 is the right button. The piece is replaced by its flipped twin triangle5_6,
-        ' which is shown and brought in front of overlapping pieces. The placement search below
-        ' runs for either button.
+        ' which is shown and brought in front of overlapping pieces. The placement search below does
+        ' not run after a right release.
         If e.button = 2 Then 'bouton droit
             triangle5_5.Visible = False
             triangle5_6.Visible = True
             triangle5_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then 'bouton gauche
             _mouseDown = False

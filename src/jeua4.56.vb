@@ -3,8 +3,8 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Handles the drop of triangle5_6. triangle5_1 marks the home spot: every rejected drop moves
-    ''' triangle5_6 back to triangle5_1's Top and Left. The placement checks below run whichever
-    ''' button was released.
+    ''' triangle5_6 back to triangle5_1's Top and Left. The placement checks below do not run after
+    ''' a right release.
     ''' </summary>
     Private Sub triangle5_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_6.MouseUpEvent
 
@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle5_6.Visible = False
             triangle5_1.Visible = True
             triangle5_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Left button ends the drag; the drop is then checked against the fixed pieces below.

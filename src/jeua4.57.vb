@@ -2,18 +2,19 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Release handler for piece 6 in its first form. A right button swaps it for triangle6_2. Then
-    ''' the piece tries to snap beside a placed neighbour in a fixed order: to its right, then to
-    ''' its left, then above one. Each snap is checked against the other touching edges, then an
-    ''' exercise window opens and the counter rises.
+    ''' Release handler for piece 6 in its first form. A right button swaps it for triangle6_2.
+    ''' Otherwise the piece tries to snap beside a placed neighbour in a fixed order: to its right,
+    ''' then to its left, then above one. Each snap is checked against the other touching edges,
+    ''' then an exercise window opens and the counter rises.
     ''' </summary>
     Private Sub triangle6_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_1.MouseUpEvent
-        ' Button 2 is the right button. The swap shows triangle6_2 in place of this control, and
-        ' the matching checks below still run on triangle6_1.
+        ' Button 2 is the right button. The swap shows triangle6_2 in place of this control, and the
+        ' matching checks below do not run on triangle6_1.
         If e.button = 2 Then
             triangle6_1.Visible = False
             triangle6_2.Visible = True
             triangle6_2.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Clearing the flag ends the drag so later mouse moves stop
         ' moving the piece.

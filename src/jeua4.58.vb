@@ -18,6 +18,7 @@ Partial Public Class jeua4
             Me.triangle6_3.Visible = True
 
             triangle6_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -13,6 +13,7 @@ Partial Public Class jeua4
             triangle6_3.Visible = False
             triangle6_4.Visible = True
             triangle6_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Button code 1 is the left button. Releasing it ends the drag. The placement search

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle6_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_4.MouseUpEvent
 
-        ' The right button swaps this piece for triangle6_5. The handler does not return here, so
-        ' the placement checks below still run for triangle6_4.
+        ' The right button swaps this piece for triangle6_5. The handler leaves here, so the
+        ' placement checks below do not run for triangle6_4.
         If e.button = 2 Then
             triangle6_4.Visible = False
             triangle6_5.Visible = True
             triangle6_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' the pieces scanned here and for triangle6_5 once it snaps.
     ''' </summary>
     Private Sub triangle6_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_5.MouseUpEvent
-        ' Button 2 swaps this piece for triangle6_6 and brings that one to the front. The
-        ' placement checks below still run for triangle6_5.
+        ' Button 2 swaps this piece for triangle6_6 and brings that one to the front. The placement
+        ' checks below do not run for triangle6_5.
         If e.button = 2 Then
             triangle6_5.Visible = False
             triangle6_6.Visible = True
             triangle6_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 clears _mouseDown, which ends the drag.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class jeua4
     ''' no exercise window opens and the counter does not change.
     ''' </summary>
     Private Sub triangle6_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_6.MouseUpEvent
-        ' Button 2 hides this piece and shows triangle6_1 in front. The placement checks below
-        ' still run for triangle6_6 afterwards.
+        ' Button 2 hides this piece and shows triangle6_1 in front. The placement checks below do
+        ' not run for triangle6_6 afterwards.
         If e.button = 2 Then
             triangle6_6.Visible = False
             triangle6_1.Visible = True
             triangle6_1.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared before any check, so the drag ends even when the drop is rejected.
         If e.button = 1 Then

@@ -7,13 +7,14 @@ Partial Public Class jeua4
     'déplacement du triangle souris cliquée
     Private Sub triangle7_1_MouseUpEvent(eventSender As Object, eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_1.MouseUpEvent
 
-        ' The event reports button 1 for left and 2 for right. A right release swaps in
-        ' triangle7_2, but the checks below still run.
+        ' The event reports button 1 for left and 2 for right. A right release swaps in triangle7_2,
+        ' and the checks below do not run.
         If eventArgs.button = 2 Then 'clic droit
             triangle7_1.Visible = False
             triangle7_2.Visible = True
             'et réaffiche le triangle d'origine
             triangle7_2.BringToFront()
+            Exit Sub
         End If
 
         If eventArgs.button = 1 Then 'clic gauche

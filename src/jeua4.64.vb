@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle7_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_2.MouseUpEvent
         ' A right click swaps in triangle7_3 at the front of the z-order. The rest of the handler
-        ' still runs for triangle7_2.
+        ' does not run for triangle7_2.
         If e.button = 2 Then
             triangle7_2.Visible = False
             triangle7_3.Visible = True
             triangle7_3.BringToFront()
+            Exit Sub
         End If
         ' A left release clears _mouseDown so the drag stops.
         If e.button = 1 Then

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' triangle7_2's position and leaves without a window or a count.
     ''' </summary>
     Private Sub triangle7_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_3.MouseUpEvent
-        ' 2 is the right button; it swaps this piece for triangle7_4. The placement checks below
-        ' still run on triangle7_3's position.
+        ' 2 is the right button; it swaps this piece for triangle7_4. The placement checks below do
+        ' not run.
         If e.Button = 2 Then
             triangle7_3.Visible = False
             triangle7_4.Visible = True
             triangle7_4.BringToFront()
+            Exit Sub
         End If
         ' 1 is the left button; only a left release clears _mouseDown.
         If e.Button = 1 Then

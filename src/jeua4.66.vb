@@ -11,12 +11,13 @@ Partial Public Class jeua4
     ''' the counter is not updated.
     ''' </summary>
     Private Sub triangle7_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_4.MouseUpEvent
-        ' A right click swaps in triangle7_5 in place of this piece. The rest of the handler still
-        ' runs for triangle7_4.
+        ' A right click swaps in triangle7_5 in place of this piece. The rest of the handler does
+        ' not run for triangle7_4.
         If e.button = 2 Then
             triangle7_4.Visible = False
             triangle7_5.Visible = True
             triangle7_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

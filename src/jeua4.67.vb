@@ -13,12 +13,13 @@ Partial Public Class jeua4
     ''' and leaves the sub.
     ''' </summary>
     Private Sub triangle7_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_5.MouseUpEvent
-        ' The right button hides this piece and shows triangle7_6 on top in its place. The
-        ' placement checks below still run for triangle7_5.
+        ' The right button hides this piece and shows triangle7_6 on top in its place. The placement
+        ' checks below do not run for triangle7_5.
         If e.button = 2 Then
             triangle7_5.Visible = False
             triangle7_6.Visible = True
             triangle7_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' The left button ends the drag by clearing _mouseDown.

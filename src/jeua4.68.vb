@@ -10,11 +10,12 @@ Partial Public Class jeua4
     Private Sub triangle7_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_6.MouseUpEvent
         Dim calcul1, calcul2, calcul3 As calculseul
         ' The right button (2) swaps in triangle7_1 in place of this tile, and the left button (1)
-        ' ends the drag. The rest of the handler runs for either button.
+        ' ends the drag. The rest of the handler does not run after a right release.
         If e.button = 2 Then
             triangle7_6.Visible = False
             triangle7_1.Visible = True
             triangle7_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

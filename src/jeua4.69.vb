@@ -13,6 +13,7 @@ Partial Public Class jeua4
             triangle8_1.Visible = False
             triangle8_2.Visible = True
             triangle8_2.BringToFront()
+            Exit Sub
 
         End If
         If (e.button = 1) Then

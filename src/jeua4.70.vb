@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' move.
     ''' </summary>
     Private Sub triangle8_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_2.MouseUpEvent
-        ' The right button swaps this tile for triangle8_3. The placement checks below still run
-        ' for either button.
+        ' The right button swaps this tile for triangle8_3. The placement checks below do not run
+        ' after a right release.
         If (e.button = 2) Then
             triangle8_2.Visible = False
             triangle8_3.Visible = True
             triangle8_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -5,12 +5,13 @@ Partial Public Class jeua4
 
 
         ' A right click hides this piece and shows triangle8_4 in its place, on top. The placement
-        ' code below still runs for triangle8_3.
+        ' code below does not run for triangle8_3.
         If e.button = vbRightButton Then
 
             triangle8_3.Visible = False
             triangle8_4.Visible = True
             triangle8_4.BringToFront()
+            Exit Sub
 
         End If
         If e.button = vbLeftButton Then

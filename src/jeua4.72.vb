@@ -16,6 +16,7 @@ Partial Public Class jeua4
             triangle8_4.Visible = False
             triangle8_5.Visible = True
             triangle8_5.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button ends the drag tracked by _mouseDown.

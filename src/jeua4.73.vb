@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle8_5.Visible = False
             triangle8_6.Visible = True
             triangle8_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

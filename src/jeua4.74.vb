@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle8_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_6.MouseUpEvent
         ' A right click swaps this tile for triangle8_1 and brings that one to the front. The drop
-        ' logic below still runs for either button.
+        ' logic below does not run after a right release.
         If e.button = 2 Then
             triangle8_6.Visible = False
             triangle8_1.Visible = True
             triangle8_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

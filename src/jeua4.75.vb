@@ -6,7 +6,7 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Right button swaps this tile for triangle9_2 and brings it to the front; the drop checks
-    ''' below still run for triangle9_1.
+    ''' below do not run for triangle9_1.
     ''' </summary>
     Private Sub triangle9_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_1.MouseUpEvent
 
@@ -15,6 +15,7 @@ Partial Public Class jeua4
             triangle9_2.Visible = True
 
             triangle9_2.BringToFront()
+            Exit Sub
         End If
 
 

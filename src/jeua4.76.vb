@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle9_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_2.MouseUpEvent
         ' The right button hides this piece and shows triangle9_3 on top in its place. The drop
-        ' checks below still run for triangle9_2.
+        ' checks below do not run for triangle9_2.
         If e.button = 2 Then
             triangle9_2.Visible = False
             triangle9_3.Visible = True
             triangle9_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -2,10 +2,10 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Drop handler for triangle9_3. Neither button branch returns, so the placement checks run on
-    ''' every release. The attachments are tried in a fixed order: to the right of a placed piece,
-    ''' then to its left, then above it. The first case that finds a piece in range decides the
-    ''' outcome, and at most one exercise window opens.
+    ''' Drop handler for triangle9_3. The right-button branch returns, so the placement checks do
+    ''' not run on a right release. The attachments are tried in a fixed order: to the right of a
+    ''' placed piece, then to its left, then above it. The first case that finds a piece in range
+    ''' decides the outcome, and at most one exercise window opens.
     ''' </summary>
     Private Sub triangle9_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_3.MouseUpEvent
         ' Button 2 swaps triangle9_3 for triangle9_4. BringToFront keeps the shown piece above
@@ -14,6 +14,7 @@ Partial Public Class jeua4
             triangle9_3.Visible = False
             triangle9_4.Visible = True
             triangle9_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

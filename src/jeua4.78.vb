@@ -5,12 +5,13 @@ Partial Public Class jeua4
         Dim f1 As calculseul
         Dim f2 As calculseul
         Dim f3 As calculseul
-        ' Button 2 swaps the shown triangle for triangle9_5. The placement logic below still runs
-        ' for either button.
+        ' Button 2 swaps the shown triangle for triangle9_5. The placement logic below does not run
+        ' after a right release.
         If (e.button = 2) Then
             triangle9_4.Visible = False
             triangle9_5.Visible = True
             triangle9_5.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             ' Button 1 ends the drag.

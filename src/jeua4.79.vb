@@ -10,6 +10,7 @@ Partial Public Class jeua4
             triangle9_5.Visible = False
             triangle9_6.Visible = True
             triangle9_6.BringToFront()
+            Exit Sub
         End If
         ' _mouseDown is cleared only on a left release. A right release leaves it unchanged.
         If e.button = 1 Then _mouseDown = False

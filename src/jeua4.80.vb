@@ -9,12 +9,13 @@ Partial Public Class jeua4
     ''' position and leaves through Exit Sub, so the counter is not raised.
     ''' </summary>
     Private Sub triangle9_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_6.MouseUpEvent
-        ' A right click swaps this tile for triangle9_1, but the handler does not stop there: the
-        ' whole placement search below still runs for triangle9_6.
+        ' A right click swaps this tile for triangle9_1, and the handler stops there, so the whole
+        ' placement search below does not run for triangle9_6.
         If e.button = 2 Then
             triangle9_6.Visible = False
             triangle9_1.Visible = True
             triangle9_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

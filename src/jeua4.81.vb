@@ -10,11 +10,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle10_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_1.MouseUpEvent
         ' Button value 2 is the right button of the ActiveX mouse event, so the piece is swapped
-        ' for triangle10_2. The placement checks below still run after this, for any button.
+        ' for triangle10_2. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle10_1.Visible = False
             triangle10_2.Visible = True
             triangle10_2.BringToFront()
+            Exit Sub
         End If
         ' Button value 1 is the left button, and releasing it ends the drag.
         If e.button = 1 Then

@@ -13,12 +13,13 @@ Partial Public Class jeua4
         Dim calculseulb As calculseul
 
         ' A right click brings triangle10_3 in front in place of this piece. The placement logic
-        ' below still runs for triangle10_2 afterwards.
+        ' below does not run for triangle10_2 afterwards.
         If e.button = 2 Then
 
             triangle10_2.Visible = False
             triangle10_3.Visible = True
             triangle10_3.BringToFront()
+            Exit Sub
 
         End If
 

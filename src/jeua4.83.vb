@@ -12,12 +12,13 @@ Partial Public Class jeua4
     Private Sub triangle10_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_3.MouseUpEvent
 
 
-        ' The right button shows triangle10_4 in place of this tile. The rest of the handler still
-        ' runs for the now hidden triangle10_3.
+        ' The right button shows triangle10_4 in place of this tile. The rest of the handler does
+        ' not run for the now hidden triangle10_3.
         If e.button = 2 Then
             triangle10_3.Visible = False
             triangle10_4.Visible = True
             triangle10_4.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button ends the drag state.

@@ -16,6 +16,7 @@ Partial Public Class jeua4
             triangle10_4.Visible = False
             triangle10_5.Visible = True
             triangle10_5.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

@@ -3,12 +3,13 @@ Partial Public Class jeua4
 
     Private Sub triangle10_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_5.MouseUpEvent
 
-        ' The snap checks below run whatever button was released. Code 2 (right button) hides
+        ' The snap checks below do not run after a right release. Code 2 (right button) hides
         ' triangle10_5 and shows triangle10_6 in its place, in front of the other controls.
         If e.button = 2 Then
             triangle10_5.Visible = False
             triangle10_6.Visible = True
             triangle10_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -5,12 +5,13 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle10_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_6.MouseUpEvent
-        ' Button 2 hides this piece and brings triangle10_1 to the front. The scans below still
-        ' run for this piece afterwards.
+        ' Button 2 hides this piece and brings triangle10_1 to the front. The scans below do not run
+        ' for this piece afterwards.
         If e.button = 2 Then
             triangle10_6.Visible = False
             triangle10_1.Visible = True
             triangle10_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

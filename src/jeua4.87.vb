@@ -3,11 +3,12 @@ Partial Public Class jeua4
 
     Private Sub triangle11_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_1.MouseUpEvent
         ' The right button swaps this piece for triangle11_2 and brings that one forward. The rest
-        ' of the handler still runs for the now hidden triangle11_1.
+        ' of the handler does not run for the now hidden triangle11_1.
         If e.button = 2 Then
             triangle11_1.Visible = False
             triangle11_2.Visible = True
             triangle11_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then

@@ -15,6 +15,7 @@ Partial Public Class jeua4
             triangle11_2.Visible = False
             triangle11_3.Visible = True
             triangle11_3.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

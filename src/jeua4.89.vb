@@ -5,11 +5,12 @@ Partial Public Class jeua4
     Private Sub triangle11_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_3.MouseUpEvent
 
         ' On a right-button release this piece is hidden and triangle11_4 is shown in its place.
-        ' The drop checks below still run on triangle11_3.
+        ' The drop checks below do not run on triangle11_3.
         If e.button = 2 Then
             triangle11_3.Visible = False
             triangle11_4.Visible = True
             triangle11_4.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

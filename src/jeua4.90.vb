@@ -12,13 +12,14 @@ Partial Public Class jeua4
     ''' triangle11_1 sits and leaves without opening a window or counting.
     ''' </summary>
     Private Sub triangle11_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_4.MouseUpEvent
-        ' A right release swaps this tile for triangle11_5 by visibility. Neither button exits
-        ' here, so the placement checks below run on either release.
+        ' A right release swaps this tile for triangle11_5 by visibility. The right button exits
+        ' here, so the placement checks below do not run on a right release.
         If e.button = 2 Then
             triangle11_4.Visible = False
             triangle11_5.Visible = True
             ' Brought to the front so the swapped-in tile is drawn above its siblings.
             triangle11_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown. A right release leaves it as it was.
         If e.button = 1 Then

@@ -8,14 +8,15 @@ Partial Public Class jeua4
     ''' its follow-up checks and opens one exercise window.
     ''' </summary>
     Private Sub triangle11_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_5.MouseUpEvent
-        ' A right click swaps this tile for triangle11_6. The handler does not return here, so
-        ' every check below still runs against triangle11_5's position.
+        ' A right click swaps this tile for triangle11_6. The handler leaves here, so no check below
+        ' runs.
         If e.button = 2 Then
             triangle11_5.Visible = False
             triangle11_6.Visible = True
             ' Without this, other controls in Panel1 could be drawn over triangle11_6 once it is
             ' shown.
             triangle11_6.BringToFront()
+            Exit Sub
         End If
 
         ' Clearing _mouseDown on release is what stops the drag from following the pointer.

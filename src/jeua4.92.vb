@@ -11,11 +11,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle11_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_6.MouseUpEvent
         ' Button 2 is the right button. It hides this piece and shows triangle11_1 on top in its
-        ' place. The snap logic below still runs for this release.
+        ' place. The snap logic below does not run for this release.
         If e.button = 2 Then
             triangle11_6.Visible = False
             triangle11_1.Visible = True
             triangle11_1.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; clearing _mouseDown ends the drag.

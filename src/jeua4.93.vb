@@ -14,12 +14,13 @@ Partial Public Class jeua4
     Private Sub triangle12_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_1.MouseUpEvent
 
 
-        ' The right button swaps the piece for triangle12_2. This block does not return, so the
-        ' snapping below still runs for triangle12_1 after a right-click.
+        ' The right button swaps the piece for triangle12_2. This block returns, so the snapping
+        ' below does not run for triangle12_1 after a right-click.
         If e.button = 2 Then
             triangle12_1.Visible = False
             triangle12_2.Visible = True
             triangle12_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -14,11 +14,12 @@ Partial Public Class jeua4
         Dim formulaire2 As calculseul
         Dim formulaire3 As calculseul
         ' The right button swaps this tile for triangle12_3 and raises that tile. The rest of the
-        ' handler still runs for either button.
+        ' handler does not run after a right release.
         If e.button = 2 Then
             triangle12_2.Visible = False
             triangle12_3.Visible = True
             triangle12_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -14,10 +14,11 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle12_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_3.MouseUpEvent
 
-        ' Right button (2) swaps the visible piece for triangle12_4, but the rest of this handler
-        ' still runs for triangle12_3.
+        ' Right button (2) swaps the visible piece for triangle12_4, and the rest of this handler
+        ' does not run for triangle12_3.
         If e.button = 2 Then
             triangle12_3.Visible = False : triangle12_4.Visible = True : triangle12_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then _mouseDown = False

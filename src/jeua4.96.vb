@@ -12,11 +12,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle12_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_4.MouseUpEvent
         ' A right click hides this control and shows triangle12_5 in its place, in front of the
-        ' others. The placement logic below still runs for this event.
+        ' others. The placement logic below does not run for this event.
         If e.button = 2 Then
             triangle12_4.Visible = False
             triangle12_5.Visible = True
             triangle12_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag. Every other step of the handler runs whatever button
         ' was released.

@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' piece. A failed drop puts it back at triangle12_2's position.
     ''' </summary>
     Private Sub triangle12_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_5.MouseUpEvent
-        ' The right button swaps to triangle12_6, but the rest of the handler still runs for
+        ' The right button swaps to triangle12_6, and the rest of the handler does not run for
         ' triangle12_5.
         If e.button = 2 Then
             triangle12_5.Visible = False
             triangle12_6.Visible = True
             triangle12_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,11 +9,12 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle12_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_6.MouseUpEvent
         ' In the ActiveX mouse event, button 2 is the right button. It swaps this piece for
-        ' triangle12_1, which is shown on top, and the checks below still run.
+        ' triangle12_1, which is shown on top, and the checks below do not run.
         If e.button = 2 Then
             triangle12_6.Visible = False
             triangle12_1.Visible = True
             triangle12_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

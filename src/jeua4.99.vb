@@ -10,12 +10,13 @@ Partial Public Class jeua4
     ''' </summary>
     Private Sub triangle13_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_1.MouseUpEvent
         Dim t1 As calculseul, t2 As calculseul, t3 As calculseul
-        ' Button 2 swaps this tile for triangle13_2. No Exit follows, so the placement checks
-        ' below also run after a right-button release.
+        ' Button 2 swaps this tile for triangle13_2. Exit Sub follows, so the placement checks below
+        ' do not run after a right-button release.
         If e.button = 2 Then
             triangle13_1.Visible = False
             triangle13_2.Visible = True
             triangle13_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False
