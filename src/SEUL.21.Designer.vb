@@ -7,6 +7,7 @@ Partial Class seul
             triangle2_4.Visible = False
             triangle2_5.Visible = True
             triangle2_5.BringToFront()
+            Exit Sub
 
         End If
 

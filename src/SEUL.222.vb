@@ -12,6 +12,7 @@ Partial Public Class seul
             triangle33_5.Visible = False
             triangle33_6.Visible = True
             triangle33_6.BringToFront()
+            Exit Sub
         End If
         ' The left button clears _mouseDown, ending the drag before the snap checks run.
         If e.button = 1 Then

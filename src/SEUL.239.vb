@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle36_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_4.MouseUpEvent
         ' A right click swaps this piece for triangle36_5 and puts it at the front. The placement
-        ' checks below still run for triangle36_4.
+        ' checks below do not run for triangle36_4.
         If (e.button = 2) Then
             triangle36_4.Visible = False
             triangle36_5.Visible = True
             triangle36_5.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag that _mouseDown tracks.
         If (e.button = 1) Then

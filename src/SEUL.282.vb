@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle43_6.Visible = False
             triangle43_1.Visible = True
             triangle43_1.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag, so the piece stops following the mouse before the
         ' placement checks below move it.

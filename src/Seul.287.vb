@@ -5,12 +5,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle44_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_5.MouseUpEvent
-        ' The right button (2) hides this piece and shows triangle44_6 in its place. The drop
-        ' checks below still run on triangle44_5.
+        ' The right button (2) hides this piece and shows triangle44_6 in its place. The drop checks
+        ' below do not run on triangle44_5.
         If e.button = 2 Then
             triangle44_5.Visible = False
             triangle44_6.Visible = True
             triangle44_6.BringToFront()
+            Exit Sub
         End If
         ' The left button (1) ends the drag.
         If e.button = 1 Then _mouseDown = False

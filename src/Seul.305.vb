@@ -14,11 +14,12 @@ Partial Public Class seul
         Dim calcul, calcul1, calcul2 As calculseul
 
         ' Right button swaps this tile for triangle47_6 at its own position. The placement checks
-        ' below still run against triangle47_5.
+        ' below do not run against triangle47_5.
         If e.button = 2 Then
             triangle47_5.Visible = False
             triangle47_6.Visible = True
             triangle47_6.BringToFront()
+            Exit Sub
         End If
 
 

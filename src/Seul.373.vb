@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle59_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_1.MouseUpEvent
         ' The right button hides this piece and brings triangle59_2 to the front. The placement
-        ' checks below still run on triangle59_1's current position.
+        ' checks below do not run.
         If e.button = 2 Then
             triangle59_1.Visible = False
             triangle59_2.Visible = True
             triangle59_2.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag. The drop is evaluated whichever button was released.

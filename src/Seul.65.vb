@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle7_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_3.MouseUpEvent
-        ' Right button (2) swaps triangle7_4 in for this tile. The placement checks below still
-        ' run for triangle7_3.
+        ' Right button (2) swaps triangle7_4 in for this tile. The placement checks below do not run
+        ' for triangle7_3.
         If e.button = 2 Then
             triangle7_3.Visible = False
             triangle7_4.Visible = True
             triangle7_4.BringToFront()
+            Exit Sub
 
         End If
 

@@ -6,12 +6,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle13_2_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle13_2.MouseUpEvent
-        ' The right button swaps this piece for triangle13_3, yet the placement checks below still
+        ' The right button swaps this piece for triangle13_3, and the placement checks below do not
         ' run on triangle13_2.
         If (e.button = 2) Then
             triangle13_2.Visible = False
             triangle13_3.Visible = True
             triangle13_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle13_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_3.MouseUpEvent
-        ' Button 2 hides this piece and shows triangle13_4 in its place. There is no Exit here, so
-        ' the placement checks below still run on the hidden triangle13_3.
+        ' Button 2 hides this piece and shows triangle13_4 in its place. The handler leaves here, so
+        ' the placement checks below do not run on the hidden triangle13_3.
         If e.button = 2 Then
             triangle13_3.Visible = False
             triangle13_4.Visible = True
             triangle13_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a button 1 release clears _mouseDown.

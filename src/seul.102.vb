@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' opens a practice sheet and raises the placement counter.
     ''' </summary>
     Private Sub triangle13_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_4.MouseUpEvent
-        ' Right button swaps visibility to triangle13_5. The placement checks below still run for
-        ' any button.
+        ' Right button swaps visibility to triangle13_5. The placement checks below do not run after
+        ' a right release.
         If e.button = 2 Then
             triangle13_4.Visible = False
             triangle13_5.Visible = True
             triangle13_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag state.
         If e.button = 1 Then _mouseDown = False

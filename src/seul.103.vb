@@ -18,12 +18,13 @@ Private Sub triangle13_5_MouseUpEvent(sender As System.Object, e As AxTransPictu
         Dim calculseul2 As calculseul
         Dim calculseul3 As calculseul
 
-        ' A right-button release swaps in triangle13_6. The rest of the handler still runs, so
-        ' triangle13_5 can still snap from where it was released.
+        ' A right-button release swaps in triangle13_6. The rest of the handler does not run, so
+        ' triangle13_5 cannot snap from where it was released.
         If e.button = 2 Then
             triangle13_5.Visible = False
             triangle13_6.Visible = True
             triangle13_6.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown on a left release ends the drag state before the snapping logic
         ' moves the tile.

@@ -14,11 +14,12 @@ Partial Public Class seul
 	''' </summary>
 	Private Sub triangle13_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_6.MouseUpEvent
 		' Button 2 is the right button. It swaps this tile for triangle13_1, and the rest of the
-		' handler still runs.
+		' handler does not run.
 		If e.button = 2 Then
 			triangle13_6.Visible = False
 			triangle13_1.Visible = True
 			triangle13_1.BringToFront()
+			Exit Sub
 		End If
 		If e.button = 1 Then
 			_mouseDown = False

@@ -12,13 +12,14 @@ Partial Public Class seul
 
 
         ' Button value 2 is the right button: it hides this tile and brings triangle14_2 to the
-        ' front. The placement checks below run whatever button was released.
+        ' front. The placement checks below do not run after a right release.
         If e.button = 2 Then
             Me.triangle14_1.Visible = False
 
             Me.triangle14_2.Visible = True
 
             Me.triangle14_2.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,11 +3,12 @@ Partial Public Class seul
 
     Private Sub triangle14_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_2.MouseUpEvent
         ' Button 2 hides triangle14_2 and brings triangle14_3 to the front. The placement checks
-        ' below still run for triangle14_2 afterwards.
+        ' below do not run for triangle14_2 afterwards.
         If e.button = 2 Then
             triangle14_2.Visible = False
             triangle14_3.Visible = True
             triangle14_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only button 1 clears _mouseDown. A right-click leaves it as it was.

@@ -3,12 +3,13 @@ Partial Public Class seul
 
     Private Sub triangle14_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_3.MouseUpEvent
 
-        ' The right button swaps this tile for triangle14_4 and brings that one to the front. No
-        ' Exit Sub follows, so the placement checks below still run for triangle14_3.
+        ' The right button swaps this tile for triangle14_4 and brings that one to the front. The
+        ' handler leaves here, so the placement checks below do not run for triangle14_3.
         If e.button = 2 Then
             triangle14_3.Visible = False
             triangle14_4.Visible = True
             triangle14_4.BringToFront()
+            Exit Sub
         End If
 
 

@@ -9,13 +9,14 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle14_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_4.MouseUpEvent
 
-        ' Button 2 swaps this piece for triangle14_5. There is no Exit Sub, so the placement
-        ' checks below still run on triangle14_4's position.
+        ' Button 2 swaps this piece for triangle14_5. The handler leaves here, so the placement
+        ' checks below do not run.
         If e.button = 2 Then
             triangle14_4.Visible = False
             triangle14_5.Visible = True
 
             triangle14_5.BringToFront()
+            Exit Sub
         End If
 
 

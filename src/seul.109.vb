@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' to the counter. If nothing matches, the tile goes back to where triangle14_2 sits.
     ''' </summary>
     Private Sub triangle14_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_5.MouseUpEvent
-        ' No Exit Sub follows either button test, so the snapping checks below run for both the
-        ' right and the left button.
+        ' Exit Sub follows the right-button test, so the snapping checks below do not run for the
+        ' right button.
         If e.button = 2 Then
             triangle14_5.Visible = False
             triangle14_6.Visible = True
             triangle14_6.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,12 +3,13 @@ Partial Public Class seul
 
     Private Sub triangle14_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_6.MouseUpEvent
 
-        ' A right click swaps to triangle14_1 and brings it forward. The handler does not stop
-        ' there, so the placement checks below still run for this piece.
+        ' A right click swaps to triangle14_1 and brings it forward. The handler stops there, so the
+        ' placement checks below do not run for this piece.
         If e.button = 2 Then
             triangle14_6.Visible = False
             triangle14_1.Visible = True
             triangle14_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
 

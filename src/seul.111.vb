@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle15_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_1.MouseUpEvent
         ' With the right button, triangle15_2 is shown in place of this piece and brought to the
-        ' front. The placement checks below still run after the swap.
+        ' front. The placement checks below do not run after the swap.
         If e.button = 2 Then
             triangle15_1.Visible = False
             triangle15_2.Visible = True
             triangle15_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then        'on clique et on repousse la souris donc on déclenche Mouseup
             _mouseDown = False

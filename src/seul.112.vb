@@ -7,12 +7,13 @@ Partial Public Class seul
     ''' tile. Any rejection sends it back to the spot of triangle15_1.
     ''' </summary>
     Private Sub triangle15_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_2.MouseUpEvent
-        ' The right button swaps this control for triangle15_3. The placement checks below still
-        ' run for every button, not only the left one.
+        ' The right button swaps this control for triangle15_3. The placement checks below do not
+        ' run after a right release.
         If e.button = 2 Then
             triangle15_2.Visible = False
             triangle15_3.Visible = True
             triangle15_3.BringToFront()
+            Exit Sub
         End If
 
         ' Ends the drag, so later mouse moves no longer move the tile.

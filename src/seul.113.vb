@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' opens the exercise window and counts the placement.
     ''' </summary>
     Private Sub triangle15_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_4.MouseUpEvent
-        ' The right button swaps the visible piece to triangle15_5. The placement checks below
-        ' still run for this drop.
+        ' The right button swaps the visible piece to triangle15_5. The placement checks below do
+        ' not run for this drop.
         If e.button = 2 Then
             triangle15_4.Visible = False
             triangle15_5.Visible = True
             triangle15_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' These flags are not declared in this method, so they are cleared on every release.

@@ -4,13 +4,14 @@ Partial Public Class seul
 
     ''' <summary>
     ''' The right button swaps this tile for triangle15_6 and brings that one forward; the left
-    ''' button ends the drag. The placement checks below still run for every button.
+    ''' button ends the drag. The placement checks below do not run after a right release.
     ''' </summary>
     Private Sub triangle15_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_5.MouseUpEvent
         If e.button = 2 Then
             triangle15_5.Visible = False
             triangle15_6.Visible = True
             triangle15_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

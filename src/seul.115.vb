@@ -2,8 +2,8 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Drop handler for piece triangle15_6. Every release runs the snap search below, whatever the
-    ''' button. Three ways are tried in turn: beside a placed piece on its left, beside one on its
+    ''' Drop handler for piece triangle15_6. The snap search below does not run after a right
+    ''' release. Three ways are tried in turn: beside a placed piece on its left, beside one on its
     ''' right, then under one. The first way that fits is used. A colour mismatch or a taken spot
     ''' sends the piece back to the position of triangle15_1. That ends the handler before any
     ''' exercise window opens or the counter moves.
@@ -16,6 +16,7 @@ Partial Public Class seul
             triangle15_6.Visible = False
             triangle15_1.Visible = True
             triangle15_1.BringToFront()
+            Exit Sub
         End If
 
 

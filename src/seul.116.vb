@@ -5,11 +5,12 @@ Partial Public Class seul
         Dim calcul, calcul2, calcul3 As calculseul
 
         ' The right button hides this tile and brings triangle16_2 to the front. The placement
-        ' checks below still run with triangle16_1's position.
+        ' checks below do not run.
         If e.button = 2 Then
             triangle16_1.Visible = False
             triangle16_2.Visible = True
             triangle16_2.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag by clearing _mouseDown.

@@ -14,11 +14,12 @@ Partial Public Class seul
     Private Sub triangle16_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_2.MouseUpEvent
 
         ' Button 2 is the right mouse button: this tile is hidden and triangle16_3 is shown on top
-        ' in its place. The placement checks below still run for this release.
+        ' in its place. The placement checks below do not run for this release.
         If e.button = 2 Then
             triangle16_2.Visible = False
             triangle16_3.Visible = True
             triangle16_3.BringToFront()
+            Exit Sub
         End If
 
 

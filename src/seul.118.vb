@@ -11,12 +11,13 @@ Partial Public Class seul
     ''' the counter nor a calculation sheet is touched.
     ''' </summary>
     Private Sub triangle16_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_3.MouseUpEvent
-        ' Button 2 is the right button. It hides this tile and shows triangle16_4 in its place,
-        ' but the placement checks below still run for triangle16_3.
+        ' Button 2 is the right button. It hides this tile and shows triangle16_4 in its place, and
+        ' the placement checks below do not run for triangle16_3.
         If e.button = 2 Then
             triangle16_3.Visible = False
             triangle16_4.Visible = True
             triangle16_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then _mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle16_4.Visible = False
             triangle16_5.Visible = True
             triangle16_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -11,12 +11,13 @@ Partial Public Class seul
     Private Sub triangle16_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_5.MouseUpEvent
 
 
-        ' Button code 2 hides this piece and brings triangle16_6 forward. No Exit Sub follows, so
-        ' the fit tests below still run for triangle16_5.
+        ' Button code 2 hides this piece and brings triangle16_6 forward. The handler leaves here,
+        ' so the fit tests below do not run for triangle16_5.
         If e.button = 2 Then
             triangle16_5.Visible = False
             triangle16_6.Visible = True
             triangle16_6.BringToFront()
+            Exit Sub
         End If
 
 

@@ -12,12 +12,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle16_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle16_6.MouseUpEvent
 
-' The right button hides this piece and shows triangle16_1 on top. Nothing exits here, so the
-' placement checks below still run after a right-button release.
+' The right button hides this piece and shows triangle16_1 on top. The handler leaves here, so the
+' placement checks below do not run after a right-button release.
 If e.button = 2 Then
     triangle16_6.Visible = False
     triangle16_1.Visible = True
     triangle16_1.BringToFront()
+    Exit Sub
 End If
 If e.button = 1 Then _mouseDown = False
 ' All nine side flags are cleared on every release so that matches from an earlier drop cannot

@@ -11,11 +11,12 @@ Partial Public Class seul
         '*** 3 chiffres  =0 1 1 1
 
         If e.button = 2 Then
-            ' A right-click swaps in triangle17_2 and brings it in front. The placement checks
-            ' below still run after a right-click.
+            ' A right-click swaps in triangle17_2 and brings it in front. The placement checks below
+            ' do not run after a right-click.
             triangle17_1.Visible = False
             triangle17_2.Visible = True
             triangle17_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

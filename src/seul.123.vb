@@ -12,10 +12,11 @@ Partial Public Class seul
 
         If e.button = 2 Then
             ' A right-button release hides triangle17_2 and shows triangle17_3 in front of the
-            ' other panel controls. The checks below run whichever button was released.
+            ' other panel controls. The checks below do not run after a right release.
             triangle17_2.Visible = False
             triangle17_3.Visible = True
             triangle17_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,11 +3,12 @@ Partial Public Class seul
 
     Private Sub triangle17_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_3.MouseUpEvent
         ' The right button swaps this tile for triangle17_4 and brings that one to the front. The
-        ' handler does not return here, so the snap tests below still run on triangle17_3.
+        ' handler leaves here, so the snap tests below do not run on triangle17_3.
         If e.button = 2 Then
             Me.triangle17_3.Visible = False
             Me.triangle17_4.Visible = True
             Me.triangle17_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

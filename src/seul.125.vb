@@ -3,17 +3,18 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Handles the release of piece triangle17_4 on Panel1. A right click swaps it for
-    ''' triangle17_5. A release then tries three ways to attach it to an already placed piece, in
-    ''' this order: to the right of one, to the left of one, then below one. The first way that
-    ''' succeeds opens a calculseul window with the exercises for each touching edge.
+    ''' triangle17_5. Any other release then tries three ways to attach it to an already placed
+    ''' piece, in this order: to the right of one, to the left of one, then below one. The first way
+    ''' that succeeds opens a calculseul window with the exercises for each touching edge.
     ''' </summary>
     Private Sub triangle17_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle17_4.MouseUpEvent
-        ' The right-click swap does not leave the handler, so the placement checks below still run
-        ' against triangle17_4's position while it is hidden.
+        ' The right-click swap leaves the handler, so the placement checks below do not run against
+        ' triangle17_4's position while it is hidden.
         If e.button = 2 Then
             triangle17_4.Visible = False
             triangle17_5.Visible = True
             triangle17_5.BringToFront()
+            Exit Sub
 
         End If
         ' Only the left button clears _mouseDown; a right click leaves it as it was.

@@ -12,6 +12,7 @@ Partial Public Class seul
             triangle17_5.Visible = False
             triangle17_6.Visible = True
             triangle17_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Releasing the left button ends the drag before the placement checks below run.

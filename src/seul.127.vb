@@ -8,6 +8,7 @@ Partial Public Class seul
             Me.triangle17_6.Visible = False
             Me.triangle17_1.Visible = True
             triangle17_1.BringToFront()
+            Exit Sub
         End If
         '==========PREGREP2=========
         If e.button = 1 Then       ' si clic gauche

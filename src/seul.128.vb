@@ -17,13 +17,14 @@ Partial Public Class seul
 
         If (e.button = 2) Then
 
-            ' Right-click swaps in triangle18_2. The handler does not return here, so the
-            ' placement logic below still runs for triangle18_1.
+            ' Right-click swaps in triangle18_2. The handler leaves here, so the placement logic
+            ' below does not run for triangle18_1.
             triangle18_1.Visible = False
             triangle18_2.Visible = True
 
             ' Keeps triangle18_2 drawn above the controls that overlap it.
             triangle18_2.BringToFront()
+            Exit Sub
 
         End If
 

@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle18_2.Visible = 0
             triangle18_3.Visible = 1
             triangle18_3.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag started on mouse down.
         If e.button = 1 Then

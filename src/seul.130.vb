@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle18_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_3.MouseUpEvent
 
-        ' The right button swaps to triangle18_4. Either button then falls through to the
+        ' The right button swaps to triangle18_4. A right release does not fall through to the
         ' placement checks below.
         If e.button = 2 Then 'clique droit
             triangle18_3.Visible = False
             triangle18_4.Visible = True
             triangle18_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then 'clique gauche

@@ -8,11 +8,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle18_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_4.MouseUpEvent
         ' Button 2 is the right button. It swaps the visible tile to triangle18_5. The placement
-        ' checks below still run after it.
+        ' checks below do not run after it.
         If e.button = 2 Then
             triangle18_4.Visible = False
             triangle18_5.Visible = True
             triangle18_5.BringToFront()
+            Exit Sub
         End If
         ' Only button 1, the left button, clears _mouseDown.
         If e.button = 1 Then

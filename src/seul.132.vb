@@ -13,12 +13,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle18_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_5.MouseUpEvent
 
-        ' Button 2 swaps this tile for triangle18_6 and brings that one to the front. Nothing here
-        ' returns early, so the placement checks below still run for triangle18_5.
+        ' Button 2 swaps this tile for triangle18_6 and brings that one to the front. The handler
+        ' leaves here, so the placement checks below do not run for triangle18_5.
         If e.button = 2 Then
             triangle18_5.Visible = False
             triangle18_6.Visible = True
             triangle18_6.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 only clears _mouseDown; the same checks follow for either button.

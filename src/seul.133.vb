@@ -6,8 +6,9 @@ Partial Public Class seul
         'fermeture par la droite
         If e.button = 2 Then
             ' Right-click hides this piece and shows triangle18_1 in its place; the rest of the
-            ' routine still runs afterwards.
+            ' routine does not run afterwards.
             triangle18_6.Visible = False : triangle18_1.Visible = True : triangle18_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class seul
 		Dim recopie2 As calculseul
 		Dim recopie3 As calculseul
 		
-		' The right button swaps this piece for triangle19_2. The snap logic below still runs for
-		' both buttons.
+		' The right button swaps this piece for triangle19_2. The snap logic below does not run
+		' after a right release.
 		If eventArgs.button = 2 Then
 			triangle19_1.Visible = False
 			triangle19_2.Visible = True
 			triangle19_2.BringToFront()
+			Exit Sub
 		End If
 		
 		If eventArgs.button = 1 Then

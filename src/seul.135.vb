@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle19_2.Visible = False
             triangle19_3.Visible = True
             triangle19_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -13,12 +13,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle19_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_3.MouseUpEvent
 
-        ' A right click swaps this piece for triangle19_4 but does not end the handler, so the
-        ' snap logic below still runs on triangle19_3.
+        ' A right click swaps this piece for triangle19_4 and ends the handler, so the snap logic
+        ' below does not run on triangle19_3.
         If e.button = 2 Then
             triangle19_3.Visible = False
             triangle19_4.Visible = True
             triangle19_4.BringToFront()
+            Exit Sub
 
         End If
 

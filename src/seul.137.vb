@@ -16,11 +16,12 @@ Partial Public Class seul
 
 
         ' In the VB mouse-button convention, 2 is the right button. It hides this piece and brings
-        ' triangle19_5 to the front. The placement checks below still run after it.
+        ' triangle19_5 to the front. The placement checks below do not run after it.
         If e.button = 2 Then
             triangle19_4.Visible = False
             triangle19_5.Visible = True
             triangle19_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

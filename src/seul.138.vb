@@ -4,12 +4,13 @@ Partial Public Class seul
 
     Private Sub triangle19_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle19_5.MouseUpEvent
 
-        ' The rest of the handler runs for any button, so after this swap the checks below still
-        ' test triangle19_5.
+        ' The rest of the handler does not run after a right release, so after this swap the checks
+        ' below do not test triangle19_5.
         If e.button = vbRightButton Then
             triangle19_5.Visible = False
             triangle19_6.Visible = True
             triangle19_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = vbLeftButton Then

@@ -10,13 +10,14 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle19_6_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle19_6.MouseUpEvent
 
-        ' The right button swaps this piece for triangle19_1 by visibility. The drop checks below
-        ' still run on triangle19_6 afterwards.
+        ' The right button swaps this piece for triangle19_1 by visibility. The drop checks below do
+        ' not run on triangle19_6 afterwards.
         If e.button = 2 Then
 
             Me.triangle19_6.Visible = False
             Me.triangle19_1.Visible = True
             Me.triangle19_1.BringToFront()
+            Exit Sub
 
         End If
 

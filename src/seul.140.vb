@@ -14,11 +14,12 @@ Partial Public Class seul
         Dim frm2 As calculseul
 
         ' A right-button release hides this piece and shows triangle20_2 in front. The placement
-        ' search below still runs after the swap.
+        ' search below does not run after the swap.
         If e.button = 2 Then
             triangle20_1.Visible = False
             triangle20_2.Visible = True
             triangle20_2.BringToFront()
+            Exit Sub
 
         End If
         ' A left-button release ends the drag that _mouseDown tracks.

@@ -3,12 +3,13 @@ Partial Public Class seul
 
 
     Private Sub triangle20_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_2.MouseUpEvent
-        ' The right button swaps to triangle20_3. All the checks below still run for either
-        ' button.
+        ' The right button swaps to triangle20_3. None of the checks below run after a right
+        ' release.
         If e.button = 2 Then
             triangle20_2.Visible = False
             triangle20_3.Visible = True
             triangle20_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

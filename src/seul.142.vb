@@ -18,12 +18,12 @@ Partial Public Class seul
         Dim inst3 As calculseul
 
         ' The right button swaps the visible piece for triangle20_4 where that control already
-        ' stands. The handler does not stop here, so the snap tests below still run for
-        ' triangle20_3.
+        ' stands. The handler leaves here, so the snap tests below do not run for triangle20_3.
         If e.button = 2 Then
             triangle20_3.Visible = 0
             triangle20_4.Visible = 1
             triangle20_4.BringToFront()
+            Exit Sub
         End If
 
         ' Cleared only on the left button; a right click leaves _mouseDown as it was.

@@ -7,8 +7,8 @@ Partial Public Class seul
 
 	Private Sub triangle20_4_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_4.MouseUpEvent
 
-		' A right click swaps triangle20_4 for triangle20_5. The drop checks below still run
-		' for triangle20_4 afterwards.
+		' A right click swaps triangle20_4 for triangle20_5. The drop checks below do not run for
+		' triangle20_4 afterwards.
 		If eventArgs.button = 2 Then
 
 			triangle20_4.Visible = False
@@ -16,6 +16,7 @@ Partial Public Class seul
 
 			'passer au premier plan l'affichage de la feuille 2
 			triangle20_5.BringToFront()
+			Exit Sub
 		End If
 
 		If eventArgs.button = 1 Then

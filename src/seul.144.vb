@@ -3,11 +3,12 @@ Partial Public Class seul
 
     Private Sub triangle20_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_5.MouseUpEvent
         ' A right-button release swaps this piece for triangle20_6 and brings that one to the
-        ' front. The placement checks below still run for triangle20_5.
+        ' front. The placement checks below do not run for triangle20_5.
         If e.button = 2 Then
             triangle20_5.Visible = False
             triangle20_6.Visible = True
             triangle20_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Clearing _mouseDown ends the drag.
         If e.button = 1 Then

@@ -13,11 +13,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle20_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle20_6.MouseUpEvent
         ' The swap hides this tile and brings triangle20_1 to the front. The placement code below
-        ' still runs for this tile afterwards.
+        ' does not run for this tile afterwards.
         If e.button = 2 Then
             triangle20_6.Visible = False
             triangle20_1.Visible = True
             triangle20_1.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown stops the move logic from dragging the tile after release.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' triangle, sends the piece back to triangle21_2's position and leaves the handler.
     ''' </summary>
     Private Sub triangle21_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_1.MouseUpEvent
-        ' The right button only swaps visibility. It does not return, so the whole placement check
-        ' below still runs on the same release.
+        ' The right button only swaps visibility. It returns, so the whole placement check below
+        ' does not run on the same release.
         If e.button = 2 Then
             triangle21_1.Visible = False
             triangle21_2.Visible = True
             triangle21_2.BringToFront()
+            Exit Sub
         End If
 
         ' commutateur pour la souris qui est enfoncée et qui libère le triangle dans un seul click et champagne!

@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle21_2.Visible = False
             triangle21_3.Visible = True
             triangle21_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

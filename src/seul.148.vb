@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' counted.
     ''' </summary>
     Private Sub triangle21_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_3.MouseUpEvent
-        ' Button 2 hides this piece and shows triangle21_4 in front in its place. The handler does
-        ' not return here, so the snap search below still runs on triangle21_3's position.
+        ' Button 2 hides this piece and shows triangle21_4 in front in its place. The handler leaves
+        ' here, so the snap search below does not run.
         If e.button = 2 Then
             triangle21_3.Visible = False
             triangle21_4.Visible = True
             triangle21_4.BringToFront()
+            Exit Sub
         End If
 
         ' Clearing _mouseDown on button 1 ends the drag state for this piece.

@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle21_4.Visible = False
             triangle21_5.Visible = True
             triangle21_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -3,15 +3,16 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Handles the mouse release on triangle21_5. Right-click hides this tile and shows
-    ''' triangle21_6 in front in its place. Left-click ends the drag. The rest of the handler runs
-    ''' after either button: it tries to snap the tile beside a placed tile, opens a worksheet and
-    ''' counts the placement.
+    ''' triangle21_6 in front in its place. Left-click ends the drag. The rest of the handler does
+    ''' not run after a right-click; otherwise it tries to snap the tile beside a placed tile, opens
+    ''' a worksheet and counts the placement.
     ''' </summary>
     Private Sub triangle21_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_5.MouseUpEvent
         If e.button = 2 Then
             triangle21_5.Visible = False
             triangle21_6.Visible = True
             triangle21_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle21_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle21_6.MouseUpEvent
         ' A right click hides this piece and shows triangle21_1. Every rejected drop sends this
-        ' piece back to triangle21_1's position. The placement checks below still run after the
+        ' piece back to triangle21_1's position. The placement checks below do not run after the
         ' swap.
         If e.button = 2 Then
             triangle21_6.Visible = False
             triangle21_1.Visible = True
             triangle21_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -4,11 +4,12 @@ Partial Public Class seul
 
     Private Sub triangle22_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_1.MouseUpEvent
         ' Right-button release hides triangle22_1 and shows triangle22_2 on top. The snap search
-        ' below still runs for triangle22_1.
+        ' below does not run for triangle22_1.
         If e.button = 2 Then
             triangle22_1.Visible = False
             triangle22_2.Visible = True
             triangle22_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown. Both buttons then go through the same snap
         ' search.

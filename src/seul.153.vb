@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' calculseul window and adds at most one to the counter.
     ''' </summary>
     Private Sub triangle22_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_2.MouseUpEvent
-        ' Button 2 swaps in triangle22_3 and brings it to the front, but the handler carries on,
-        ' so every check below still runs on triangle22_2's position.
+        ' Button 2 swaps in triangle22_3 and brings it to the front, and the handler leaves, so no
+        ' check below runs on triangle22_2's position.
         If e.button = 2 Then
             triangle22_2.Visible = False
             triangle22_3.Visible = True
             triangle22_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

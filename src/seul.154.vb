@@ -8,8 +8,8 @@ Partial Public Class seul
     ''' to the spot given by triangle22_2.
     ''' </summary>
     Private Sub triangle22_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_3.MouseUpEvent
-        ' Right button (2): hides this piece and shows triangle22_4 in its place. The fitting
-        ' checks below still run on triangle22_3's position.
+        ' Right button (2): hides this piece and shows triangle22_4 in its place. The fitting checks
+        ' below do not run.
         If e.button = 2 Then
 
             triangle22_3.Visible = False
@@ -17,6 +17,7 @@ Partial Public Class seul
             triangle22_4.Visible = True
 
             triangle22_4.BringToFront()
+            Exit Sub
 
         End If
 

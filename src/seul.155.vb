@@ -19,6 +19,7 @@ Partial Public Class seul
             triangle22_4.Visible = False
             triangle22_5.Visible = True
             triangle22_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only button code 1 clears _mouseDown; a code 2 release leaves it as it was.

@@ -5,8 +5,8 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Releasing triangle22_5 tries to place it on the board. The right button swaps it for
-    ''' triangle22_6, and the left button ends the drag. The placement checks below run after either
-    ''' button.
+    ''' triangle22_6, and the left button ends the drag. The placement checks below do not run after
+    ''' a right release.
     ''' </summary>
     Private Sub triangle22_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_5.MouseUpEvent
         ' In this control's event arguments, 2 is the right button and 1 is the left.
@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle22_5.Visible = False
             triangle22_6.Visible = True
             triangle22_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

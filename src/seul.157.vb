@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' the stack.
     ''' </summary>
     Private Sub triangle22_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle22_6.MouseUpEvent
-        ' There is no Exit Sub here, so the placement checks below also run after a right click,
-        ' on the now hidden triangle.
+        ' The handler leaves here, so the placement checks below do not run after a right click, on
+        ' the now hidden triangle.
         If e.button = 2 Then ' Si on clique droit, ce triangle disparaît et l'autre se fait apparaître au dessus de la pile.
             triangle22_6.Visible = False
             triangle22_1.Visible = True
             triangle22_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then  'on réinitialise _mouseDown qui uniquement a servi de marqueur pour savoir si l'utilisateur a cliquer avant le MouseUp uniquement

@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle23_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_1.MouseUpEvent
         ' The right button swaps this tile for triangle23_2 and brings that one to the front. The
-        ' left button ends the drag. The snap logic below runs for either button.
+        ' left button ends the drag. The snap logic below does not run after a right release.
         If e.button = 2 Then
             triangle23_1.Visible = False
             triangle23_2.Visible = True
             triangle23_2.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -11,12 +11,13 @@ Partial Public Class seul
         Dim monCalcul2 As calculseul
         Dim monCalcul3 As calculseul
         ' Rotation swaps controls: this piece is hidden and triangle23_3 is shown on top. The
-        ' handler continues after this, so the placement checks below still run.
+        ' handler leaves after this, so the placement checks below do not run.
         If e.button = 2 Then
             'ajout (rotation)
             triangle23_2.Visible = False
             triangle23_3.Visible = True
             triangle23_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -12,12 +12,13 @@ Partial Public Class seul
         ' The three drop cases are exclusive: case 2 runs only when trg1 is 0, and case 3 only
         ' when trg1 and trg2 are both 0. So at most one of these windows is created per drop.
         Dim nbr, nbr2, nbr3 As calculseul
-        ' The right-button swap does not leave the handler; all the placement checks below still
-        ' run for triangle23_3.
+        ' The right-button swap leaves the handler, so none of the placement checks below run for
+        ' triangle23_3.
         If e.button = 2 Then
             triangle23_3.Visible = False
             triangle23_4.Visible = True
             triangle23_4.BringToFront()
+            Exit Sub
 
         End If
         ' Releasing the left button ends the drag.

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' the tile goes back to triangle23_1's position.
     ''' </summary>
     Private Sub triangle23_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_4.MouseUpEvent
-        ' The right button does not return early. After triangle23_5 is swapped in, the placement
-        ' checks below still run against triangle23_4.
+        ' The right button returns early. After triangle23_5 is swapped in, the placement checks
+        ' below do not run against triangle23_4.
         If e.button = 2 Then
             triangle23_4.Visible = 0
             triangle23_5.Visible = 1
             triangle23_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = 0

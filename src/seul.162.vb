@@ -2,13 +2,14 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle23_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_5.MouseUpEvent
-        ' In this mouse event, button 2 is the right button and 1 is the left. A right click
-        ' brings triangle23_6 to the front in place of triangle23_5, and the rest of the handler
-        ' still runs for triangle23_5.
+        ' In this mouse event, button 2 is the right button and 1 is the left. A right click brings
+        ' triangle23_6 to the front in place of triangle23_5, and the rest of the handler does not
+        ' run for triangle23_5.
         If e.button = 2 Then
             triangle23_5.Visible = False
             triangle23_6.Visible = True
             triangle23_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

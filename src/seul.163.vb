@@ -15,12 +15,13 @@ Partial Public Class seul
     Private Sub triangle23_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle23_6.MouseUpEvent
 
 
-        ' The right button swaps the shown piece for triangle23_1. The snap search below still
-        ' runs afterwards.
+        ' The right button swaps the shown piece for triangle23_1. The snap search below does not
+        ' run afterwards.
         If e.button = 2 Then
             triangle23_6.Visible = False
             triangle23_1.Visible = True
             triangle23_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
       

@@ -7,10 +7,11 @@ Partial Public Class seul
         'retourne un position
         If e.button = 2 Then
             ' The right button swaps to triangle24_2, whose position is also where every rejected
-            ' drop sends triangle24_1 back. The snap checks below still run after the swap.
+            ' drop sends triangle24_1 back. The snap checks below do not run after the swap.
             triangle24_1.Visible = False
             triangle24_2.Visible = True
             triangle24_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Releasing the left button ends the drag. The snap logic below runs for either

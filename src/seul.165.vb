@@ -11,12 +11,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle24_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_2.MouseUpEvent
 
-        ' Right button (2) swaps in triangle24_3 and brings it to the front. The drop tests below
-        ' still run for triangle24_2.
+        ' Right button (2) swaps in triangle24_3 and brings it to the front. The drop tests below do
+        ' not run for triangle24_2.
         If e.button = 2 Then
             triangle24_2.Visible = False
             triangle24_3.Visible = True
             triangle24_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -6,12 +6,13 @@ Partial Public Class seul
     Private Sub triangle24_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_3.MouseUpEvent
         ' On release the tile is tried right of, then left of, then above a placed tile. A match
         ' with fitting colours snaps it, opens a calculseul window and counts it. Anything else
-        ' sends it back to triangle24_2's position. The right button also hides this tile and
-        ' brings triangle24_4 to the front, and the checks below still run for either button.
+        ' sends it back to triangle24_2's position. The right button also hides this tile and brings
+        ' triangle24_4 to the front, and the checks below do not run after a right release.
         If (e.button = 2) Then
             triangle24_3.Visible = False
             triangle24_4.Visible = True
             triangle24_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle24_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_4.MouseUpEvent
-        ' Button 2 hides this tile and shows triangle24_5 in front. The swap does not end the
-        ' handler, so the placement checks below still run for triangle24_4.
+        ' Button 2 hides this tile and shows triangle24_5 in front. The swap ends the handler, so
+        ' the placement checks below do not run for triangle24_4.
         If e.button = 2 Then
             triangle24_4.Visible = False
             triangle24_5.Visible = True
             triangle24_5.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then _mouseDown = False
         ' These flags are fields, so they are cleared on every release. The later blocks test trg1

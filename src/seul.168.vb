@@ -3,12 +3,13 @@ Partial Public Class seul
 
     Private Sub triangle24_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle24_5.MouseUpEvent
 
-        ' A right click hides this tile and brings triangle24_6 to the front in its place. The
-        ' rest of the handler still runs against triangle24_5.
+        ' A right click hides this tile and brings triangle24_6 to the front in its place. The rest
+        ' of the handler does not run against triangle24_5.
         If e.button = 2 Then
             triangle24_5.Visible = False
             triangle24_6.Visible = True
             triangle24_6.BringToFront()
+            Exit Sub
         End If
 
 

@@ -23,6 +23,7 @@ Partial Public Class seul
 			triangle24_6.Visible = False
 			triangle24_1.Visible = True
 			triangle24_1.BringToFront()
+			Exit Sub
 		End If
 		If e.button = 1 Then
 			_mouseDown = False

@@ -4,12 +4,12 @@ Partial Public Class seul
     Private Sub triangle25_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_1.MouseUpEvent
 
         ' A right click hides this piece and shows triangle25_2 in its place. BringToFront keeps
-        ' triangle25_2 drawn above any piece it overlaps. The placement checks below still run for
-        ' triangle25_1 at its current position.
+        ' triangle25_2 drawn above any piece it overlaps. The placement checks below do not run.
         If e.button = vbRightButton Then
             triangle25_1.Visible = False
             triangle25_2.Visible = True
             triangle25_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown. A right click leaves the drag flag

@@ -2,7 +2,7 @@ Partial Public Class seul
     Inherits Form
 
     ''' <summary>
-    ''' Fires for any mouse button, and the placement checks below run whatever button was released.
+    ''' Fires for any mouse button, and the placement checks below do not run after a right release.
     ''' A right click hides this piece and shows triangle25_3 at the front in its place.
     ''' </summary>
     Private Sub triangle25_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_2.MouseUpEvent
@@ -11,6 +11,7 @@ Partial Public Class seul
             triangle25_2.Visible = False
             triangle25_3.Visible = True
             triangle25_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag; a right click leaves _mouseDown as it was.
         If e.button = 1 Then

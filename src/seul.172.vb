@@ -3,14 +3,15 @@ Partial Public Class seul
 
     Private Sub triangle25_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_3.MouseUpEvent
 
-        ' Button 2 swaps this piece for triangle25_4 and brings that one to the front. The
-        ' placement checks below still run for triangle25_3.
+        ' Button 2 swaps this piece for triangle25_4 and brings that one to the front. The placement
+        ' checks below do not run for triangle25_3.
         If e.button = 2 Then
 
             triangle25_3.Visible = False
 
             triangle25_4.Visible = True
             triangle25_4.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 ends the drag.

@@ -9,12 +9,13 @@ Partial Public Class seul
         Dim calculdebas As calculseul
 
         ' A right-button release hides this tile and shows triangle25_5 in its place. The checks
-        ' below still run for triangle25_4.
+        ' below do not run for triangle25_4.
         If e.button = 2 Then 'bouton droit souris relâché
             triangle25_4.Visible = False
 
             triangle25_5.Visible = True 'rotation 90°
             triangle25_5.BringToFront()
+            Exit Sub
 
         End If
 

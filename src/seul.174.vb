@@ -3,13 +3,14 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Right button hides this tile and shows triangle25_6 in its place; left button ends the drag.
-    ''' The placement logic below runs after either button.
+    ''' The placement logic below does not run after a right release.
     ''' </summary>
     Private Sub triangle25_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle25_5.MouseUpEvent
         If e.button = 2 Then
             triangle25_5.Visible = False
             triangle25_6.Visible = True
             triangle25_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

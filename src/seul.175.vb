@@ -16,6 +16,7 @@ Partial Public Class seul
             triangle25_6.Visible = False
             triangle25_1.Visible = True
             triangle25_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False  ' indique que nous avons relâché le bouton de la souris

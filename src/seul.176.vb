@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle26_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_1.MouseUpEvent
-        ' A right click shows triangle26_2 in place of this control. The rest of the handler still
-        ' runs afterwards, as it does for a left click.
+        ' A right click shows triangle26_2 in place of this control. The rest of the handler does
+        ' not run afterwards.
         If e.button = 2 Then
             Me.triangle26_1.Visible = False
             Me.triangle26_2.Visible = True
             Me.triangle26_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

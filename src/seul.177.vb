@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle26_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_2.MouseUpEvent
         ' Button 2 is the right button. It swaps this tile for triangle26_3, the next orientation
-        ' of tile 26. The rest of the handler still runs on triangle26_2.
+        ' of tile 26. The rest of the handler does not run on triangle26_2.
         If e.button = 2 Then
             triangle26_2.Visible = False
             triangle26_3.Visible = True
             ' Brings the swapped-in tile to the front so no tile on the board covers it.
             triangle26_3.BringToFront()
+            Exit Sub
         End If
 
         ' gere le rotation du triangle # 26

@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle26_3.Visible = False
             triangle26_4.Visible = True
             triangle26_4.BringToFront()
+            Exit Sub
 
 
         End If

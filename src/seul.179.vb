@@ -13,12 +13,13 @@ Partial Public Class seul
 
 
 
-        ' A right-button release swaps triangle26_4 for triangle26_5, but the snap search below
-        ' still runs against triangle26_4's position.
+        ' A right-button release swaps triangle26_4 for triangle26_5, and the snap search below does
+        ' not run.
         If e.button = 2 Then
             Me.triangle26_4.Visible = False
             Me.triangle26_5.Visible = True
             Me.triangle26_5.BringToFront()
+            Exit Sub
         End If
 
 

@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' sends the tile back to the spot of triangle26_2 and leaves the counter unchanged.
     ''' </summary>
     Private Sub triangle26_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_5.MouseUpEvent
-        ' Right button hides this tile and brings triangle26_6 to the front in its place. Nothing
-        ' returns here, so the placement checks below still run.
+        ' Right button hides this tile and brings triangle26_6 to the front in its place. The
+        ' handler leaves here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle26_5.Visible = False
             triangle26_6.Visible = True
             triangle26_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown; a right-button release leaves it as it

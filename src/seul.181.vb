@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle26_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle26_6.MouseUpEvent
         ' A right-click swaps this tile for triangle26_1 and brings that one to the front. The
-        ' matching below still runs afterwards.
+        ' matching below does not run afterwards.
         If e.button = 2 Then
             triangle26_6.Visible = False
             triangle26_1.Visible = True
             triangle26_1.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag that _mouseDown was tracking.
         If e.button = 1 Then

@@ -7,12 +7,13 @@ Partial Public Class seul
     ''' sides and opens one arithmetic exercise built from the touching edge numbers.
     ''' </summary>
     Private Sub triangle27_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_1.MouseUpEvent
-        ' A right-click hides this piece and shows triangle27_2 in front. No placement attempt is
-        ' skipped, so the attachment scans below still run.
+        ' A right-click hides this piece and shows triangle27_2 in front. Every placement attempt is
+        ' skipped, so the attachment scans below do not run.
         If e.button = 2 Then
             triangle27_1.Visible = False
             triangle27_2.Visible = True
             triangle27_2.BringToFront()
+            Exit Sub
         End If
 
 

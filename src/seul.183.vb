@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle27_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_2.MouseUpEvent
         Dim tablissimauto, tablissimauto2, tablissimauto3 As calculseul
-        ' Right button hides this tile and shows triangle27_3 in its place. The drop checks below
-        ' still run for any button.
+        ' Right button hides this tile and shows triangle27_3 in its place. The drop checks below do
+        ' not run after a right release.
         If e.button = 2 Then
             triangle27_2.Visible = False
             triangle27_3.Visible = True
             triangle27_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

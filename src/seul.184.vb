@@ -10,11 +10,12 @@ Partial Public Class seul
     Private Sub triangle27_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_3.MouseUpEvent
 
         ' The right button swaps this piece for triangle27_4 and brings that one to the front. The
-        ' rest of the handler still runs for triangle27_3, which is now hidden.
+        ' rest of the handler does not run for triangle27_3, which is now hidden.
         If e.button = 2 Then
             triangle27_3.Visible = False
             triangle27_4.Visible = True
             triangle27_4.BringToFront()
+            Exit Sub
 
         End If
 

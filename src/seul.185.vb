@@ -11,11 +11,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle27_4_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle27_4.MouseUpEvent
         ' A right-click hides this tile and brings triangle27_5 to the front in its place. The
-        ' placement logic below still runs for triangle27_4.
+        ' placement logic below does not run for triangle27_4.
         If e.button = 2 Then
             triangle27_4.Visible = False
             triangle27_5.Visible = True
             triangle27_5.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

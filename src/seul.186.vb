@@ -16,10 +16,11 @@ Partial Public Class seul
 
         If e.button = 2 Then
             ' The right button swaps this piece for triangle27_6 and brings it to the front. The
-            ' placement checks below still run for triangle27_5 whatever button was released.
+            ' placement checks below do not run for triangle27_5 after a right release.
             triangle27_5.Visible = False
             triangle27_6.Visible = True
             triangle27_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

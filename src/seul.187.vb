@@ -4,11 +4,12 @@ Partial Public Class seul
   'déplacement triangle 27_6
   Private Sub triangle27_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_6.MouseUpEvent
     ' The right button swaps this piece for triangle27_1 and brings that one to the front. The
-    ' placement checks below still run for either button.
+    ' placement checks below do not run after a right release.
     If e.button = 2 Then
       triangle27_6.Visible = False
       triangle27_1.Visible = True
       triangle27_1.BringToFront()
+      Exit Sub
     End If
     If e.button = 1 Then
       _mouseDown = False

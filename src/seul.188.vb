@@ -8,6 +8,7 @@ Partial Public Class seul
             triangle28_1.Visible = False
             triangle28_2.Visible = True
             triangle28_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

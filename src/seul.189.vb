@@ -8,12 +8,12 @@ Partial Public Class seul
     ''' through Exit Sub, so the counter is not touched.
     ''' </summary>
     Private Sub triangle28_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_2.MouseUpEvent
-        ' After a right click the placement checks below still run on triangle28_2, even though it
-        ' is now hidden.
+        ' After a right click the placement checks below do not run on triangle28_2.
         If e.button = 2 Then
             triangle28_2.Visible = False
             triangle28_3.Visible = True
             triangle28_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' is accepted, the piece goes back to triangle28_2's position.
     ''' </summary>
     Private Sub triangle28_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_3.MouseUpEvent
-        ' The right button only swaps triangle28_3 for triangle28_4. The snap checks below still
-        ' run for either button.
+        ' The right button only swaps triangle28_3 for triangle28_4. The snap checks below do not
+        ' run after a right release.
         If e.button = 2 Then
             triangle28_3.Visible = False
             triangle28_4.Visible = True
             triangle28_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

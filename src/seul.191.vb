@@ -13,11 +13,12 @@ Partial Public Class seul
         Dim resultat3 As calculseul
 
         ' The right button hides this piece and shows triangle28_5 in front. The placement logic
-        ' below still runs afterwards, using triangle28_4's current position.
+        ' below does not run afterwards.
         If e.button = 2 Then
             triangle28_4.Visible = False
             triangle28_5.Visible = True
             triangle28_5.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button ends the drag state, so the piece stops following the mouse.

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' triangle28_2.
     ''' </summary>
     Private Sub triangle28_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_5.MouseUpEvent
-        ' Button 2 hides this piece and shows triangle28_6, but the rest of the handler still runs
+        ' Button 2 hides this piece and shows triangle28_6, and the rest of the handler does not run
         ' for triangle28_5.
         If e.button = 2 Then
             triangle28_5.Visible = False
             triangle28_6.Visible = True
             triangle28_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag.
         If e.button = 1 Then

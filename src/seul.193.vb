@@ -7,12 +7,13 @@ Partial Public Class seul
     ''' tile, opens a calculseul exercise built from each matched edge, and counts the tile.
     ''' </summary>
     Private Sub triangle28_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle28_6.MouseUpEvent
-        ' Button 2 (right) swaps the visible tile for triangle28_1. The rest of the handler still
-        ' runs afterwards.
+        ' Button 2 (right) swaps the visible tile for triangle28_1. The rest of the handler does not
+        ' run afterwards.
         If e.button = 2 Then
             triangle28_6.Visible = False
             triangle28_1.Visible = True
             triangle28_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 (left) ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class seul
 	''' </summary>
 	Private Sub triangle29_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_1.MouseUpEvent
 
-		' Right-click shows triangle29_2 in place of this control. The placement checks below
-		' still run for triangle29_1.
+		' Right-click shows triangle29_2 in place of this control. The placement checks below do not
+		' run for triangle29_1.
 		If e.button = vbRightButton Then
 			triangle29_1.Visible = False
 			triangle29_2.Visible = True
 			triangle29_2.BringToFront()
+			Exit Sub
 		End If
 
 		If e.button = vbLeftButton Then

@@ -13,11 +13,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle29_2_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle29_2.MouseUpEvent
         ' The right button hides this tile and shows triangle29_3 in its place. The rest of the
-        ' handler still runs for triangle29_2.
+        ' handler does not run for triangle29_2.
         If e.button = 2 Then
             triangle29_2.Visible = False
             triangle29_3.Visible = True
             triangle29_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -10,13 +10,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle29_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_3.MouseUpEvent
 
-        ' Button 2 (right) swaps this piece for triangle29_4, brought to the front. The
-        ' handler carries on, so the placement checks still run for triangle29_3 after a
-        ' right-button release.
+        ' Button 2 (right) swaps this piece for triangle29_4, brought to the front. The handler
+        ' leaves, so the placement checks do not run for triangle29_3 after a right-button release.
         If e.button = 2 Then
             triangle29_3.Visible = False
             triangle29_4.Visible = True
             triangle29_4.BringToFront()
+            Exit Sub
         End If
 
 

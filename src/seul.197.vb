@@ -12,11 +12,12 @@ Partial Public Class seul
     Private Sub triangle29_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_4.MouseUpEvent
         Dim calculer, calculer2, calculer3 As calculseul
         ' The right button hides this piece and shows triangle29_5 instead. The placement checks
-        ' below still run for either button.
+        ' below do not run after a right release.
         If e.button = 2 Then
             triangle29_4.Visible = False
             triangle29_5.Visible = True
             triangle29_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,12 +8,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle29_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_5.MouseUpEvent
         ' Button 2 hides this piece and brings triangle29_6 to the front, while button 1 only ends
-        ' the drag. The placement checks below run for either button, using triangle29_5's current
-        ' position.
+        ' the drag. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle29_5.Visible = False
             triangle29_6.Visible = True
             triangle29_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,11 +8,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle29_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle29_6.MouseUpEvent
         ' The right button hides this tile and shows triangle29_1 in its place. The rest of the
-        ' handler still runs afterwards.
+        ' handler does not run afterwards.
         If e.button = 2 Then
             triangle29_6.Visible = False
             triangle29_1.Visible = True
             triangle29_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle30_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_1.MouseUpEvent
         ' In the VB mouse button convention, 2 is the right button and 1 the left. The placement
-        ' checks below run whichever button was released.
+        ' checks below do not run after a right release.
         If (e.button = 2) Then
             triangle30_1.Visible = False
             triangle30_2.Visible = True
             triangle30_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

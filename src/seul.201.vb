@@ -8,12 +8,13 @@ Partial Public Class seul
         ' calculseul.
         Dim calc, calc2, calc3 As calculseul
 
-        ' A right-button release swaps the visible tile for triangle30_3. The placement checks
-        ' below still run for triangle30_2.
+        ' A right-button release swaps the visible tile for triangle30_3. The placement checks below
+        ' do not run for triangle30_2.
         If e.button = 2 Then
             triangle30_2.Visible = False
             triangle30_3.Visible = True
             triangle30_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

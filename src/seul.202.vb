@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle30_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_3.MouseUpEvent
-        ' The right button swaps triangle30_4 in for this tile. The placement checks below still
-        ' run whichever button was released.
+        ' The right button swaps triangle30_4 in for this tile. The placement checks below do not
+        ' run after a right release.
         If e.button = 2 Then
             triangle30_3.Visible = False
             triangle30_4.Visible = True
             triangle30_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -2,10 +2,10 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the release of triangle30_4. A right click swaps it for triangle30_5. Every release
-    ''' then tries to snap the piece beside or below a piece already on the board. If it snaps, an
-    ''' exercise form opens and the counter goes up. On a colour mismatch or an occupied spot, the
-    ''' piece goes back to where triangle30_1 sits and nothing is counted.
+    ''' Handles the release of triangle30_4. A right click swaps it for triangle30_5. Every other
+    ''' release then tries to snap the piece beside or below a piece already on the board. If it
+    ''' snaps, an exercise form opens and the counter goes up. On a colour mismatch or an occupied
+    ''' spot, the piece goes back to where triangle30_1 sits and nothing is counted.
     ''' </summary>
     Private Sub triangle30_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle30_4.MouseUpEvent
         ' With the right button, triangle30_4 is hidden and triangle30_5 is shown in its place.
@@ -13,6 +13,7 @@ Partial Public Class seul
             triangle30_4.Visible = False
             triangle30_5.Visible = True
             triangle30_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -12,12 +12,13 @@ Partial Public Class seul
 
 
         ' Button 2 swaps this tile for its variant triangle30_6. BringToFront keeps the variant
-        ' drawn above the other panel controls. The placement checks below still run after the
+        ' drawn above the other panel controls. The placement checks below do not run after the
         ' swap.
         If e.button = 2 Then
             triangle30_5.Visible = False
             triangle30_6.Visible = True
             triangle30_6.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing button 1 clears _mouseDown. The placement checks below run for either button.

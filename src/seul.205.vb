@@ -7,11 +7,12 @@ Partial Public Class seul
         Dim calc3 As calculseul
 
         ' A right-button release swaps this piece for triangle30_1 and brings that one to the
-        ' front. The rest of the handler still runs afterwards.
+        ' front. The rest of the handler does not run afterwards.
         If e.button = 2 Then
             triangle30_6.Visible = False
             triangle30_1.Visible = True
             triangle30_1.BringToFront()
+            Exit Sub
         End If
 
         ' A left-button release ends the drag.

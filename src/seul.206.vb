@@ -11,11 +11,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle31_1_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle31_1.MouseUpEvent
         ' Button 2 is the right button. The tile is swapped for triangle31_2, and the drop checks
-        ' below still run.
+        ' below do not run.
         If e.button = 2 Then
             triangle31_1.Visible = False
             triangle31_2.Visible = True
             triangle31_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -7,6 +7,7 @@ Partial Public Class seul
             triangle31_2.Visible = False
             triangle31_3.Visible = True
             triangle31_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

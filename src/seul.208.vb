@@ -11,11 +11,12 @@ Partial Public Class seul
     Private Sub triangle31_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_3.MouseUpEvent
 
         ' Button 2 is the right mouse button, and it swaps this tile for triangle31_4 on screen.
-        ' The placement code below still runs for triangle31_3 afterwards.
+        ' The placement code below does not run for triangle31_3 afterwards.
         If e.button = 2 Then
             Me.triangle31_3.Visible = False
             Me.triangle31_4.Visible = True
             Me.triangle31_4.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left mouse button; clearing _mouseDown ends the drag.

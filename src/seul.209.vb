@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' calculseul exercise and raises the placement counter.
     ''' </summary>
     Private Sub triangle31_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_4.MouseUpEvent
-        ' Right button hides this piece and shows triangle31_5 at the front. The handler does not
-        ' stop here, so the placement checks below still run.
+        ' Right button hides this piece and shows triangle31_5 at the front. The handler leaves
+        ' here, so the placement checks below do not run.
         If e.button = 2 Then
             triangle31_4.Visible = False
             triangle31_5.Visible = True
             triangle31_5.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

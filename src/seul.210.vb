@@ -19,11 +19,12 @@ Partial Public Class seul
 		
 		If e.button = 2 Then
 			
-			' Right button swaps this piece for triangle31_6 and brings it to the front. The rest
-			' of the handler still runs for triangle31_5.
+			' Right button swaps this piece for triangle31_6 and brings it to the front. The rest of
+			' the handler does not run for triangle31_5.
 			triangle31_5.Visible = False
 			triangle31_6.Visible = True
 			triangle31_6.BringToFront()
+			Exit Sub
 			
 		End If
 		

@@ -7,12 +7,13 @@ Partial Public Class seul
     ''' decides which calculation window opens and whether the counter moves.
     ''' </summary>
     Private Sub triangle31_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_6.MouseUpEvent
-        ' A right-button release hides this piece and shows triangle31_1 in its place. No snapping
-        ' is skipped, because the code below still runs.
+        ' A right-button release hides this piece and shows triangle31_1 in its place. All snapping
+        ' is skipped, because the code below does not run.
         If (e.button = 2) Then
             triangle31_6.Visible = False
             triangle31_1.Visible = True
             triangle31_1.BringToFront()
+            Exit Sub
 
 
         End If

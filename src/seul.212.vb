@@ -5,11 +5,12 @@ Partial Public Class seul
     Private Sub triangle32_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_1.MouseUpEvent
 
         ' With button 2, this control is hidden and triangle32_2 is shown and brought forward in
-        ' its place. The placement checks below still run afterwards.
+        ' its place. The placement checks below do not run afterwards.
         If e.button = 2 Then
             triangle32_1.Visible = False
             triangle32_2.Visible = True
             triangle32_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

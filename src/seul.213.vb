@@ -11,11 +11,12 @@ Partial Public Class seul
 
 
         ' A right-button release swaps this tile for triangle32_3 at its own position and brings
-        ' that one to the front. The placement checks below still run against triangle32_2.
+        ' that one to the front. The placement checks below do not run against triangle32_2.
         If e.button = 2 Then
             triangle32_2.Visible = False
             triangle32_3.Visible = True
             triangle32_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle32_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_3.MouseUpEvent
         ' In these ActiveX mouse events, 1 is the left button and 2 the right. A right click shows
-        ' triangle32_4 in this piece's place. The rest of the handler still runs for either
-        ' button.
+        ' triangle32_4 in this piece's place. The rest of the handler does not run after a right
+        ' release.
         If e.button = 2 Then
             Me.triangle32_3.Visible = False
             Me.triangle32_4.Visible = True
             Me.triangle32_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -7,13 +7,14 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Button 2 is the right mouse button. Right-click hides this tile and shows triangle32_5 in
-    ''' front of everything, but the drop checks below still run for triangle32_4.
+    ''' front of everything, and the drop checks below do not run for triangle32_4.
     ''' </summary>
     Private Sub triangle32_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_4.MouseUpEvent
         If e.button = 2 Then
             triangle32_4.Visible = False
             triangle32_5.Visible = True
             triangle32_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button. Releasing it ends the drag started on mouse-down.
         If e.button = 1 Then

@@ -14,12 +14,13 @@ Partial Public Class seul
     Private Sub triangle32_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_5.MouseUpEvent
         Dim calc, calcm As calculseul
 
-        ' A right-click hides 32_5 and shows 32_6 on top. The snap logic below still runs for 32_5
+        ' A right-click hides 32_5 and shows 32_6 on top. The snap logic below does not run for 32_5
         ' during this same release.
         If e.button = 2 Then
             triangle32_5.Visible = False
             triangle32_6.Visible = True
             triangle32_6.BringToFront()
+            Exit Sub
         End If
 
         ' A left release ends the drag. The placement checks below run whichever button was

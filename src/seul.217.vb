@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' placed-tile counter only goes up when a placement is kept.
     ''' </summary>
     Private Sub triangle32_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle32_6.MouseUpEvent
-        ' A right click swaps this tile for triangle32_1. It does not leave the handler, so the
-        ' placement search below still runs for triangle32_6.
+        ' A right click swaps this tile for triangle32_1. It leaves the handler, so the placement
+        ' search below does not run for triangle32_6.
         If e.button = vbRightButton Then
             triangle32_6.Visible = False
             triangle32_1.Visible = True
             triangle32_1.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release clears _mouseDown. A right-button release leaves it as it
         ' was.

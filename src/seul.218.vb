@@ -10,12 +10,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle33_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_1.MouseUpEvent
 
-        ' In this event, button 2 is the right button. It hides triangle33_1 and shows
-        ' triangle33_2 in front, and the attach passes below still run afterwards.
+        ' In this event, button 2 is the right button. It hides triangle33_1 and shows triangle33_2
+        ' in front, and the attach passes below do not run afterwards.
         If e.button = 2 Then
             triangle33_1.Visible = False
             triangle33_2.Visible = True
             triangle33_2.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button. Clearing _mouseDown ends the drag.

@@ -3,8 +3,8 @@ Partial Public Class seul
 
 
     ''' <summary>
-    ''' Drop handler for triangle33_2. A right click swaps it for triangle33_3. The tile is then
-    ''' tried in three positions, in fixed order: right of a placed tile, left of one, below one.
+    ''' Drop handler for triangle33_2. A right click swaps it for triangle33_3. Otherwise the tile
+    ''' is tried in three positions, in fixed order: right of a placed tile, left of one, below one.
     ''' The first position that matches wins. Its free neighbours are checked, and a calculseul
     ''' window opens with one row per matched edge. A colour mismatch or an overlap sends the tile
     ''' back to triangle33_1's position and ends the handler.
@@ -14,12 +14,13 @@ Partial Public Class seul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' Button 2 is the right button. Nothing returns here, so the placement tests below run
-        ' after a right click as well.
+        ' Button 2 is the right button. The handler leaves here, so the placement tests below do not
+        ' run after a right click.
         If e.button = 2 Then
             triangle33_2.Visible = False
             triangle33_3.Visible = True
             triangle33_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then

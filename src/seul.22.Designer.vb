@@ -7,6 +7,7 @@ Partial Class seul
             triangle3_6.Visible = False
             triangle3_1.Visible = True
             triangle3_1.BringToFront()
+            Exit Sub
 
         End If
 

@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle33_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_3.MouseUpEvent
         ' Button 2 is the right mouse button. It hides this tile and shows triangle33_4 in its
-        ' place. The snap logic below still runs for this tile on a right-click.
+        ' place. The snap logic below does not run for this tile on a right-click.
         If e.button = 2 Then
             triangle33_3.Visible = False
             triangle33_4.Visible = True
             triangle33_4.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left release ends the drag, so a right-click leaves _mouseDown as it was.

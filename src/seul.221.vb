@@ -8,8 +8,8 @@ Partial Public Class seul
     ''' without opening a calculation window or counting it.
     ''' </summary>
     Private Sub triangle33_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_4.MouseUpEvent
-        ' Right button shows triangle33_5 in place of this tile, but the placement checks below
-        ' still run for the now hidden triangle33_4.
+        ' Right button shows triangle33_5 in place of this tile, and the placement checks below do
+        ' not run for the now hidden triangle33_4.
         If e.button = 2 Then
 
             triangle33_4.Visible = False
@@ -17,6 +17,7 @@ Partial Public Class seul
             triangle33_5.Visible = True
 
             triangle33_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -8,11 +8,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle33_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle33_6.MouseUpEvent
         ' The right button hands over to triangle33_1 and brings it to the front. The rest of the
-        ' handler still runs with triangle33_6's position.
+        ' handler does not run.
         If e.button = 2 Then
             triangle33_6.Visible = False
             triangle33_1.Visible = True
             triangle33_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown; a right release leaves it as it was.
         If e.button = 1 Then

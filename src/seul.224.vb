@@ -3,12 +3,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle34_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_1.MouseUpEvent
-        ' Button 2 hides this piece and brings triangle34_2 to the front in its place. The
-        ' placement checks below still run after this. Button 1 ends the drag.
+        ' Button 2 hides this piece and brings triangle34_2 to the front in its place. The placement
+        ' checks below do not run after this. Button 1 ends the drag.
         If e.button = 2 Then
             triangle34_1.Visible = False
             triangle34_2.Visible = True
             triangle34_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' en dessous les variables vont dire les triangles qui sont positionnés

@@ -11,13 +11,14 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle34_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_2.MouseUpEvent
 
-        ' The right button does not leave the handler, so the placement checks below also run
-        ' after a right click.
+        ' The right button leaves the handler, so the placement checks below do not run after a
+        ' right click.
         If e.button = 2 Then
             ' demasquer le crayon
             triangle34_2.Visible = False
             triangle34_3.Visible = True
             triangle34_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -5,12 +5,13 @@ Partial Public Class seul
 
     Private Sub triangle34_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_3.MouseUpEvent
 
-        ' A right-button release swaps this tile for triangle34_4. There is no Exit Sub here, so
-        ' the drop logic below still runs on that release.
+        ' A right-button release swaps this tile for triangle34_4. The handler leaves here, so the
+        ' drop logic below does not run on that release.
         If e.button = 2 Then
             triangle34_3.Visible = False
             triangle34_4.Visible = True
             triangle34_4.BringToFront()
+            Exit Sub
         End If
 
         ' A left-button release ends the drag state.

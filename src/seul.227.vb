@@ -11,11 +11,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle34_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_4.MouseUpEvent
         ' Right button: this piece is hidden and triangle34_5 is shown in its place and brought to
-        ' the front. The placement logic below still runs on triangle34_4.
+        ' the front. The placement logic below does not run on triangle34_4.
         If e.button = 2 Then
             Call triangle34_4.Hide()
             Call triangle34_5.Show()
             Call triangle34_5.BringToFront()
+            Exit Sub
         End If
         ' Left button release ends the drag that _mouseDown tracks.
         If e.button = 1 Then

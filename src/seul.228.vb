@@ -3,11 +3,12 @@ Partial Public Class seul
 
     Private Sub triangle34_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_5.MouseUpEvent
         ' A right-button release swaps this tile for triangle34_6, which is shown in its place and
-        ' brought to the front. The placement logic below runs whichever button was released.
+        ' brought to the front. The placement logic below does not run after a right release.
         If e.button = 2 Then
             triangle34_5.Visible = False
             triangle34_6.Visible = True
             triangle34_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -13,13 +13,14 @@ Partial Public Class seul
     Private Sub triangle34_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle34_6.MouseUpEvent
 
 
-        ' Neither button branch returns, so the placement scan below runs for every button. A
-        ' right click hides this triangle and leaves triangle34_1 visible in front; triangle34_1's
-        ' position is also where rejected drops are sent back.
+        ' The right-button branch returns, so the placement scan below does not run for the right
+        ' button. A right click hides this triangle and leaves triangle34_1 visible in front;
+        ' triangle34_1's position is also where rejected drops are sent back.
         If e.button = 2 Then
             triangle34_6.Visible = False
             triangle34_1.Visible = True
             triangle34_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

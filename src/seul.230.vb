@@ -13,11 +13,12 @@ Partial Public Class seul
     Private Sub triangle35_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_1.MouseUpEvent
 
         ' Button value 2 is the right button, which swaps the tile for its companion control
-        ' triangle35_2. The placement checks below still run after the swap.
+        ' triangle35_2. The placement checks below do not run after the swap.
         If e.button = 2 Then
             triangle35_1.Visible = False
             triangle35_2.Visible = True
             triangle35_2.BringToFront()
+            Exit Sub
         End If
 
         ' Button value 1 is the left button; clearing the flag ends the drag.

@@ -7,12 +7,12 @@ Partial Public Class seul
 
     Private Sub triangle35_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_2.MouseUpEvent
         ' In this ActiveX mouse event, 2 is the right button and 1 the left. A right-click hides
-        ' this piece and shows triangle35_3 in its place, yet the placement checks below still
-        ' run.
+        ' this piece and shows triangle35_3 in its place, and the placement checks below do not run.
         If e.button = 2 Then
             triangle35_2.Visible = False
             triangle35_3.Visible = True
             triangle35_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

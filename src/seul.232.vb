@@ -5,11 +5,12 @@ Partial Public Class seul
     Private Sub triangle35_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_3.MouseUpEvent
         If e.button = 2 Then
             ' A right-button release hides triangle35_3 and brings triangle35_4 to the front. The
-            ' rest of the handler still runs for triangle35_3. The integers 0 and 1 are converted
+            ' rest of the handler does not run for triangle35_3. The integers 0 and 1 are converted
             ' to False and True.
             triangle35_3.Visible = 0
             triangle35_4.Visible = 1
             triangle35_4.BringToFront()
+            Exit Sub
         End If
         ' A left-button release clears _mouseDown.
         If e.button = 1 Then

@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle35_4.Visible = False
             triangle35_5.Visible = True
             triangle35_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown.
         If e.button = 1 Then

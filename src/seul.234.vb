@@ -12,12 +12,13 @@ Partial Public Class seul
     ''' that fits adds one exercise row to a calculseul window.
     ''' </summary>
     Private Sub triangle35_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_5.MouseUpEvent
-        ' Right button hides this piece and shows triangle35_6 in its place. The snap scans below
-        ' still run for triangle35_5 on either button.
+        ' Right button hides this piece and shows triangle35_6 in its place. The snap scans below do
+        ' not run for triangle35_5 after a right release.
         If e.button = 2 Then
             triangle35_5.Visible = False
             triangle35_6.Visible = True
             triangle35_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

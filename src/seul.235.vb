@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle35_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_6.MouseUpEvent
 
-        ' A right-click release hides this piece and shows triangle35_1 in its place. The
-        ' placement logic below still runs for the same release.
+        ' A right-click release hides this piece and shows triangle35_1 in its place. The placement
+        ' logic below does not run for the same release.
         If e.button = 2 Then
             triangle35_6.Visible = False
             triangle35_1.Visible = True
             triangle35_1.BringToFront()
+            Exit Sub
         End If
 
         ' A left-button release ends the drag started on mouse down.

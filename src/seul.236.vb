@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' triangle36_2's position.
     ''' </summary>
     Private Sub triangle36_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_1.MouseUpEvent
-        ' A right-button release swaps this tile for triangle36_2. There is no Exit Sub, so the
-        ' placement checks below still run for triangle36_1.
+        ' A right-button release swaps this tile for triangle36_2. The handler leaves here, so the
+        ' placement checks below do not run for triangle36_1.
         If e.button = 2 Then
             triangle36_1.Visible = False
             triangle36_2.Visible = True
             triangle36_2.BringToFront()
+            Exit Sub
         End If
 
         ' A left-button release ends the drag. The drop is checked straight away in the same

@@ -4,11 +4,12 @@ Partial Public Class seul
     Private Sub triangle36_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_2.MouseUpEvent
 
         ' Button 2 is the right button. It swaps this piece for triangle36_3, which is brought to
-        ' the front in its place. The drop handling below still runs afterwards.
+        ' the front in its place. The drop handling below does not run afterwards.
         If e.button = 2 Then
             triangle36_2.Visible = False
             triangle36_3.Visible = True
             triangle36_3.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button, and only it clears _mouseDown.
         If e.button = 1 Then

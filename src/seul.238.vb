@@ -3,11 +3,12 @@ Partial Public Class seul
 
     Private Sub triangle36_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_3.MouseUpEvent
         ' Right button hides this piece and shows triangle36_4 in its place. The placement checks
-        ' below still run for triangle36_3.
+        ' below do not run for triangle36_3.
         If e.button = 2 Then
             triangle36_3.Visible = False
             triangle36_4.Visible = True
             triangle36_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag; other buttons leave _mouseDown as it is.
         If e.button = 1 Then

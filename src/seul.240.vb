@@ -7,12 +7,13 @@ Partial Public Class seul
     ''' the tile. Any rejection puts the tile back at triangle36_2's position.
     ''' </summary>
     Private Sub triangle36_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_5.MouseUpEvent
-        ' The right button (2) hides this control and brings triangle36_6 to the front. The rest
-        ' of the handler still runs with triangle36_5's position.
+        ' The right button (2) hides this control and brings triangle36_6 to the front. The rest of
+        ' the handler does not run.
         If e.button = 2 Then
             triangle36_5.Visible = False
             triangle36_6.Visible = True
             triangle36_6.BringToFront()
+            Exit Sub
         End If
 
         ' The left button (1) clears _mouseDown before the drop is evaluated.

@@ -4,12 +4,12 @@ Partial Public Class seul
     Private Sub triangle36_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle36_6.MouseUpEvent
 
 
-        ' The swap to triangle36_1 does not exit, so the snap logic below still runs for
-        ' triangle36_6 at its current position.
+        ' The swap to triangle36_1 exits, so the snap logic below does not run.
         If e.button = vbRightButton Then
             triangle36_6.Visible = False
             triangle36_1.Visible = True
             triangle36_1.BringToFront()
+            Exit Sub
 
         End If
 

@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle37_1.Visible = False
             triangle37_2.Visible = True
             triangle37_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,11 +11,12 @@ Partial Public Class seul
 
 
         ' A right-button release swaps in triangle37_3 at the top of the z-order. The placement
-        ' checks below still run for triangle37_2.
+        ' checks below do not run for triangle37_2.
         If e.button = 2 Then
             triangle37_2.Visible = False
             triangle37_3.Visible = True
             triangle37_3.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown; a right-button release leaves it unchanged.

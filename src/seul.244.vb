@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle37_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle37_3.MouseUpEvent
         Dim calc1, calc2, calc3 As calculseul
-        ' The right button hides this tile and shows triangle37_4 above the others. The rest of
-        ' the handler still runs for triangle37_3.
+        ' The right button hides this tile and shows triangle37_4 above the others. The rest of the
+        ' handler does not run for triangle37_3.
         If e.button = 2 Then
             triangle37_3.Visible = False
             triangle37_4.Visible = True
             triangle37_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' The left button ends the drag so the tile stops following the mouse.

@@ -7,6 +7,7 @@ Partial Public Class seul
             triangle37_4.Visible = False
             triangle37_5.Visible = True
             triangle37_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

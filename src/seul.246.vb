@@ -13,6 +13,7 @@ Partial Public Class seul
             triangle37_5.Visible = False
             triangle37_6.Visible = True
             triangle37_6.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag tracked by _mouseDown.
         If e.button = 1 Then

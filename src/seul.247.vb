@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle37_6.Visible = False
             triangle37_1.Visible = True
             triangle37_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown; the placement checks below run for any button.
         If e.button = 1 Then

@@ -8,12 +8,13 @@ Partial Public Class seul
 	Private Sub triangle38_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_1.MouseUpEvent
 
 
-		' A right-button release only swaps which of the two controls is shown. The placement
-		' checks below still run for every button.
+		' A right-button release only swaps which of the two controls is shown. The placement checks
+		' below do not run after a right release.
 		If e.button = 2 Then
 			triangle38_1.Visible = False
 			triangle38_2.Visible = True
 			triangle38_2.BringToFront()
+			Exit Sub
 
 		End If
 		If e.button = 1 Then

@@ -9,13 +9,14 @@ Partial Public Class seul
 	
     Private Sub triangle38_2_MouseUpEvent(ByVal sender As Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_2.MouseUpEvent
 		' Button 2 is the right mouse button and 1 the left. A right click swaps this tile for
-		' triangle38_3, and a left click ends the drag. The drop checks below run after either
-		' one.
+		' triangle38_3, and a left click ends the drag. The drop checks below do not run after a
+		' right release.
 		Dim button As Short = eventArgs.button
 		If button = 2 Then
 			triangle38_2.Visible = False
 			triangle38_3.Visible = True
 			triangle38_3.BringToFront()
+			Exit Sub
 		End If
 		
 		If button = 1 Then

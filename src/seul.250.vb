@@ -7,11 +7,12 @@ Partial Public Class seul
     Private Sub triangle38_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_3.MouseUpEvent
 
         ' The right button hides this tile and brings triangle38_4 to the front in its place. The
-        ' placement checks below still run for triangle38_3 on the same release.
+        ' placement checks below do not run for triangle38_3 on the same release.
         If e.button = 2 Then
             triangle38_3.Visible = False
             triangle38_4.Visible = True
             triangle38_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -4,11 +4,12 @@ Partial Public Class seul
     Private Sub triangle38_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_4.MouseUpEvent
 
         ' A right-button release hides this piece and shows triangle38_5 in its place. The snap
-        ' search below still runs, using triangle38_4's position.
+        ' search below does not run.
         If (e.button = 2) Then
             triangle38_4.Visible = False
             triangle38_5.Visible = True
             triangle38_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears the drag flag.

@@ -10,12 +10,13 @@ Partial Public Class seul
     ''' at once.
     ''' </summary>
     Private Sub triangle38_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_5.MouseUpEvent
-        ' Right button swaps the visible piece for triangle38_6. The rest of the handler still
-        ' runs on triangle38_5, which is now hidden.
+        ' Right button swaps the visible piece for triangle38_6. The rest of the handler does not
+        ' run on triangle38_5, which is now hidden.
         If e.button = 2 Then
             triangle38_5.Visible = False
             triangle38_6.Visible = True
             triangle38_6.BringToFront()
+            Exit Sub
 
         End If
         ' Left button ends the drag started elsewhere through _mouseDown.

@@ -10,12 +10,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle38_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_6.MouseUpEvent
         Dim calcul1, calcul2, calcul3 As calculseul
-        ' The right button swaps this tile for triangle38_1, and the drop test below still runs
+        ' The right button swaps this tile for triangle38_1, and the drop test below does not run
         ' afterwards.
         If e.button = 2 Then
             Me.triangle38_6.Visible = False
             Me.triangle38_1.Visible = True
             Me.triangle38_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

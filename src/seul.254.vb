@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle39_1_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_1.MouseUpEvent
         ' The right button hides this tile and shows triangle39_2 in front of it. The placement
-        ' search below still runs afterwards.
+        ' search below does not run afterwards.
         If e.button = 2 Then
             triangle39_1.Visible = False
             triangle39_2.Visible = True
             triangle39_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

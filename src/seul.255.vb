@@ -7,11 +7,13 @@ Partial Public Class seul
     ''' rejected drop sends the piece back to triangle39_1's spot.
     ''' </summary>
     Private Sub triangle39_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_2.MouseUpEvent
-        ' Neither button branch returns, so the matching below runs for every button release.
+        ' The right-button branch returns, so the matching below does not run for a right-button
+        ' release.
         If e.button = 2 Then
             triangle39_2.Visible = False
             triangle39_3.Visible = True
             triangle39_3.BringToFront()
+            Exit Sub
         End If
 
         ' A left release ends the drag before any position is tested.

@@ -11,12 +11,13 @@ Partial Public Class seul
         Dim calcul As calculseul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
-        ' The right button swaps this piece for triangle39_4. The handler does not return here, so
-        ' the snap checks below still run on the now hidden triangle39_3.
+        ' The right button swaps this piece for triangle39_4. The handler leaves here, so the snap
+        ' checks below do not run on the now hidden triangle39_3.
         If e.button = 2 Then
             triangle39_3.Visible = False
             triangle39_4.Visible = True
             triangle39_4.BringToFront()
+            Exit Sub
         End If
 
         ' Releasing the left button ends the drag.

@@ -8,11 +8,12 @@ Partial Public Class seul
 
         If e.button = 2 Then
 
-            ' The right button swaps in triangle39_5 in place of this tile. The handler does not
-            ' return here, so the placement checks below still run for triangle39_4.
+            ' The right button swaps in triangle39_5 in place of this tile. The handler leaves here,
+            ' so the placement checks below do not run for triangle39_4.
             triangle39_4.Visible = False
             triangle39_5.Visible = True
             triangle39_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

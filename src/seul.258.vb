@@ -12,12 +12,13 @@ Partial Public Class seul
 
     Private Sub triangle39_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_5.MouseUpEvent
 
-        ' Only the visible piece is swapped on a right click. The neighbour search below still
-        ' runs for either button.
+        ' Only the visible piece is swapped on a right click. The neighbour search below does not
+        ' run after a right release.
         If e.button = 2 Then 'rotatiob droit de la opile d'éponges
             triangle39_5.Visible = False
             triangle39_6.Visible = True
             triangle39_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then : _mouseDown = False 'fin du mouvement de la pile d'éponges

@@ -8,6 +8,7 @@ Partial Public Class seul
             triangle39_6.Visible = False
             triangle39_1.Visible = True
             triangle39_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -3,11 +3,12 @@ Partial Public Class seul
 
 
         ' Button 2 is the right button: the tile is swapped for triangle40_2. The placement checks
-        ' below still run for triangle40_1 after the swap.
+        ' below do not run for triangle40_1 after the swap.
         If e.button = 2 Then
             triangle40_1.Visible = 0
             triangle40_2.Visible = 255
             triangle40_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = 0

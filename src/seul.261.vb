@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' triangle40_1's position and leaves before the counter changes.
     ''' </summary>
     Private Sub triangle40_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_2.MouseUpEvent
-        ' Button 2 hides this tile and shows triangle40_3 in its place. The drop logic below still
-        ' runs on triangle40_2's position.
+        ' Button 2 hides this tile and shows triangle40_3 in its place. The drop logic below does
+        ' not run.
         If e.button = 2 Then
             triangle40_2.Visible = False
             triangle40_3.Visible = True
             triangle40_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

@@ -6,11 +6,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle40_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_3.MouseUpEvent
         ' A right-button release hides this piece and shows triangle40_4 in front of the panel's
-        ' other controls. The snap logic below still runs for triangle40_3.
+        ' other controls. The snap logic below does not run for triangle40_3.
         If e.button = 2 Then
             triangle40_3.Visible = False
             triangle40_4.Visible = True
             triangle40_4.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag. The snap is then decided from where the piece was
         ' let go.

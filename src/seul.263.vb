@@ -11,11 +11,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle40_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_4.MouseUpEvent
         ' The right button hides this tile and shows triangle40_5 above the other controls. The
-        ' snapping below still runs for triangle40_4.
+        ' snapping below does not run for triangle40_4.
         If e.button = 2 Then
             triangle40_4.Visible = False
             triangle40_5.Visible = True
             triangle40_5.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown. Snapping is attempted on release of any button.

@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle40_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_5.MouseUpEvent
-        ' Button 2 (right) hides this tile and shows triangle40_6 in its place. The placement
-        ' logic below still runs for triangle40_5 afterwards.
+        ' Button 2 (right) hides this tile and shows triangle40_6 in its place. The placement logic
+        ' below does not run for triangle40_5 afterwards.
         If e.button = 2 Then
             triangle40_5.Visible = False
             triangle40_6.Visible = True
             triangle40_6.BringToFront()
+            Exit Sub
         End If
 
 

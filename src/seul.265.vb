@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' with up to three exercises and adds one to the counter.
     ''' </summary>
     Private Sub triangle40_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle40_6.MouseUpEvent
-        ' Button value 2 swaps this control for triangle40_1. The placement logic below still
-        ' runs, using the coordinates of the now hidden control.
+        ' Button value 2 swaps this control for triangle40_1. The placement logic below does not
+        ' run.
         If e.button = 2 Then
             triangle40_6.Visible = False
             triangle40_1.Visible = True
             triangle40_1.BringToFront()
+            Exit Sub
         End If
         ' Only button value 1 clears _mouseDown here.
         If e.button = 1 Then

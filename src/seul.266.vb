@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle41_2.Visible = True
             ' BringToFront keeps the alternate image above any pieces that overlap it.
             triangle41_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only a left-button release clears _mouseDown.

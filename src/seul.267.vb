@@ -7,11 +7,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle41_3_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_3.MouseUpEvent
         ' Button 2 is the right button: this tile is hidden and triangle41_4 is shown on top in
-        ' its place. The placement checks below still run for this tile.
+        ' its place. The placement checks below do not run for this tile.
         If e.button = 2 Then
             triangle41_3.Visible = False
             triangle41_4.Visible = True
             triangle41_4.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

@@ -14,11 +14,12 @@ Partial Public Class seul
 	Private Sub triangle41_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_4.MouseUpEvent
 		Dim calcul, calcul2, calcul3 As calculseul
 		' The right button hides this piece and brings triangle41_5 to the front in its place. The
-		' snap checks below still run for triangle41_4.
+		' snap checks below do not run for triangle41_4.
 		If e.button = 2 Then
 			triangle41_4.Visible = False
 			triangle41_5.Visible = True
 			triangle41_5.BringToFront()
+			Exit Sub
 		End If
 
 		' A left-button release ends the drag before any snapping moves the piece.

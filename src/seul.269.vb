@@ -15,11 +15,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle41_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_5.MouseUpEvent
         ' A right-button release hides this piece and shows triangle41_6 in front instead. The
-        ' placement checks below still run for triangle41_5.
+        ' placement checks below do not run for triangle41_5.
         If e.button = 2 Then
             triangle41_5.Visible = False
             triangle41_6.Visible = True
             triangle41_6.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag.
         If e.button = 1 Then

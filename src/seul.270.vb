@@ -10,12 +10,13 @@ Partial Public Class seul
 	''' </summary>
 	Private Sub triangle41_6_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_6.MouseUpEvent
         Dim calcul As calculseul
-        ' Right-click swaps this piece for triangle41_1. The drop checks below still run
+        ' Right-click swaps this piece for triangle41_1. The drop checks below do not run
         ' afterwards.
         If eventArgs.button = 2 Then
             triangle41_6.Visible = False
             triangle41_1.Visible = True
             triangle41_1.BringToFront()
+            Exit Sub
         End If
 
         If eventArgs.button = 1 Then

@@ -12,11 +12,12 @@ Partial Public Class seul
 
         ' The button values follow the classic VB mouse constants: 1 is the left button, 2 the
         ' right. A right-button release hides this piece and brings triangle42_2 forward, and the
-        ' placement checks below still run.
+        ' placement checks below do not run.
         If e.button = 2 Then
             triangle42_1.Visible = False
             triangle42_2.Visible = True
             triangle42_2.BringToFront()
+            Exit Sub
 
         End If
 

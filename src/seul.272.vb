@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' Exit Sub, so neither the sheet nor the counter is reached.
     ''' </summary>
     Private Sub triangle42_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_2.MouseUpEvent
-        ' A right release swaps in triangle42_3. The handler does not return here, so the
-        ' placement checks below still run.
+        ' A right release swaps in triangle42_3. The handler leaves here, so the placement checks
+        ' below do not run.
         If e.Button = 2 Then
             triangle42_2.Visible = False
             triangle42_3.Visible = True
             triangle42_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown.
         If e.button = 1 Then _mouseDown = False

@@ -2,13 +2,14 @@ Partial Public Class seul
 Inherits Form
 ''' <summary>
 ''' Runs on release of any button. The right button swaps this piece for triangle42_4, and the left
-''' button ends the drag. The snapping below runs in both cases.
+''' button ends the drag. The snapping below does not run after a right release.
 ''' </summary>
 Private Sub triangle42_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_3.MouseUpEvent
 If e.button = 2 Then
 triangle42_3.Visible = False
 triangle42_4.Visible = True
 triangle42_4.BringToFront()
+Exit Sub
 End If
 If e.button = 1 Then
 _mouseDown = False

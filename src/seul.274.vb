@@ -6,12 +6,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle42_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_4.MouseUpEvent
-        ' The right button swaps this piece for triangle42_5. The placement checks below still run
-        ' for triangle42_4 on this release, whichever button was used.
+        ' The right button swaps this piece for triangle42_5. The placement checks below do not run
+        ' for triangle42_4 after a right release.
         If e.button = 2 Then
             triangle42_4.Visible = False
             triangle42_5.Visible = True
             triangle42_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' The left button ends the drag before the checks below move the piece.

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' opens one exercise row per neighbour and counts the placement.
     ''' </summary>
     Private Sub triangle42_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_5.MouseUpEvent
-        ' Button 2 swaps visibility to triangle42_6, but the placement checks below still run
-        ' for triangle42_5 afterwards.
+        ' Button 2 swaps visibility to triangle42_6, and the placement checks below do not run for
+        ' triangle42_5 afterwards.
         If e.button = 2 Then
             triangle42_5.Visible = False
             triangle42_6.Visible = True
             triangle42_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

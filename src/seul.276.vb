@@ -13,10 +13,11 @@ Partial Public Class seul
         'le triangle avec un 4 se remet à sa place s'il est déposé en dehors de la pyramide
         If e.button = 2 Then
             ' A right click hides this copy and shows triangle42_1 in front. The snapping tests
-            ' below still run for the same release.
+            ' below do not run for the same release.
             triangle42_6.Visible = False
             triangle42_1.Visible = True
             triangle42_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a left release clears _mouseDown. A right release leaves it as it was.

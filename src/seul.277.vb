@@ -4,14 +4,15 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle43_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_1.MouseUpEvent
-        ' Button 2 (right in the VB6 button codes) swaps triangle43_1 for triangle43_2. There is
-        ' no exit here, so the snap logic below still runs for triangle43_1.
+        ' Button 2 (right in the VB6 button codes) swaps triangle43_1 for triangle43_2. The handler
+        ' leaves here, so the snap logic below does not run for triangle43_1.
         If e.button = 2 Then
             triangle43_1.Visible = False
             ' triangle43_2's position is also the home spot that every rejection sends
             ' triangle43_1 back to.
             triangle43_2.Visible = True
             triangle43_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

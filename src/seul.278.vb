@@ -11,11 +11,12 @@ Partial Public Class seul
     Private Sub triangle43_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) _
             Handles triangle43_2.MouseUpEvent
         ' The right button (2) hides this tile and shows triangle43_3 in its place. The snapping
-        ' checks below still run for triangle43_2.
+        ' checks below do not run for triangle43_2.
         If e.button = 2 Then
             Me.triangle43_2.Visible = False
             triangle43_3.Visible = True
             triangle43_3.BringToFront()
+            Exit Sub
         End If
         ' The left button (1) ends the drag state. The other buttons leave _mouseDown as it was.
         If e.button = 1 Then

@@ -11,11 +11,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle43_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_3.MouseUpEvent
 		' The right button hides this piece and brings triangle43_4 to the front. The rest of the
-		' handler still runs for the hidden triangle43_3.
+		' handler does not run for the hidden triangle43_3.
 		If e.button = 2 Then
 			Me.triangle43_3.Visible = False
 			Me.triangle43_4.Visible = True
 			Me.triangle43_4.BringToFront()
+			Exit Sub
 		End If
 		' The left button ends the drag by clearing _mouseDown.
 		If e.button = 1 Then

@@ -6,12 +6,13 @@ Partial Public Class seul
         Dim calc As calculseul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
-        ' A right click swaps in triangle43_5 in place of this control. The drop logic below still
-        ' runs for either button and always moves triangle43_4.
+        ' A right click swaps in triangle43_5 in place of this control. The drop logic below does
+        ' not run after a right release; after a left one it always moves triangle43_4.
         If e.button = 2 Then
             triangle43_4.Visible = False
             triangle43_5.Visible = True
             triangle43_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

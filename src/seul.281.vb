@@ -13,6 +13,7 @@ Partial Public Class seul
             triangle43_5.Visible = False
             triangle43_6.Visible = True
             triangle43_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag. The fit tests below run whichever button was released.
         If e.button = 1 Then

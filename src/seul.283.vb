@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle44_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_1.MouseUpEvent
 
-        ' In this ActiveX mouse event, 1 is the left button and 2 the right. A right click swaps
-        ' the visible control to triangle44_2, and the placement checks below still run.
+        ' In this ActiveX mouse event, 1 is the left button and 2 the right. A right click swaps the
+        ' visible control to triangle44_2, and the placement checks below do not run.
         If e.button = 2 Then
             triangle44_1.Visible = False
             triangle44_2.Visible = True
             triangle44_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

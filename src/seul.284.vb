@@ -8,11 +8,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle44_2_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_2.MouseUpEvent
         ' Right button hides this tile and shows triangle44_3 in front. The placement checks below
-        ' still run for any button.
+        ' do not run after a right release.
         If e.button = 2 Then
             triangle44_2.Visible = False
             triangle44_3.Visible = True
             triangle44_3.BringToFront()
+            Exit Sub
         End If
         ' Left button ends the drag started elsewhere.
         If e.button = 1 Then

@@ -13,12 +13,13 @@ Partial Public Class seul
         Dim calculs1 As calculseul
         Dim calculs2 As calculseul
         Dim calculs3 As calculseul
-        ' The right button does not place the piece; it hides triangle44_3 and shows triangle44_4
-        ' in its place, but the placement checks below still run for triangle44_3.
+        ' The right button does not place the piece; it hides triangle44_3 and shows triangle44_4 in
+        ' its place, and the placement checks below do not run for triangle44_3.
         If e.button = 2 Then
             triangle44_3.Visible = False
             triangle44_4.Visible = True
             triangle44_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' The left button ends the drag before any snapping, so the snapped position is not

@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle44_4.Visible = False
             triangle44_5.Visible = True
             triangle44_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -5,17 +5,18 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Drop handler for triangle44_6. The right button swaps it for triangle44_1, and the left
-    ''' button ends the drag. In both cases the tile is then tried against the board in a fixed
-    ''' order: first to the right of a placed tile, then to its left, then below it. Only the first
-    ''' of these that snaps is used, so at most one exercise window opens per drop.
+    ''' button ends the drag. After a left release the tile is then tried against the board in a
+    ''' fixed order: first to the right of a placed tile, then to its left, then below it. Only the
+    ''' first of these that snaps is used, so at most one exercise window opens per drop.
     ''' </summary>
     Private Sub triangle44_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle44_6.MouseUpEvent
         ' The right button hides this tile and brings triangle44_1 to the front. The placement
-        ' checks below still run on triangle44_6's position.
+        ' checks below do not run.
         If e.button = 2 Then
             triangle44_6.Visible = False
             triangle44_1.Visible = True
             triangle44_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

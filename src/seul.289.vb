@@ -8,11 +8,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle45_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_1.MouseUpEvent
         ' Button 2 is the right button. It hides this tile and brings triangle45_2 to the front in
-        ' its place, and the rest of the handler still runs afterwards.
+        ' its place, and the rest of the handler does not run afterwards.
         If e.button = 2 Then
             triangle45_1.Visible = False
             triangle45_2.Visible = True
             triangle45_2.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button, and only that button clears _mouseDown.
         If e.button = 1 Then

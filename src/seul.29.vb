@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle1_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_1.MouseUpEvent
         ' A right click hides this piece and brings triangle1_2 to the front. The rest of the
-        ' handler still runs for triangle1_1.
+        ' handler does not run for triangle1_1.
         If e.button = 2 Then
             triangle1_1.Visible = False
             triangle1_2.Visible = True
             triangle1_2.BringToFront()
+            Exit Sub
         End If
         ' Only a left button release ends the drag. Other buttons leave _mouseDown as it was.
         If e.button = 1 Then

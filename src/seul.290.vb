@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle45_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_2.MouseUpEvent
-        ' Button 2 swaps this tile for triangle45_3, brought to the front. The drop logic below
-        ' still runs for triangle45_2.
+        ' Button 2 swaps this tile for triangle45_3, brought to the front. The drop logic below does
+        ' not run for triangle45_2.
         If e.button = 2 Then
             triangle45_2.Visible = False
             triangle45_3.Visible = True
             triangle45_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

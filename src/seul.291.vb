@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle45_3.Visible = False
             triangle45_4.Visible = True
             triangle45_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

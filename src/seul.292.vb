@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle45_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_4.MouseUpEvent
-        ' The right button hides this piece and shows triangle45_5 on top in its place. The rest
-        ' of the handler still runs for triangle45_4.
+        ' The right button hides this piece and shows triangle45_5 on top in its place. The rest of
+        ' the handler does not run for triangle45_4.
         If e.button = 2 Then ' * clique bouton droit *
             triangle45_4.Visible = False
             triangle45_5.Visible = True
             triangle45_5.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag tracked by _mouseDown.
         If e.button = 1 Then

@@ -9,13 +9,14 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle45_5_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_5.MouseUpEvent
 
-        ' A right-click hides this tile and brings triangle45_6 to the front in its place. The
-        ' drop checks below still run for triangle45_5's position.
+        ' A right-click hides this tile and brings triangle45_6 to the front in its place. The drop
+        ' checks below do not run.
         If e.button = 2 Then
 
             triangle45_5.Visible = False
             triangle45_6.Visible = True
             triangle45_6.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -3,11 +3,12 @@ Partial Public Class seul
 
     'triangle déplacement 45deg sans anneau
     Private Sub triangle45_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_6.MouseUpEvent
-        ' Right button swaps to triangle45_1. The checks below still run for triangle45_6.
+        ' Right button swaps to triangle45_1. The checks below do not run for triangle45_6.
         If e.button = 2 Then
             triangle45_6.Visible = False
             triangle45_1.Visible = True
             triangle45_1.BringToFront()
+            Exit Sub
         End If
 
         ' Left button release ends the drag that _mouseDown tracks.

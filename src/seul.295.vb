@@ -10,12 +10,12 @@ Partial Public Class seul
 	''' </summary>
 	Private Sub triangle46_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_1.MouseUpEvent
 		
-		' The swap does not end the handler, so the placement checks below still run on
-		' triangle46_1.
+		' The swap ends the handler, so the placement checks below do not run on triangle46_1.
 		If e.button = 2 Then ' bouton di droit de la souris
 			triangle46_1.Visible = False
 			triangle46_2.Visible = True
 			triangle46_2.BringToFront()
+			Exit Sub
 		End If
 		
 		' Left button release ends the drag started elsewhere.

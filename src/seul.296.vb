@@ -11,12 +11,13 @@ Partial Public Class seul
     Private Sub triangle46_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_2.MouseUpEvent
 
 
-        ' Button 2 swaps in the triangle46_3 variant. All the placement logic below still runs for
-        ' every button, this one included.
+        ' Button 2 swaps in the triangle46_3 variant. None of the placement logic below runs for
+        ' this button.
         If e.button = 2 Then
             triangle46_2.Visible = False
             triangle46_3.Visible = True
             triangle46_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

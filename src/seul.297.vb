@@ -16,6 +16,7 @@ Partial Public Class seul
             Me.triangle46_3.Visible = False
             Me.triangle46_4.Visible = True
             Me.triangle46_4.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

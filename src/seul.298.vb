@@ -12,12 +12,13 @@ Partial Public Class seul
     ''' triangle46_1's position.
     ''' </summary>
     Private Sub triangle46_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle46_4.MouseUpEvent
-        ' Button 2 swaps the piece for triangle46_5. The handler does not return here, so the
-        ' placement checks below still run for triangle46_4.
+        ' Button 2 swaps the piece for triangle46_5. The handler leaves here, so the placement
+        ' checks below do not run for triangle46_4.
         If e.button = 2 Then
             triangle46_4.Visible = False
             triangle46_5.Visible = True
             triangle46_5.BringToFront()
+            Exit Sub
         End If
         ' Only a left release clears _mouseDown. A right release leaves it unchanged.
         If e.button = 1 Then

@@ -17,12 +17,13 @@ Partial Public Class seul : Inherits System.Windows.Forms.Form
         Dim calcul46 As calculseul
         Dim calcul47 As calculseul
 
-        ' A right click swaps this tile for triangle46_6 and brings that one to the front. The
-        ' rest of the handler still runs for triangle46_5 afterwards.
+        ' A right click swaps this tile for triangle46_6 and brings that one to the front. The rest
+        ' of the handler does not run for triangle46_5 afterwards.
         If e.button = 2 Then
             triangle46_5.Visible = False
             triangle46_6.Visible = True
             triangle46_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle1_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_2.MouseUpEvent
         ' The right button hides this tile and brings triangle1_3 forward in its place. The
-        ' placement checks below still run afterwards.
+        ' placement checks below do not run afterwards.
         If e.button = 2 Then
             triangle1_2.Visible = False
             triangle1_3.Visible = True
             triangle1_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

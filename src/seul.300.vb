@@ -7,10 +7,11 @@ Partial Public Class seul
         '=======================================================================================================================
         If e.button = 2 Then
             ' A right click hides this tile and brings triangle46_1 to the front. The placement
-            ' tests below still run after this.
+            ' tests below do not run after this.
             triangle46_6.Visible = False
             triangle46_1.Visible = True
             triangle46_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' A left release ends the drag.

@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle47_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_1.MouseUpEvent
         ' A right click hides this piece and shows triangle47_2 in front. The snapping logic below
-        ' still runs afterwards for the hidden piece.
+        ' does not run afterwards.
         If e.button = 2 Then
             triangle47_1.Visible = False
             triangle47_2.Visible = True
             triangle47_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' The tr flags are fields, not locals, so they keep the outcome of the previous drop. They

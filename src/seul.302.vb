@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle47_2.Visible = False
             triangle47_3.Visible = True
             triangle47_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -2,8 +2,8 @@ Partial Public Class seul
     Inherits Form
 
     ''' <summary>
-    ''' This runs on every mouse release on triangle47_3, whatever the button, so the placement
-    ''' checks below also run after a right-click swap. A drop is either rejected, which sends the
+    ''' This runs on every mouse release on triangle47_3, whatever the button, but the placement
+    ''' checks below do not run after a right-click swap. A drop is either rejected, which sends the
     ''' tile back to triangle47_2's position, or accepted, which snaps the tile beside a placed
     ''' tile, opens a calculseul exercise and adds one to the tile count.
     ''' </summary>
@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle47_3.Visible = 0
             triangle47_4.Visible = 1
             triangle47_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Only a left-button release clears _mouseDown; a right-button release leaves it as it

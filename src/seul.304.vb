@@ -8,8 +8,8 @@ Partial Public Class seul
     ''' three rows.
     ''' </summary>
     Private Sub triangle47_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_4.MouseUpEvent
-        ' Button 2 swaps this piece for triangle47_5. The handler does not return here, so the
-        ' snap checks below still run on triangle47_4.
+        ' Button 2 swaps this piece for triangle47_5. The handler leaves here, so the snap checks
+        ' below do not run on triangle47_4.
         If e.button = 2 Then
 
             triangle47_4.Visible = False
@@ -17,6 +17,7 @@ Partial Public Class seul
             ' BringToFront puts triangle47_5 on top of the z-order so overlapping controls in the
             ' panel do not hide it.
             triangle47_5.BringToFront()
+            Exit Sub
 
         End If
 

@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' mismatch the piece goes back to triangle47_1's position and the counter is not touched.
     ''' </summary>
     Private Sub triangle47_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle47_6.MouseUpEvent
-        ' The right button swaps this piece for triangle47_1. Nothing exits here, so the placement
-        ' logic below still runs afterwards.
+        ' The right button swaps this piece for triangle47_1. The handler leaves here, so the
+        ' placement logic below does not run afterwards.
         If e.button = 2 Then
             triangle47_6.Visible = False
             triangle47_1.Visible = True
             triangle47_1.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears the drag flag.

@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle48_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_1.MouseUpEvent
         ' Button 2 (right) swaps to triangle48_2: this one is hidden and the other shown on top.
-        ' The placement checks below still run on this piece.
+        ' The placement checks below do not run on this piece.
         If e.button = 2 Then
             triangle48_1.Visible = False
             triangle48_2.Visible = True
             triangle48_2.BringToFront()
+            Exit Sub
 
         End If
         ' Button 1 (left) ends the drag that _mouseDown tracks.

@@ -7,11 +7,12 @@ Partial Public Class seul
         Dim calcul As calculseul
 
         ' The right button swaps this piece for triangle48_3 and brings that one to the front. The
-        ' rest of the handler still runs for triangle48_2.
+        ' rest of the handler does not run for triangle48_2.
         If e.button = 2 Then
             triangle48_2.Visible = False
             triangle48_3.Visible = True
             triangle48_3.BringToFront()
+            Exit Sub
         End If
 
 

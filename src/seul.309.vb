@@ -19,6 +19,7 @@ Partial Public Class seul
             triangle48_3.Visible = False
             triangle48_4.Visible = True
             triangle48_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' through Exit Sub, so the counter at the end is not raised.
     ''' </summary>
     Private Sub triangle1_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_3.MouseUpEvent
-        ' Only the right-click swap is conditional. The placement check below still runs after it.
+        ' Only the right-click swap is conditional. The placement check below does not run after it.
         If e.button = 2 Then
             triangle1_3.Visible = False
             triangle1_4.Visible = True
             triangle1_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

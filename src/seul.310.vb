@@ -11,11 +11,12 @@ Partial Public Class seul
         Dim fen_cal2 As calculseul
         Dim fen_cal3 As calculseul
         ' Button 2 is the right button: it hides this piece and shows triangle48_5 in its place.
-        ' The rest of the handler still runs for either button.
+        ' The rest of the handler does not run after a right release.
         If e.button = 2 Then
             triangle48_4.Visible = False
             triangle48_5.Visible = True
             triangle48_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button, and clearing _mouseDown ends the drag.
         If e.button = 1 Then

@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle48_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_5.MouseUpEvent
 
-        ' A right click swaps in triangle48_6 in front of this control. No Exit Sub follows, so
-        ' the placement checks below still run on triangle48_5's position.
+        ' A right click swaps in triangle48_6 in front of this control. The handler leaves here, so
+        ' the placement checks below do not run.
         If e.button = 2 Then
             triangle48_5.Visible = False
             triangle48_6.Visible = True
             triangle48_6.BringToFront()
+            Exit Sub
         End If
 
 

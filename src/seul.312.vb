@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' and leaves through Exit Sub, so no exercise opens and the counter is not raised.
     ''' </summary>
     Private Sub triangle48_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle48_6.MouseUpEvent
-        ' A right click swaps this piece for triangle48_1 and brings that one to the front. The
-        ' snap logic below still runs for triangle48_6 afterwards.
+        ' A right click swaps this piece for triangle48_1 and brings that one to the front. The snap
+        ' logic below does not run for triangle48_6 afterwards.
         If e.button = 2 Then
             triangle48_6.Visible = False
             triangle48_1.Visible = True
             triangle48_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -12,12 +12,13 @@ Partial Public Class seul
         Dim calcul As calculseul
         Dim calcul1 As calculseul
         Dim calcul2 As calculseul
-        ' A right-click shows triangle49_2 in this piece's place, but the rest of the handler
-        ' still runs for triangle49_1.
+        ' A right-click shows triangle49_2 in this piece's place, and the rest of the handler does
+        ' not run for triangle49_1.
         If e.button = 2 Then
             triangle49_1.Visible = False
             triangle49_2.Visible = True
             triangle49_2.BringToFront()
+            Exit Sub
 
         End If
         ' _mouseDown is cleared only for the left button.

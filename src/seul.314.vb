@@ -13,12 +13,12 @@ Partial Public Class seul
         ' At most one of these is created per release, because the branches exclude each other.
         Dim calculseul1, calculseul2, Calculseul3 As calculseul
 
-        ' No Exit Sub follows the swap, so the placement checks below still run on triangle49_2's
-        ' current position whichever button was released.
+        ' The handler leaves here, so the placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle49_2.Visible = False
             triangle49_3.Visible = True
             triangle49_3.BringToFront()
+            Exit Sub
         End If
 
 

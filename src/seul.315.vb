@@ -8,12 +8,13 @@ Partial Public Class seul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
 
-        ' Right button swaps this piece for triangle49_4. The placement checks below still run for
-        ' either button.
+        ' Right button swaps this piece for triangle49_4. The placement checks below do not run
+        ' after a right release.
         If e.button = 2 Then
             Me.triangle49_3.Visible = False
             Me.triangle49_4.Visible = True
             Me.triangle49_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -16,6 +16,7 @@ Partial Public Class seul
             triangle49_4.Visible = False
             triangle49_5.Visible = True
             triangle49_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,11 +11,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle49_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_5.MouseUpEvent
         ' Right button hides this tile and shows triangle49_6 in its place. The placement check
-        ' below still runs for either button.
+        ' below does not run after a right release.
         If e.button = 2 Then
             triangle49_5.Visible = False
             triangle49_6.Visible = True
             triangle49_6.BringToFront()
+            Exit Sub
 
         End If
 

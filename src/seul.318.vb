@@ -3,8 +3,8 @@ Partial Public Class seul
 
     Private Sub triangle49_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle49_6.MouseUpEvent
         ' A right click hides this piece and brings triangle49_1 to the front. The placement logic
-        ' below still runs for this piece.
-        If e.Button = 2 Then triangle49_6.Visible = False : triangle49_1.Visible = True : triangle49_1.BringToFront()
+        ' below does not run for this piece.
+        If e.Button = 2 Then triangle49_6.Visible = False : triangle49_1.Visible = True : triangle49_1.BringToFront() : Exit Sub
         ' A left-button release ends the drag by clearing _mouseDown.
         If e.Button = 1 Then _mouseDown = False
         ' All nine flags must start at 0 on every release. They record which placement happened

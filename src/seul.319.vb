@@ -4,12 +4,13 @@ Partial Public Class seul
     Private Sub triangle50_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_1.MouseUpEvent
 
           ' The right button (2) swaps this piece for triangle50_2, which is then shown on top.
-          ' The left button (1) only ends the drag. Both buttons then run the same placement check
-          ' below.
+          ' The left button (1) only ends the drag. The right button does not then run the placement
+          ' check below.
           If e.button = 2 Then
             triangle50_1.Visible = False
             triangle50_2.Visible = True
             triangle50_2.BringToFront()
+            Exit Sub
 
         End If
 

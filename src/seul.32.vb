@@ -9,6 +9,7 @@ Partial Public Class seul
             triangle1_4.Visible() = False
             triangle1_5.Visible() = True
             triangle1_5.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

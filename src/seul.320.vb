@@ -13,6 +13,7 @@ Partial Public Class seul
             triangle50_2.Visible = False
             triangle50_3.Visible = True
             triangle50_3.BringToFront()
+            Exit Sub
 
         End If
 

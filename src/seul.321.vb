@@ -8,6 +8,7 @@ Partial Public Class seul
             triangle50_3.Visible = False
             triangle50_4.Visible = True
             triangle50_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
         ' All flags are cleared on every release, so neighbours found on an earlier drop are not

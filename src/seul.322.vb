@@ -7,12 +7,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle50_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_4.MouseUpEvent
-        ' The right button swaps this tile for triangle50_5. Every placement check below still
-        ' runs for either button.
+        ' The right button swaps this tile for triangle50_5. No placement check below runs after a
+        ' right release.
         If (e.button = 2) Then
             triangle50_4.Visible = False
             triangle50_5.Visible = True
             triangle50_5.BringToFront()
+            Exit Sub
         End If
 
         If (e.button = 1) Then

@@ -14,12 +14,13 @@ Partial Public Class seul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' The right button hides this piece and shows triangle50_6 in front instead. The snap
-        ' checks below still run on triangle50_5 afterwards.
+        ' The right button hides this piece and shows triangle50_6 in front instead. The snap checks
+        ' below do not run on triangle50_5 afterwards.
         If (e.button = 2) Then
             triangle50_5.Visible = False
             triangle50_6.Visible = True
             triangle50_6.BringToFront()
+            Exit Sub
         End If
 
         ' The left button clears the _mouseDown drag flag.

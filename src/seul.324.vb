@@ -6,6 +6,7 @@ Partial Public Class seul
       triangle50_6.Visible = False
       triangle50_1.Visible = True
       triangle50_1.BringToFront()
+      Exit Sub
 
     End If
 

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' refused colour, an overlap or no match it puts the piece back where triangle51_2 sits.
     ''' </summary>
     Private Sub triangle51_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_1.MouseUpEvent
-        ' Code 2 swaps the visible piece for triangle51_2 and brings it to the front. The
-        ' placement scan still runs afterwards on triangle51_1.
+        ' Code 2 swaps the visible piece for triangle51_2 and brings it to the front. The placement
+        ' scan does not run afterwards on triangle51_1.
         If e.button = 2 Then
             triangle51_1.Visible = False
             triangle51_2.Visible = True
             triangle51_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Code 1 ends the drag by clearing _mouseDown.

@@ -13,11 +13,12 @@ Partial Public Class seul
         Dim fenetre3 As calculseul
 
         ' The right button hides this piece and shows triangle51_3 in front of it. The placement
-        ' checks below still run on triangle51_2.
+        ' checks below do not run on triangle51_2.
         If e.button = 2 Then 'click droit
             triangle51_2.Visible = False
             triangle51_3.Visible = True
             triangle51_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -5,13 +5,14 @@ Partial Public Class seul
 
     Private Sub triangle51_3_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle51_3.MouseUpEvent
 
-        ' Button 2 swaps this tile for triangle51_4 and brings that one to the front. The
-        ' placement checks below still run afterwards, whichever button was released.
+        ' Button 2 swaps this tile for triangle51_4 and brings that one to the front. The placement
+        ' checks below do not run after a right release.
         If e.button = 2 Then
 
         triangle51_3.Visible = False
         triangle51_4.Visible = True
             triangle51_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -2,20 +2,22 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the drop of piece triangle51_4. Right button swaps in triangle51_5. Every mouse-up
-    ''' then tries to snap the piece next to a placed piece: first to the right of one, then to the
-    ''' left of one, then below one. Each touching edge must carry an accepted colour. On success
-    ''' the practice window opens with one exercise per touching edge and the counter goes up.
+    ''' Handles the drop of piece triangle51_4. Right button swaps in triangle51_5. Every other
+    ''' mouse-up then tries to snap the piece next to a placed piece: first to the right of one,
+    ''' then to the left of one, then below one. Each touching edge must carry an accepted colour.
+    ''' On success the practice window opens with one exercise per touching edge and the counter
+    ''' goes up.
     ''' </summary>
     Private Sub triangle51_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_4.MouseUpEvent
         Dim essai As calculseul
-        ' Button 2 is the right button. The piece is swapped for triangle51_5, but the rest of
-        ' this handler still runs on triangle51_4.
+        ' Button 2 is the right button. The piece is swapped for triangle51_5, and the rest of this
+        ' handler does not run on triangle51_4.
         If e.button = 2 Then
             triangle51_4.Visible = False
             triangle51_5.Visible = True
             ' BringToFront makes the swapped-in piece draw above any control that overlaps it.
             triangle51_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 is the left button; releasing it ends the drag.

@@ -9,6 +9,7 @@ Partial Public Class seul
             triangle51_5.Visible = False
             triangle51_6.Visible = True
             triangle51_6.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left mouse button, and releasing it ends the drag.
         If e.button = 1 Then

@@ -13,6 +13,7 @@ Partial Public Class seul
             triangle1_5.Visible = False
             triangle1_6.Visible = True
             triangle1_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then _mouseDown = False
 

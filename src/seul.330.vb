@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle51_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle51_6.MouseUpEvent
 
-        ' Showing triangle51_1 in place of triangle51_6 does not end the handler. The placement
-        ' checks below still run on triangle51_6's position.
+        ' Showing triangle51_1 in place of triangle51_6 ends the handler. The placement checks below
+        ' do not run.
         If e.button = 2 Then  'clic doit
             triangle51_6.Visible = False
             triangle51_1.Visible = True
             triangle51_1.BringToFront()
+            Exit Sub
         End If
 
 

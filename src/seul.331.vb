@@ -15,13 +15,14 @@ Partial Public Class seul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' A right click swaps the piece for its copy triangle52_2. The placement search below
-        ' still runs for every button.
+        ' A right click swaps the piece for its copy triangle52_2. The placement search below does
+        ' not run after a right release.
         If e.button = 2 Then ' sélection d'un schéma de triangle cliqué par click droit va le déposer dans schéma choisi
 
             triangle52_1.Visible = False
             triangle52_2.Visible = True
             triangle52_2.BringToFront()
+            Exit Sub
 
         End If
 

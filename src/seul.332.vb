@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' calculseul worksheet and counts the placement.
     ''' </summary>
     Private Sub triangle52_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_2.MouseUpEvent
-        ' Right button hides this control and brings triangle52_3 to the front instead. Neither
-        ' button test returns, so the placement scans below run for every button.
+        ' Right button hides this control and brings triangle52_3 to the front instead. The
+        ' right-button test returns, so the placement scans below do not run for the right button.
         If e.button = 2 Then
             triangle52_2.Visible = False
             triangle52_3.Visible = True
             triangle52_3.BringToFront()
+            Exit Sub
         End If
 
         ' Left button only clears the drag flag; the drop itself is handled by the scans below.

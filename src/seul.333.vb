@@ -9,12 +9,13 @@ Partial Public Class seul
 	''' unchanged.
 	''' </summary>
 	Private Sub triangle52_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_3.MouseUpEvent
-		' Right-click swaps in triangle52_4 straight away. The placement checks below still run
-		' for every button, not only the left one.
+		' Right-click swaps in triangle52_4 straight away. The placement checks below do not run
+		' after a right release.
 		If e.button = 2 Then
 			triangle52_3.Visible = False
 			triangle52_4.Visible = True
 			triangle52_4.BringToFront()
+			Exit Sub
 		End If
 		If e.button = 1 Then _mouseDown = False
 		' All flags are cleared on each release, so matches from an earlier drop cannot carry over

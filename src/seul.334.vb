@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle52_4.Visible = False
             triangle52_5.Visible = True
             triangle52_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle52_5.Visible = False
             triangle52_6.Visible = True
             triangle52_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -4,12 +4,13 @@ Partial Public Class seul
     Private Sub triangle53_1_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_1.MouseUpEvent
 
         ' The right button hides this tile and brings triangle53_2 to the front. The placement
-        ' checks below still run for triangle53_1.
+        ' checks below do not run for triangle53_1.
         If e.button = 2 Then
 
             triangle53_1.Visible = False
             triangle53_2.Visible = True
             triangle53_2.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag.
         If e.button = 1 Then

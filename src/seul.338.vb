@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle53_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_2.MouseUpEvent
         ' Right button swaps this piece for triangle53_3 and brings that one to the front. The
-        ' release is still processed for triangle53_2 below.
+        ' release is not processed for triangle53_2 below.
         If e.button = 2 Then
             triangle53_2.Visible = False
             triangle53_3.Visible = True
             triangle53_3.BringToFront()
+            Exit Sub
         End If
         ' Left button clears _mouseDown, ending the drag.
         If e.button = 1 Then

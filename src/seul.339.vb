@@ -4,13 +4,13 @@ Partial Public Class seul
 
     Private Sub triangle53_3_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle53_3.MouseUpEvent
 
-        ' e.button 1 is the left button and 2 the right button. The handler does not return after
-        ' the swap to triangle53_4, so the snapping below still runs with triangle53_3's current
-        ' position.
+        ' e.button 1 is the left button and 2 the right button. The handler returns after the swap
+        ' to triangle53_4, so the snapping below does not run.
         If e.button = 2 Then
             triangle53_3.Visible = False
             triangle53_4.Visible = True
             triangle53_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

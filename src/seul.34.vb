@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle1_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_6.MouseUpEvent
         ' A right-button release hides this piece and shows triangle1_1 in front. The placement
-        ' checks below run for either button.
+        ' checks below do not run after a right release.
         If e.button = 2 Then
             triangle1_6.Visible = False
             triangle1_1.Visible = True
             triangle1_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -12,11 +12,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle53_4_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle53_4.MouseUpEvent
         ' Button 2 hides this piece and shows triangle53_5 on top of it. The rest of the handler
-        ' still runs against triangle53_4.
+        ' does not run against triangle53_4.
         If e.button = 2 Then
             triangle53_4.Visible = False
             triangle53_5.Visible = True
             triangle53_5.BringToFront()
+            Exit Sub
         End If
 
 

@@ -2,11 +2,11 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Mouse-up handler for tile triangle53_5. A right click swaps in triangle53_6. A release then
-    ''' tries to snap the tile against placed tiles in three exclusive attempts: left neighbour
-    ''' (trg1), right neighbour (trg2), tile below (trg3). An accepted drop opens a calculseul
-    ''' window and raises the placed-tile counter. A colour mismatch or an overlap sends the tile
-    ''' back to triangle53_2's position with nothing counted.
+    ''' Mouse-up handler for tile triangle53_5. A right click swaps in triangle53_6. Any other
+    ''' release then tries to snap the tile against placed tiles in three exclusive attempts: left
+    ''' neighbour (trg1), right neighbour (trg2), tile below (trg3). An accepted drop opens a
+    ''' calculseul window and raises the placed-tile counter. A colour mismatch or an overlap sends
+    ''' the tile back to triangle53_2's position with nothing counted.
     ''' </summary>
     Private Sub triangle53_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_5.MouseUpEvent
 
@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle53_5.Visible = False
             triangle53_6.Visible = True
             triangle53_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

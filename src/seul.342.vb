@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle53_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle53_6.MouseUpEvent
-        ' After a right-button release swaps in triangle53_1, execution does not stop here. The
-        ' placement search below still runs for triangle53_6.
+        ' After a right-button release swaps in triangle53_1, execution stops here. The placement
+        ' search below does not run for triangle53_6.
         If e.button = vbRightButton Then
             triangle53_6.Visible = False
             triangle53_1.Visible = True
             triangle53_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = vbLeftButton Then

@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle54_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_1.MouseUpEvent
         ' In the button codes of this control, 2 is the right button and 1 the left. A right click
-        ' hides this piece and brings triangle54_2 to the front. The rest of the handler still
-        ' runs for either button.
+        ' hides this piece and brings triangle54_2 to the front. The rest of the handler does not
+        ' run after a right release.
         If e.button = 2 Then
             triangle54_1.Visible = False
             triangle54_2.Visible = True
             triangle54_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -13,9 +13,10 @@ Partial Public Class seul
         If e.button = 2 Then
             triangle54_2.Visible = False
             triangle54_3.Visible = True
-            ' The right button swaps this piece for triangle54_3 at the front. The snap logic
-            ' below still runs for triangle54_2 on the same release.
+            ' The right button swaps this piece for triangle54_3 at the front. The snap logic below
+            ' does not run for triangle54_2 on the same release.
             triangle54_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

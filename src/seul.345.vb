@@ -2,19 +2,20 @@ Partial Public Class seul
     Inherits Form
 
     ''' <summary>
-    ''' Handles the release on triangle54_3. A right click swaps it for triangle54_4. After that,
-    ''' the code tries three placements: just right of a placed piece, then just left of one, then
-    ''' just above one. Each edge that meets a placed piece of an accepted colour becomes a row on a
+    ''' Handles the release on triangle54_3. A right click swaps it for triangle54_4. Otherwise the
+    ''' code tries three placements: just right of a placed piece, then just left of one, then just
+    ''' above one. Each edge that meets a placed piece of an accepted colour becomes a row on a
     ''' calculation sheet. A refused drop goes back to triangle54_2's position.
     ''' </summary>
     Private Sub triangle54_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_3.MouseUpEvent
         'quand on clic sur le clic droit
         If e.button = vbRightButton Then
-            ' The right-click branch does not leave the handler, so the placement checks below
-            ' still run after the swap.
+            ' The right-click branch leaves the handler, so the placement checks below do not run
+            ' after the swap.
             triangle54_3.Visible = False
             triangle54_4.Visible = True
             triangle54_4.BringToFront()
+            Exit Sub
         End If
         'ceci permet de de déclencher le click que lorsque l'on arrete le clic de la souris
         ' ainsi en maintenant le clic enfonce on peu bouger sur tous les triangles sans aucune erreur

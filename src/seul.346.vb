@@ -12,12 +12,13 @@ Partial Public Class seul
 	''' touched.
 	''' </summary>
 	Private Sub triangle54_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_4.MouseUpEvent
-		' A right click hides this piece and shows triangle54_5, but the rest of the handler still
-		' runs for triangle54_4.
+		' A right click hides this piece and shows triangle54_5, and the rest of the handler does
+		' not run for triangle54_4.
 		If e.button = 2 Then
 			triangle54_4.Visible = False
 			triangle54_5.Visible = True
 			triangle54_5.BringToFront()
+			Exit Sub
 		End If
 		
 		If e.button = 1 Then

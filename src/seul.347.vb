@@ -4,11 +4,12 @@ Partial Public Class seul
     Private Sub triangle54_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_5.MouseUpEvent
 
         ' Right button (2): triangle54_6 is shown and brought in front in place of this tile. The
-        ' placement code below still runs.
+        ' placement code below does not run.
         If e.button = 2 Then
             triangle54_5.Visible = False
             triangle54_6.Visible = True
             triangle54_6.BringToFront()
+            Exit Sub
 
         End If
         ' Left button (1) ends the drag, so the tile stops following the mouse.

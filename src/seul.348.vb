@@ -2,11 +2,11 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles the drop of piece triangle54_6. A right click swaps it for triangle54_1, but the
-    ''' attach logic below still runs for triangle54_6. On drop, the piece tries three placements in
-    ''' order: to the right of a placed piece, to the left of one, or below one. It then checks its
-    ''' other touching edges and opens one exercise window if it sticks. A piece counts as placed
-    ''' while Enabled is False, and every scan below relies on that.
+    ''' Handles the drop of piece triangle54_6. A right click swaps it for triangle54_1, and the
+    ''' attach logic below does not run for triangle54_6. On drop, the piece tries three placements
+    ''' in order: to the right of a placed piece, to the left of one, or below one. It then checks
+    ''' its other touching edges and opens one exercise window if it sticks. A piece counts as
+    ''' placed while Enabled is False, and every scan below relies on that.
     ''' </summary>
     Private Sub triangle54_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle54_6.MouseUpEvent
         ' Right button hides this variant and brings triangle54_1 to the front in its place.
@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle54_6.Visible = False
             triangle54_1.Visible = True
             triangle54_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

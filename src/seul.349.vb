@@ -13,12 +13,13 @@ Partial Public Class seul
 	''' and leaves by Exit Sub, so no window opens and the counter does not change.
 	''' </summary>
 	Private Sub triangle55_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_1.MouseUpEvent
-		' The right button swaps the visible control to triangle55_2. Nothing exits here, so the
-		' placement checks below still run for the right button.
+		' The right button swaps the visible control to triangle55_2. The handler leaves here, so
+		' the placement checks below do not run for the right button.
 		If e.button = 2 Then
 			triangle55_1.Visible = False
 			triangle55_2.Visible = True
 			triangle55_2.BringToFront()
+			Exit Sub
 		End If
 		If e.button = 1 Then _mouseDown = False
 		

@@ -7,6 +7,7 @@ Partial Public Class seul
             triangle2_1.Visible = False
             triangle2_2.Visible = True
             triangle2_2.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 ends the drag. The snap logic below runs for either button.

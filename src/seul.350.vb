@@ -17,10 +17,11 @@ Partial Public Class seul
         '================
         If e.button = 2 Then ' bouton droit 2
             ' The right button swaps this piece for triangle55_3 and brings that one to the front.
-            ' No Exit Sub follows, so the drop logic below still runs for triangle55_2.
+            ' The handler leaves here, so the drop logic below does not run for triangle55_2.
             triangle55_2.Visible = False
             triangle55_3.Visible = True
             triangle55_3.BringToFront()
+            Exit Sub
 
         End If
 

@@ -13,12 +13,13 @@ Partial Public Class seul
         Dim resultat2 As calculseul
         Dim resultat3 As calculseul
 
-        ' Right button swaps the shown piece for triangle55_4. This is not an early exit:
-        ' everything below still runs for triangle55_3.
+        ' Right button swaps the shown piece for triangle55_4. This is an early exit: nothing below
+        ' runs for triangle55_3.
         If e.button = 2 Then
             triangle55_3.Visible = False
             triangle55_4.Visible = True
             triangle55_4.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

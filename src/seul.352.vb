@@ -6,11 +6,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle55_4_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_4.MouseUpEvent
         ' Button 2 (right) hides this control and shows triangle55_5 in front of the others. The
-        ' drop check below still runs for triangle55_4.
+        ' drop check below does not run for triangle55_4.
         If e.button = 2 Then
             Me.triangle55_4.Visible = False
             Me.triangle55_5.Visible = True
             Me.triangle55_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 (left) clears _mouseDown, which ends the drag.
         If e.button = 1 Then

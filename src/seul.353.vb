@@ -8,13 +8,14 @@ Partial Public Class seul
 
     Private Sub triangle55_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) _
         Handles triangle55_5.MouseUpEvent
-        ' Button value 2 hides this triangle and shows triangle55_6 in its place. The handler
-        ' does not stop here, so the checks below still run on triangle55_5.
+        ' Button value 2 hides this triangle and shows triangle55_6 in its place. The handler leaves
+        ' here, so the checks below do not run on triangle55_5.
         If e.button = 2 Then
             triangle55_5.Visible = False
             triangle55_6.Visible = True
             ' BringToFront draws triangle55_6 above any triangle overlapping it in the panel.
             triangle55_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle55_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle55_6.MouseUpEvent
-        ' The right button swaps visibility to triangle55_1 but does not leave the handler. All
-        ' the snapping below still runs for triangle55_6 at its current position.
+        ' The right button swaps visibility to triangle55_1 and leaves the handler. None of the
+        ' snapping below runs for triangle55_6.
         If e.button = 2 Then
             triangle55_6.Visible = False
             triangle55_1.Visible = True
             triangle55_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -11,13 +11,14 @@ Partial Public Class seul
     Private Sub triangle56_1_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_1.MouseUpEvent
         ' Button 2 is the right button: triangle56_1 is hidden, and triangle56_2 is shown and
         ' raised above the other controls. Button 1 only clears the drag flag. The snapping below
-        ' runs for either button.
+        ' does not run after a right release.
         If e.button = 2 Then
 
             triangle56_1.Visible = False
             triangle56_2.Visible = True
 
             triangle56_2.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -6,6 +6,7 @@ Partial Public Class seul
             triangle56_2.Visible = False
             triangle56_3.Visible = True
             triangle56_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag. A right-click swaps triangle56_2 for triangle56_3
         ' but still falls through to all the placement checks below.

@@ -11,12 +11,13 @@ Partial Public Class seul
         Dim fenetre1 As calculseul
         Dim fenetre2 As calculseul
         Dim fenetre3 As calculseul
-        ' The button codes are 1 for left and 2 for right. A right click shows triangle56_4 in
-        ' place of triangle56_3, but the placement checks below still run on triangle56_3.
+        ' The button codes are 1 for left and 2 for right. A right click shows triangle56_4 in place
+        ' of triangle56_3, and the placement checks below do not run on triangle56_3.
         If e.button = 2 Then
             triangle56_3.Visible = False
             triangle56_4.Visible = True
             triangle56_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -13,6 +13,7 @@ Partial Public Class seul
             triangle56_4.Visible = False
             triangle56_5.Visible = True
             triangle56_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

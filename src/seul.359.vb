@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle56_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle56_5.MouseUpEvent
-        ' Right click hides this control and brings triangle56_6 to the front. The handler does
-        ' not return here, so the drop checks below still run against triangle56_5's position.
+        ' Right click hides this control and brings triangle56_6 to the front. The handler leaves
+        ' here, so the drop checks below do not run.
         If (e.button = 2) Then
             triangle56_5.Visible = False
             triangle56_6.Visible = True
             triangle56_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only this assignment depends on the left button. Every line below runs for any button,

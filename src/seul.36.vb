@@ -11,11 +11,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle2_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_2.MouseUpEvent
         ' Button 2 (right) swaps the visible piece for triangle2_3. Button 1 (left) ends the drag.
-        ' The snap tests below run for either button.
+        ' The snap tests below do not run after a right release.
         If e.button = 2 Then
             triangle2_2.Visible = False
             triangle2_3.Visible = True
             triangle2_3.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -12,11 +12,12 @@ Partial Class seul
         Dim recal As calculseul
 
         ' A right-click hides this tile and shows triangle56_1 in front of it. The matching below
-        ' still runs for triangle56_6 afterwards.
+        ' does not run for triangle56_6 afterwards.
         If e.button = 2 Then
             triangle56_6.Visible = False
             triangle56_1.Visible = True
             triangle56_1.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -10,7 +10,7 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle57_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_1.MouseUpEvent
         ' Button 2 is the right button and swaps triangle57_1 for triangle57_2. The placement code
-        ' below still runs afterwards.
+        ' below does not run afterwards.
         If e.button = 2 Then
 
             triangle57_1.Visible = False
@@ -18,6 +18,7 @@ Partial Public Class seul
 
             ' Keeps triangle57_2 above controls that overlap it.
             triangle57_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown; a right click leaves it as it was.

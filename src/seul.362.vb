@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle57_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_2.MouseUpEvent
-        ' The right button swaps triangle57_2 for triangle57_3. The placement checks below still
+        ' The right button swaps triangle57_2 for triangle57_3. The placement checks below do not
         ' run for triangle57_2 afterwards.
         If e.button = 2% Then
             triangle57_2.Visible = False
             triangle57_3.Visible = True
             triangle57_3.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared only for the left button.

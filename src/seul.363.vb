@@ -2,16 +2,17 @@ Partial Public Class seul
     Inherits Form
 
     ''' <summary>
-    ''' Right button swaps this piece for triangle57_4, and the placement checks below still run for
-    ''' either button. The piece is tried right of a placed piece, then left of one, then above one.
-    ''' The first fit opens a calculseul exercise; a piece that fits nowhere, or touches a wrong
-    ''' colour, goes back to the spot of triangle57_2.
+    ''' Right button swaps this piece for triangle57_4, and the placement checks below do not run
+    ''' after a right release. The piece is tried right of a placed piece, then left of one, then
+    ''' above one. The first fit opens a calculseul exercise; a piece that fits nowhere, or touches
+    ''' a wrong colour, goes back to the spot of triangle57_2.
     ''' </summary>
     Private Sub triangle57_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_3.MouseUpEvent
         If e.button = 2 Then
             triangle57_3.Visible = False
             triangle57_4.Visible = True
             triangle57_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

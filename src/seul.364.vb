@@ -10,12 +10,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle57_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_4.MouseUpEvent
 
-        ' Right button swaps the visible piece for triangle57_5. The snap search below still runs
-        ' for every button, this one included.
+        ' Right button swaps the visible piece for triangle57_5. The snap search below does not run
+        ' after a right release.
         If (e.button = 2) Then
             triangle57_4.Visible = False
             triangle57_5.Visible = True
             triangle57_5.BringToFront()
+            Exit Sub
         End If
 
         'relache le triangle

@@ -12,11 +12,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle57_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_5.MouseUpEvent
         ' A right-button release swaps the visible piece for triangle57_6. The placement checks
-        ' below still run against triangle57_5.
+        ' below do not run against triangle57_5.
         If e.button = 2 Then
             triangle57_5.Visible = False
             triangle57_6.Visible = True
             triangle57_6.BringToFront()
+            Exit Sub
         End If
         ' A left-button release ends the drag that _mouseDown tracks.
         If e.button = 1 Then

@@ -2,17 +2,18 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Right button swaps this piece for triangle57_1. Then, for any button, the piece tries to
-    ''' snap right of, left of, or below a placed piece whose facing side colour matches. On success
-    ''' it opens one exercise window with a sum per touching piece and counts the piece.
+    ''' Right button swaps this piece for triangle57_1. Then, for any other button, the piece tries
+    ''' to snap right of, left of, or below a placed piece whose facing side colour matches. On
+    ''' success it opens one exercise window with a sum per touching piece and counts the piece.
     ''' </summary>
     Private Sub triangle57_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_6.MouseUpEvent
-        ' Right button hides this piece and shows triangle57_1 over the other pieces. The snap
-        ' logic below still runs for triangle57_6.
+        ' Right button hides this piece and shows triangle57_1 over the other pieces. The snap logic
+        ' below does not run for triangle57_6.
         If e.button = 2 Then
             triangle57_6.Visible = False
             triangle57_1.Visible = True
             triangle57_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _MouseDown = False

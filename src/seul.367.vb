@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' later attempt runs only if the earlier ones found nothing.
     ''' </summary>
     Private Sub triangle58_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_1.MouseUpEvent
-        ' A right-click swaps to triangle58_2. No Exit Sub follows, so the snap search below still
-        ' runs.
+        ' A right-click swaps to triangle58_2. The handler leaves here, so the snap search below
+        ' does not run.
         If e.button = 2 Then
             Me.triangle58_1.Visible = False
             Me.triangle58_2.Visible = True
             Me.triangle58_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown. Any other button leaves it as it was.

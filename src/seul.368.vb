@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle58_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_2.MouseUpEvent
         ' Right button (2) hides this piece and brings triangle58_3 to the front in its place. The
-        ' rest of the handler still runs for triangle58_2.
+        ' rest of the handler does not run for triangle58_2.
         If e.button = 2 Then
             triangle58_2.Visible = False
             triangle58_3.Visible = True
             triangle58_3.BringToFront()
+            Exit Sub
         End If
         ' Only a left-button release ends the drag; a right click leaves _mouseDown as it was.
         If e.button = 1 Then _mouseDown = False

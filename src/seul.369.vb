@@ -11,11 +11,12 @@ Partial Public Class seul
     Private Sub triangle58_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_3.MouseUpEvent
 
         ' The right button swaps this piece for triangle58_4, which is brought in front. The drop
-        ' checks below still run.
+        ' checks below do not run.
         If e.button = 2 Then
             triangle58_3.Visible = False
             triangle58_4.Visible = True
             triangle58_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

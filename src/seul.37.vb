@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle2_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_3.MouseUpEvent
         ' A right release swaps this piece for triangle2_4, and BringToFront draws the new piece
-        ' above any neighbours it overlaps. The rest of the handler still runs afterwards.
+        ' above any neighbours it overlaps. The rest of the handler does not run afterwards.
         If e.button = 2 Then 'clique droit pour retourner
             triangle2_3.Visible = False
             triangle2_4.Visible = True
             triangle2_4.BringToFront()
+            Exit Sub
 
         End If
 

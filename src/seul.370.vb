@@ -19,6 +19,7 @@ Partial Public Class seul
 			triangle58_4.Visible = False
 			triangle58_5.Visible = True
 			triangle58_5.BringToFront()
+			Exit Sub
 		End If
 		If eventArgs.button = 1 Then
 			_mouseDown = False

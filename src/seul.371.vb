@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle58_5.Visible = False
             triangle58_6.Visible = True
             triangle58_6.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag.
         If e.button = 1 Then _mouseDown = False

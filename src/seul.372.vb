@@ -2,8 +2,8 @@ Partial Public Class seul
     Private Sub triangle58_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle58_6.MouseUpEvent
 
         ' All three statements after Then run only for the right button (2). The placement checks
-        ' below still run for every button, because nothing returns here.
-        If e.button = 2 Then triangle58_6.Visible = False : triangle58_1.Visible = True : triangle58_1.BringToFront()
+        ' below do not run after a right release, because the handler returns here.
+        If e.button = 2 Then triangle58_6.Visible = False : triangle58_1.Visible = True : triangle58_1.BringToFront() : Return
 
         If e.button = 1 Then _mouseDown = False
 

@@ -17,12 +17,13 @@ Partial Public Class seul
 
         Dim t As Calculseul
 
-        ' Right button hides this piece and shows triangle59_3 instead. The rest of the
-        ' handler still runs and still tests triangle59_2's position.
+        ' Right button hides this piece and shows triangle59_3 instead. The rest of the handler does
+        ' not run and does not test triangle59_2's position.
         If e.button = 2 Then
             triangle59_2.Visible = False
             triangle59_3.Visible = True
             triangle59_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -18,6 +18,7 @@ Partial Public Class seul
             triangle59_3.Visible = False
             triangle59_4.Visible = True
             triangle59_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             ' Ends the drag started on mouse down.

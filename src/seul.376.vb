@@ -15,6 +15,7 @@ Partial Public Class seul
             triangle59_4.Visible = False
             triangle59_5.Visible = True
             triangle59_5.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag.
         If e.button = 1 Then

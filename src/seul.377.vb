@@ -9,6 +9,7 @@ Partial Public Class seul
             triangle59_5.Visible = False
             triangle59_6.Visible = True
             triangle59_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown; a right click leaves it as it was.

@@ -3,11 +3,12 @@ Partial Public Class seul
 
     Private Sub triangle59_6_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle59_6.MouseUpEvent
         ' The right button swaps this tile for triangle59_1, whose position is also where every
-        ' rejected drop returns. The placement checks below still run for either button.
+        ' rejected drop returns. The placement checks below do not run after a right release.
         If e.button = 2 Then
             triangle59_6.Visible = False
             triangle59_1.Visible = True
             triangle59_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag here.
         If e.button = 1 Then

@@ -17,6 +17,7 @@ Partial Public Class seul
             triangle60_1.Visible = False
             triangle60_2.Visible = True
             triangle60_2.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

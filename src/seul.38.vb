@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' handler without counting.
     ''' </summary>
     Private Sub triangle2_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle2_5.MouseUpEvent
-        ' Button 2 swaps the visible piece from triangle2_5 to triangle2_6. The snap checks below
-        ' still run whichever button was released.
+        ' Button 2 swaps the visible piece from triangle2_5 to triangle2_6. The snap checks below do
+        ' not run after a right release.
         If e.button = 2 Then
             triangle2_5.Visible = False
             triangle2_6.Visible = True
             triangle2_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

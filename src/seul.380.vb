@@ -6,11 +6,12 @@ Partial Public Class seul
 
     Private Sub triangle60_2_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_2.MouseUpEvent
         ' Button 2 is the right button. It swaps this tile for triangle60_3 and brings that one to
-        ' the front, and the rest of the handler still runs on triangle60_2.
+        ' the front, and the rest of the handler does not run on triangle60_2.
         If e.button = 2 Then
             triangle60_2.Visible = False
             triangle60_3.Visible = True
             triangle60_3.BringToFront()
+            Exit Sub
         End If
         ' Button 1 is the left button; clearing _mouseDown ends the drag.
         If e.button = 1 Then

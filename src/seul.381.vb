@@ -11,11 +11,12 @@ Partial Public Class seul
 
 
         ' A right click hides this tile and shows triangle60_4 in front of it. The rest of the
-        ' handler still runs on triangle60_3's current position.
+        ' handler does not run.
         If e.button = 2 Then
             triangle60_3.Visible = False
             triangle60_4.Visible = True
             triangle60_4.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag that _mouseDown tracks.
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class seul
     Private Sub triangle60_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_4.MouseUpEvent
 
         ' Button 2 (right) hides this piece and shows triangle60_5 in front in its place. The drop
-        ' checks below still run for triangle60_4.
+        ' checks below do not run for triangle60_4.
         If e.button = 2 Then
             triangle60_4.Visible = False
             triangle60_5.Visible = True
             triangle60_5.BringToFront()
+            Exit Sub
         End If
 
         ' Button 1 (left) ends the drag.

@@ -3,18 +3,19 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Release handler for piece triangle60_5. A right click swaps it for triangle60_6. On every
-    ''' release it tries to lock the piece to a placed neighbour: first on its left, then on its
-    ''' right, then below it. If a fit is found, the exercise window opens and the counter goes up.
-    ''' If no fit is found, the piece goes back to the position of triangle60_2.
+    ''' other release it tries to lock the piece to a placed neighbour: first on its left, then on
+    ''' its right, then below it. If a fit is found, the exercise window opens and the counter goes
+    ''' up. If no fit is found, the piece goes back to the position of triangle60_2.
     ''' </summary>
     Private Sub triangle60_5_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_5.MouseUpEvent
         ' Right button: hide this piece and show triangle60_6 in its place, brought to the front
-        ' so it is the one that gets the next clicks. The placement checks below still run on
+        ' so it is the one that gets the next clicks. The placement checks below do not run on
         ' triangle60_5.
         If e.button = 2 Then
             triangle60_5.Visible = False
             triangle60_6.Visible = True
             triangle60_6.BringToFront()
+            Exit Sub
         End If
         ' Left button: clearing _mouseDown ends the drag, so the piece stops following the mouse
         ' before it is snapped below.

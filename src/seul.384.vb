@@ -12,12 +12,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle60_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle60_6.MouseUpEvent
         ' Button code 2 is the right button and 1 the left. The right-click swap to triangle60_1
-        ' does not end the handler, so the drop checks below still run against triangle60_6's
-        ' position.
+        ' ends the handler, so the drop checks below do not run.
         If e.button = 2 Then
             triangle60_6.Visible = False
             triangle60_1.Visible = True
             triangle60_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,11 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle61_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_1.MouseUpEvent
         ' Button 2 is the right button. It hides this piece and brings triangle61_2 to the front,
-        ' and the drop checks below still run for triangle61_1.
+        ' and the drop checks below do not run for triangle61_1.
         If e.button = 2 Then
             triangle61_1.Visible = False
             triangle61_2.Visible = True
             triangle61_2.BringToFront()
+            Exit Sub
         End If
         ' Only releasing the left button ends the drag.
         If e.button = 1 Then _mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' changes.
     ''' </summary>
     Private Sub triangle61_2_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_2.MouseUpEvent
-        ' Button 2 swaps this piece for triangle61_3 and brings that one to the front. The
-        ' placement logic below still runs for triangle61_2 either way.
+        ' Button 2 swaps this piece for triangle61_3 and brings that one to the front. The placement
+        ' logic below does not run for triangle61_2.
         If e.button = 2 Then
             triangle61_2.Visible = False
             triangle61_3.Visible = True
             triangle61_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,12 +9,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle61_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_3.MouseUpEvent
 
-        ' Button 2 swaps in triangle61_4 but does not return, so the placement search below still
-        ' runs on triangle61_3's position.
+        ' Button 2 swaps in triangle61_4 and returns, so the placement search below does not run.
         If e.button = 2 Then
             triangle61_3.Visible = False
             triangle61_4.Visible = True
             triangle61_4.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle61_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_4.MouseUpEvent
         ' Button 2 is the right button. The piece is hidden, and triangle61_5 is shown in its
-        ' place and raised above the others. The placement checks below still run afterwards.
+        ' place and raised above the others. The placement checks below do not run afterwards.
         If e.button = 2 Then
             triangle61_4.Visible = False
             triangle61_5.Visible = True
             triangle61_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears the drag flag. A right release leaves it unchanged.
         If e.button = 1 Then

@@ -5,11 +5,12 @@ Partial Public Class seul
 
 
         ' The right button (2) hides this control and shows triangle61_6 in front. The snap logic
-        ' below still runs for triangle61_5 afterwards.
+        ' below does not run for triangle61_5 afterwards.
         If (e.button = 2) Then
             Me.triangle61_5.Visible = False
             Me.triangle61_6.Visible = True
             Me.triangle61_6.BringToFront()
+            Exit Sub
         End If
 
         ' The left button (1) clears _mouseDown when released.

@@ -16,11 +16,12 @@ Partial Public Class seul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
         ' Right button hides this piece and shows triangle2_1 in its place, on top of the other
-        ' controls. The drop handling below still runs afterwards.
+        ' controls. The drop handling below does not run afterwards.
         If e.button = 2 Then
             triangle2_6.Visible = False
             triangle2_1.Visible = True
             triangle2_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -7,8 +7,8 @@ Partial Public Class seul
     ''' calculseul exercise with one row per shared edge.
     ''' </summary>
     Private Sub triangle61_6_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle61_6.MouseUpEvent
-        ' Right-click swaps this piece for triangle61_1, and the drop handling below still runs.
-        If e.button = 2 Then triangle61_6.Visible = False : triangle61_1.Visible = True : triangle61_1.BringToFront()
+        ' Right-click swaps this piece for triangle61_1, and the drop handling below does not run.
+        If e.button = 2 Then triangle61_6.Visible = False : triangle61_1.Visible = True : triangle61_1.BringToFront() : Exit Sub
         ' Only a left-button release clears _mouseDown.
         If e.button = 1 Then _mouseDown = False
         ' These flags keep their values between calls, so they are cleared on every release.

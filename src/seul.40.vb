@@ -3,12 +3,13 @@ Partial Public Class seul
 
     Private Sub triangle3_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_1.MouseUpEvent
 Dim calcul, calcul1, calcul2 As calculseul
-' Button 2 (right) hides this piece and brings triangle3_2 to the front. The placement checks
-' below still run afterwards.
+' Button 2 (right) hides this piece and brings triangle3_2 to the front. The placement checks below
+' do not run afterwards.
 If e.button = 2 Then
 triangle3_1.Visible = False
 triangle3_2.Visible = True
 triangle3_2.BringToFront()
+Exit Sub
 End If
 If e.button = 1 Then
 _mouseDown = False

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' to where triangle3_1 stands, and only a piece that stays is counted.
     ''' </summary>
     Private Sub triangle3_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_2.MouseUpEvent
-        ' A right release swaps this piece for triangle3_3 by visibility. The placement checks
-        ' below still run afterwards for triangle3_2.
+        ' A right release swaps this piece for triangle3_3 by visibility. The placement checks below
+        ' do not run afterwards for triangle3_2.
         If e.button = 2 Then
             triangle3_2.Visible = False
             triangle3_3.Visible = True
             triangle3_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,11 +9,12 @@ Partial Public Class seul
     Private Sub triangle3_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_3.MouseUpEvent
 
         ' The right button hides this piece and brings triangle3_4 to the front. The placement
-        ' checks below still run for triangle3_3.
+        ' checks below do not run for triangle3_3.
         If e.button = 2 Then
             triangle3_3.Visible = False
             triangle3_4.Visible = True
             triangle3_4.BringToFront()
+            Exit Sub
         End If
         ' Releasing the left button ends the drag.
         If e.button = 1 Then

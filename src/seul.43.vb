@@ -5,8 +5,8 @@ Partial Public Class seul
         Dim seul As calculseul
         Dim seul2 As calculseul
         Dim seul3 As calculseul
-        ' The swap does not end the handler. The placement checks below still run on triangle3_4.
-        If e.button = 2 Then triangle3_4.Visible = False : triangle3_5.Visible = True : triangle3_5.BringToFront()
+        ' The swap ends the handler. The placement checks below do not run on triangle3_4.
+        If e.button = 2 Then triangle3_4.Visible = False : triangle3_5.Visible = True : triangle3_5.BringToFront() : Exit Sub
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then _mouseDown = False
         ' These flags are not declared in this handler, so each drop resets them; otherwise a

@@ -9,12 +9,12 @@ Partial Public Class seul
     ''' leaves through Exit Sub, so no window opens and nothing is counted.
     ''' </summary>
     Private Sub triangle3_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle3_5.MouseUpEvent
-        ' After the swap the rest of the handler still runs for triangle3_5, even though it is now
-        ' hidden.
+        ' After the swap the rest of the handler does not run for triangle3_5.
         If e.button = 2 Then 'clique droit
             triangle3_5.Visible = False
             triangle3_6.Visible = True
             triangle3_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

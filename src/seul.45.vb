@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' handler then returns without opening the calculation window and without counting the tile.
     ''' </summary>
     Private Sub triangle4_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_1.MouseUpEvent
-        ' The right button shows triangle4_2 in place of triangle4_1, but the placement checks
-        ' below still run for triangle4_1.
+        ' The right button shows triangle4_2 in place of triangle4_1, and the placement checks below
+        ' do not run for triangle4_1.
         If e.button = 2 Then
             triangle4_1.Visible = False
             triangle4_2.Visible = True
             triangle4_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             Me._mouseDown = False

@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' counter unchanged.
     ''' </summary>
     Private Sub triangle4_2_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_2.MouseUpEvent
-        ' Button 2 swaps the visible piece to triangle4_3, and button 1 ends the drag. The
-        ' placement checks below run for any button.
+        ' Button 2 swaps the visible piece to triangle4_3, and button 1 ends the drag. The placement
+        ' checks below do not run after a right release.
         If e.button = 2 Then
             triangle4_2.Visible = False
             triangle4_3.Visible = True
             triangle4_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

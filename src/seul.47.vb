@@ -8,11 +8,12 @@ Partial Public Class seul
 
     Private Sub triangle4_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_3.MouseUpEvent
         ' The right button swaps this piece for triangle4_4 and brings that one in front of the
-        ' others. The placement logic below still runs for triangle4_3.
+        ' others. The placement logic below does not run for triangle4_3.
         If e.button = 2 Then
             triangle4_3.Visible = False
             triangle4_4.Visible = True
             triangle4_4.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag.

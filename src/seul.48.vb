@@ -8,16 +8,16 @@ Partial Public Class seul
     ''' two remaining neighbour spots are checked at exact offsets. One exercise form then opens
     ''' with one row per touching edge, and the placed-tile counter goes up. A wrong colour or an
     ''' occupied spot sends the tile back to triangle4_1's position and ends the handler with no
-    ''' exercise and no count. The placement logic runs on every button release, not only the left
-    ''' one.
+    ''' exercise and no count. The placement logic does not run on a right-button release.
     ''' </summary>
     Private Sub triangle4_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_4.MouseUpEvent
         ' A right-button release hides this tile and shows triangle4_5 raised above the other
-        ' controls. The placement checks below still run for triangle4_4 afterwards.
+        ' controls. The placement checks below do not run for triangle4_4 afterwards.
         If e.button = 2 Then
             triangle4_4.Visible = False
             triangle4_5.Visible = True
             triangle4_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

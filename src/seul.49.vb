@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle4_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_5.MouseUpEvent
-        ' The right button swaps this piece for triangle4_6. The rest of the handler still runs
+        ' The right button swaps this piece for triangle4_6. The rest of the handler does not run
         ' for triangle4_5.
         If e.button = 2 Then
             triangle4_5.Visible = False
             triangle4_6.Visible = True
             triangle4_6.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -12,11 +12,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle4_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_6.MouseUpEvent
         ' With the right button, triangle4_6 is hidden and triangle4_1 is shown in its place.
-        ' Placement is still checked below for triangle4_6.
+        ' Placement is not checked below for triangle4_6.
         If e.button = 2 Then
             triangle4_6.Visible = False
             triangle4_1.Visible = True
             triangle4_1.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears _mouseDown.
         If e.button = 1 Then _mouseDown = False

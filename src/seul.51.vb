@@ -14,12 +14,13 @@ Partial Public Class seul
 	''' exercise and adds one to the counter.
 	''' </summary>
 	Private Sub triangle5_1_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_1.MouseUpEvent
-		' The right button swaps in triangle5_2. The placement checks below run for any button,
-		' not only the left one.
+		' The right button swaps in triangle5_2. The placement checks below do not run after a right
+		' release.
 		If eventArgs.button = 2 Then
 			triangle5_1.Visible = False
 			triangle5_2.Visible = True
 			triangle5_2.BringToFront()
+			Exit Sub
 		End If
 		If eventArgs.button = 1 Then
 			_mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle5_2.Visible = False
             triangle5_3.Visible = True
             triangle5_3.BringToFront()
+            Exit Sub
         End If
         ' With the left button, the drag ends; _mouseDown is cleared whatever the outcome of the
         ' drop.

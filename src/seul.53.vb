@@ -9,12 +9,13 @@ Partial Public Class seul
    ''' </summary>
    Private Sub triangle5_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_3.MouseUpEvent
 
-      ' A right click swaps in triangle5_4 but does not return, so all the placement checks below
-      ' still run for triangle5_3.
+      ' A right click swaps in triangle5_4 and returns, so none of the placement checks below run
+      ' for triangle5_3.
       If e.button = 2 Then  'accés au socle seul
          triangle5_3.Visible = False
          triangle5_4.Visible = True
          triangle5_4.BringToFront()
+         Exit Sub
       End If
 
       ' _mouseDown is only cleared for the left button, so a right click leaves it as it was.

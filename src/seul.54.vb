@@ -12,6 +12,7 @@ Partial Public Class seul
             triangle5_4.Visible = False
             triangle5_5.Visible = True
             triangle5_5.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

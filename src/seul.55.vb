@@ -16,11 +16,12 @@ Partial Public Class seul
         Dim calc, calcg, calcd As calculseul
 
         ' A right-button release swaps this tile for triangle5_6 and brings it to the front. The
-        ' placement checks below still run for triangle5_5 afterwards.
+        ' placement checks below do not run for triangle5_5 afterwards.
         If e.button = 2 Then
             triangle5_5.Visible = False
             triangle5_6.Visible = True
             triangle5_6.BringToFront()
+            Exit Sub
 
         End If
 

@@ -9,13 +9,14 @@ Partial Public Class seul
     ''' handler early, so nothing is counted.
     ''' </summary>
     Private Sub triangle5_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle5_6.MouseUpEvent
-        ' A right click swaps this piece for its twin triangle5_1. The drop checks below still run
+        ' A right click swaps this piece for its twin triangle5_1. The drop checks below do not run
         ' for triangle5_6.
         If e.button = 2 Then
             triangle5_6.Visible = False
             triangle5_1.Visible = True
             ' Brought to front so the twin is drawn over pieces it overlaps.
             triangle5_1.BringToFront()
+            Exit Sub
 
         End If
         ' Only a left button release clears _mouseDown. A right click leaves it as it was.

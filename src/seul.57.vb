@@ -10,11 +10,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle6_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_1.MouseUpEvent
         ' Button codes follow the VB6 convention: 2 is the right button, 1 the left. After a
-        ' right-button release the placement checks below still run.
+        ' right-button release the placement checks below do not run.
         If e.button = 2 Then
             Me.triangle6_1.Visible = 0
             Me.triangle6_2.Visible = True
             Me.triangle6_2.BringToFront()
+            Exit Sub
         End If
         ' Clearing _mouseDown ends the drag that the mouse-down and mouse-move handlers track.
         If e.button = 1 Then

@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle6_2.Visible = False
             triangle6_3.Visible = True
             triangle6_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -11,12 +11,13 @@ Partial Public Class seul
     ''' position of triangle6_2.
     ''' </summary>
     Private Sub triangle6_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_3.MouseUpEvent
-        ' The right button swaps this piece for triangle6_4. The placement checks below still run
+        ' The right button swaps this piece for triangle6_4. The placement checks below do not run
         ' for triangle6_3 afterwards.
         If e.button = 2 Then
             triangle6_3.Visible = False
             triangle6_4.Visible = True
             triangle6_4.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag started on mouse down.
         If e.button = 1 Then

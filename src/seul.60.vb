@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' calculation window and increments the counter.
     ''' </summary>
     Private Sub triangle6_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_4.MouseUpEvent
-        ' Right button hides this piece and shows triangle6_5 in its place. Neither button exits
-        ' here, so the placement check below runs on every release.
+        ' Right button hides this piece and shows triangle6_5 in its place. The right button exits
+        ' here, so the placement check below does not run on a right release.
         If (e.button = 2) Then
             triangle6_4.Visible = False
             triangle6_5.Visible = True
             triangle6_5.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then _mouseDown = False
 

@@ -4,13 +4,14 @@ Partial Public Class seul
 
     Private Sub triangle6_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_5.MouseUpEvent
 
-        ' e.button uses the ActiveX mouse codes: 1 is the left button and 2 the right. A right
-        ' click hides this control and shows triangle6_6 above the others, and the placement
-        ' checks below still run for this control.
+        ' e.button uses the ActiveX mouse codes: 1 is the left button and 2 the right. A right click
+        ' hides this control and shows triangle6_6 above the others, and the placement checks below
+        ' do not run for this control.
         If e.button = 2 Then
             triangle6_5.Visible = False
             triangle6_6.Visible = True
             triangle6_6.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False ' on relâche le clic gauche : on arrête de déplacer le triangle

@@ -8,11 +8,12 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle6_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle6_6.MouseUpEvent
         ' In this mouse event, 2 is the right button. It hides this piece and shows triangle6_1 in
-        ' front, and the rest of the handler still runs afterwards.
+        ' front, and the rest of the handler does not run afterwards.
         If e.button = 2 Then
             triangle6_6.Visible = False
             triangle6_1.Visible = True
             triangle6_1.BringToFront()
+            Exit Sub
         End If
         ' The left button ends the drag state.
         If e.button = 1 Then

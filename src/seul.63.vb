@@ -13,12 +13,13 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle7_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_1.MouseUpEvent
 
-        ' Button 2 swaps the piece for triangle7_2, and the rest of the handler still runs.
+        ' Button 2 swaps the piece for triangle7_2, and the rest of the handler does not run.
         If e.button = 2 Then
 
             triangle7_1.Visible = False
             triangle7_2.Visible = True
             triangle7_2.BringToFront()
+            Exit Sub
 
         End If
 

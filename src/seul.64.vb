@@ -23,6 +23,7 @@ Partial Public Class seul
             triangle7_3.Visible = True
 
             triangle7_3.BringToFront()
+            Exit Sub
 
         End If
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class seul
     Private Sub triangle7_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_4.MouseUpEvent
 
         If e.button = 2 Then 'clic droit de la souris
-            ' The rest of the handler still runs after this swap and tests triangle7_4's current
-            ' position.
+            ' The rest of the handler does not run after this swap, so it does not test
+            ' triangle7_4's current position.
             triangle7_4.Visible = False
             triangle7_5.Visible = True
             triangle7_5.BringToFront()
+            Exit Sub
         End If
         ' Only the left-button release clears _mouseDown.
         If e.button = 1 Then

@@ -12,11 +12,12 @@ Partial Public Class seul
 	Private Sub triangle7_5_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle7_5.MouseUpEvent
 		
 		' Right button: this piece is hidden and triangle7_6 is shown in its place. The placement
-		' checks below still run with triangle7_5's position.
+		' checks below do not run.
 		If eventArgs.button = 2 Then
 			triangle7_5.Visible = False
 			triangle7_6.Visible = True
 			triangle7_6.BringToFront()
+			Exit Sub
 		End If
 		' Left button: ends the drag started on mouse-down, so the piece stops following the
 		' cursor before its position is tested.

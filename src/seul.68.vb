@@ -15,6 +15,7 @@ Partial Public Class seul
             Me.triangle7_6.Visible = False
             Me.triangle7_1.Visible = True
             Me.triangle7_1.BringToFront()
+            Return
         End If
         ' Button 1 is the left button. Releasing it ends the drag started on mouse down.
         If e.button = 1 Then

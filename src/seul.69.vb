@@ -11,11 +11,12 @@ Partial Public Class seul
     Private Sub triangle8_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_1.MouseUpEvent
 
         ' A right-click swaps in triangle8_2 and brings it to the front. The rest of the handler
-        ' still runs for either button.
+        ' does not run after a right release.
         If e.button = 2 Then
             triangle8_1.Visible = False
             triangle8_2.Visible = True
             triangle8_2.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
 

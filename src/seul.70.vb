@@ -16,11 +16,12 @@ Partial Public Class seul
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
         ' The right button hides this tile and brings triangle8_3 to the front instead. The snap
-        ' checks below still run afterwards against triangle8_2's position.
+        ' checks below do not run afterwards.
         If e.button = 2 Then
             triangle8_2.Visible = False
             triangle8_3.Visible = True
             triangle8_3.BringToFront()
+            Exit Sub
         End If
         ' Only the left button clears the drag state.
         If e.button = 1 Then _mouseDown = False

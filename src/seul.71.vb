@@ -11,12 +11,13 @@ Partial Class seul
     ''' </summary>
     Private Sub triangle8_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_3.MouseUpEvent
 
-        ' A right click hides this tile and shows triangle8_4 in front in its place. The rest of
-        ' the handler still runs for triangle8_3.
+        ' A right click hides this tile and shows triangle8_4 in front in its place. The rest of the
+        ' handler does not run for triangle8_3.
         If e.button = 2 Then
             triangle8_3.Visible =  False
             triangle8_4.Visible = True
             triangle8_4.BringToFront()
+            Exit Sub
         End If
 
         ' A left click ends the drag, so later mouse moves no longer carry the tile.

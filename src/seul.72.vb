@@ -4,17 +4,18 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Handles the release of piece triangle8_4. A right-button release swaps this piece for
-    ''' triangle8_5. Any release then tries to snap the piece against a placed piece in three
+    ''' triangle8_5. Any other release then tries to snap the piece against a placed piece in three
     ''' directions, one after the other: to its right, to its left, then below it. At most one
     ''' direction succeeds, because each later pass runs only when every earlier flag is still 0.
     ''' </summary>
     Private Sub triangle8_4_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_4.MouseUpEvent
         ' In the TransPicture mouse events, button 2 is the right button and 1 the left. A right
-        ' release does not return here, so the placement logic below still runs for triangle8_4.
+        ' release returns here, so the placement logic below does not run for triangle8_4.
         If e.button = 2 Then
             triangle8_4.Visible = False
             triangle8_5.Visible = True
             triangle8_5.BringToFront()
+            Exit Sub
 
         End If
         ' Ending the drag on a left release stops the move handling from following the mouse any

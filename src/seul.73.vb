@@ -13,11 +13,12 @@ Partial Public Class seul
     Private Sub triangle8_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle8_5.MouseUpEvent
 
         ' The right button hides this piece and shows triangle8_6 in front. The placement scans
-        ' below still run for triangle8_5.
+        ' below do not run for triangle8_5.
         If e.button = 2 Then 'clic droit
             triangle8_5.Visible = False
             triangle8_6.Visible = True
             triangle8_6.BringToFront()
+            Exit Sub
         End If
 
         ' The left button ends the drag by clearing _mouseDown. The drop position is then tested

@@ -16,12 +16,12 @@ Dim cal2 As calculseul
 Dim cal3 As calculseul
 
 
-        ' After the swap the handler still runs on, so the snapping below is still tried for
-        ' triangle8_6.
+        ' After the swap the handler leaves, so the snapping below is not tried for triangle8_6.
         If e.button = 2 Then   '------------clique droit de la souris----------
             triangle8_6.Visible = False
             triangle8_1.Visible = True
             triangle8_1.BringToFront()
+            Exit Sub
 
         End If
 

@@ -10,11 +10,12 @@ Partial Public Class seul
     Private Sub triangle9_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_1.MouseUpEvent
         'création du triangle mobile: on change le triangle fixe quand on clique droit
         If e.button = 2 Then
-            ' A right release swaps in triangle9_2 but does not end the handler, so the placement
-            ' search below still runs for every button.
+            ' A right release swaps in triangle9_2 and ends the handler, so the placement search
+            ' below does not run after a right release.
             triangle9_1.Visible = False
             triangle9_2.Visible = True
             triangle9_2.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button clears _mouseDown; the other buttons leave it as it was.

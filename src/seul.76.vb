@@ -15,12 +15,13 @@ Partial Public Class seul
         Dim resultat As calculseul
         Dim resultat1 As calculseul
         Dim resultat2 As calculseul
-        ' With button 2, triangle9_2 is hidden and triangle9_3 is shown on top, but the placement
-        ' logic below still runs for triangle9_2.
+        ' With button 2, triangle9_2 is hidden and triangle9_3 is shown on top, and the placement
+        ' logic below does not run for triangle9_2.
         If e.button = 2 Then
             triangle9_2.Visible = False
             triangle9_3.Visible = True
             triangle9_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -17,6 +17,7 @@ Partial Public Class seul
             triangle9_3.Visible = False
             triangle9_4.Visible = True
             triangle9_4.BringToFront()
+            Exit Sub
         End If
 
 

@@ -12,12 +12,13 @@ Partial Public Class seul
     ''' pairs. Otherwise it returns the piece to triangle9_1's position.
     ''' </summary>
     Private Sub triangle9_4_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle9_4.MouseUpEvent
-        ' A right-button release swaps in triangle9_5. The placement logic below still runs for
-        ' triangle9_4 afterwards, because nothing exits here.
+        ' A right-button release swaps in triangle9_5. The placement logic below does not run for
+        ' triangle9_4 afterwards, because the handler leaves here.
         If e.button = 2 Then
             triangle9_4.Visible = False
             triangle9_5.Visible = True
             triangle9_5.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

@@ -5,12 +5,13 @@ Partial Public Class seul
     ''' or occupied slot sends the piece back to triangle9_2's position.
     ''' </summary>
     Private Sub triangle9_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_5.MouseUpEvent
-        ' Button 2 (right) swaps this piece for triangle9_6. The rest of the handler still runs on
+        ' Button 2 (right) swaps this piece for triangle9_6. The rest of the handler does not run on
         ' triangle9_5.
         If e.button = 2 Then
             triangle9_5.Visible = False
             triangle9_6.Visible = True
             triangle9_6.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then _mouseDown = False

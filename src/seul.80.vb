@@ -2,13 +2,13 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle9_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle9_6.MouseUpEvent
-        ' The right button hides this tile and shows triangle9_1 in its place. There is no Exit
-        ' Sub here, so the placement search below still runs for triangle9_6 at its current
-        ' position.
+        ' The right button hides this tile and shows triangle9_1 in its place. The handler leaves
+        ' here, so the placement search below does not run.
         If e.button = 2 Then
             triangle9_6.Visible = False
             triangle9_1.Visible = True
             triangle9_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -9,8 +9,8 @@ Partial Public Class seul
     ''' </summary>
     Private Sub triangle10_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_1.MouseUpEvent
         ' In a single-line If, all the colon-joined statements are conditional, so only the right
-        ' button swaps to triangle10_2. The rest of the handler still runs for every button.
-        If e.button = 2 Then triangle10_1.Visible = False : triangle10_2.Visible = True : triangle10_2.BringToFront()
+        ' button swaps to triangle10_2. The rest of the handler does not run after a right release.
+        If e.button = 2 Then triangle10_1.Visible = False : triangle10_2.Visible = True : triangle10_2.BringToFront() : Exit Sub
         If e.button = 1 Then _mouseDown = False
 
         ' The three trg flags record which pass snapped the tile. The trd and trh flags record

@@ -4,12 +4,13 @@ Partial Public Class seul
 
     Private Sub triangle10_2_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_2.MouseUpEvent
 
-        ' Button code 2, the right button, swaps this tile for triangle10_3. The handler does not
-        ' stop there, so the placement scans below still run for triangle10_2.
+        ' Button code 2, the right button, swaps this tile for triangle10_3. The handler stops
+        ' there, so the placement scans below do not run for triangle10_2.
         If e.button = 2 Then
             triangle10_2.Visible = False
             triangle10_3.Visible = True
             triangle10_3.BringToFront()
+            Exit Sub
         End If
 
 

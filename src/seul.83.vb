@@ -3,12 +3,13 @@ Partial Public Class seul
 
 
     Private Sub triangle10_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_3.MouseUpEvent
-        ' Right button hides this piece and shows triangle10_4 in front of it. The placement
-        ' checks below still run for triangle10_3.
+        ' Right button hides this piece and shows triangle10_4 in front of it. The placement checks
+        ' below do not run for triangle10_3.
         If e.button = 2 Then
             triangle10_3.Visible = False
             triangle10_4.Visible = True
             triangle10_4.BringToFront()
+            Exit Sub
         End If
         ' Only a left button release clears _mouseDown; other buttons leave it unchanged.
         If e.button = 1 Then

@@ -12,12 +12,13 @@ Partial Public Class seul
     ''' returns the tile and ends the handler at once, even if another side would have matched.
     ''' </summary>
     Private Sub triangle10_4_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_4.MouseUpEvent
-        ' A right click swaps this control for triangle10_5. There is no Exit Sub, so the
-        ' placement scan below still runs for triangle10_4 at its current position.
+        ' A right click swaps this control for triangle10_5. The handler leaves here, so the
+        ' placement scan below does not run.
         If e.button = 2 Then
             triangle10_4.Visible = False
             triangle10_5.Visible = True
             triangle10_5.BringToFront()
+            Exit Sub
         End If
         ' A left release ends the drag state set on mouse down.
         If e.button = 1 Then

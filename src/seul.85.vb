@@ -3,11 +3,12 @@ Partial Public Class seul
 
     Private Sub triangle10_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle10_5.MouseUpEvent
         ' Button 2 hides this piece and brings triangle10_6 forward in its place. The placement
-        ' checks below still run for triangle10_5.
+        ' checks below do not run for triangle10_5.
         If e.button = 2 Then
             triangle10_5.Visible = False
             triangle10_6.Visible = True
             triangle10_6.BringToFront()
+            Exit Sub
         End If
         ' Only button 1 ends dragging. After button 2, _mouseDown keeps its value.
         If e.button = 1 Then _mouseDown = False

@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle10_6.Visible = False
             triangle10_1.Visible = True
             triangle10_1.BringToFront()
+            Exit Sub
         End If
         ' Button 1 ends the drag that began on mouse down.
         If e.button = 1 Then

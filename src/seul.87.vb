@@ -15,6 +15,7 @@ If eventArgs.button = 2 Then
 triangle11_1.Visible = False
 triangle11_2.Visible = True
 triangle11_2.BringToFront()
+Exit Sub
 End If
 If eventArgs.button = 1 Then
 _mouseDown = False

@@ -13,6 +13,7 @@ Partial Public Class seul
             triangle11_2.Visible = False
             triangle11_3.Visible = True
             triangle11_3.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

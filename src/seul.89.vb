@@ -5,11 +5,12 @@ Partial Public Class seul
 
     Private Sub triangle11_3_MouseUpEvent(sender As Object, e As __TransPictureCtl_MouseUpEvent) Handles triangle11_3.MouseUpEvent
         ' The right button hides this piece and brings triangle11_4 to the front. The placement
-        ' search below still runs for triangle11_3.
+        ' search below does not run for triangle11_3.
         If e.button = 2 Then
             triangle11_3.Visible = False
             triangle11_4.Visible = True
             triangle11_4.BringToFront()
+            Exit Sub
         End If
 
         ' _mouseDown is cleared before any Exit Sub below, so every left-button release resets it.

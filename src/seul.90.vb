@@ -12,6 +12,7 @@ Partial Public Class seul
             Me.triangle11_4.Visible = False
             Me.triangle11_5.Visible = True
             triangle11_5.BringToFront()
+            Exit Sub
         End If
         ' Button 1 resets _mouseDown.
         If e.button = 1 Then

@@ -10,11 +10,12 @@ Partial Public Class seul
         Dim calcul2, calcul3 As calculseul
 
         ' A right-button release hides this tile and shows triangle11_6 in front. The rest of the
-        ' handler still runs with triangle11_5's position.
+        ' handler does not run.
         If e.button = 2 Then
             triangle11_5.Visible = False
             triangle11_6.Visible = True
             triangle11_6.BringToFront()
+            Exit Sub
         End If
 
         ' Only the left button ends the drag state.

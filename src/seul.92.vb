@@ -9,12 +9,13 @@ Partial Public Class seul
     ''' change to one must be made to all three.
     ''' </summary>
     Private Sub triangle11_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle11_6.MouseUpEvent
-        ' Button 2 is the right button. triangle11_1 takes this piece's place on screen, but the
-        ' checks below still run after the swap.
+        ' Button 2 is the right button. triangle11_1 takes this piece's place on screen, and the
+        ' checks below do not run after the swap.
         If e.button = 2 Then
             triangle11_6.Visible = False
             triangle11_1.Visible = True
             triangle11_1.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

@@ -8,12 +8,13 @@ Partial Public Class seul
     ''' nothing is counted.
     ''' </summary>
     Private Sub triangle12_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_1.MouseUpEvent
-        ' The right button swaps the visible piece for triangle12_2. The drop checks below still
-        ' run against triangle12_1's current position.
+        ' The right button swaps the visible piece for triangle12_2. The drop checks below do not
+        ' run.
         If e.button = 2 Then
             triangle12_1.Visible = False
             triangle12_2.Visible = True
             triangle12_2.BringToFront()
+            Exit Sub
         End If
         ' Only the left button ends the drag. A right-button release leaves _mouseDown as it was.
         If e.button = 1 Then

@@ -13,12 +13,13 @@ Partial Public Class seul
         Dim calc2 As calculseul
         Dim calc3 As calculseul
 
-        ' The right button swaps visibility to triangle12_3, but the rest of the method still runs
-        ' against triangle12_2's position.
+        ' The right button swaps visibility to triangle12_3, and the rest of the method does not
+        ' run.
         If e.button = 2 Then
             triangle12_2.Visible = False
             triangle12_3.Visible = True
             triangle12_3.BringToFront()
+            Exit Sub
         End If
 
         If e.button = 1 Then

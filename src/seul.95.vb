@@ -10,11 +10,12 @@ Partial Public Class seul
 
     Private Sub triangle12_3_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_3.MouseUpEvent
         ' Right button hides this tile and brings the triangle12_4 control forward in its
-        ' place. The drop handling below still runs afterwards for any button.
+        ' place. The drop handling below does not run after a right release.
         If e.button = 2 Then
             triangle12_3.Visible = False
             triangle12_4.Visible = True
             triangle12_4.BringToFront()
+            Exit Sub
 
         End If
         ' Only the left button ends a drag; the placement check below runs whatever the

@@ -14,12 +14,13 @@ Partial Public Class seul
         Dim monTag5 As calculseul
         Dim monTag6 As calculseul
         ' In this event, button 2 is the right button and 1 is the left. A right click shows
-        ' triangle12_5 in place of this tile, but the rest of the routine still runs for
+        ' triangle12_5 in place of this tile, and the rest of the routine does not run for
         ' triangle12_4.
         If (e.button = 2) Then
             triangle12_4.Visible = False
             triangle12_5.Visible = True
             triangle12_5.BringToFront()
+            Exit Sub
         End If
         If (e.button = 1) Then
             _mouseDown = False

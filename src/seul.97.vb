@@ -2,12 +2,13 @@ Partial Public Class seul
     Inherits Form
 
     Private Sub triangle12_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_5.MouseUpEvent
-        ' A right click swaps in triangle12_6 and brings it to the front. There is no Exit Sub
-        ' here, so the searches below still run for triangle12_5.
+        ' A right click swaps in triangle12_6 and brings it to the front. The handler leaves here,
+        ' so the searches below do not run for triangle12_5.
         If e.button = 2 Then
             triangle12_5.Visible = False
             triangle12_6.Visible = True
             triangle12_6.BringToFront()
+            Exit Sub
 
         End If
         ' Releasing the left button ends the drag.

@@ -9,12 +9,13 @@ Partial Class seul
     ''' </summary>
     Private Sub triangle12_6_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle12_6.MouseUpEvent
 
-        ' Right click swaps this tile for triangle12_1. No Exit Sub follows, so the placement
-        ' checks below still run for the now hidden tile.
+        ' Right click swaps this tile for triangle12_1. The handler leaves here, so the placement
+        ' checks below do not run.
         If e.button = vbRightButton Then
             triangle12_6.Visible = False
             triangle12_1.Visible = True
             triangle12_1.BringToFront()
+            Exit Sub
 
         End If
 

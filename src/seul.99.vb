@@ -4,12 +4,13 @@ Partial Public Class seul
     'CODE TRIANGLE 17/ 1er TRIANGLE/ 1er PETIT TRIANGLE HAUT GAUCHE
     Private Sub triangle13_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_1.MouseUpEvent
         ' The mouse codes are 1 for the left button and 2 for the right. A right click hides this
-        ' piece and brings triangle13_2 to the front. There is no Exit Sub after it, so the
-        ' placement checks below still run on the hidden piece.
+        ' piece and brings triangle13_2 to the front. The handler leaves here, so the placement
+        ' checks below do not run.
         If e.button = 2 Then
             triangle13_1.Visible = False
             triangle13_2.Visible = True
             triangle13_2.BringToFront()
+            Exit Sub
 
         End If
 

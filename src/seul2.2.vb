@@ -14,6 +14,7 @@ Partial Public Class seul
             triangle41_2.Visible = False
             triangle41_3.Visible = True
             triangle41_3.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False

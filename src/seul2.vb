@@ -5,13 +5,14 @@ Partial Public Class seul
     ''' Drop handler for triangle15_3. It snaps the piece beside a placed piece whose touching edge
     ''' fits. On an overlap or a mismatch it sends the piece back to the position of triangle15_2.
     ''' When the piece fits, it opens a calculseul sheet with one row per touching edge and counts
-    ''' the piece. The checks run on every mouse-up, whatever the button.
+    ''' the piece. The checks do not run after a right-button mouse-up.
     ''' </summary>
     Private Sub triangle15_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle15_3.MouseUpEvent
         If e.button = 2 Then
             triangle15_3.Visible = False
             triangle15_4.Visible = True
             triangle15_4.BringToFront()
+            Exit Sub
         End If
         If e.button = 1 Then
             _mouseDown = False
