@@ -74,4 +74,33 @@ Public Class MissingHandlerTests
         Verifier(p, p.triangle44_4, p.triangle44_1, p.triangle1_1, p.triangle1_5, "3", p.compteur)
     End Sub
 
+    <Fact>
+    Public Sub Jeua2RightReleaseBesideAPlacedTileOnlyShowsTheNextVariant()
+        ' Issue 19: triangle15_4 lies where a left release snaps it, right of triangle1_3 (right side
+        ' colour 3, which fits), and the right button (VB6 code 2) is released on it.
+        FromExeFolder()
+        Dim p As New jeua2
+        p.Show()
+        Application.DoEvents()
+        Try
+            Dim tours = compteurtriangle
+            Dim avant = Application.OpenForms.OfType(Of calculseul)().ToList()
+            p.triangle1_3.Top = 100 : p.triangle1_3.Left = 200 : p.triangle1_3.Visible = True : p.triangle1_3.Enabled = False
+            p.triangle15_4.Visible = True : p.triangle15_4.Top = 103 : p.triangle15_4.Left = 227
+            Relache(p.triangle15_4, MouseButtons.Right)
+            Application.DoEvents()
+            Dim ouvertes = Application.OpenForms.OfType(Of calculseul)().Except(avant).ToList()
+            For Each fenetre As calculseul In ouvertes
+                fenetre.Close()
+            Next
+            Assert.Empty(ouvertes)
+            Assert.True(p.triangle15_4.Enabled)
+            Assert.True(p.triangle15_5.Visible)
+            Assert.Equal(tours, compteurtriangle)
+        Finally
+            Cursor.Clip = Drawing.Rectangle.Empty
+            p.Close()
+        End Try
+    End Sub
+
 End Class
