@@ -19,37 +19,36 @@ Partial Public Class jeua2
             ' These handlers only read _mouseDown. A piece moves only while something else has set
             ' it to True.
             If _mouseDown = True Then
-                ' This compares the piece's Top with the form's own Top, with one pixel of slack.
-                ' If Me.Top is 100, a piece whose Top is 101 or less takes this branch. This test
+                ' This compares the piece's Top with Panel1's top edge, with one pixel of slack:
+                ' a piece whose Top is 1 or less takes this branch. This test
                 ' runs before the left one, so a piece that meets both tests gets only the
                 ' vertical step on that move.
-                If triangle5_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not follow the pointer here. It grows by one from the last value left
-                    ' in formNewPos, so a piece last placed at Y 40 goes to 41, then to 42 on the
-                    ' next move, while X still follows the pointer. Because formNewPos is shared
-                    ' by every handler, that last value may have been left by a different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y does not follow the pointer here. It grows by one from the piece's own Top,
+                    ' so a piece at Y 0 goes to 1, then to 2 on the
+                    ' next move, while X still follows the pointer.
+                    formNewPos.Y = triangle5_1.Top + 1
                     triangle5_1.Location = formNewPos
                     ' All three branches overwrite formPos and MouseCurrentPos with the values
                     ' just applied.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top case. X steps up by one from the previous formNewPos.X,
+                ElseIf triangle5_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top case. X steps up by one from the piece's own Left,
                     ' and Y follows the pointer. It is reached only when the top test has failed.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle5_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' MousePosition is in screen coordinates and goes straight into Location, so
+                    ' MousePosition is converted to Panel1's coordinates, those of Location, so
                     ' the piece's top-left corner lands on the pointer rather than the point where
                     ' it was grabbed.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_1.Location = formNewPos
@@ -76,22 +75,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle5_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_2.Top + 1
                     triangle5_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_2.Location = formNewPos
@@ -116,22 +115,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle5_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_3.Top + 1
                     triangle5_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_3.Location = formNewPos
@@ -156,22 +155,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle5_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_4.Top + 1
                     triangle5_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_4.Location = formNewPos
@@ -196,22 +195,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle5_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_5.Top + 1
                     triangle5_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_5.Location = formNewPos
@@ -236,22 +235,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle5_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_6.Top + 1
                     triangle5_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_6.Location = formNewPos
@@ -276,22 +275,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle6_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_1.Top + 1
                     triangle6_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_1.Location = formNewPos
@@ -316,22 +315,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle6_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_2.Top + 1
                     triangle6_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_2.Location = formNewPos
@@ -356,22 +355,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle6_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_3.Top + 1
                     triangle6_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_3.Location = formNewPos
@@ -396,22 +395,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle6_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_4.Top + 1
                     triangle6_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_4.Location = formNewPos
@@ -436,22 +435,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle6_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_5.Top + 1
                     triangle6_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_5.Location = formNewPos
@@ -476,22 +475,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle6_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_6.Top + 1
                     triangle6_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_6.Location = formNewPos
@@ -516,22 +515,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle7_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_1.Top + 1
                     triangle7_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_1.Location = formNewPos
@@ -556,22 +555,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle7_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_2.Top + 1
                     triangle7_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_2.Location = formNewPos
@@ -596,22 +595,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle7_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_3.Top + 1
                     triangle7_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_3.Location = formNewPos
@@ -636,22 +635,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle7_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_4.Top + 1
                     triangle7_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_4.Location = formNewPos
@@ -676,22 +675,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle7_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_5.Top + 1
                     triangle7_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_5.Location = formNewPos
@@ -716,22 +715,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle7_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_6.Top + 1
                     triangle7_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_6.Location = formNewPos
@@ -756,22 +755,22 @@ Partial Public Class jeua2
 
 
             If _mouseDown = True Then
-                If triangle8_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_1.Top + 1
                     triangle8_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle8_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle8_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle8_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_1.Location = formNewPos

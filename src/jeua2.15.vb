@@ -19,31 +19,31 @@ Partial Public Class jeua2
             If _mouseDown = True Then
                 ' The top test comes first. When the piece meets both the top and left limits,
                 ' only this branch runs and X keeps following the pointer.
-                If triangle11_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Y is not taken from the pointer here. It is stepped one pixel down from the
-                    ' last stored position, so each move event at the top pushes the piece one
-                    ' pixel inward. Example: stored (120, 40) and pointer (300, 5) give (300, 41).
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' piece's own Top, so each move event at the top pushes the piece one
+                    ' pixel inward. Example: Top 0 and pointer (300, 5) give (300, 1).
+                    formNewPos.Y = triangle11_3.Top + 1
                     ' Location is replaced as a whole Point because Point is a structure. Visual
                     ' Basic does not allow assigning triangle11_3.Location.X directly.
                     triangle11_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top case on the other axis. Example: stored (3, 80) and
-                    ' pointer (200, 150) give (4, 150).
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top case on the other axis. Example: Left 1 and
+                    ' pointer (0, 150) give (2, 150).
+                    formNewPos.X = triangle11_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' MousePosition is in screen coordinates and is used as the piece's Location
+                    ' MousePosition, converted to Panel1's coordinates, is used as the piece's Location
                     ' as it stands, so the piece's top-left corner is placed at that point.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_3.Location = formNewPos
@@ -66,22 +66,22 @@ Partial Public Class jeua2
         triangle11_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_4.Top + 1
                     triangle11_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_4.Location = formNewPos
@@ -102,22 +102,22 @@ Partial Public Class jeua2
         triangle11_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_5.Top + 1
                     triangle11_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_5.Location = formNewPos
@@ -138,22 +138,22 @@ Partial Public Class jeua2
         triangle11_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_6.Top + 1
                     triangle11_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_6.Location = formNewPos
@@ -174,22 +174,22 @@ Partial Public Class jeua2
         triangle12_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_1.Top + 1
                     triangle12_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_1.Location = formNewPos
@@ -210,22 +210,22 @@ Partial Public Class jeua2
         triangle12_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_2.Top + 1
                     triangle12_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_2.Location = formNewPos
@@ -246,22 +246,22 @@ Partial Public Class jeua2
         triangle12_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_3.Top + 1
                     triangle12_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_3.Location = formNewPos
@@ -282,22 +282,22 @@ Partial Public Class jeua2
         triangle12_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_4.Top + 1
                     triangle12_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_4.Location = formNewPos
@@ -318,22 +318,22 @@ Partial Public Class jeua2
         triangle12_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_5.Top + 1
                     triangle12_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_5.Location = formNewPos
@@ -354,22 +354,22 @@ Partial Public Class jeua2
         triangle12_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_6.Top + 1
                     triangle12_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_6.Location = formNewPos
@@ -390,22 +390,22 @@ Partial Public Class jeua2
         triangle13_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_1.Top + 1
                     triangle13_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_1.Location = formNewPos
@@ -426,22 +426,22 @@ Partial Public Class jeua2
         triangle13_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_2.Top + 1
                     triangle13_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_2.Location = formNewPos
@@ -462,22 +462,22 @@ Partial Public Class jeua2
         triangle13_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_3.Top + 1
                     triangle13_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_3.Location = formNewPos
@@ -498,22 +498,22 @@ Partial Public Class jeua2
         triangle13_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_4.Top + 1
                     triangle13_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_4.Location = formNewPos
@@ -534,22 +534,22 @@ Partial Public Class jeua2
         triangle13_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_5.Top + 1
                     triangle13_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_5.Location = formNewPos
@@ -570,22 +570,22 @@ Partial Public Class jeua2
         triangle13_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_6.Top + 1
                     triangle13_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_6.Location = formNewPos
@@ -606,22 +606,22 @@ Partial Public Class jeua2
         triangle14_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle14_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_1.Top + 1
                     triangle14_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_1.Location = formNewPos
@@ -642,22 +642,22 @@ Partial Public Class jeua2
         triangle14_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle14_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_2.Top + 1
                     triangle14_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_2.Location = formNewPos
@@ -678,22 +678,22 @@ Partial Public Class jeua2
         triangle14_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle14_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_3.Top + 1
                     triangle14_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_3.Location = formNewPos

@@ -18,37 +18,37 @@ Partial Public Class jeua2
             If Me._mouseDown Then
                 ' The top edge is tested before the left edge, so at a corner only the downward
                 ' nudge applies and X still follows the pointer. The test compares the piece's
-                ' Top, which is relative to the form's client area, with the form's own Top plus
-                ' one. Example: with the form's Top at 100, any piece whose Top is 101 or less
+                ' Top, which is relative to Panel1, with Panel1's top edge plus
+                ' one. Example: any piece whose Top is 1 or less
                 ' takes this branch.
-                If Me.triangle14_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle14_4.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows by one from the previous formNewPos.Y, not from the pointer or from
-                    ' this piece's own Top. Example: formNewPos (40, 100) and pointer at (250, 80)
-                    ' give a new location of (250, 101). Each move event while the piece stays at
+                    ' Y grows by one from this piece's own Top, not from the pointer.
+                    ' Example: the piece at (40, 0) and pointer at (250, 0)
+                    ' give a new location of (250, 1). Each move event while the piece stays at
                     ' the edge adds another pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle14_4.Top + 1
                     ' Point is a structure, so Location receives a copy. Later changes to
                     ' formNewPos do not move this piece by themselves.
                     Me.triangle14_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle14_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' This mirrors the top-edge case. X grows by one from the previous
-                        ' formNewPos.X while Y follows the pointer. Example: formNewPos (100, 40)
-                        ' and pointer at (80, 250) give (101, 250).
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle14_4.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        ' This mirrors the top-edge case. X grows by one from this piece's
+                        ' own Left while Y follows the pointer. Example: the piece at (1, 40)
+                        ' and pointer at (0, 250) give (2, 250).
+                        formNewPos.X = Me.triangle14_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle14_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
-                        ' The pointer's screen coordinates from MousePosition are assigned
-                        ' directly as the piece's Location. No offset between the grab point and
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        ' The pointer's coordinates from MousePosition, converted to Panel1's, are
+                        ' assigned directly as the piece's Location. No offset between the grab point and
                         ' the piece's corner is kept.
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -73,23 +73,23 @@ Partial Public Class jeua2
         Me.triangle14_5.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle14_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle14_5.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle14_5.Top + 1
                     Me.triangle14_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle14_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle14_5.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle14_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle14_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle14_5.Location = formNewPos
@@ -110,23 +110,23 @@ Partial Public Class jeua2
         Me.triangle14_6.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle14_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle14_6.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle14_6.Top + 1
                     Me.triangle14_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle14_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle14_6.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle14_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle14_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle14_6.Location = formNewPos
@@ -147,23 +147,23 @@ Partial Public Class jeua2
         Me.triangle15_1.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle15_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle15_1.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle15_1.Top + 1
                     Me.triangle15_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle15_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle15_1.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle15_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_1.Location = formNewPos
@@ -184,23 +184,23 @@ Partial Public Class jeua2
         Me.triangle15_2.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle15_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle15_2.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle15_2.Top + 1
                     Me.triangle15_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle15_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle15_2.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle15_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_2.Location = formNewPos
@@ -215,29 +215,29 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Same drag logic as the triangle14_4 handler, applied to triangle15_3. Edge nudges continue
-    ''' from the last computed formNewPos.
+    ''' from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle15_3_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle15_3.MouseMoveEvent
         Me.triangle15_3.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle15_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle15_3.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle15_3.Top + 1
                     Me.triangle15_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle15_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle15_3.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle15_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_3.Location = formNewPos
@@ -258,23 +258,23 @@ Partial Public Class jeua2
         Me.triangle15_4.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle15_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle15_4.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle15_4.Top + 1
                     Me.triangle15_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle15_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle15_4.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle15_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_4.Location = formNewPos
@@ -295,23 +295,23 @@ Partial Public Class jeua2
         Me.triangle15_5.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle15_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle15_5.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle15_5.Top + 1
                     Me.triangle15_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle15_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle15_5.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle15_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_5.Location = formNewPos
@@ -332,23 +332,23 @@ Partial Public Class jeua2
         Me.triangle15_6.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle15_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle15_6.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle15_6.Top + 1
                     Me.triangle15_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle15_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle15_6.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle15_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle15_6.Location = formNewPos
@@ -369,23 +369,23 @@ Partial Public Class jeua2
         Me.triangle16_1.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle16_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle16_1.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle16_1.Top + 1
                     Me.triangle16_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle16_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle16_1.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle16_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_1.Location = formNewPos
@@ -406,23 +406,23 @@ Partial Public Class jeua2
         Me.triangle16_2.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle16_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle16_2.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle16_2.Top + 1
                     Me.triangle16_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle16_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle16_2.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle16_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_2.Location = formNewPos
@@ -437,29 +437,29 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Same drag logic as the triangle14_4 handler, applied to triangle16_3. Edge nudges continue
-    ''' from the last computed formNewPos.
+    ''' from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle16_3_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle16_3.MouseMoveEvent
         Me.triangle16_3.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle16_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle16_3.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle16_3.Top + 1
                     Me.triangle16_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle16_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle16_3.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle16_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_3.Location = formNewPos
@@ -480,23 +480,23 @@ Partial Public Class jeua2
         Me.triangle16_4.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle16_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle16_4.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle16_4.Top + 1
                     Me.triangle16_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle16_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle16_4.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle16_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_4.Location = formNewPos
@@ -517,23 +517,23 @@ Partial Public Class jeua2
         Me.triangle16_5.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle16_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle16_5.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle16_5.Top + 1
                     Me.triangle16_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle16_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle16_5.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle16_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_5.Location = formNewPos
@@ -554,23 +554,23 @@ Partial Public Class jeua2
         Me.triangle16_6.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle16_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle16_6.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle16_6.Top + 1
                     Me.triangle16_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle16_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle16_6.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle16_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle16_6.Location = formNewPos
@@ -591,23 +591,23 @@ Partial Public Class jeua2
         Me.triangle17_1.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle17_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle17_1.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle17_1.Top + 1
                     Me.triangle17_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle17_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle17_1.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle17_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle17_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle17_1.Location = formNewPos
@@ -628,23 +628,23 @@ Partial Public Class jeua2
         Me.triangle17_2.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle17_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle17_2.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle17_2.Top + 1
                     Me.triangle17_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle17_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle17_2.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle17_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle17_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle17_2.Location = formNewPos
@@ -659,29 +659,29 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Same drag logic as the triangle14_4 handler, applied to triangle17_3. Edge nudges continue
-    ''' from the last computed formNewPos.
+    ''' from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle17_3_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle17_3.MouseMoveEvent
         Me.triangle17_3.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle17_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle17_3.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle17_3.Top + 1
                     Me.triangle17_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle17_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle17_3.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle17_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle17_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle17_3.Location = formNewPos
@@ -702,23 +702,23 @@ Partial Public Class jeua2
         Me.triangle17_4.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown Then
-                If Me.triangle17_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If Me.triangle17_4.Top <= 1 Then
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle17_4.Top + 1
                     Me.triangle17_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If Me.triangle17_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If Me.triangle17_4.Left <= 1 Then
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                        formNewPos.X = Me.triangle17_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle17_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle17_4.Location = formNewPos

@@ -22,33 +22,30 @@ Partial Public Class jeua2
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
                 ' The top test runs before the left test, so a piece in the top-left corner is
-                ' only nudged downward and its X is still taken from the pointer. With Me.Top =
-                ' 100, a Top of 101 counts as at the edge and a Top of 102 does not.
-                If triangle24_1.Top <= Me.Top + 1 Then
-                    ' formNewPos is one field shared by all nineteen handlers. The one-step nudge
-                    ' therefore starts from the last location set for whichever piece moved last,
-                    ' not necessarily this one.
-                    MouseNewPos = Control.MousePosition
+                ' only nudged downward and its X is still taken from the pointer. A Top of 1
+                ' counts as at the edge and a Top of 2 does not.
+                If triangle24_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y comes from the previous formNewPos.Y, not from the pointer, so each move
+                    ' Y comes from the piece's own Top, not from the pointer, so each move
                     ' event near the top edge steps the piece down one pixel while X keeps
-                    ' following the pointer. Example: formNewPos at (300, 40) and the pointer at
-                    ' (320, 12) give a new Location of (320, 41).
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' following the pointer. Example: the piece at (300, 0) and the pointer at
+                    ' (320, 0) give a new Location of (320, 1).
+                    formNewPos.Y = triangle24_1.Top + 1
                     triangle24_1.Location = formNewPos
                     ' In every branch formPos and MouseCurrentPos are overwritten with the
                     ' location just set and the pointer just read, so after any move they hold the
                     ' latest state.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_1.Left <= Me.Left + 1 Then
+                ElseIf triangle24_1.Left <= 1 Then
                     ' This branch is reached only when the top test failed, so the left nudge
                     ' never combines with the top nudge in the same event.
-                    MouseNewPos = Control.MousePosition
-                    ' This mirrors the top case: X is the last X plus one and Y follows the
-                    ' pointer. Example: formNewPos at (40, 300) and the pointer at (15, 330) give
-                    ' (41, 330).
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' This mirrors the top case: X is the piece's Left plus one and Y follows the
+                    ' pointer. Example: the piece at (1, 300) and the pointer at (0, 330) give
+                    ' (2, 330).
+                    formNewPos.X = triangle24_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_1.Location = formNewPos
                     formPos = formNewPos
@@ -57,7 +54,7 @@ Partial Public Class jeua2
                     ' Away from both edges, the piece's top-left corner is placed at the pointer
                     ' position read here. The point where the piece was grabbed is not kept as an
                     ' offset.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_1.Location = formNewPos
@@ -72,8 +69,7 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as the triangle24_1 handler, applied to triangle24_2. It writes the shared
-    ''' formNewPos, so the next edge nudge on any piece starts from where this piece was left.
+    ''' Same drag rules as the triangle24_1 handler, applied to triangle24_2.
     ''' </summary>
     Private Sub triangle24_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle24_2.MouseMoveEvent
         triangle24_2.BringToFront()
@@ -81,24 +77,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle24_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle24_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The one-pixel downward step starts from the shared formNewPos, not from this
-                    ' piece's own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The one-pixel downward step starts from this piece's own Top.
+                    formNewPos.Y = triangle24_2.Top + 1
                     triangle24_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle24_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_2.Location = formNewPos
@@ -120,24 +115,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle24_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle24_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The step down starts from the last location set for any piece, not from this
-                    ' piece's own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The step down starts from this piece's own Top.
+                    formNewPos.Y = triangle24_3.Top + 1
                     triangle24_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle24_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_3.Location = formNewPos
@@ -159,24 +153,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle24_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle24_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The step down starts from the last location set for any piece, not from this
-                    ' piece's own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The step down starts from this piece's own Top.
+                    formNewPos.Y = triangle24_4.Top + 1
                     triangle24_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle24_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_4.Location = formNewPos
@@ -198,24 +191,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle24_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle24_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_5.Top + 1
                     triangle24_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' The step right starts from the shared formNewPos.X, not from this piece's
-                    ' own Left.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' The step right starts from this piece's own Left.
+                    formNewPos.X = triangle24_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_5.Location = formNewPos
@@ -236,22 +228,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle24_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle24_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_6.Top + 1
                     triangle24_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle24_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_6.Location = formNewPos
@@ -273,24 +265,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle25_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle25_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The step down starts from the last location set for any piece, not from this
-                    ' piece's own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The step down starts from this piece's own Top.
+                    formNewPos.Y = triangle25_1.Top + 1
                     triangle25_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle25_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_1.Location = formNewPos
@@ -311,22 +302,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle25_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle25_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_2.Top + 1
                     triangle25_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle25_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_2.Location = formNewPos
@@ -347,22 +338,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle25_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle25_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_3.Top + 1
                     triangle25_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle25_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_3.Location = formNewPos
@@ -383,22 +374,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle25_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle25_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_4.Top + 1
                     triangle25_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle25_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_4.Location = formNewPos
@@ -419,22 +410,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle25_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle25_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_5.Top + 1
                     triangle25_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle25_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_5.Location = formNewPos
@@ -455,22 +446,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle25_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle25_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_6.Top + 1
                     triangle25_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle25_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_6.Location = formNewPos
@@ -492,24 +483,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle26_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle26_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The step down starts from the last location set for any piece, not from this
-                    ' piece's own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The step down starts from this piece's own Top.
+                    formNewPos.Y = triangle26_1.Top + 1
                     triangle26_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle26_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_1.Location = formNewPos
@@ -530,22 +520,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle26_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle26_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_2.Top + 1
                     triangle26_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle26_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_2.Location = formNewPos
@@ -566,22 +556,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle26_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle26_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_3.Top + 1
                     triangle26_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle26_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_3.Location = formNewPos
@@ -602,22 +592,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle26_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle26_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_4.Top + 1
                     triangle26_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle26_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_4.Location = formNewPos
@@ -638,22 +628,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle26_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle26_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_5.Top + 1
                     triangle26_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle26_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_5.Location = formNewPos
@@ -674,22 +664,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle26_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle26_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_6.Top + 1
                     triangle26_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle26_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_6.Location = formNewPos
@@ -711,25 +701,24 @@ Partial Public Class jeua2
         If e.button = 1 Then
             '' Check if the _mouseDown variable is true
             If _mouseDown Then
-                If triangle27_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle27_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_1.Top + 1
                     triangle27_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' The step right starts from the shared formNewPos.X, not from this piece's
-                    ' own Left. Example: if the last piece was left at X = 40, this piece goes to
-                    ' X = 41.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' The step right starts from this piece's own Left. Example: at Left 1 this
+                    ' piece goes to X = 2.
+                    formNewPos.X = triangle27_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_1.Location = formNewPos

@@ -15,17 +15,17 @@ Partial Public Class jeua2
         ' above.
         If e.button = 1 Then
             If _mouseDown = True Then
-                ' This compares the piece's Top with the form's own Top plus one. Because this
+                ' This compares the piece's Top with Panel1's top edge plus one. Because this
                 ' test comes first, a piece meeting both edge tests gets only the vertical nudge,
                 ' and its X still follows the cursor.
-                If triangle27_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y steps down one pixel from the last applied location instead of following
-                    ' the cursor. With formNewPos at (200, 50) and the cursor at (230, 40), the
-                    ' piece goes to (230, 51). Each further move event while the test still holds
+                    ' Y steps down one pixel from the piece's own Top instead of following
+                    ' the cursor. With the piece at (200, 0) and the cursor at (230, 0), the
+                    ' piece goes to (230, 1). Each further move event while the test still holds
                     ' adds another pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_2.Top + 1
                     triangle27_2.Location = formNewPos
                     ' Both tracking fields are kept in step with what was just applied, in all
                     ' three cases.
@@ -34,12 +34,12 @@ Partial Public Class jeua2
                 Else
                     ' This is reached only when the top test failed, so the horizontal nudge never
                     ' combines with the vertical one in the same event.
-                    If triangle27_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' X steps right one pixel from the last applied location while Y follows
-                        ' the cursor. With formNewPos at (10, 120) and the cursor at (5, 140), the
-                        ' piece goes to (11, 140).
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle27_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' X steps right one pixel from the piece's own Left while Y follows
+                        ' the cursor. With the piece at (1, 120) and the cursor at (0, 140), the
+                        ' piece goes to (2, 140).
+                        formNewPos.X = triangle27_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_2.Location = formNewPos
                         formPos = formNewPos
@@ -47,7 +47,7 @@ Partial Public Class jeua2
                     Else
                         ' In the free move, the top-left corner takes the cursor position as read,
                         ' with no offset kept from the point where the piece was grabbed.
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_2.Location = formNewPos
@@ -71,23 +71,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle27_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_3.Top + 1
                     triangle27_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle27_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle27_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_3.Location = formNewPos
@@ -108,23 +108,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle27_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_4.Top + 1
                     triangle27_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle27_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle27_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_4.Location = formNewPos
@@ -145,23 +145,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle27_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_5.Top + 1
                     triangle27_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle27_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle27_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_5.Location = formNewPos
@@ -182,23 +182,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle27_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_6.Top + 1
                     triangle27_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle27_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle27_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_6.Location = formNewPos
@@ -219,23 +219,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle28_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_1.Top + 1
                     triangle28_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle28_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle28_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_1.Location = formNewPos
@@ -255,23 +255,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle28_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_2.Top + 1
                     triangle28_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle28_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle28_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_2.Location = formNewPos
@@ -292,23 +292,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle28_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_3.Top + 1
                     triangle28_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle28_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle28_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_3.Location = formNewPos
@@ -329,23 +329,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle28_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_4.Top + 1
                     triangle28_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle28_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle28_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_4.Location = formNewPos
@@ -366,23 +366,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle28_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_5.Top + 1
                     triangle28_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle28_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle28_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_5.Location = formNewPos
@@ -402,23 +402,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle28_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_6.Top + 1
                     triangle28_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle28_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle28_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_6.Location = formNewPos
@@ -439,23 +439,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle29_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_1.Top + 1
                     triangle29_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle29_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle29_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_1.Location = formNewPos
@@ -475,23 +475,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle29_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_2.Top + 1
                     triangle29_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle29_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle29_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_2.Location = formNewPos
@@ -511,23 +511,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle29_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_3.Top + 1
                     triangle29_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle29_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle29_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_3.Location = formNewPos
@@ -547,23 +547,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle29_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_4.Top + 1
                     triangle29_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle29_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle29_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_4.Location = formNewPos
@@ -583,23 +583,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle29_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_5.Top + 1
                     triangle29_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle29_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle29_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_5.Location = formNewPos
@@ -619,23 +619,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle29_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_6.Top + 1
                     triangle29_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle29_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle29_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_6.Location = formNewPos
@@ -656,23 +656,23 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle30_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_1.Top + 1
                     triangle30_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle30_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle30_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle30_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_1.Location = formNewPos
@@ -693,25 +693,24 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top test comes first, so at a corner only Y is nudged.
-                If triangle30_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' As in every handler, the nudge adds 1 to the shared formNewPos, so the new Y
-                    ' depends on whichever piece moved last.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' As in every handler, the nudge adds 1 to the piece's own Top.
+                    formNewPos.Y = triangle30_2.Top + 1
                     triangle30_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle30_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle30_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle30_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_2.Location = formNewPos

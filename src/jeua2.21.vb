@@ -20,37 +20,37 @@ Partial Public Class jeua2
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
 
-                If triangle30_3.Top <= Me.Top + 1 Then
-                    ' This branch is taken when the piece's Top is at most one pixel below Me.Top.
+                If triangle30_3.Top <= 1 Then
+                    ' This branch is taken when the piece's Top is at most one pixel below Panel1's top.
                     ' X still tracks the cursor while Y is pushed down.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' The vertical position grows by one pixel per move event, counted from the
-                    ' last stored position. For example, if formNewPos was (120, 40) and the
-                    ' cursor is at (130, 35), the piece goes to (130, 41). It keeps stepping down
-                    ' one pixel per event until its Top is more than one pixel below Me.Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' piece's own Top. For example, if the piece is at (120, 0) and the
+                    ' cursor is at (130, 0), the piece goes to (130, 1). It keeps stepping down
+                    ' one pixel per event until its Top is more than one pixel below Panel1's top.
+                    formNewPos.Y = triangle30_3.Top + 1
                     triangle30_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_3.Left <= Me.Left + 1 Then
+                ElseIf triangle30_3.Left <= 1 Then
                     ' This branch is reached only when the top test failed. A piece touching both
                     ' the top and left edges is first pushed down, and only once it clears the top
                     ' does the left nudge apply.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     ' The horizontal position grows by one pixel per move event, counted from the
-                    ' last stored position, while Y follows the cursor. For example, if formNewPos
-                    ' was (10, 90) and the cursor is at (4, 150), the piece goes to (11, 150).
-                    formNewPos.X = formNewPos.X + 1
+                    ' piece's own Left, while Y follows the cursor. For example, if the piece
+                    ' is at (1, 90) and the cursor is at (0, 150), the piece goes to (2, 150).
+                    formNewPos.X = triangle30_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
-                    ' The piece's top-left corner is placed at the cursor's screen coordinates
-                    ' exactly as Control.MousePosition reports them. For example, a cursor at
-                    ' (300, 200) gives a Location of (300, 200).
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' The piece's top-left corner is placed at the cursor's coordinates in Panel1,
+                    ' converted from those Control.MousePosition reports. For example, a cursor at
+                    ' (300, 200) in Panel1 gives a Location of (300, 200).
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_3.Location = formNewPos
@@ -72,22 +72,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle30_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle30_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_4.Top + 1
                     triangle30_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle30_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle30_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_4.Location = formNewPos
@@ -107,22 +107,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle30_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle30_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_5.Top + 1
                     triangle30_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle30_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle30_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_5.Location = formNewPos
@@ -142,22 +142,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle30_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle30_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_6.Top + 1
                     triangle30_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle30_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle30_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_6.Location = formNewPos
@@ -177,22 +177,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle31_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle31_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_1.Top + 1
                     triangle31_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle31_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_1.Location = formNewPos
@@ -212,22 +212,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle31_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle31_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_2.Top + 1
                     triangle31_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle31_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_2.Location = formNewPos
@@ -247,22 +247,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle31_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle31_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_3.Top + 1
                     triangle31_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle31_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_3.Location = formNewPos
@@ -282,22 +282,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle31_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle31_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_4.Top + 1
                     triangle31_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle31_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_4.Location = formNewPos
@@ -317,22 +317,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle31_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle31_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_5.Top + 1
                     triangle31_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle31_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_5.Location = formNewPos
@@ -352,22 +352,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle31_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle31_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_6.Top + 1
                     triangle31_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle31_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_6.Location = formNewPos
@@ -387,22 +387,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle32_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle32_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_1.Top + 1
                     triangle32_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle32_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_1.Location = formNewPos
@@ -422,22 +422,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle32_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle32_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_2.Top + 1
                     triangle32_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle32_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_2.Location = formNewPos
@@ -457,22 +457,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle32_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle32_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_3.Top + 1
                     triangle32_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle32_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_3.Location = formNewPos
@@ -492,22 +492,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle32_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle32_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_4.Top + 1
                     triangle32_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle32_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_4.Location = formNewPos
@@ -527,22 +527,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle32_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle32_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_5.Top + 1
                     triangle32_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle32_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_5.Location = formNewPos
@@ -562,22 +562,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle32_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle32_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_6.Top + 1
                     triangle32_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle32_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_6.Location = formNewPos
@@ -597,22 +597,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle33_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle33_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_1.Top + 1
                     triangle33_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle33_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle33_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_1.Location = formNewPos
@@ -632,22 +632,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle33_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle33_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_2.Top + 1
                     triangle33_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle33_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle33_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_2.Location = formNewPos
@@ -667,22 +667,22 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If _mouseDown Then
                 'la petite manipulation de la fenetre est suffisante a mon avis
-                If triangle33_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle33_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_3.Top + 1
                     triangle33_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle33_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle33_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_3.Location = formNewPos

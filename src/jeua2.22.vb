@@ -16,16 +16,16 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                ' Compares the piece's Top with the form's own Top plus one pixel. At or below
+                ' Compares the piece's Top with Panel1's top edge plus one pixel. At or below
                 ' that value, the vertical follow is replaced by a nudge.
-                If triangle33_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y ignores the pointer and is the previous formNewPos.Y plus one. Example:
-                    ' formNewPos (200, 50) and pointer (300, 40) give location (300, 51). Each
+                    ' Y ignores the pointer and is the piece's own Top plus one. Example:
+                    ' the piece at (200, 0) and pointer (300, 0) give location (300, 1). Each
                     ' further move event in this state adds another pixel until the Top test
                     ' fails.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_4.Top + 1
 
 
                     triangle33_4.Location = formNewPos
@@ -39,12 +39,12 @@ Partial Public Class jeua2
 
                     ' Reached only when the top test failed, so the left nudge never combines with
                     ' the top nudge in one event.
-                    If triangle33_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' Mirror of the top branch: X grows by one from the previous formNewPos.X
-                        ' while Y follows the pointer. Example: formNewPos (10, 80) and pointer
-                        ' (5, 120) give (11, 120).
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle33_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' Mirror of the top branch: X grows by one from the piece's own Left
+                        ' while Y follows the pointer. Example: the piece at (1, 80) and pointer
+                        ' (0, 120) give (2, 120).
+                        formNewPos.X = triangle33_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -54,10 +54,10 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        ' Free follow sets the piece's top-left to the pointer's screen
+                        ' Free follow sets the piece's top-left to the pointer's Panel1
                         ' coordinates. There is no offset for where inside the piece it was
                         ' grabbed.
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -85,10 +85,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle33_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_5.Top + 1
 
 
                     triangle33_5.Location = formNewPos
@@ -98,9 +98,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle33_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle33_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle33_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -110,7 +110,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -128,18 +128,18 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same drag logic as triangle33_4, applied to triangle33_6. It shares formNewPos, so its
-    ''' nudges continue from the last piece moved.
+    ''' Same drag logic as triangle33_4, applied to triangle33_6. Its nudges
+    ''' continue from its own Top or Left.
     ''' </summary>
     Private Sub triangle33_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle33_6.MouseMoveEvent
         triangle33_6.BringToFront()
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle33_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_6.Top + 1
 
 
                     triangle33_6.Location = formNewPos
@@ -149,9 +149,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle33_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle33_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle33_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -161,7 +161,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -187,10 +187,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle34_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_1.Top + 1
 
 
                     triangle34_1.Location = formNewPos
@@ -200,9 +200,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle34_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle34_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -212,7 +212,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -238,10 +238,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle34_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_2.Top + 1
 
 
                     triangle34_2.Location = formNewPos
@@ -251,9 +251,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle34_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle34_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -263,7 +263,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -289,10 +289,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle34_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_3.Top + 1
 
 
                     triangle34_3.Location = formNewPos
@@ -302,9 +302,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle34_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle34_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -314,7 +314,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -340,10 +340,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle34_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_4.Top + 1
 
 
                     triangle34_4.Location = formNewPos
@@ -353,9 +353,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle34_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle34_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -365,7 +365,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -391,10 +391,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle34_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_5.Top + 1
 
 
                     triangle34_5.Location = formNewPos
@@ -404,9 +404,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle34_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle34_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -416,7 +416,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -434,18 +434,18 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same drag logic as triangle33_4, applied to triangle34_6. Its nudges start from the shared
-    ''' formNewPos.
+    ''' Same drag logic as triangle33_4, applied to triangle34_6. Its nudges start from its own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle34_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle34_6.MouseMoveEvent
         triangle34_6.BringToFront()
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle34_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_6.Top + 1
 
 
                     triangle34_6.Location = formNewPos
@@ -455,9 +455,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle34_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle34_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -467,7 +467,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -493,10 +493,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle35_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_1.Top + 1
 
 
                     triangle35_1.Location = formNewPos
@@ -506,9 +506,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle35_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle35_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -518,7 +518,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -544,10 +544,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle35_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_2.Top + 1
 
 
                     triangle35_2.Location = formNewPos
@@ -557,9 +557,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle35_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle35_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -569,7 +569,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -595,10 +595,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle35_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_3.Top + 1
 
 
                     triangle35_3.Location = formNewPos
@@ -608,9 +608,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle35_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle35_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -620,7 +620,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -646,10 +646,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle35_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_4.Top + 1
 
 
                     triangle35_4.Location = formNewPos
@@ -659,9 +659,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle35_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle35_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -671,7 +671,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -697,10 +697,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle35_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_5.Top + 1
 
 
                     triangle35_5.Location = formNewPos
@@ -710,9 +710,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle35_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle35_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -722,7 +722,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -740,18 +740,18 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same drag logic as triangle33_4, applied to triangle35_6. Its nudges start from the shared
-    ''' formNewPos.
+    ''' Same drag logic as triangle33_4, applied to triangle35_6. Its nudges start from its own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle35_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle35_6.MouseMoveEvent
         triangle35_6.BringToFront()
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle35_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_6.Top + 1
 
 
                     triangle35_6.Location = formNewPos
@@ -761,9 +761,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle35_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle35_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -773,7 +773,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -799,10 +799,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle36_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_1.Top + 1
 
 
                     triangle36_1.Location = formNewPos
@@ -812,9 +812,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle36_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle36_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle36_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -824,7 +824,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -850,10 +850,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle36_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_2.Top + 1
 
 
                     triangle36_2.Location = formNewPos
@@ -863,9 +863,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle36_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle36_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle36_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -875,7 +875,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -901,10 +901,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle36_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_3.Top + 1
 
 
                     triangle36_3.Location = formNewPos
@@ -914,9 +914,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle36_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle36_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle36_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -926,7 +926,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 
@@ -952,10 +952,10 @@ Partial Public Class jeua2
         If e.button = 1 Then
 
             If (_mouseDown) Then
-                If triangle36_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_4.Top + 1
 
 
                     triangle36_4.Location = formNewPos
@@ -965,9 +965,9 @@ Partial Public Class jeua2
 
                 Else
 
-                    If triangle36_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle36_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle36_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
 
 
@@ -977,7 +977,7 @@ Partial Public Class jeua2
                         MouseCurrentPos = MouseNewPos
 
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 

@@ -15,36 +15,36 @@ Partial Public Class jeua2
         ' The test is for equality, so only a button value of exactly 1 lets the piece move.
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                ' The threshold is the form's own Top plus one pixel, and the piece's Top is
-                ' compared against it as it stands.
-                If (Me.triangle36_5.Top <= Me.Top + 1) Then
-                    ' Control.MousePosition gives the cursor in screen coordinates. It is read
-                    ' fresh here rather than taken from e.
-                    MouseNewPos = Control.MousePosition
+                ' The threshold is Panel1's top edge plus one pixel, and the piece's Top,
+                ' measured in Panel1, is compared against it as it stands.
+                If (Me.triangle36_5.Top <= 1) Then
+                    ' Control.MousePosition gives the cursor in screen coordinates, converted here
+                    ' to Panel1's. It is read fresh rather than taken from e.
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not come from the cursor here. It is the previous formNewPos.Y plus
-                    ' one. For example, formNewPos at (280, 40) with the cursor at (300, 120)
-                    ' gives a new location of (300, 41). While this branch keeps firing, Y climbs
+                    ' Y does not come from the cursor here. It is the piece's own Top plus
+                    ' one. For example, the piece at (280, 0) with the cursor at (300, 0)
+                    ' gives a new location of (300, 1). While this branch keeps firing, Y climbs
                     ' one pixel per event whatever the cursor does vertically.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle36_5.Top + 1
                     Me.triangle36_5.Location = formNewPos
                     ' formPos and MouseCurrentPos are overwritten in every branch. They always
                     ' hold the last location set on any piece and the last cursor position read.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle36_5.Left <= Me.Left + 1) Then
+                ElseIf (Me.triangle36_5.Left <= 1) Then
                     ' This is reached only when the top threshold did not hold.
-                    MouseNewPos = Control.MousePosition
-                    ' This mirrors the top branch: X is the previous formNewPos.X plus one, and Y
-                    ' follows the cursor. For example, formNewPos at (10, 90) with the cursor at
-                    ' (5, 200) gives (11, 200).
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    ' This mirrors the top branch: X is the piece's own Left plus one, and Y
+                    ' follows the cursor. For example, the piece at (1, 90) with the cursor at
+                    ' (0, 200) gives (2, 200).
+                    formNewPos.X = Me.triangle36_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle36_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     ' Free move: both coordinates come straight from the cursor, so any value
                     ' carried over in formNewPos is discarded.
                     formNewPos.X = MouseNewPos.X
@@ -68,22 +68,22 @@ Partial Public Class jeua2
         Me.triangle36_6.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle36_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle36_6.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle36_6.Top + 1
                     Me.triangle36_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle36_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle36_6.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle36_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle36_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle36_6.Location = formNewPos
@@ -96,29 +96,29 @@ Partial Public Class jeua2
     End Sub
     ''' <summary>
     ''' Same logic as triangle36_5. In the edge branches, the clamped coordinate comes from the
-    ''' shared formNewPos, which may have been last set by another piece.
+    ''' piece's own Top or Left.
     ''' </summary>
     Private Sub triangle37_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle37_1.MouseMoveEvent
         Dim MOUSEMOVE As New System.Drawing.Point
         Me.triangle37_1.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle37_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle37_1.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle37_1.Top + 1
                     Me.triangle37_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle37_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle37_1.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle37_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_1.Location = formNewPos
@@ -137,22 +137,22 @@ Partial Public Class jeua2
         Me.triangle37_2.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle37_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle37_2.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle37_2.Top + 1
                     Me.triangle37_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle37_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle37_2.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle37_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_2.Location = formNewPos
@@ -172,22 +172,22 @@ Partial Public Class jeua2
         Me.triangle37_3.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle37_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle37_3.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle37_3.Top + 1
                     Me.triangle37_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle37_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle37_3.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle37_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_3.Location = formNewPos
@@ -207,22 +207,22 @@ Partial Public Class jeua2
         Me.triangle37_4.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle37_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle37_4.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle37_4.Top + 1
                     Me.triangle37_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle37_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle37_4.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle37_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_4.Location = formNewPos
@@ -242,22 +242,22 @@ Partial Public Class jeua2
         Me.triangle37_5.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle37_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle37_5.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle37_5.Top + 1
                     Me.triangle37_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle37_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle37_5.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle37_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_5.Location = formNewPos
@@ -277,22 +277,22 @@ Partial Public Class jeua2
         Me.triangle37_6.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle37_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle37_6.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle37_6.Top + 1
                     Me.triangle37_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle37_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle37_6.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle37_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle37_6.Location = formNewPos
@@ -311,22 +311,22 @@ Partial Public Class jeua2
         Me.triangle38_1.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle38_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle38_1.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle38_1.Top + 1
                     Me.triangle38_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle38_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle38_1.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle38_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_1.Location = formNewPos
@@ -338,30 +338,30 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same logic as triangle36_5. The threshold tests compare the piece's Top and Left with the
-    ''' form's Top and Left plus one.
+    ''' Same logic as triangle36_5. The threshold tests compare the piece's Top and Left with
+    ''' Panel1's top and left edges plus one.
     ''' </summary>
     Private Sub triangle38_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle38_2.MouseMoveEvent
         Dim MOUSEMOVE As New System.Drawing.Point
         Me.triangle38_2.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle38_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle38_2.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle38_2.Top + 1
                     Me.triangle38_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle38_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle38_2.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle38_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_2.Location = formNewPos
@@ -381,22 +381,22 @@ Partial Public Class jeua2
         Me.triangle38_3.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle38_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle38_3.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle38_3.Top + 1
                     Me.triangle38_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle38_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle38_3.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle38_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_3.Location = formNewPos
@@ -415,22 +415,22 @@ Partial Public Class jeua2
         Me.triangle38_4.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle38_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle38_4.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle38_4.Top + 1
                     Me.triangle38_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle38_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle38_4.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle38_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_4.Location = formNewPos
@@ -442,30 +442,29 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same logic as triangle36_5. The shared formNewPos links this piece's edge behaviour to the
-    ''' last piece moved.
+    ''' Same logic as triangle36_5. Its edge nudges build on its own Top and Left.
     ''' </summary>
     Private Sub triangle38_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle38_5.MouseMoveEvent
         Dim MOUSEMOVE As New System.Drawing.Point
         Me.triangle38_5.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle38_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle38_5.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle38_5.Top + 1
                     Me.triangle38_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle38_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle38_5.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle38_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_5.Location = formNewPos
@@ -484,22 +483,22 @@ Partial Public Class jeua2
         Me.triangle38_6.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle38_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle38_6.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle38_6.Top + 1
                     Me.triangle38_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle38_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle38_6.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle38_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle38_6.Location = formNewPos
@@ -519,22 +518,22 @@ Partial Public Class jeua2
         Me.triangle39_1.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle39_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle39_1.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle39_1.Top + 1
                     Me.triangle39_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle39_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle39_1.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle39_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_1.Location = formNewPos
@@ -554,22 +553,22 @@ Partial Public Class jeua2
         Me.triangle39_2.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle39_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle39_2.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle39_2.Top + 1
                     Me.triangle39_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle39_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle39_2.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle39_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_2.Location = formNewPos
@@ -589,22 +588,22 @@ Partial Public Class jeua2
         Me.triangle39_3.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle39_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle39_3.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle39_3.Top + 1
                     Me.triangle39_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle39_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle39_3.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle39_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_3.Location = formNewPos
@@ -623,22 +622,22 @@ Partial Public Class jeua2
         Me.triangle39_4.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle39_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle39_4.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle39_4.Top + 1
                     Me.triangle39_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle39_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle39_4.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle39_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_4.Location = formNewPos
@@ -658,22 +657,22 @@ Partial Public Class jeua2
         Me.triangle39_5.BringToFront()
         If (e.button = 1) Then 'bouton gauche
             If _mouseDown Then
-                If (Me.triangle39_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (Me.triangle39_5.Top <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle39_5.Top + 1
                     Me.triangle39_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (Me.triangle39_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (Me.triangle39_5.Left <= 1) Then
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = Me.triangle39_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle39_5.Location = formNewPos

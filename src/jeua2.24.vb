@@ -17,25 +17,25 @@ Partial Public Class jeua2
             If _mouseDown Then 'this is when it is actually moving 
                 ' The top-edge test comes before the left-edge test. At the top-left corner the
                 ' piece is only pushed down, and its X still follows the cursor.
-                If triangle39_6.Top <= Me.Top + 1 Then
+                If triangle39_6.Top <= 1 Then
                     ' The position comes from the MousePosition property read at this moment, not
                     ' from coordinates carried in e.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y ignores the cursor and grows by one pixel per move event from the last
-                    ' value stored in formNewPos. For example, 10 becomes 11, then 12, for as long
-                    ' as the piece's Top stays within one pixel of the form's Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y ignores the cursor and grows by one pixel per move event from the piece's
+                    ' own Top. For example, 0 becomes 1, then 2, for as long
+                    ' as the piece's Top stays within one pixel of Panel1's top.
+                    formNewPos.Y = triangle39_6.Top + 1
                     triangle39_6.Location = formNewPos
                     ' Both fields are overwritten on every handled move, so they always hold the
                     ' values from the last event of whichever piece moved most recently.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' For example, an X of 5 becomes 6 on the next move event, and 7 on the one
-                    ' after, while the piece's Left stays within one pixel of the form's Left.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle39_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' For example, an X of 0 becomes 1 on the next move event, and 2 on the one
+                    ' after, while the piece's Left stays within one pixel of Panel1's left.
+                    formNewPos.X = triangle39_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_6.Location = formNewPos
                     formPos = formNewPos
@@ -43,7 +43,7 @@ Partial Public Class jeua2
                 Else
                     ' Away from both edges, the piece's Location is set straight to the cursor
                     ' position, with no offset kept from where the piece was grabbed.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_6.Location = formNewPos
@@ -69,16 +69,16 @@ Partial Public Class jeua2
                 ' Repainting here, ahead of the edge tests, means the top and left branches of
                 ' this handler are also redrawn.
                 Me.Refresh()
-                If triangle40_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_1.Top + 1
                     triangle40_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_1.Location = formNewPos
                     formPos = formNewPos
@@ -87,7 +87,7 @@ Partial Public Class jeua2
                     ' This second repaint comes before the new Location is set rather than after
                     ' it, so the frame drawn here still shows the piece at its previous spot.
                     Me.Refresh()
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_1.Location = formNewPos
@@ -104,22 +104,22 @@ Partial Public Class jeua2
         triangle40_2.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle40_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_2.Top + 1
                     triangle40_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_2.Location = formNewPos
@@ -137,22 +137,22 @@ Partial Public Class jeua2
         triangle40_3.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle40_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_3.Top + 1
                     triangle40_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_3.Location = formNewPos
@@ -170,22 +170,22 @@ Partial Public Class jeua2
         triangle40_4.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle40_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_4.Top + 1
                     triangle40_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_4.Location = formNewPos
@@ -203,22 +203,22 @@ Partial Public Class jeua2
         triangle40_5.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle40_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_5.Top + 1
                     triangle40_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_5.Location = formNewPos
@@ -236,22 +236,22 @@ Partial Public Class jeua2
         triangle40_6.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle40_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_6.Top + 1
                     triangle40_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_6.Location = formNewPos
@@ -269,22 +269,22 @@ Partial Public Class jeua2
         triangle41_1.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle41_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_1.Top + 1
                     triangle41_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_1.Location = formNewPos
@@ -302,22 +302,22 @@ Partial Public Class jeua2
         triangle41_2.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle41_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_2.Top + 1
                     triangle41_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_2.Location = formNewPos
@@ -335,22 +335,22 @@ Partial Public Class jeua2
         triangle41_3.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle41_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_3.Top + 1
                     triangle41_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_3.Location = formNewPos
@@ -368,22 +368,22 @@ Partial Public Class jeua2
         triangle41_4.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle41_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_4.Top + 1
                     triangle41_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_4.Location = formNewPos
@@ -401,22 +401,22 @@ Partial Public Class jeua2
         triangle41_5.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle41_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_5.Top + 1
                     triangle41_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_5.Location = formNewPos
@@ -434,22 +434,22 @@ Partial Public Class jeua2
         triangle41_6.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle41_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_6.Top + 1
                     triangle41_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_6.Location = formNewPos
@@ -467,22 +467,22 @@ Partial Public Class jeua2
         triangle42_1.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle42_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_1.Top + 1
                     triangle42_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_1.Location = formNewPos
@@ -500,22 +500,22 @@ Partial Public Class jeua2
         triangle42_2.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle42_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_2.Top + 1
                     triangle42_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_2.Location = formNewPos
@@ -533,22 +533,22 @@ Partial Public Class jeua2
         triangle42_3.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle42_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_3.Top + 1
                     triangle42_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_3.Location = formNewPos
@@ -566,22 +566,22 @@ Partial Public Class jeua2
         triangle42_4.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle42_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_4.Top + 1
                     triangle42_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_4.Location = formNewPos
@@ -599,22 +599,22 @@ Partial Public Class jeua2
         triangle42_5.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle42_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_5.Top + 1
                     triangle42_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_5.Location = formNewPos
@@ -632,22 +632,22 @@ Partial Public Class jeua2
         triangle42_6.BringToFront()
         If e.button = 1 Then 'left mouse pressed 
             If _mouseDown Then 'this is when it is actually moving 
-                If triangle42_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_6.Top + 1
                     triangle42_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_6.Location = formNewPos

@@ -18,29 +18,29 @@ Partial Public Class jeua2
             If _mouseDown Then
                 ' The top test comes first, so a piece at both the top and the left edge is only
                 ' pushed down in this event. Its X still follows the cursor.
-                If triangle43_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle43_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows by one per move event instead of jumping to the cursor. If the last
-                    ' applied Y was 40, this event places the piece at 41 and the next at 42, for
+                    ' Y grows by one per move event instead of jumping to the cursor. If the piece's
+                    ' Top is 0, this event places the piece at 1 and the next at 2, for
                     ' as long as the test above keeps holding.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_1.Top + 1
                     triangle43_1.Location = formNewPos
                     ' formPos and MouseCurrentPos are kept in step with formNewPos and MouseNewPos
                     ' in all three branches.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' Same nudge on X. A last applied X of 15 becomes 16 here, while Y tracks the
+                ElseIf triangle43_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' Same nudge on X. A Left of 1 becomes 2 here, while Y tracks the
                     ' cursor.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle43_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     ' The cursor position is used as-is, with no offset from where the piece was
@@ -64,22 +64,22 @@ Partial Public Class jeua2
         triangle43_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle43_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle43_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_2.Top + 1
                     triangle43_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle43_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_2.Location = formNewPos
@@ -99,22 +99,22 @@ Partial Public Class jeua2
         triangle43_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle43_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle43_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_3.Top + 1
                     triangle43_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle43_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_3.Location = formNewPos
@@ -127,29 +127,29 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Drags triangle43_4 by the triangle43_1 rules. The edge nudge builds on the shared
-    ''' formNewPos, so it can start from a position set while another piece was dragged.
+    ''' Drags triangle43_4 by the triangle43_1 rules. The edge nudge builds on the piece's
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle43_4_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle43_4.MouseMoveEvent
         triangle43_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle43_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle43_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_4.Top + 1
                     triangle43_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle43_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_4.Location = formNewPos
@@ -169,22 +169,22 @@ Partial Public Class jeua2
         triangle43_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle43_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle43_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_5.Top + 1
                     triangle43_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle43_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_5.Location = formNewPos
@@ -204,22 +204,22 @@ Partial Public Class jeua2
         triangle43_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle43_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle43_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_6.Top + 1
                     triangle43_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle43_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_6.Location = formNewPos
@@ -239,22 +239,22 @@ Partial Public Class jeua2
         triangle44_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle44_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle44_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_1.Top + 1
                     triangle44_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle44_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_1.Location = formNewPos
@@ -274,22 +274,22 @@ Partial Public Class jeua2
         triangle44_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle44_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle44_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_2.Top + 1
                     triangle44_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle44_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_2.Location = formNewPos
@@ -309,22 +309,22 @@ Partial Public Class jeua2
         triangle44_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle44_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle44_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_3.Top + 1
                     triangle44_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle44_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_3.Location = formNewPos
@@ -344,22 +344,22 @@ Partial Public Class jeua2
         triangle44_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle44_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle44_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_4.Top + 1
                     triangle44_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle44_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_4.Location = formNewPos
@@ -379,22 +379,22 @@ Partial Public Class jeua2
         triangle44_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle44_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle44_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_5.Top + 1
                     triangle44_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle44_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_5.Location = formNewPos
@@ -414,22 +414,22 @@ Partial Public Class jeua2
         triangle44_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle44_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle44_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_6.Top + 1
                     triangle44_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle44_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_6.Location = formNewPos
@@ -449,22 +449,22 @@ Partial Public Class jeua2
         triangle45_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle45_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle45_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_1.Top + 1
                     triangle45_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle45_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_1.Location = formNewPos
@@ -484,22 +484,22 @@ Partial Public Class jeua2
         triangle45_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle45_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle45_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_2.Top + 1
                     triangle45_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle45_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_2.Location = formNewPos
@@ -519,22 +519,22 @@ Partial Public Class jeua2
         triangle45_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle45_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle45_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_3.Top + 1
                     triangle45_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle45_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_3.Location = formNewPos
@@ -554,22 +554,22 @@ Partial Public Class jeua2
         triangle45_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle45_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle45_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_4.Top + 1
                     triangle45_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle45_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_4.Location = formNewPos
@@ -589,22 +589,22 @@ Partial Public Class jeua2
         triangle45_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle45_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle45_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_5.Top + 1
                     triangle45_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle45_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_5.Location = formNewPos
@@ -624,22 +624,22 @@ Partial Public Class jeua2
         triangle45_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle45_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle45_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_6.Top + 1
                     triangle45_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle45_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_6.Location = formNewPos
@@ -658,22 +658,22 @@ Partial Public Class jeua2
         triangle46_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle46_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle46_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_1.Top + 1
                     triangle46_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle46_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_1.Location = formNewPos

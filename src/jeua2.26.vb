@@ -18,36 +18,34 @@ Partial Public Class jeua2
             If _mouseDown Then
                 ' The top edge is tested before the left edge, so a piece that meets both
                 ' conditions gets only the vertical nudge on this event. The test allows one pixel
-                ' of slack: with Me.Top at 100, a piece Top of 101 or less takes this branch.
-                If (triangle46_2.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                ' of slack: a piece Top of 1 or less takes this branch.
+                If (triangle46_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not come from the pointer here. It grows by one from whatever the
-                    ' last handler stored, so while the piece stays in this branch it creeps down
-                    ' one pixel per move event. With a stored Y of 40, three move events place it
-                    ' at 41, 42 and 43, and the pointer's Y is ignored.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y does not come from the pointer here. It grows by one from the piece's
+                    ' own Top, so while the piece stays in this branch it creeps down
+                    ' one pixel per move event. With a Top of 0, two move events place it
+                    ' at 1 and 2, and the pointer's Y is ignored.
+                    formNewPos.Y = triangle46_2.Top + 1
                     ' Location is the piece's top-left corner, so the piece jumps to put that
                     ' corner on the point. The offset at which the piece was first grabbed is not
                     ' kept.
                     triangle46_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle46_2.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    ' X grows by one from the stored value instead of following the pointer, so
+                ElseIf (triangle46_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X grows by one from the piece's own Left instead of following the pointer, so
                     ' the piece moves one pixel to the right per move event while Y tracks the
-                    ' pointer. With a stored X of 10, two events give X 11 and then 12.
-                    formNewPos.X = formNewPos.X + 1
+                    ' pointer. With a Left of 0, two events give X 1 and then 2.
+                    formNewPos.X = triangle46_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
-                    ' Both coordinates follow the pointer here. This also resets the running value
-                    ' that the edge branches add one to, so after a free move the next nudge
-                    ' starts from the pointer's point.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Both coordinates follow the pointer here.
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_2.Location = formNewPos
@@ -71,22 +69,22 @@ Partial Public Class jeua2
         triangle46_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle46_3.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle46_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_3.Top + 1
                     triangle46_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle46_3.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle46_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_3.Location = formNewPos
@@ -101,28 +99,28 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' This repeats the drag rules of triangle46_2_MouseMoveEvent for triangle46_4. A nudge here
-    ''' continues from the last point stored by any piece.
+    ''' continues from this piece's own Top or Left.
     ''' </summary>
     Private Sub triangle46_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle46_4.MouseMoveEvent
         triangle46_4.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle46_4.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle46_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_4.Top + 1
                     triangle46_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle46_4.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle46_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_4.Location = formNewPos
@@ -143,22 +141,22 @@ Partial Public Class jeua2
         triangle46_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle46_5.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle46_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_5.Top + 1
                     triangle46_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle46_5.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle46_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_5.Location = formNewPos
@@ -179,22 +177,22 @@ Partial Public Class jeua2
         triangle46_6.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle46_6.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle46_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_6.Top + 1
                     triangle46_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle46_6.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle46_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_6.Location = formNewPos
@@ -215,22 +213,22 @@ Partial Public Class jeua2
         triangle47_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle47_1.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle47_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_1.Top + 1
                     triangle47_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle47_1.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle47_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_1.Location = formNewPos
@@ -251,22 +249,22 @@ Partial Public Class jeua2
         triangle47_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle47_2.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle47_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_2.Top + 1
                     triangle47_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle47_2.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle47_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_2.Location = formNewPos
@@ -287,22 +285,22 @@ Partial Public Class jeua2
         triangle47_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle47_3.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle47_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_3.Top + 1
                     triangle47_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle47_3.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle47_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_3.Location = formNewPos
@@ -323,22 +321,22 @@ Partial Public Class jeua2
         triangle47_4.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle47_4.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle47_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_4.Top + 1
                     triangle47_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle47_4.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle47_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_4.Location = formNewPos
@@ -359,22 +357,22 @@ Partial Public Class jeua2
         triangle47_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle47_5.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle47_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_5.Top + 1
                     triangle47_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle47_5.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle47_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_5.Location = formNewPos
@@ -395,22 +393,22 @@ Partial Public Class jeua2
         triangle47_6.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle47_6.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle47_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_6.Top + 1
                     triangle47_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle47_6.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle47_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_6.Location = formNewPos
@@ -425,28 +423,28 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' This repeats the drag rules of triangle46_2_MouseMoveEvent for triangle48_1. An edge nudge
-    ''' adds one pixel to the last stored coordinate.
+    ''' adds one pixel to the piece's own coordinate.
     ''' </summary>
     Private Sub triangle48_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle48_1.MouseMoveEvent
         triangle48_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle48_1.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle48_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_1.Top + 1
                     triangle48_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle48_1.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle48_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_1.Location = formNewPos
@@ -467,22 +465,22 @@ Partial Public Class jeua2
         triangle48_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle48_2.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle48_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_2.Top + 1
                     triangle48_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle48_2.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle48_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_2.Location = formNewPos
@@ -503,22 +501,22 @@ Partial Public Class jeua2
         triangle48_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle48_3.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle48_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_3.Top + 1
                     triangle48_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle48_3.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle48_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_3.Location = formNewPos
@@ -539,22 +537,22 @@ Partial Public Class jeua2
         triangle48_4.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle48_4.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle48_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_4.Top + 1
                     triangle48_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle48_4.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle48_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_4.Location = formNewPos
@@ -575,22 +573,22 @@ Partial Public Class jeua2
         triangle48_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle48_5.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle48_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_5.Top + 1
                     triangle48_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle48_5.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle48_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_5.Location = formNewPos
@@ -611,22 +609,22 @@ Partial Public Class jeua2
         triangle48_6.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle48_6.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle48_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_6.Top + 1
                     triangle48_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle48_6.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle48_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_6.Location = formNewPos
@@ -641,28 +639,28 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' This repeats the drag rules of triangle46_2_MouseMoveEvent for triangle49_1. A nudge here
-    ''' continues from the last point stored by any piece.
+    ''' continues from this piece's own Top or Left.
     ''' </summary>
     Private Sub triangle49_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle49_1.MouseMoveEvent
         triangle49_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle49_1.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle49_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_1.Top + 1
                     triangle49_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle49_1.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle49_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_1.Location = formNewPos
@@ -683,22 +681,22 @@ Partial Public Class jeua2
         triangle49_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If (triangle49_2.Top <= (Me.Top + 1)) Then
-                    MouseNewPos = MousePosition
+                If (triangle49_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_2.Top + 1
                     triangle49_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle49_2.Left <= (Me.Left + 1)) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle49_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_2.Location = formNewPos

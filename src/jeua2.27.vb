@@ -3,7 +3,7 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Moves triangle49_3 with the cursor while the left button is held. It pushes the piece back
-    ''' one pixel when its top or left edge reaches the form's top or left plus one.
+    ''' one pixel when its top or left edge reaches the board's top or left plus one.
     ''' </summary>
     Private Sub triangle49_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle49_3.MouseMoveEvent
 
@@ -15,18 +15,18 @@ Partial Public Class jeua2
         If (e.button = 1) Then
             If _mouseDown Then
                 ' The top check comes first. A piece at both the top and the left limit takes this
-                ' branch, so only Y is nudged and X keeps following the cursor. Me.Top is the
-                ' form's position on the screen, and the piece's Top is within its parent.
-                If triangle49_3.Top <= Me.Top + 1 Then
-                    ' Control.MousePosition is in screen coordinates. It is copied unchanged into
-                    ' the piece's Location, which is measured from the parent's corner.
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                ' branch, so only Y is nudged and X keeps following the cursor. The limit is
+                ' Panel1's top edge, where the piece's Top, within its parent, is 0.
+                If triangle49_3.Top <= 1 Then
+                    ' Control.MousePosition is in screen coordinates. It is converted to Panel1's,
+                    ' those of the piece's Location, which is measured from the parent's corner.
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is the last stored Y plus one, not the cursor's Y. The piece steps down
-                    ' one pixel per move event while the condition holds. With Me.Top = 100 and a
-                    ' stored Y of 99, successive events give 100, 101 and 102, and at 102 the free
+                    ' Y is the piece's own Top plus one, not the cursor's Y. The piece steps down
+                    ' one pixel per move event while the condition holds. With a
+                    ' Top of -1, successive events give 0, 1 and 2, and at 2 the free
                     ' branch takes over.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_3.Top + 1
                     ' Setting Location moves the piece's top-left corner. That changes the Top and
                     ' Left values tested on the next event.
                     triangle49_3.Location = formNewPos
@@ -34,11 +34,11 @@ Partial Public Class jeua2
                     ' equal to the last placed position and the last sampled cursor.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle49_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    ' The same stepping as for Y above. With Me.Left = 50 and a stored X of 50,
-                    ' events give 51, then 52, and the free branch takes over.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    ' The same stepping as for Y above. With a Left of 0,
+                    ' events give 1, then 2, and the free branch takes over.
+                    formNewPos.X = triangle49_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_3.Location = formNewPos
                     formPos = formNewPos
@@ -46,7 +46,7 @@ Partial Public Class jeua2
                 Else
                     ' Free movement: both coordinates follow the cursor directly, with no offset
                     ' for where on the piece it was grabbed.
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_3.Location = formNewPos
@@ -69,22 +69,22 @@ Partial Public Class jeua2
             If _mouseDown Then
                 ' Top is tested before Left, as in every handler, so the top limit wins at the
                 ' corner.
-                If triangle49_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle49_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_4.Top + 1
                     triangle49_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle49_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle49_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_4.Location = formNewPos
@@ -103,23 +103,23 @@ Partial Public Class jeua2
         triangle49_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle49_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle49_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Adds to the shared stored Y, not to this piece's own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Adds to this piece's own Top.
+                    formNewPos.Y = triangle49_5.Top + 1
                     triangle49_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle49_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle49_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_5.Location = formNewPos
@@ -138,22 +138,22 @@ Partial Public Class jeua2
         triangle49_6.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle49_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle49_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_6.Top + 1
                     triangle49_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle49_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle49_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_6.Location = formNewPos
@@ -172,22 +172,22 @@ Partial Public Class jeua2
         triangle50_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle50_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle50_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_1.Top + 1
                     triangle50_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle50_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle50_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_1.Location = formNewPos
@@ -206,22 +206,22 @@ Partial Public Class jeua2
         triangle50_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle50_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle50_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_2.Top + 1
                     triangle50_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle50_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle50_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_2.Location = formNewPos
@@ -240,22 +240,22 @@ Partial Public Class jeua2
         triangle50_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle50_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle50_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_3.Top + 1
                     triangle50_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle50_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle50_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_3.Location = formNewPos
@@ -274,22 +274,22 @@ Partial Public Class jeua2
         triangle50_4.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle50_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle50_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_4.Top + 1
                     triangle50_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle50_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle50_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_4.Location = formNewPos
@@ -308,22 +308,22 @@ Partial Public Class jeua2
         triangle50_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle50_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle50_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_5.Top + 1
                     triangle50_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle50_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle50_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_5.Location = formNewPos
@@ -342,22 +342,22 @@ Partial Public Class jeua2
         triangle50_6.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle50_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle50_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_6.Top + 1
                     triangle50_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle50_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle50_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_6.Location = formNewPos
@@ -376,22 +376,22 @@ Partial Public Class jeua2
         triangle51_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle51_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle51_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_1.Top + 1
                     triangle51_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle51_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle51_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_1.Location = formNewPos
@@ -410,22 +410,22 @@ Partial Public Class jeua2
         triangle51_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle51_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle51_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_2.Top + 1
                     triangle51_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle51_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle51_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_2.Location = formNewPos
@@ -444,22 +444,22 @@ Partial Public Class jeua2
         triangle51_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle51_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle51_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_3.Top + 1
                     triangle51_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle51_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle51_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_3.Location = formNewPos
@@ -478,22 +478,22 @@ Partial Public Class jeua2
         triangle51_4.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle51_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle51_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_4.Top + 1
                     triangle51_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle51_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle51_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_4.Location = formNewPos
@@ -512,22 +512,22 @@ Partial Public Class jeua2
         triangle51_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle51_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle51_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_5.Top + 1
                     triangle51_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle51_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle51_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_5.Location = formNewPos
@@ -546,22 +546,22 @@ Partial Public Class jeua2
         triangle51_6.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle51_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle51_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_6.Top + 1
                     triangle51_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle51_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle51_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_6.Location = formNewPos
@@ -580,22 +580,22 @@ Partial Public Class jeua2
         triangle52_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle52_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle52_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_1.Top + 1
                     triangle52_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle52_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_1.Location = formNewPos
@@ -614,22 +614,22 @@ Partial Public Class jeua2
         triangle52_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle52_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle52_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_2.Top + 1
                     triangle52_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle52_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_2.Location = formNewPos
@@ -649,22 +649,22 @@ Partial Public Class jeua2
         triangle52_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown Then
-                If triangle52_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle52_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_3.Top + 1
                     triangle52_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle52_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_3.Location = formNewPos

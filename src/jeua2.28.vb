@@ -16,36 +16,35 @@ Partial Public Class jeua2
             If _mouseDown = True Then
                 ' The top test runs before the left test. A piece past both edges therefore gets
                 ' only the vertical nudge in this event, and its X follows the mouse. The <= with
-                ' the +1 means a piece within one pixel of Me.Top already counts as at the edge.
-                If triangle52_4.Top <= Me.Top + 1 Then
+                ' the +1 means a piece within one pixel of Panel1's top already counts as at the edge.
+                If triangle52_4.Top <= 1 Then
                     ' The mouse is read fresh on every event rather than derived from
                     ' MouseCurrentPos, so skipped events do not accumulate error.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' formNewPos is shared by all handlers, so this adds 1 to the Y last written
-                    ' by any piece, not to this piece's own Top. Example: formNewPos at (120, 40)
-                    ' with the mouse at (300, 500) gives (300, 41). Each further move event while
+                    ' This adds 1 to this piece's own Top. Example: the piece at (120, 0)
+                    ' with the mouse at (300, 0) gives (300, 1). Each further move event while
                     ' the top test holds adds one more pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_4.Top + 1
                     triangle52_4.Location = formNewPos
                     ' formPos and MouseCurrentPos are updated on every branch. After any handler
                     ' they match the last placement and the last mouse reading, whichever piece
                     ' was moved.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' Mirror of the top nudge: X steps one past the last shared value while Y
-                    ' follows the mouse. Example: formNewPos.X of 15 becomes 16, and the mouse Y
+                ElseIf triangle52_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Mirror of the top nudge: X steps one past the piece's own Left while Y
+                    ' follows the mouse. Example: a Left of 1 becomes 2, and the mouse Y
                     ' is used unchanged.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle52_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Neither edge is reached, so the piece follows the mouse on both axes.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_4.Location = formNewPos
@@ -61,28 +60,28 @@ Partial Public Class jeua2
 
     ''' <summary>
     ''' Same rules as triangle52_4_MouseMoveEvent, applied to triangle52_5. It writes the same
-    ''' shared fields, so its nudge continues from whatever the last handler left.
+    ''' shared fields; its nudge continues from its own Top or Left.
     ''' </summary>
     Private Sub triangle52_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle52_5.MouseMoveEvent
         triangle52_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle52_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle52_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_5.Top + 1
                     triangle52_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_5.Location = formNewPos
@@ -102,22 +101,22 @@ Partial Public Class jeua2
         triangle52_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle52_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle52_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_6.Top + 1
                     triangle52_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_6.Location = formNewPos
@@ -137,22 +136,22 @@ Partial Public Class jeua2
         triangle53_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle53_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_1.Top + 1
                     triangle53_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_1.Location = formNewPos
@@ -172,22 +171,22 @@ Partial Public Class jeua2
         triangle53_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle53_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_2.Top + 1
                     triangle53_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_2.Location = formNewPos
@@ -207,22 +206,22 @@ Partial Public Class jeua2
         triangle53_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle53_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_3.Top + 1
                     triangle53_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_3.Location = formNewPos
@@ -242,22 +241,22 @@ Partial Public Class jeua2
         triangle53_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle53_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_4.Top + 1
                     triangle53_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_4.Location = formNewPos
@@ -277,22 +276,22 @@ Partial Public Class jeua2
         triangle53_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle53_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_5.Top + 1
                     triangle53_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_5.Location = formNewPos
@@ -312,22 +311,22 @@ Partial Public Class jeua2
         triangle53_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle53_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_6.Top + 1
                     triangle53_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_6.Location = formNewPos
@@ -347,22 +346,22 @@ Partial Public Class jeua2
         triangle54_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle54_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_1.Top + 1
                     triangle54_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_1.Location = formNewPos
@@ -382,22 +381,22 @@ Partial Public Class jeua2
         triangle54_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle54_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_2.Top + 1
                     triangle54_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_2.Location = formNewPos
@@ -417,22 +416,22 @@ Partial Public Class jeua2
         triangle54_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle54_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_3.Top + 1
                     triangle54_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_3.Location = formNewPos
@@ -452,22 +451,22 @@ Partial Public Class jeua2
         triangle54_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle54_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_4.Top + 1
                     triangle54_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_4.Location = formNewPos
@@ -487,22 +486,22 @@ Partial Public Class jeua2
         triangle54_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle54_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_5.Top + 1
                     triangle54_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_5.Location = formNewPos
@@ -522,22 +521,22 @@ Partial Public Class jeua2
         triangle54_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle54_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_6.Top + 1
                     triangle54_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_6.Location = formNewPos
@@ -557,22 +556,22 @@ Partial Public Class jeua2
         triangle55_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle55_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_1.Top + 1
                     triangle55_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_1.Location = formNewPos
@@ -592,22 +591,22 @@ Partial Public Class jeua2
         triangle55_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle55_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_2.Top + 1
                     triangle55_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_2.Location = formNewPos
@@ -627,22 +626,22 @@ Partial Public Class jeua2
         triangle55_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle55_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_3.Top + 1
                     triangle55_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_3.Location = formNewPos
@@ -662,22 +661,22 @@ Partial Public Class jeua2
         triangle55_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle55_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_4.Top + 1
                     triangle55_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_4.Location = formNewPos

@@ -17,29 +17,29 @@ Partial Public Class jeua2
             If _mouseDown = True Then
                 ' The top edge is tested before the left edge. At the corner where both hold, only
                 ' Y is nudged and X still follows the pointer. The test uses <=, so a piece
-                ' exactly one pixel below Me.Top, or anywhere above it, takes this branch.
-                If triangle55_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' exactly one pixel below Panel1's top, or anywhere above it, takes this branch.
+                If triangle55_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is one more than the stored formNewPos.Y, not the piece's current Top. For
-                    ' example, if the last event stored Y = 40, the piece goes to Y = 41 while X
+                    ' Y is one more than the piece's current Top. For
+                    ' example, with Top = 0, the piece goes to Y = 1 while X
                     ' jumps to the pointer's X. Each further event in this branch adds another
                     ' pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_5.Top + 1
                     triangle55_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top-edge rule for X. A stored X of 12 becomes 13, and Y
+                ElseIf triangle55_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top-edge rule for X. A Left of 1 becomes 2, and Y
                     ' follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle55_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' Away from both edges, both coordinates come straight from the pointer.
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -62,22 +62,22 @@ Partial Public Class jeua2
         triangle55_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle55_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_6.Top + 1
                     triangle55_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_6.Location = formNewPos
@@ -90,29 +90,29 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Same drag rule as triangle55_5, applied to triangle56_1. It writes the same shared fields,
-    ''' so its edge nudges build on whichever piece moved last.
+    ''' Same drag rule as triangle55_5, applied to triangle56_1. It writes the same shared fields;
+    ''' its edge nudges build on its own Top or Left.
     ''' </summary>
     Private Sub triangle56_1_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle56_1.MouseMoveEvent
         triangle56_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle56_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_1.Top + 1
                     triangle56_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_1.Location = formNewPos
@@ -132,22 +132,22 @@ Partial Public Class jeua2
         triangle56_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle56_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_2.Top + 1
                     triangle56_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_2.Location = formNewPos
@@ -167,22 +167,22 @@ Partial Public Class jeua2
         triangle56_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle56_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_3.Top + 1
                     triangle56_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_3.Location = formNewPos
@@ -202,22 +202,22 @@ Partial Public Class jeua2
         triangle56_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle56_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_4.Top + 1
                     triangle56_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_4.Location = formNewPos
@@ -237,22 +237,22 @@ Partial Public Class jeua2
         triangle56_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle56_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_5.Top + 1
                     triangle56_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_5.Location = formNewPos
@@ -265,29 +265,29 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Same drag rule as triangle55_5, applied to triangle56_6. Its edge branches add one to the
-    ''' shared formNewPos rather than to its own Location.
+    ''' Same drag rule as triangle55_5, applied to triangle56_6. Its edge branches add one to its
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle56_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle56_6.MouseMoveEvent
         triangle56_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle56_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_6.Top + 1
                     triangle56_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_6.Location = formNewPos
@@ -307,22 +307,22 @@ Partial Public Class jeua2
         triangle57_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle57_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_1.Top + 1
                     triangle57_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_1.Location = formNewPos
@@ -342,22 +342,22 @@ Partial Public Class jeua2
         triangle57_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle57_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_2.Top + 1
                     triangle57_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_2.Location = formNewPos
@@ -377,22 +377,22 @@ Partial Public Class jeua2
         triangle57_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle57_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_3.Top + 1
                     triangle57_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_3.Location = formNewPos
@@ -412,22 +412,22 @@ Partial Public Class jeua2
         triangle57_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle57_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_4.Top + 1
                     triangle57_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_4.Location = formNewPos
@@ -447,22 +447,22 @@ Partial Public Class jeua2
         triangle57_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle57_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_5.Top + 1
                     triangle57_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_5.Location = formNewPos
@@ -475,29 +475,29 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Same drag rule as triangle55_5, applied to triangle57_6. Its edge branches add one to the
-    ''' shared formNewPos rather than to its own Location.
+    ''' Same drag rule as triangle55_5, applied to triangle57_6. Its edge branches add one to its
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle57_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle57_6.MouseMoveEvent
         triangle57_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle57_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_6.Top + 1
                     triangle57_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_6.Location = formNewPos
@@ -517,22 +517,22 @@ Partial Public Class jeua2
         triangle58_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle58_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_1.Top + 1
                     triangle58_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_1.Location = formNewPos
@@ -552,22 +552,22 @@ Partial Public Class jeua2
         triangle58_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle58_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_2.Top + 1
                     triangle58_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_2.Location = formNewPos
@@ -587,22 +587,22 @@ Partial Public Class jeua2
         triangle58_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle58_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_3.Top + 1
                     triangle58_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_3.Location = formNewPos
@@ -622,22 +622,22 @@ Partial Public Class jeua2
         triangle58_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle58_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_4.Top + 1
                     triangle58_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_4.Location = formNewPos
@@ -657,22 +657,22 @@ Partial Public Class jeua2
         triangle58_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle58_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_5.Top + 1
                     triangle58_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_5.Location = formNewPos

@@ -18,26 +18,27 @@ Partial Public Class jeua2
 
                 ' The top test comes first. A piece that meets both the top and the left test
                 ' takes this branch, and only its Y is stepped.
-                If triangle58_6.Top <= Me.Top + 1 Then
+                If triangle58_6.Top <= 1 Then
                     ' Read fresh from Control.MousePosition on each event, which reports the
-                    ' cursor in screen coordinates, rather than taken from the event arguments.
-                    MouseNewPos = Control.MousePosition()
+                    ' cursor in screen coordinates, rather than taken from the event arguments,
+                    ' and converted to Panel1's coordinates, those of the piece's Location.
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    ' Y is stepped from the last stored position, not from the cursor. If
-                    ' formNewPos is (120, 5), the next location is (cursor X, 6), then (cursor X,
-                    ' 7), one pixel per move event while the test holds.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y is stepped from the piece's own Top, not from the cursor. If
+                    ' the piece is at (120, 0), the next location is (cursor X, 1), then (cursor X,
+                    ' 2), one pixel per move event while the test holds.
+                    formNewPos.Y = triangle58_6.Top + 1
                     ' Point is a structure, so the control receives a copy. Later changes to
                     ' formNewPos do not move this piece.
                     triangle58_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_6.Left <= Me.Left + 1 Then
+                ElseIf triangle58_6.Left <= 1 Then
                     ' X is stepped and Y follows the cursor. This is the mirror of the top case.
-                    MouseNewPos = Control.MousePosition()
-                    ' If formNewPos is (3, 80), the next location is (4, cursor Y), then (5,
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    ' If the piece is at (0, 80), the next location is (1, cursor Y), then (2,
                     ' cursor Y), one pixel per move event.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle58_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_6.Location = formNewPos
                     formPos = formNewPos
@@ -46,7 +47,7 @@ Partial Public Class jeua2
                     ' The piece's top-left corner is put on the cursor point itself, with no
                     ' offset for where the piece was grabbed. So the piece jumps on the first
                     ' move.
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_6.Location = formNewPos
@@ -73,22 +74,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle59_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle59_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_1.Top + 1
                     triangle59_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle59_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_1.Location = formNewPos
@@ -111,22 +112,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle59_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle59_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_2.Top + 1
                     triangle59_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle59_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_2.Location = formNewPos
@@ -140,8 +141,8 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the last position
-    ''' stored by any piece.
+    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the piece's own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle59_3_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle59_3.MouseMoveEvent
         triangle59_3.BringToFront()
@@ -149,22 +150,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle59_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle59_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_3.Top + 1
                     triangle59_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle59_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_3.Location = formNewPos
@@ -186,22 +187,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle59_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle59_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_4.Top + 1
                     triangle59_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle59_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_4.Location = formNewPos
@@ -224,22 +225,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle59_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle59_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_5.Top + 1
                     triangle59_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle59_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_5.Location = formNewPos
@@ -253,8 +254,8 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the last position
-    ''' stored by any piece.
+    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the piece's own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle59_6_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle59_6.MouseMoveEvent
         triangle59_6.BringToFront()
@@ -262,22 +263,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle59_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle59_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_6.Top + 1
                     triangle59_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle59_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_6.Location = formNewPos
@@ -300,22 +301,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle60_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle60_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_1.Top + 1
                     triangle60_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle60_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_1.Location = formNewPos
@@ -336,22 +337,22 @@ Partial Public Class jeua2
         triangle60_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle60_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle60_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_2.Top + 1
                     triangle60_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle60_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_2.Location = formNewPos
@@ -364,8 +365,8 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the last position
-    ''' stored by any piece.
+    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the piece's own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle60_3_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle60_3.MouseMoveEvent
         triangle60_3.BringToFront()
@@ -373,22 +374,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle60_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle60_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_3.Top + 1
                     triangle60_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle60_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_3.Location = formNewPos
@@ -409,22 +410,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle60_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle60_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_4.Top + 1
                     triangle60_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle60_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_4.Location = formNewPos
@@ -446,22 +447,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle60_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle60_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_5.Top + 1
                     triangle60_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle60_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_5.Location = formNewPos
@@ -474,8 +475,8 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the last position
-    ''' stored by any piece.
+    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the piece's own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle60_6_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle60_6.MouseMoveEvent
         triangle60_6.BringToFront()
@@ -483,22 +484,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle60_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle60_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_6.Top + 1
                     triangle60_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle60_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_6.Location = formNewPos
@@ -521,22 +522,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle61_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle61_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_1.Top + 1
                     triangle61_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle61_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_1.Location = formNewPos
@@ -559,22 +560,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle61_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle61_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_2.Top + 1
                     triangle61_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle61_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_2.Location = formNewPos
@@ -587,8 +588,8 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the last position
-    ''' stored by any piece.
+    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the piece's own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle61_3_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_3.MouseMoveEvent
         triangle61_3.BringToFront()
@@ -596,22 +597,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle61_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle61_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_3.Top + 1
                     triangle61_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle61_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_3.Location = formNewPos
@@ -632,22 +633,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle61_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle61_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_4.Top + 1
                     triangle61_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle61_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_4.Location = formNewPos
@@ -669,22 +670,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle61_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle61_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_5.Top + 1
                     triangle61_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle61_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_5.Location = formNewPos
@@ -697,8 +698,8 @@ Partial Public Class jeua2
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the last position
-    ''' stored by any piece.
+    ''' Same drag rules as triangle58_6_MouseMoveEvent. Edge steps continue from the piece's own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle61_6_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_6.MouseMoveEvent
         triangle61_6.BringToFront()
@@ -706,22 +707,22 @@ Partial Public Class jeua2
             If _mouseDown Then
 
 
-                If triangle61_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle61_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_6.Top + 1
                     triangle61_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                    formNewPos.X = triangle61_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_6.Location = formNewPos
