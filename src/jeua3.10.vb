@@ -16,12 +16,12 @@ Partial Public Class jeua3
             If _mouseDown = True Then 'if mouse is down
                 ' The top test is checked first. When it holds, the left test is skipped even if
                 ' the piece is also at the left edge, and X keeps following the pointer.
-                If triangle8_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y ignores the pointer here and steps 1 pixel down from the last formNewPos
-                    ' on each move event. For example, 40 becomes 41.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y ignores the pointer here and steps 1 pixel down from the piece's own Top
+                    ' on each move event. For example, 0 becomes 1.
+                    formNewPos.Y = triangle8_1.Top + 1
                     ' Point is a structure, so Location receives a copy. Later changes to
                     ' formNewPos do not move this piece.
                     Me.triangle8_1.Location = formNewPos
@@ -29,20 +29,20 @@ Partial Public Class jeua3
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' This test is reached only when the top test failed.
-                    If triangle8_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' X steps 1 pixel right from the last formNewPos on each move event, for
-                        ' example 12 becomes 13. Y follows the pointer.
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle8_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' X steps 1 pixel right from the piece's own Left on each move event, for
+                        ' example 1 becomes 2. Y follows the pointer.
+                        formNewPos.X = triangle8_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        ' MousePosition is in screen coordinates and becomes the Location as it
+                        ' MousePosition, converted to Panel1's coordinates, becomes the Location as it
                         ' is, with no grab offset. The piece's top-left corner goes to that point,
                         ' not the spot that was grabbed.
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_1.Location = formNewPos
@@ -66,25 +66,24 @@ Partial Public Class jeua3
         triangle8_2.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle8_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Steps down 1 from the shared formNewPos, which may have been set by another
-                    ' piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Steps down 1 from this piece's own Top.
+                    formNewPos.Y = triangle8_2.Top + 1
                     Me.triangle8_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle8_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_2.Location = formNewPos
@@ -98,32 +97,32 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle8_1. An edge nudge starts from the shared formNewPos, and only
-    ''' the free move calls Refresh.
+    ''' Same drag rules as triangle8_1. An edge nudge starts from the piece's own Top or Left, and
+    ''' only the free move calls Refresh.
     ''' </summary>
     Private Sub triangle8_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle8_3.MouseMoveEvent
         triangle8_3.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle8_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' 1 pixel down from the last formNewPos on each event. The pointer's Y is not
+                    ' 1 pixel down from the piece's own Top on each event. The pointer's Y is not
                     ' used in this branch.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_3.Top + 1
                     Me.triangle8_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle8_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_3.Location = formNewPos
@@ -143,23 +142,23 @@ Partial Public Class jeua3
         triangle8_4.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle8_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_4.Top + 1
                     Me.triangle8_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle8_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_4.Location = formNewPos
@@ -179,24 +178,24 @@ Partial Public Class jeua3
         triangle8_5.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle8_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' 1 pixel down per move event from the shared formNewPos.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' 1 pixel down per move event from the piece's own Top.
+                    formNewPos.Y = triangle8_5.Top + 1
                     Me.triangle8_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle8_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_5.Location = formNewPos
@@ -217,23 +216,23 @@ Partial Public Class jeua3
         triangle8_6.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle8_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_6.Top + 1
                     Me.triangle8_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle8_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle8_6.Location = formNewPos
@@ -255,24 +254,24 @@ Partial Public Class jeua3
         triangle9_1.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle9_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y comes from the shared formNewPos plus 1, not from the pointer.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y comes from the piece's own Top plus 1, not from the pointer.
+                    formNewPos.Y = triangle9_1.Top + 1
                     Me.triangle9_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle9_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_1.Location = formNewPos
@@ -292,23 +291,23 @@ Partial Public Class jeua3
         triangle9_2.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle9_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_2.Top + 1
                     Me.triangle9_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle9_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_2.Location = formNewPos
@@ -322,30 +321,30 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle8_1. The new Location is the pointer's screen position with no
+    ''' Same drag rules as triangle8_1. The new Location is the pointer's position in Panel1 with no
     ''' grab offset.
     ''' </summary>
     Private Sub triangle9_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle9_3.MouseMoveEvent
         triangle9_3.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle9_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_3.Top + 1
                     Me.triangle9_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle9_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_3.Location = formNewPos
@@ -359,29 +358,29 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle8_1. An edge nudge adds 1 to the last formNewPos on each event.
+    ''' Same drag rules as triangle8_1. An edge nudge adds 1 to the piece's own Top or Left on each event.
     ''' </summary>
     Private Sub triangle9_4_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle9_4.MouseMoveEvent
         triangle9_4.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle9_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_4.Top + 1
                     Me.triangle9_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle9_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_4.Location = formNewPos
@@ -401,23 +400,23 @@ Partial Public Class jeua3
         triangle9_5.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle9_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_5.Top + 1
                     Me.triangle9_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle9_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_5.Location = formNewPos
@@ -438,25 +437,25 @@ Partial Public Class jeua3
         triangle9_6.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle9_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_6.Top + 1
                     Me.triangle9_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle9_6.Left <= Me.Left + 1 Then
+                    If triangle9_6.Left <= 1 Then
                         ' Reached only when the top test failed. X steps right by 1 from the
-                        ' shared formNewPos.
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                        ' piece's own Left.
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle9_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle9_6.Location = formNewPos
@@ -478,24 +477,24 @@ Partial Public Class jeua3
         triangle10_1.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle10_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' 1 pixel down per event. The pointer's Y is not used here.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_1.Top + 1
                     Me.triangle10_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle10_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_1.Location = formNewPos
@@ -515,23 +514,23 @@ Partial Public Class jeua3
         triangle10_2.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle10_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_2.Top + 1
                     Me.triangle10_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle10_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_2.Location = formNewPos
@@ -551,23 +550,23 @@ Partial Public Class jeua3
         triangle10_3.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle10_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_3.Top + 1
                     Me.triangle10_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle10_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_3.Location = formNewPos
@@ -588,23 +587,23 @@ Partial Public Class jeua3
         triangle10_4.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle10_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_4.Top + 1
                     Me.triangle10_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle10_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_4.Location = formNewPos
@@ -624,23 +623,23 @@ Partial Public Class jeua3
         triangle10_5.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle10_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_5.Top + 1
                     Me.triangle10_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle10_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_5.Location = formNewPos
@@ -654,29 +653,29 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle8_1. An edge nudge starts from whichever piece moved last.
+    ''' Same drag rules as triangle8_1. An edge nudge starts from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle10_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle10_6.MouseMoveEvent
         triangle10_6.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle10_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_6.Top + 1
                     Me.triangle10_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle10_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle10_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle10_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle10_6.Location = formNewPos
@@ -698,26 +697,26 @@ Partial Public Class jeua3
         triangle11_1.BringToFront()
         If e.button = 1 Then 'we want left button to move
             If _mouseDown = True Then 'if mouse is down
-                If triangle11_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y steps down 1 from the shared formNewPos. For example, 40 becomes 41.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y steps down 1 from the piece's own Top. For example, 0 becomes 1.
+                    formNewPos.Y = triangle11_1.Top + 1
                     Me.triangle11_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle11_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' X steps right 1 from the shared formNewPos. For example, 12 becomes 13,
+                    If triangle11_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' X steps right 1 from the piece's own Left. For example, 1 becomes 2,
                         ' while Y follows the pointer.
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle11_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle11_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'if yes, we take the Point value (x,y)
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'if yes, we take the Point value (x,y)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         Me.triangle11_1.Location = formNewPos

@@ -17,28 +17,28 @@ Partial Public Class jeua3
       ' the button already held when the pointer enters a piece does nothing until the flag is
       ' True.
       If _mouseDown Then
-        ' The edge test allows one pixel of slack. With Me.Top at 100, a piece whose Top is 101 or
+        ' The edge test allows one pixel of slack: a piece whose Top is 1 or
         ' less takes this branch.
-        If triangle11_2.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle11_2.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          ' Y is stepped from the previous formNewPos, not from the pointer, so it grows by one
-          ' per move event while the piece stays in this branch. Example: formNewPos (50, 20) and
-          ' pointer (80, 15) give a new Location of (80, 21).
-          formNewPos.Y = formNewPos.Y + 1
+          ' Y is stepped from the piece's own Top, not from the pointer, so it grows by one
+          ' per move event while the piece stays in this branch. Example: the piece at (50, 0) and
+          ' pointer (80, 0) give a new Location of (80, 1).
+          formNewPos.Y = triangle11_2.Top + 1
           triangle11_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle11_2.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          ' Example: formNewPos (30, 60) and pointer (10, 90) give a new Location of (31, 90).
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle11_2.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          ' Example: the piece at (1, 60) and pointer (0, 90) give a new Location of (2, 90).
+          formNewPos.X = triangle11_2.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle11_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           ' No grab offset is kept, so the piece's top-left corner is placed exactly at the
           ' pointer position. Example: pointer (240, 130) gives Location (240, 130).
           formNewPos.X = MouseNewPos.X
@@ -62,22 +62,22 @@ Partial Public Class jeua3
     triangle11_3.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle11_3.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle11_3.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle11_3.Top + 1
           triangle11_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle11_3.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle11_3.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle11_3.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle11_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle11_3.Location = formNewPos
@@ -96,22 +96,22 @@ Partial Public Class jeua3
     triangle11_4.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle11_4.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle11_4.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle11_4.Top + 1
           triangle11_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle11_4.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle11_4.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle11_4.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle11_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle11_4.Location = formNewPos
@@ -130,22 +130,22 @@ Partial Public Class jeua3
     triangle11_5.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle11_5.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle11_5.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle11_5.Top + 1
           triangle11_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle11_5.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle11_5.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle11_5.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle11_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle11_5.Location = formNewPos
@@ -164,22 +164,22 @@ Partial Public Class jeua3
     triangle11_6.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle11_6.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle11_6.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle11_6.Top + 1
           triangle11_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle11_6.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle11_6.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle11_6.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle11_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle11_6.Location = formNewPos
@@ -198,22 +198,22 @@ Partial Public Class jeua3
     triangle12_1.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle12_1.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle12_1.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle12_1.Top + 1
           triangle12_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle12_1.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle12_1.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle12_1.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle12_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle12_1.Location = formNewPos
@@ -232,22 +232,22 @@ Partial Public Class jeua3
     triangle12_2.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle12_2.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle12_2.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle12_2.Top + 1
           triangle12_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle12_2.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle12_2.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle12_2.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle12_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle12_2.Location = formNewPos
@@ -266,22 +266,22 @@ Partial Public Class jeua3
     triangle12_3.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle12_3.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle12_3.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle12_3.Top + 1
           triangle12_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle12_3.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle12_3.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle12_3.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle12_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle12_3.Location = formNewPos
@@ -300,22 +300,22 @@ Partial Public Class jeua3
     triangle12_4.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle12_4.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle12_4.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle12_4.Top + 1
           triangle12_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle12_4.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle12_4.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle12_4.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle12_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle12_4.Location = formNewPos
@@ -334,22 +334,22 @@ Partial Public Class jeua3
     triangle12_5.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle12_5.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle12_5.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle12_5.Top + 1
           triangle12_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle12_5.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle12_5.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle12_5.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle12_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle12_5.Location = formNewPos
@@ -368,22 +368,22 @@ Partial Public Class jeua3
     triangle12_6.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle12_6.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle12_6.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle12_6.Top + 1
           triangle12_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle12_6.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle12_6.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle12_6.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle12_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle12_6.Location = formNewPos
@@ -402,22 +402,22 @@ Partial Public Class jeua3
     triangle13_1.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle13_1.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle13_1.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle13_1.Top + 1
           triangle13_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle13_1.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle13_1.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle13_1.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle13_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle13_1.Location = formNewPos
@@ -436,22 +436,22 @@ Partial Public Class jeua3
     triangle13_2.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle13_2.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle13_2.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle13_2.Top + 1
           triangle13_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle13_2.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle13_2.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle13_2.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle13_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle13_2.Location = formNewPos
@@ -470,22 +470,22 @@ Partial Public Class jeua3
     triangle13_3.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle13_3.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle13_3.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle13_3.Top + 1
           triangle13_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle13_3.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle13_3.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle13_3.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle13_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle13_3.Location = formNewPos
@@ -504,22 +504,22 @@ Partial Public Class jeua3
     triangle13_4.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle13_4.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle13_4.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle13_4.Top + 1
           triangle13_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle13_4.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle13_4.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle13_4.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle13_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle13_4.Location = formNewPos
@@ -538,22 +538,22 @@ Partial Public Class jeua3
     triangle13_5.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle13_5.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle13_5.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle13_5.Top + 1
           triangle13_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle13_5.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle13_5.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle13_5.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle13_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle13_5.Location = formNewPos
@@ -572,22 +572,22 @@ Partial Public Class jeua3
     triangle13_6.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle13_6.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle13_6.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle13_6.Top + 1
           triangle13_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle13_6.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle13_6.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle13_6.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle13_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle13_6.Location = formNewPos
@@ -606,22 +606,22 @@ Partial Public Class jeua3
     triangle14_1.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle14_1.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle14_1.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle14_1.Top + 1
           triangle14_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle14_1.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle14_1.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle14_1.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle14_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle14_1.Location = formNewPos
@@ -640,22 +640,22 @@ Partial Public Class jeua3
     triangle14_2.BringToFront()
     If e.button = 1 Then
       If _mouseDown Then
-        If triangle14_2.Top <= Me.Top + 1 Then
-          MouseNewPos = Control.MousePosition
+        If triangle14_2.Top <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle14_2.Top + 1
           triangle14_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle14_2.Left <= Me.Left + 1 Then
-          MouseNewPos = Control.MousePosition
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle14_2.Left <= 1 Then
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+          formNewPos.X = triangle14_2.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle14_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle14_2.Location = formNewPos

@@ -17,27 +17,27 @@ Partial Public Class jeua3
             ' flag. With _mouseDown False the piece stays put even while the button is held.
             If _mouseDown Then
                 ' The piece counts as at the top edge when its Top is no more than one pixel below
-                ' Me.Top. With Me.Top = 100, a Top of 101 takes this branch and 102 does not. The
+                ' Panel1's top. A Top of 1 takes this branch and 2 does not. The
                 ' top test comes first, so a piece near both edges gets only the vertical nudge.
-                If triangle14_3.Top <= Me.Top + 1 Then
-                    ' Control.MousePosition is the pointer position in screen coordinates. It
-                    ' becomes the piece's top-left corner directly, with no offset for where
+                If triangle14_3.Top <= 1 Then
+                    ' Control.MousePosition is the pointer position in screen coordinates. Converted
+                    ' to Panel1's, it becomes the piece's top-left corner directly, with no offset for where
                     ' inside the piece the pointer sits.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not follow the pointer here. It is the previous formNewPos.Y plus
-                    ' one: formNewPos (250, 40) and a pointer at (260, 45) give the new Location
-                    ' (260, 41). Three events in a row in this band move Y from 40 to 43 whatever
+                    ' Y does not follow the pointer here. It is the piece's own Top plus
+                    ' one: the piece at (250, 0) and a pointer at (260, 5) give the new Location
+                    ' (260, 1). Two events in a row in this band move Y from 0 to 2 whatever
                     ' the pointer's Y is.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_3.Top + 1
                     triangle14_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' X is the previous formNewPos.X plus one and Y follows the pointer:
-                    ' formNewPos (250, 40) and a pointer at (260, 45) give (251, 45).
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' X is the piece's own Left plus one and Y follows the pointer:
+                    ' the piece at (1, 40) and a pointer at (0, 45) give (2, 45).
+                    formNewPos.X = triangle14_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_3.Location = formNewPos
                     formPos = formNewPos
@@ -45,7 +45,7 @@ Partial Public Class jeua3
                 Else
                     ' Free move. The piece's top-left corner goes straight to the pointer, so a
                     ' pointer at (400, 300) puts the piece at (400, 300).
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_3.Location = formNewPos
@@ -67,26 +67,26 @@ Partial Public Class jeua3
         triangle14_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle14_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle14_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' As in triangle14_3, Y is the shared formNewPos.Y plus one rather than the
+                    ' As in triangle14_3, Y is the piece's own Top plus one rather than the
                     ' pointer's Y.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_4.Top + 1
                     triangle14_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' As in triangle14_3, X is the shared formNewPos.X plus one rather than the
+                ElseIf triangle14_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' As in triangle14_3, X is the piece's own Left plus one rather than the
                     ' pointer's X.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle14_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_4.Location = formNewPos
@@ -105,22 +105,22 @@ Partial Public Class jeua3
         triangle14_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle14_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle14_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_5.Top + 1
                     triangle14_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle14_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_5.Location = formNewPos
@@ -139,22 +139,22 @@ Partial Public Class jeua3
         triangle14_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle14_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle14_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_6.Top + 1
                     triangle14_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle14_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_6.Location = formNewPos
@@ -173,22 +173,22 @@ Partial Public Class jeua3
         triangle15_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle15_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_1.Top + 1
                     triangle15_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle15_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle15_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle15_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_1.Location = formNewPos
@@ -207,22 +207,22 @@ Partial Public Class jeua3
         triangle15_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle15_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_2.Top + 1
                     triangle15_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle15_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle15_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle15_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_2.Location = formNewPos
@@ -241,22 +241,22 @@ Partial Public Class jeua3
         triangle15_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle15_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_3.Top + 1
                     triangle15_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle15_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle15_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle15_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_3.Location = formNewPos
@@ -275,22 +275,22 @@ Partial Public Class jeua3
         triangle15_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle15_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_4.Top + 1
                     triangle15_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle15_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle15_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle15_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_4.Location = formNewPos
@@ -309,22 +309,22 @@ Partial Public Class jeua3
         triangle15_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle15_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_5.Top + 1
                     triangle15_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle15_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle15_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle15_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_5.Location = formNewPos
@@ -343,22 +343,22 @@ Partial Public Class jeua3
         triangle15_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle15_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_6.Top + 1
                     triangle15_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle15_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle15_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle15_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_6.Location = formNewPos
@@ -377,22 +377,22 @@ Partial Public Class jeua3
         triangle16_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle16_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_1.Top + 1
                     triangle16_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle16_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle16_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle16_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_1.Location = formNewPos
@@ -411,22 +411,22 @@ Partial Public Class jeua3
         triangle16_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle16_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_2.Top + 1
                     triangle16_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle16_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle16_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle16_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_2.Location = formNewPos
@@ -445,22 +445,22 @@ Partial Public Class jeua3
         triangle16_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle16_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_3.Top + 1
                     triangle16_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle16_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle16_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle16_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_3.Location = formNewPos
@@ -479,22 +479,22 @@ Partial Public Class jeua3
         triangle16_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle16_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_4.Top + 1
                     triangle16_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle16_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle16_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle16_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_4.Location = formNewPos
@@ -513,22 +513,22 @@ Partial Public Class jeua3
         triangle16_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle16_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_5.Top + 1
                     triangle16_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle16_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle16_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle16_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_5.Location = formNewPos
@@ -547,22 +547,22 @@ Partial Public Class jeua3
         triangle16_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle16_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_6.Top + 1
                     triangle16_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle16_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle16_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle16_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_6.Location = formNewPos
@@ -581,22 +581,22 @@ Partial Public Class jeua3
         triangle17_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle17_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_1.Top + 1
                     triangle17_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle17_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle17_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_1.Location = formNewPos
@@ -615,22 +615,22 @@ Partial Public Class jeua3
         triangle17_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle17_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_2.Top + 1
                     triangle17_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle17_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle17_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_2.Location = formNewPos
@@ -644,29 +644,28 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag rules as triangle14_3_MouseMoveEvent, applied to triangle17_3. It writes the same
-    ''' shared formNewPos, so dragging this piece after another one starts any edge nudge from that
-    ''' other piece's last position.
+    ''' shared formNewPos; its edge nudges start from its own Top or Left.
     ''' </summary>
     Private Sub triangle17_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle17_3.MouseMoveEvent
         triangle17_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle17_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_3.Top + 1
                     triangle17_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle17_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle17_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_3.Location = formNewPos

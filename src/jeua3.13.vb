@@ -3,7 +3,7 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Drags triangle17_4 while the left button is held. It raises the piece, then puts it at the
-    ''' pointer, or nudges it 1 pixel inward when its Top or Left is within 1 of the form's. The
+    ''' pointer, or nudges it 1 pixel inward when its Top or Left is within 1 of Panel1's edge. The
     ''' eighteen handlers below repeat this logic line for line with only the piece name changed, so
     ''' a change made here has to be copied into each of them.
     ''' </summary>
@@ -18,18 +18,17 @@ Partial Public Class jeua3
             ' assigns it.
             If _mouseDown Then
                 ' The top test runs before the left test, so at the top-left corner only Y is
-                ' nudged and X keeps following the pointer. Me.Top and Me.Left give the form's
-                ' position in screen coordinates, the same space as Control.MousePosition below.
-                If triangle17_4.Top <= Me.Top + 1 Then
-                    ' The pointer is read from Control.MousePosition in screen coordinates on each
-                    ' event, not from the fields of e.
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                ' nudged and X keeps following the pointer. The limits are Panel1's top and left
+                ' edges, in the space of the piece's Top and Left.
+                If triangle17_4.Top <= 1 Then
+                    ' The pointer is read from Control.MousePosition on each event, not from the
+                    ' fields of e, and converted from screen to Panel1 coordinates.
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The Y nudge starts from formNewPos, the last position written by any piece's
-                    ' handler, not from this piece's own Top. While the piece stays at or above
+                    ' The Y nudge starts from this piece's own Top. While the piece stays at or above
                     ' the line, it creeps down 1 pixel per move event whatever the pointer's Y,
-                    ' for example 10 becomes 11.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' for example 0 becomes 1.
+                    formNewPos.Y = triangle17_4.Top + 1
                     ' Location takes the pointer's X unchanged, so the piece's left edge lines up
                     ' with the pointer with no offset for where it was grabbed.
                     triangle17_4.Location = formNewPos
@@ -37,17 +36,17 @@ Partial Public Class jeua3
                     ' later changes to formNewPos do not alter them.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    ' X creeps right by 1 per move event from the shared formNewPos.X, for example
-                    ' 3 becomes 4, while Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle17_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    ' X creeps right by 1 per move event from the piece's own Left, for example
+                    ' 1 becomes 2, while Y follows the pointer.
+                    formNewPos.X = triangle17_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     ' With neither edge reached, the top-left corner follows the pointer exactly.
                     ' For example, a pointer at (300, 200) sets Location to (300, 200).
                     formNewPos.X = MouseNewPos.X
@@ -65,28 +64,28 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag rules as triangle17_4, applied to triangle17_5. It shares formNewPos with every
-    ''' other piece, so an edge nudge continues from the last piece moved.
+    ''' other piece; an edge nudge continues from its own Top or Left.
     ''' </summary>
     Private Sub triangle17_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle17_5.MouseMoveEvent
         triangle17_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle17_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_5.Top + 1
                     triangle17_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle17_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle17_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_5.Location = formNewPos
@@ -106,22 +105,22 @@ Partial Public Class jeua3
         triangle17_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle17_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_6.Top + 1
                     triangle17_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle17_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle17_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_6.Location = formNewPos
@@ -141,22 +140,22 @@ Partial Public Class jeua3
         triangle18_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle18_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_1.Top + 1
                     triangle18_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle18_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle18_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_1.Location = formNewPos
@@ -176,22 +175,22 @@ Partial Public Class jeua3
         triangle18_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle18_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_2.Top + 1
                     triangle18_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle18_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle18_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_2.Location = formNewPos
@@ -204,29 +203,29 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle17_4, applied to triangle18_3. Its edge nudge starts from the
-    ''' shared formNewPos.
+    ''' Same drag rules as triangle17_4, applied to triangle18_3. Its edge nudge starts from its
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle18_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle18_3.MouseMoveEvent
         triangle18_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle18_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_3.Top + 1
                     triangle18_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle18_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle18_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_3.Location = formNewPos
@@ -246,22 +245,22 @@ Partial Public Class jeua3
         triangle18_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle18_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_4.Top + 1
                     triangle18_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle18_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle18_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_4.Location = formNewPos
@@ -281,22 +280,22 @@ Partial Public Class jeua3
         triangle18_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle18_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_5.Top + 1
                     triangle18_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle18_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle18_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_5.Location = formNewPos
@@ -316,22 +315,22 @@ Partial Public Class jeua3
         triangle18_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle18_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle18_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_6.Top + 1
                     triangle18_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle18_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle18_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_6.Location = formNewPos
@@ -351,22 +350,22 @@ Partial Public Class jeua3
         triangle19_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle19_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_1.Top + 1
                     triangle19_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle19_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle19_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_1.Location = formNewPos
@@ -379,29 +378,29 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle17_4, applied to triangle19_2. Its edge nudge starts from the
-    ''' shared formNewPos.
+    ''' Same drag rules as triangle17_4, applied to triangle19_2. Its edge nudge starts from its
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle19_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle19_2.MouseMoveEvent
         triangle19_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle19_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_2.Top + 1
                     triangle19_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle19_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle19_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_2.Location = formNewPos
@@ -421,22 +420,22 @@ Partial Public Class jeua3
         triangle19_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle19_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_3.Top + 1
                     triangle19_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle19_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle19_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_3.Location = formNewPos
@@ -456,22 +455,22 @@ Partial Public Class jeua3
         triangle19_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle19_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_4.Top + 1
                     triangle19_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle19_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle19_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_4.Location = formNewPos
@@ -491,22 +490,22 @@ Partial Public Class jeua3
         triangle19_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle19_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_5.Top + 1
                     triangle19_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle19_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle19_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_5.Location = formNewPos
@@ -526,22 +525,22 @@ Partial Public Class jeua3
         triangle19_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle19_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle19_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_6.Top + 1
                     triangle19_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle19_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle19_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_6.Location = formNewPos
@@ -561,22 +560,22 @@ Partial Public Class jeua3
         triangle20_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle20_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle20_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_1.Top + 1
                     triangle20_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle20_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle20_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_1.Location = formNewPos
@@ -596,22 +595,22 @@ Partial Public Class jeua3
         triangle20_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle20_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle20_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_2.Top + 1
                     triangle20_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle20_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle20_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_2.Location = formNewPos
@@ -624,29 +623,29 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle17_4, applied to triangle20_3. Its edge nudge starts from the
-    ''' shared formNewPos.
+    ''' Same drag rules as triangle17_4, applied to triangle20_3. Its edge nudge starts from its
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle20_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle20_3.MouseMoveEvent
         triangle20_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle20_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle20_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_3.Top + 1
                     triangle20_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle20_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle20_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_3.Location = formNewPos
@@ -666,22 +665,22 @@ Partial Public Class jeua3
         triangle20_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle20_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle20_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_4.Top + 1
                     triangle20_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle20_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle20_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_4.Location = formNewPos

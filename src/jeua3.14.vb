@@ -18,37 +18,35 @@ If (e.button = 1) Then
             If (_mouseDown) Then
                 ' The top test runs first, so a piece near both the top and the left edge takes
                 ' only this branch, and its X keeps following the cursor. The limit allows one
-                ' pixel of slack: a Top equal to Me.Top + 1 still counts as at the edge.
-                If triangle20_5.Top <= (Me.Top) + 1 Then
+                ' pixel of slack: a Top of 1 still counts as at the edge.
+                If triangle20_5.Top <= 1 Then
                     ' MousePosition is read at this moment, not taken from the event arguments.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The Y step starts from formNewPos, not from this piece's own Top. Because
-                    ' formNewPos is shared by every piece, the step continues from whatever
-                    ' location the last handler wrote. Example: with formNewPos at (200, 40) and
-                    ' the mouse at (350, 90), the piece goes to (350, 41), and the next event in
-                    ' this branch gives (mouse X, 42).
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    ' The Y step starts from this piece's own Top. Example: with the piece at (200, 0) and
+                    ' the mouse at (350, 0), the piece goes to (350, 1), and the next event in
+                    ' this branch gives (mouse X, 2).
+                    formNewPos.Y = (triangle20_5.Top) + 1
                     ' Location is set in a single assignment, so X and Y change together.
                     triangle20_5.Location = formNewPos
                     ' formPos and MouseCurrentPos are updated in every branch, so after each move
                     ' they match the location just applied and the cursor read for it.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_5.Left <= (Me.Left) + 1 Then
+                ElseIf triangle20_5.Left <= 1 Then
                     ' Reached only when the top test failed. Here X steps by one while Y follows
                     ' the cursor.
-                    MouseNewPos = MousePosition
-                    ' Same rule on the X axis: X grows by one per move event from the shared
-                    ' formNewPos while Y follows the cursor. Example: with formNewPos at (30, 200)
-                    ' and the mouse at (80, 260), the piece goes to (31, 260).
-                    formNewPos.X = (formNewPos.X) + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Same rule on the X axis: X grows by one per move event from the piece's
+                    ' own Left while Y follows the cursor. Example: with the piece at (1, 200)
+                    ' and the mouse at (0, 260), the piece goes to (2, 260).
+                    formNewPos.X = (triangle20_5.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' Location takes the cursor coordinates as they are, with no offset from the
                     ' point where the piece was grabbed.
                     formNewPos.X = MouseNewPos.X
@@ -65,30 +63,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle20_6. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle20_6. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle20_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle20_6.MouseMoveEvent
         triangle20_6.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle20_6.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle20_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle20_6.Top) + 1
                     triangle20_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_6.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle20_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle20_6.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_6.Location = formNewPos
@@ -101,30 +99,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle21_1. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle21_1. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle21_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle21_1.MouseMoveEvent
         triangle21_1.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle21_1.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle21_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle21_1.Top) + 1
                     triangle21_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_1.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle21_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle21_1.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_1.Location = formNewPos
@@ -137,30 +135,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle21_2. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle21_2. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle21_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle21_2.MouseMoveEvent
         triangle21_2.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle21_2.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle21_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle21_2.Top) + 1
                     triangle21_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_2.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle21_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle21_2.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_2.Location = formNewPos
@@ -173,30 +171,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle21_3. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle21_3. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle21_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle21_3.MouseMoveEvent
         triangle21_3.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle21_3.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle21_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle21_3.Top) + 1
                     triangle21_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_3.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle21_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle21_3.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_3.Location = formNewPos
@@ -209,30 +207,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle21_4. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle21_4. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle21_4_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle21_4.MouseMoveEvent
         triangle21_4.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle21_4.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle21_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle21_4.Top) + 1
                     triangle21_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_4.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle21_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle21_4.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_4.Location = formNewPos
@@ -245,30 +243,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle21_5. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle21_5. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle21_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle21_5.MouseMoveEvent
         triangle21_5.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle21_5.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle21_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle21_5.Top) + 1
                     triangle21_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_5.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle21_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle21_5.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_5.Location = formNewPos
@@ -281,30 +279,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle21_6. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle21_6. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle21_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle21_6.MouseMoveEvent
         triangle21_6.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle21_6.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle21_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle21_6.Top) + 1
                     triangle21_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_6.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle21_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle21_6.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_6.Location = formNewPos
@@ -317,30 +315,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle22_1. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle22_1. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle22_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_1.MouseMoveEvent
         triangle22_1.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle22_1.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle22_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle22_1.Top) + 1
                     triangle22_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_1.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle22_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle22_1.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_1.Location = formNewPos
@@ -353,30 +351,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle22_2. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle22_2. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle22_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_2.MouseMoveEvent
         triangle22_2.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle22_2.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle22_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle22_2.Top) + 1
                     triangle22_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_2.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle22_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle22_2.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_2.Location = formNewPos
@@ -389,30 +387,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle22_3. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle22_3. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle22_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_3.MouseMoveEvent
         triangle22_3.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle22_3.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle22_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle22_3.Top) + 1
                     triangle22_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_3.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle22_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle22_3.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_3.Location = formNewPos
@@ -425,30 +423,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle22_4. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle22_4. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle22_4_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_4.MouseMoveEvent
         triangle22_4.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle22_4.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle22_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle22_4.Top) + 1
                     triangle22_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_4.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle22_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle22_4.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_4.Location = formNewPos
@@ -461,30 +459,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle22_5. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle22_5. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle22_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_5.MouseMoveEvent
         triangle22_5.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle22_5.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle22_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle22_5.Top) + 1
                     triangle22_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_5.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle22_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle22_5.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_5.Location = formNewPos
@@ -497,30 +495,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle22_6. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle22_6. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle22_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_6.MouseMoveEvent
         triangle22_6.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle22_6.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle22_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle22_6.Top) + 1
                     triangle22_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_6.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle22_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle22_6.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_6.Location = formNewPos
@@ -533,30 +531,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle23_1. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle23_1. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle23_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle23_1.MouseMoveEvent
         triangle23_1.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle23_1.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle23_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle23_1.Top) + 1
                     triangle23_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_1.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle23_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle23_1.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_1.Location = formNewPos
@@ -569,30 +567,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle23_2. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle23_2. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle23_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle23_2.MouseMoveEvent
         triangle23_2.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle23_2.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle23_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle23_2.Top) + 1
                     triangle23_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_2.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle23_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle23_2.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_2.Location = formNewPos
@@ -605,30 +603,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle23_3. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle23_3. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle23_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle23_3.MouseMoveEvent
         triangle23_3.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle23_3.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle23_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle23_3.Top) + 1
                     triangle23_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_3.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle23_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle23_3.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_3.Location = formNewPos
@@ -641,30 +639,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle23_4. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle23_4. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle23_4_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle23_4.MouseMoveEvent
         triangle23_4.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle23_4.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle23_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle23_4.Top) + 1
                     triangle23_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_4.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle23_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle23_4.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_4.Location = formNewPos
@@ -677,30 +675,30 @@ If (e.button = 1) Then
     End Sub
 
 ''' <summary>
-''' Same drag rule as triangle20_5, applied to triangle23_5. It shares formNewPos, so an edge step
-''' continues from the location any piece last received.
+''' Same drag rule as triangle20_5, applied to triangle23_5. An edge step
+''' continues from its own Top or Left.
 ''' </summary>
 Private Sub triangle23_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle23_5.MouseMoveEvent
         triangle23_5.BringToFront()
 
 If (e.button = 1) Then
             If (_mouseDown) Then
-                If triangle23_5.Top <= (Me.Top) + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle23_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y) + 1
+                    formNewPos.Y = (triangle23_5.Top) + 1
                     triangle23_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_5.Left <= (Me.Left) + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X) + 1
+                ElseIf triangle23_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle23_5.Left) + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_5.Location = formNewPos

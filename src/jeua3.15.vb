@@ -16,32 +16,32 @@ Partial Public Class jeua3
         ' combination with another button, leaves the piece where it is.
         If e.button = 1 Then
             If _mouseDown Then
-                ' There is a one-pixel tolerance. With Me.Top = 100, a piece Top of 101 or less
+                ' There is a one-pixel tolerance: a piece Top of 1 or less
                 ' takes this branch.
-                If triangle23_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle23_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y steps from the previous placement, not from the pointer. For example, if
-                    ' formNewPos.Y was 5, it becomes 6. Each further move event adds 1 until the
+                    ' Y steps from the piece's own Top, not from the pointer. For example, if
+                    ' its Top was 0, it becomes 1. Each further move event adds 1 until the
                     ' piece leaves this branch.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_6.Top + 1
                     triangle23_6.Location = formNewPos
                     ' formPos and MouseCurrentPos are updated on every branch, so they always
                     ' match the latest placement and pointer reading.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' X steps by 1 from the previous placement, for example 7 becomes 8, while Y
+                ElseIf triangle23_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X steps by 1 from the piece's own Left, for example 1 becomes 2, while Y
                     ' follows the pointer. This branch is reached only when the top-edge test
                     ' failed.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle23_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' Location takes the pointer's X and Y values directly, with no grab offset
                     ' subtracted.
                     formNewPos.X = MouseNewPos.X
@@ -69,23 +69,23 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top-edge test wins at a corner. This keeps X following the pointer while Y
-                ' steps by 1 from the shared formNewPos.
-                If triangle24_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' steps by 1 from its own Top.
+                If triangle24_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_1.Top + 1
                     triangle24_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle24_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_1.Location = formNewPos
@@ -100,32 +100,32 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag steps as triangle23_6, applied to triangle24_2. The nudge starts from the position
-    ''' the previously moved piece left in formNewPos.
+    ''' Same drag steps as triangle23_6, applied to triangle24_2. The nudge starts from the piece's
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle24_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle24_2.MouseMoveEvent
         triangle24_2.BringToFront()
 
         If e.button = 1 Then
             If _mouseDown Then
-                ' A Top within one pixel of Me.Top, or above it, takes the nudge branch instead of
+                ' A Top within one pixel of Panel1's top, or above it, takes the nudge branch instead of
                 ' following the pointer.
-                If triangle24_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_2.Top + 1
                     triangle24_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle24_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_2.Location = formNewPos
@@ -148,22 +148,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle24_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_3.Top + 1
                     triangle24_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle24_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_3.Location = formNewPos
@@ -186,22 +186,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle24_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_4.Top + 1
                     triangle24_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle24_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_4.Location = formNewPos
@@ -218,29 +218,29 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag steps as triangle23_6, applied to triangle24_5. The edge branches step 1 pixel per
-    ''' move event from the shared formNewPos.
+    ''' move event from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle24_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle24_5.MouseMoveEvent
         triangle24_5.BringToFront()
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle24_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_5.Top + 1
                     triangle24_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle24_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_5.Location = formNewPos
@@ -263,22 +263,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle24_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_6.Top + 1
                     triangle24_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle24_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle24_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle24_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle24_6.Location = formNewPos
@@ -294,29 +294,29 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag steps as triangle23_6, applied to triangle25_1. All three branches write the
-    ''' shared fields, so the next piece dragged starts from this placement.
+    ''' shared fields.
     ''' </summary>
     Private Sub triangle25_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle25_1.MouseMoveEvent
         triangle25_1.BringToFront()
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle25_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_1.Top + 1
                     triangle25_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle25_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_1.Location = formNewPos
@@ -339,22 +339,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle25_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_2.Top + 1
                     triangle25_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle25_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_2.Location = formNewPos
@@ -377,22 +377,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle25_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_3.Top + 1
                     triangle25_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle25_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_3.Location = formNewPos
@@ -415,22 +415,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle25_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_4.Top + 1
                     triangle25_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle25_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_4.Location = formNewPos
@@ -453,22 +453,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle25_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_5.Top + 1
                     triangle25_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle25_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_5.Location = formNewPos
@@ -491,22 +491,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle25_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_6.Top + 1
                     triangle25_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle25_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle25_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle25_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle25_6.Location = formNewPos
@@ -529,22 +529,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle26_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_1.Top + 1
                     triangle26_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle26_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_1.Location = formNewPos
@@ -559,30 +559,30 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag steps as triangle23_6, applied to triangle26_2. Y steps by 1 from the last
-    ''' placement while the piece stays at the top edge.
+    ''' Same drag steps as triangle23_6, applied to triangle26_2. Y steps by 1 from its own
+    ''' Top while the piece stays at the top edge.
     ''' </summary>
     Private Sub triangle26_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle26_2.MouseMoveEvent
         triangle26_2.BringToFront()
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle26_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_2.Top + 1
                     triangle26_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle26_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_2.Location = formNewPos
@@ -597,30 +597,30 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag steps as triangle23_6, applied to triangle26_3. X steps by 1 from the last
-    ''' placement while the piece stays at the left edge.
+    ''' Same drag steps as triangle23_6, applied to triangle26_3. X steps by 1 from its own
+    ''' Left while the piece stays at the left edge.
     ''' </summary>
     Private Sub triangle26_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle26_3.MouseMoveEvent
         triangle26_3.BringToFront()
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle26_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_3.Top + 1
                     triangle26_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle26_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_3.Location = formNewPos
@@ -643,22 +643,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle26_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_4.Top + 1
                     triangle26_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle26_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_4.Location = formNewPos
@@ -681,22 +681,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle26_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_5.Top + 1
                     triangle26_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle26_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_5.Location = formNewPos
@@ -719,22 +719,22 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle26_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_6.Top + 1
                     triangle26_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle26_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle26_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle26_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle26_6.Location = formNewPos

@@ -16,33 +16,33 @@ Partial Public Class jeua3
             ' tile moves. It is a form-level field, so one value applies to every tile at once.
             If _mouseDown Then
                 ' The top-edge test runs first, so a tile past both the top and left limits gets
-                ' only the vertical nudge. The limit is the form's Top property plus one: with
-                ' Me.Top = 100, a tile whose Top is 101 or less takes this branch.
-                If triangle27_1.Top <= Me.Top + 1 Then
+                ' only the vertical nudge. The limit is Panel1's top edge plus one:
+                ' a tile whose Top is 1 or less takes this branch.
+                If triangle27_1.Top <= 1 Then
                     ' MousePosition is read fresh on each event rather than taken from e, so the
                     ' tile follows where the cursor is when the handler runs.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the cursor here. It is the last formNewPos.Y plus one,
-                    ' and formNewPos is shared by every tile handler. Each move event in this
-                    ' branch pushes the tile one pixel further down: 40 becomes 41, then 42, and
+                    ' Y is not taken from the cursor here. It is the tile's own Top plus one.
+                    ' Each move event in this
+                    ' branch pushes the tile one pixel further down: 0 becomes 1, then 2, and
                     ' so on while the test above stays true.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_1.Top + 1
                     triangle27_1.Location = formNewPos
                     ' formPos and MouseCurrentPos are overwritten in every branch. After the
                     ' handler they hold this move's placement and cursor reading, whichever tile
                     ' moved.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_1.Left <= Me.Left + 1 Then
+                ElseIf triangle27_1.Left <= 1 Then
                     ' This branch is reached only when the top test failed and the tile's Left is
-                    ' at most Me.Left + 1. For example, with Me.Left = 50, a Left of 51 or less
+                    ' at most 1: a Left of 1 or less
                     ' lands here.
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top-edge case. X steps right by one from the last stored
-                    ' formNewPos.X on each move event, for example 12 to 13, while Y follows the
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top-edge case. X steps right by one from the tile's own
+                    ' Left on each move event, for example 1 to 2, while Y follows the
                     ' cursor.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle27_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_1.Location = formNewPos
                     formPos = formNewPos
@@ -51,7 +51,7 @@ Partial Public Class jeua3
                     ' In the free case the tile's top-left corner goes to the cursor position. No
                     ' grab offset is kept, so the tile jumps so that its corner sits under the
                     ' cursor.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_1.Location = formNewPos
@@ -71,22 +71,22 @@ Partial Public Class jeua3
         triangle27_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle27_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_2.Top + 1
                     triangle27_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle27_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_2.Location = formNewPos
@@ -104,22 +104,22 @@ Partial Public Class jeua3
         triangle27_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle27_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_3.Top + 1
                     triangle27_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle27_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_3.Location = formNewPos
@@ -137,22 +137,22 @@ Partial Public Class jeua3
         triangle27_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle27_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_4.Top + 1
                     triangle27_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle27_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_4.Location = formNewPos
@@ -170,22 +170,22 @@ Partial Public Class jeua3
         triangle27_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle27_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_5.Top + 1
                     triangle27_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle27_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_5.Location = formNewPos
@@ -203,22 +203,22 @@ Partial Public Class jeua3
         triangle27_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle27_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_6.Top + 1
                     triangle27_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle27_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_6.Location = formNewPos
@@ -236,22 +236,22 @@ Partial Public Class jeua3
         triangle28_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle28_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_1.Top + 1
                     triangle28_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle28_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_1.Location = formNewPos
@@ -269,22 +269,22 @@ Partial Public Class jeua3
         triangle28_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle28_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_2.Top + 1
                     triangle28_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle28_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_2.Location = formNewPos
@@ -302,22 +302,22 @@ Partial Public Class jeua3
         triangle28_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle28_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_3.Top + 1
                     triangle28_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle28_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_3.Location = formNewPos
@@ -335,22 +335,22 @@ Partial Public Class jeua3
         triangle28_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle28_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_4.Top + 1
                     triangle28_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle28_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_4.Location = formNewPos
@@ -368,22 +368,22 @@ Partial Public Class jeua3
         triangle28_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle28_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_5.Top + 1
                     triangle28_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle28_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_5.Location = formNewPos
@@ -401,22 +401,22 @@ Partial Public Class jeua3
         triangle28_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle28_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle28_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_6.Top + 1
                     triangle28_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle28_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_6.Location = formNewPos
@@ -434,22 +434,22 @@ Partial Public Class jeua3
         triangle29_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle29_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_1.Top + 1
                     triangle29_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle29_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_1.Location = formNewPos
@@ -467,22 +467,22 @@ Partial Public Class jeua3
         triangle29_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle29_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_2.Top + 1
                     triangle29_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle29_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_2.Location = formNewPos
@@ -500,22 +500,22 @@ Partial Public Class jeua3
         triangle29_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle29_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_3.Top + 1
                     triangle29_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle29_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_3.Location = formNewPos
@@ -533,22 +533,22 @@ Partial Public Class jeua3
         triangle29_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle29_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_4.Top + 1
                     triangle29_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle29_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_4.Location = formNewPos
@@ -566,22 +566,22 @@ Partial Public Class jeua3
         triangle29_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle29_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_5.Top + 1
                     triangle29_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle29_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_5.Location = formNewPos
@@ -599,22 +599,22 @@ Partial Public Class jeua3
         triangle29_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle29_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle29_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_6.Top + 1
                     triangle29_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle29_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_6.Location = formNewPos
@@ -632,22 +632,22 @@ Partial Public Class jeua3
         triangle30_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle30_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_1.Top + 1
                     triangle30_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle30_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle30_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_1.Location = formNewPos

@@ -14,17 +14,17 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' The top edge is tested before the left edge. A piece in the corner gets only the
-                ' vertical nudge, while its X follows the pointer. Example: with Me.Top = 100, any
-                ' piece Top of 101 or less takes this branch.
-                If triangle30_2.Top <= Me.Top + 1 Then
-                    ' Control.MousePosition is read fresh on each event and is in screen
-                    ' coordinates.
-                    MouseNewPos = MousePosition
+                ' vertical nudge, while its X follows the pointer. Example: any
+                ' piece Top of 1 or less takes this branch.
+                If triangle30_2.Top <= 1 Then
+                    ' Control.MousePosition is read fresh on each event and converted from screen
+                    ' to Panel1 coordinates.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Adds 1 to the Y stored by the previous move, not to the pointer Y. A stored
-                    ' Y of 40 becomes 41, and each further event at the edge steps one more pixel
+                    ' Adds 1 to the piece's own Top, not to the pointer Y. A Top
+                    ' of 0 becomes 1, and each further event at the edge steps one more pixel
                     ' down.
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle30_2.Top + 1
                     ' Location is relative to the piece's parent container. The computed point
                     ' sets the piece's top-left corner, not its centre.
                     triangle30_2.Location = formnewpos
@@ -32,13 +32,13 @@ Partial Public Class jeua3
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    ' Reached only when the top test fails. It applies the same rule to X: with
-                    ' Me.Left = 200, a piece Left of 201 or less takes this branch.
-                    If triangle30_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' The same one-pixel step as the top edge, applied to the X left by the
-                        ' previous move.
-                        formNewPos.X += 1
+                    ' Reached only when the top test fails. It applies the same rule to X: a
+                    ' piece Left of 1 or less takes this branch.
+                    If triangle30_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' The same one-pixel step as the top edge, applied to the piece's
+                        ' own Left.
+                        formNewPos.X = triangle30_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_2.Location = formnewpos
                         formpos = formnewpos
@@ -46,7 +46,7 @@ Partial Public Class jeua3
                     Else
                         ' Free drag. Both coordinates come straight from the pointer, with no
                         ' offset kept between the grab point and the piece's corner.
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_2.Location = formnewpos
@@ -64,30 +64,30 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle30_2. It writes into the shared formNewPos, so the next piece to
-    ''' hit an edge steps from this piece's last point.
+    ''' Same drag rules as triangle30_2. It writes into the shared formNewPos; a piece at
+    ''' an edge steps from its own Top or Left.
     ''' </summary>
     Private Sub triangle30_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle30_3.MouseMoveEvent
         triangle30_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle30_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle30_3.Top + 1
                     triangle30_3.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle30_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle30_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle30_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_3.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_3.Location = formnewpos
@@ -110,23 +110,23 @@ Partial Public Class jeua3
         triangle30_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle30_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle30_4.Top + 1
                     triangle30_4.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle30_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle30_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle30_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_4.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_4.Location = formnewpos
@@ -149,23 +149,23 @@ Partial Public Class jeua3
         triangle30_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle30_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle30_5.Top + 1
                     triangle30_5.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle30_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle30_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle30_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_5.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_5.Location = formnewpos
@@ -187,23 +187,23 @@ Partial Public Class jeua3
         triangle30_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle30_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle30_6.Top + 1
                     triangle30_6.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle30_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle30_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle30_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_6.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_6.Location = formnewpos
@@ -226,23 +226,23 @@ Partial Public Class jeua3
         triangle31_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle31_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle31_1.Top + 1
                     triangle31_1.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle31_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle31_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle31_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_1.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_1.Location = formnewpos
@@ -265,23 +265,23 @@ Partial Public Class jeua3
         triangle31_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle31_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle31_2.Top + 1
                     triangle31_2.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle31_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle31_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle31_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_2.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_2.Location = formnewpos
@@ -304,23 +304,23 @@ Partial Public Class jeua3
         triangle31_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle31_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle31_3.Top + 1
                     triangle31_3.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle31_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle31_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle31_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_3.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_3.Location = formnewpos
@@ -343,23 +343,23 @@ Partial Public Class jeua3
         triangle31_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle31_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle31_4.Top + 1
                     triangle31_4.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle31_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle31_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle31_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_4.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_4.Location = formnewpos
@@ -375,30 +375,30 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Identical to the other handlers. The edge thresholds are one pixel past Me.Top and Me.Left,
+    ''' Identical to the other handlers. The edge thresholds are one pixel past Panel1's top and left,
     ''' so a piece exactly one pixel inside still counts as at the edge.
     ''' </summary>
     Private Sub triangle31_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle31_5.MouseMoveEvent
         triangle31_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle31_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle31_5.Top + 1
                     triangle31_5.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle31_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle31_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle31_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_5.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_5.Location = formnewpos
@@ -421,23 +421,23 @@ Partial Public Class jeua3
         triangle31_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle31_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle31_6.Top + 1
                     triangle31_6.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle31_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle31_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle31_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_6.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle31_6.Location = formnewpos
@@ -460,23 +460,23 @@ Partial Public Class jeua3
         triangle32_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle32_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle32_1.Top + 1
                     triangle32_1.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle32_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle32_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle32_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_1.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_1.Location = formnewpos
@@ -492,30 +492,30 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Identical to the other handlers. Edge steps continue from the formNewPos left by whichever
-    ''' piece moved last.
+    ''' Identical to the other handlers. Edge steps continue from the piece's own Top or
+    ''' Left.
     ''' </summary>
     Private Sub triangle32_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle32_2.MouseMoveEvent
         triangle32_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle32_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle32_2.Top + 1
                     triangle32_2.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle32_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle32_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle32_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_2.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_2.Location = formnewpos
@@ -537,23 +537,23 @@ Partial Public Class jeua3
         triangle32_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle32_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle32_3.Top + 1
                     triangle32_3.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle32_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle32_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle32_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_3.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_3.Location = formnewpos
@@ -576,23 +576,23 @@ Partial Public Class jeua3
         triangle32_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle32_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle32_4.Top + 1
                     triangle32_4.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle32_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle32_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle32_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_4.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_4.Location = formnewpos
@@ -615,23 +615,23 @@ Partial Public Class jeua3
         triangle32_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle32_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle32_5.Top + 1
                     triangle32_5.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle32_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle32_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle32_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_5.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_5.Location = formnewpos
@@ -653,23 +653,23 @@ Partial Public Class jeua3
         triangle32_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle32_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle32_6.Top + 1
                     triangle32_6.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle32_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle32_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle32_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_6.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle32_6.Location = formnewpos
@@ -692,23 +692,23 @@ Partial Public Class jeua3
         triangle33_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle33_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle33_1.Top + 1
                     triangle33_1.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle33_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle33_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle33_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_1.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_1.Location = formnewpos
@@ -731,23 +731,23 @@ Partial Public Class jeua3
         triangle33_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle33_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle33_2.Top + 1
                     triangle33_2.Location = formnewpos
                     formpos = formnewpos
                     mousecurrentpos = mousenewpos
                 Else
-                    If triangle33_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle33_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle33_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_2.Location = formnewpos
                         formpos = formnewpos
                         mousecurrentpos = mousenewpos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
 

@@ -20,16 +20,16 @@ Partial Public Class jeua3
                 ' Top is tested before Left. When a piece is near both edges, this branch wins: X
                 ' follows the pointer and only Y steps inward. The test is inclusive, so a piece
                 ' exactly one pixel below the threshold also counts as at the edge.
-                If triangle33_3.Top <= Me.Top + 1 Then
+                If triangle33_3.Top <= 1 Then
                     ' The pointer is read again here, not taken from e, so the value is the
                     ' position at the moment the handler runs.
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     ' Adds one pixel on each move event while this branch applies. For example,
-                    ' with formNewPos.Y at 40, three move events near the top give Y = 41, 42 and
-                    ' 43, while X follows the pointer.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' with the piece's Top at 0, two move events near the top give Y = 1 and
+                    ' 2, while X follows the pointer.
+                    formNewPos.Y = triangle33_3.Top + 1
                     ' Location is a value assignment of the whole point. Both coordinates change
                     ' in one step, including the one that was stepped by one pixel.
                     triangle33_3.Location = formNewPos
@@ -39,22 +39,22 @@ Partial Public Class jeua3
                     ' the latest move.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle33_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     ' Mirror of the top-edge step. X grows by one pixel on each move event,
-                    ' starting from its stored value, while Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                    ' starting from the piece's own Left, while Y follows the pointer.
+                    formNewPos.X = triangle33_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     ' The piece's top-left corner is placed at the value returned by
-                    ' MousePosition, which is in screen coordinates. No offset between the pointer
+                    ' MousePosition, converted to Panel1's coordinates. No offset between the pointer
                     ' and the corner of the piece is kept.
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -78,26 +78,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle33_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle33_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_4.Top + 1
                     triangle33_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle33_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle33_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -119,26 +119,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle33_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle33_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_5.Top + 1
                     triangle33_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle33_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle33_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -160,26 +160,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle33_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle33_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_6.Top + 1
                     triangle33_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle33_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle33_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -202,26 +202,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle34_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_1.Top + 1
                     triangle34_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle34_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -243,26 +243,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle34_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_2.Top + 1
                     triangle34_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle34_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -284,26 +284,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle34_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_3.Top + 1
                     triangle34_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle34_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -325,26 +325,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle34_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_4.Top + 1
                     triangle34_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle34_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -366,26 +366,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle34_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_5.Top + 1
                     triangle34_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle34_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -407,26 +407,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle34_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_6.Top + 1
                     triangle34_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle34_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -448,26 +448,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle35_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_1.Top + 1
                     triangle35_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle35_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -489,26 +489,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle35_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_2.Top + 1
                     triangle35_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle35_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -530,26 +530,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle35_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_3.Top + 1
                     triangle35_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle35_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -571,26 +571,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle35_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_4.Top + 1
                     triangle35_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle35_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -612,26 +612,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle35_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_5.Top + 1
                     triangle35_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle35_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -653,26 +653,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle35_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_6.Top + 1
                     triangle35_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle35_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -694,26 +694,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle36_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_1.Top + 1
                     triangle36_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle36_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -735,26 +735,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle36_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_2.Top + 1
                     triangle36_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle36_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -776,26 +776,26 @@ Partial Public Class jeua3
         Dim posSouris As New Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition()
+                If triangle36_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_3.Top + 1
                     triangle36_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition()
+                ElseIf triangle36_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y

@@ -15,32 +15,32 @@ Partial Public Class jeua3
             If _mouseDown Then
                 ' The top edge is tested before the left edge. When both hold, only the top nudge
                 ' happens and X still follows the pointer. The one-pixel margin counts a piece
-                ' within a pixel of Me.Top as touching.
-                If triangle36_4.Top <= Me.Top + 1 Then
-                    ' The pointer is read from the form's MousePosition, which is in screen
-                    ' coordinates, rather than from the coordinates carried in e.
-                    MouseNewPos = MousePosition
+                ' within a pixel of Panel1's top as touching.
+                If triangle36_4.Top <= 1 Then
+                    ' The pointer is read from the form's MousePosition, in screen coordinates,
+                    ' and converted to Panel1's, rather than taken from the coordinates carried in e.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Y does not follow the pointer here. It climbs one pixel per move event from
-                    ' its previous value. For example, with formNewPos at (120, 5) and the pointer
-                    ' at (200, 300), the piece goes to (200, 6). Several moves may be needed
+                    ' the piece's own Top. For example, with the piece at (120, 0) and the pointer
+                    ' at (200, 3), the piece goes to (200, 1). Several moves may be needed
                     ' before the top test stops holding.
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle36_4.Top + 1
                     triangle36_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' X climbs one pixel per event from its previous value while Y follows the
-                    ' pointer. For example, from (3, 80) with the pointer at (400, 250), the piece
-                    ' goes to (4, 250).
-                    formNewPos.X += 1
+                ElseIf triangle36_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X climbs one pixel per event from the piece's own Left while Y follows the
+                    ' pointer. For example, from (1, 80) with the pointer at (0, 250), the piece
+                    ' goes to (2, 250).
+                    formNewPos.X = triangle36_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_4.Location = formNewPos
@@ -62,24 +62,23 @@ Partial Public Class jeua3
         triangle36_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' One-pixel step from the shared formNewPos.Y, not from this piece's own
-                    ' position.
-                    formNewPos.Y += 1
+                    ' One-pixel step from this piece's own Top.
+                    formNewPos.Y = triangle36_5.Top + 1
                     triangle36_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle36_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle36_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_5.Location = formNewPos
@@ -98,23 +97,23 @@ Partial Public Class jeua3
         triangle36_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The step starts from the value any earlier drag left in formNewPos.
-                    formNewPos.Y += 1
+                    ' The step starts from this piece's own Top.
+                    formNewPos.Y = triangle36_6.Top + 1
                     triangle36_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle36_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle36_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_6.Location = formNewPos
@@ -133,23 +132,23 @@ Partial Public Class jeua3
         triangle37_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle37_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' This is the same one-pixel step per event that the other handlers use.
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle37_1.Top + 1
                     triangle37_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle37_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_1.Location = formNewPos
@@ -168,22 +167,22 @@ Partial Public Class jeua3
         triangle37_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle37_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle37_2.Top + 1
                     triangle37_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle37_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_2.Location = formNewPos
@@ -202,22 +201,22 @@ Partial Public Class jeua3
         triangle37_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle37_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle37_3.Top + 1
                     triangle37_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle37_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_3.Location = formNewPos
@@ -236,22 +235,22 @@ Partial Public Class jeua3
         triangle37_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle37_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle37_4.Top + 1
                     triangle37_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle37_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_4.Location = formNewPos
@@ -270,22 +269,22 @@ Partial Public Class jeua3
         triangle37_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle37_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle37_5.Top + 1
                     triangle37_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle37_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_5.Location = formNewPos
@@ -304,22 +303,22 @@ Partial Public Class jeua3
         triangle37_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle37_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle37_6.Top + 1
                     triangle37_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle37_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_6.Location = formNewPos
@@ -338,22 +337,22 @@ Partial Public Class jeua3
         triangle38_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle38_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle38_1.Top + 1
                     triangle38_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle38_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_1.Location = formNewPos
@@ -372,22 +371,22 @@ Partial Public Class jeua3
         triangle38_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle38_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle38_2.Top + 1
                     triangle38_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle38_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_2.Location = formNewPos
@@ -406,22 +405,22 @@ Partial Public Class jeua3
         triangle38_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle38_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle38_3.Top + 1
                     triangle38_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle38_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_3.Location = formNewPos
@@ -440,22 +439,22 @@ Partial Public Class jeua3
         triangle38_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle38_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle38_4.Top + 1
                     triangle38_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle38_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_4.Location = formNewPos
@@ -474,22 +473,22 @@ Partial Public Class jeua3
         triangle38_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle38_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle38_5.Top + 1
                     triangle38_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle38_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_5.Location = formNewPos
@@ -508,22 +507,22 @@ Partial Public Class jeua3
         triangle38_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle38_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle38_6.Top + 1
                     triangle38_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle38_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_6.Location = formNewPos
@@ -542,22 +541,22 @@ Partial Public Class jeua3
         triangle39_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle39_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle39_1.Top + 1
                     triangle39_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle39_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_1.Location = formNewPos
@@ -576,22 +575,22 @@ Partial Public Class jeua3
         triangle39_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle39_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle39_2.Top + 1
                     triangle39_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle39_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_2.Location = formNewPos
@@ -610,22 +609,22 @@ Partial Public Class jeua3
         triangle39_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle39_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle39_3.Top + 1
                     triangle39_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle39_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_3.Location = formNewPos
@@ -646,22 +645,22 @@ Partial Public Class jeua3
         triangle39_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle39_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle39_4.Top + 1
                     triangle39_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle39_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_4.Location = formNewPos

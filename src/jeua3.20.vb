@@ -17,17 +17,17 @@ Partial Public Class jeua3
             If _mouseDown Then
                 ' The top band is checked before the left band, so a piece that meets both tests
                 ' only takes this branch. It follows the cursor horizontally and creeps down.
-                ' Example: Me.Top = 100 gives a limit of 101, so Top = 101 enters this branch and
-                ' Top = 102 does not.
-                If triangle39_5.Top <= Me.Top + 1 Then
+                ' Example: the limit is 1, so Top = 1 enters this branch and
+                ' Top = 2 does not.
+                If triangle39_5.Top <= 1 Then
                     ' The cursor is read once and reused, so the piece's X and the stored cursor
                     ' come from the same instant.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y ignores the cursor and becomes one more than the last Y written to the
-                    ' shared formNewPos. Example: a previous Y of 40 places the piece at 41. Each
+                    ' Y ignores the cursor and becomes one more than the piece's own
+                    ' Top. Example: a Top of 0 places the piece at 1. Each
                     ' further move event in this band adds another pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_5.Top + 1
                     triangle39_5.Location = formNewPos
                     ' Point is a value type, so formPos gets its own copy. Later changes to
                     ' formNewPos do not alter it.
@@ -35,23 +35,23 @@ Partial Public Class jeua3
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' This is reached only outside the top band. The piece follows the cursor
-                    ' vertically and creeps right. Example: Me.Left = 50 gives a limit of 51, so
-                    ' Left = 51 enters this branch and Left = 52 does not.
-                    If triangle39_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' X ignores the cursor and becomes one more than the last X in the shared
-                        ' formNewPos. Example: a previous X of 200 becomes 201, and each move
+                    ' vertically and creeps right. Example: the limit is 1, so
+                    ' Left = 1 enters this branch and Left = 2 does not.
+                    If triangle39_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' X ignores the cursor and becomes one more than the piece's own
+                        ' Left. Example: a Left of 0 becomes 1, and each move
                         ' event in this band adds one more.
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle39_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle39_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
                         ' In the free-move branch both coordinates come from the cursor, so the
-                        ' piece's location equals the screen cursor position read on the line
+                        ' piece's location equals the cursor position in Panel1 read on the line
                         ' above.
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle39_5.Location = formNewPos
@@ -77,24 +77,24 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top edge wins over the left edge here as well, and the Y step builds on the
-                ' shared formNewPos.
-                If triangle39_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' piece's own Top.
+                If triangle39_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_6.Top + 1
                     triangle39_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle39_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle39_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle39_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle39_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle39_6.Location = formNewPos
@@ -115,17 +115,17 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_1.Top + 1
                     triangle40_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle40_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle40_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle40_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_1.Location = formNewPos
                         formPos = formNewPos
@@ -135,7 +135,7 @@ Partial Public Class jeua3
                         ' is redrawn once with the piece at its old place and once at its new
                         ' place.
                         Refresh()
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_1.Location = formNewPos
@@ -158,23 +158,23 @@ Partial Public Class jeua3
             If _mouseDown Then
                 ' The top band is checked before the left band, so the order of the two tests
                 ' decides which axis stays locked.
-                If triangle40_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_2.Top + 1
                     triangle40_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle40_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle40_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle40_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_2.Location = formNewPos
@@ -195,25 +195,24 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The one-pixel step depends on the last Y stored in the shared formNewPos,
-                    ' not on this piece's own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The one-pixel step depends on this piece's own Top.
+                    formNewPos.Y = triangle40_3.Top + 1
                     triangle40_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle40_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle40_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle40_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_3.Location = formNewPos
@@ -234,23 +233,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_4.Top + 1
                     triangle40_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle40_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle40_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle40_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_4.Location = formNewPos
@@ -271,23 +270,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_5.Top + 1
                     triangle40_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle40_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle40_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle40_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_5.Location = formNewPos
@@ -308,23 +307,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_6.Top + 1
                     triangle40_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle40_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle40_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle40_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle40_6.Location = formNewPos
@@ -345,23 +344,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_1.Top + 1
                     triangle41_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle41_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle41_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle41_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_1.Location = formNewPos
@@ -382,23 +381,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_2.Top + 1
                     triangle41_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle41_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle41_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle41_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_2.Location = formNewPos
@@ -419,23 +418,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_3.Top + 1
                     triangle41_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle41_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle41_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle41_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_3.Location = formNewPos
@@ -456,23 +455,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_4.Top + 1
                     triangle41_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle41_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle41_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle41_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_4.Location = formNewPos
@@ -493,23 +492,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_5.Top + 1
                     triangle41_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle41_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle41_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle41_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_5.Location = formNewPos
@@ -530,23 +529,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_6.Top + 1
                     triangle41_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle41_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle41_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle41_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle41_6.Location = formNewPos
@@ -567,23 +566,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_1.Top + 1
                     triangle42_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle42_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle42_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle42_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_1.Location = formNewPos
@@ -604,23 +603,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_2.Top + 1
                     triangle42_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle42_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle42_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle42_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_2.Location = formNewPos
@@ -641,23 +640,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_3.Top + 1
                     triangle42_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle42_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle42_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle42_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_3.Location = formNewPos
@@ -678,23 +677,23 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_4.Top + 1
                     triangle42_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle42_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle42_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle42_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_4.Location = formNewPos
@@ -715,25 +714,25 @@ Partial Public Class jeua3
         Dim loc As Point
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_5.Top + 1
                     triangle42_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' The left-edge branch is reached only when the top test has failed. X grows
-                    ' by one per event from the shared formNewPos, while Y follows the cursor.
-                    If triangle42_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    ' by one per event from the piece's own Left, while Y follows the cursor.
+                    If triangle42_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle42_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle42_5.Location = formNewPos

@@ -24,18 +24,18 @@ Partial Public Class jeua3
             If _mouseDown Then
 
                 ' The top check comes before the left check. A piece near both edges only gets the
-                ' vertical nudge while its X follows the cursor. The margin is one pixel: with
-                ' Me.Top = 100, a piece at Top 101 takes this branch and one at 102 does not.
-                If triangle42_6.Top <= Me.Top + 1 Then 'top
+                ' vertical nudge while its X follows the cursor. The margin is one pixel:
+                ' a piece at Top 1 takes this branch and one at 2 does not.
+                If triangle42_6.Top <= 1 Then 'top
 
                     ' MousePosition is read fresh on each event. No offset between the cursor and
                     ' the piece's corner is kept, so the corner jumps to the cursor point.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' This step is relative, not absolute. If formNewPos is (200, 40) and the
-                    ' cursor is at (310, 12), the piece goes to (310, 41). Each further event adds
+                    ' This step is relative, not absolute. If the piece is at (200, 0) and the
+                    ' cursor is at (310, 0), the piece goes to (310, 1). Each further event adds
                     ' one more pixel, so the nudge speed depends on how often move events arrive.
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle42_6.Top + 1
                     triangle42_6.Location = formNewPos
                     ' After every branch, formPos and MouseCurrentPos hold the last placed
                     ' location and cursor point.
@@ -43,12 +43,12 @@ Partial Public Class jeua3
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle42_6.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle42_6.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    ' With formNewPos at (15, 80) and the cursor at (3, 220), the piece lands at
-                    ' (16, 220).
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' With the piece at (1, 80) and the cursor at (0, 220), the piece lands at
+                    ' (2, 220).
+                    formNewPos.X = triangle42_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_6.Location = formNewPos
                     formPos = formNewPos
@@ -59,7 +59,7 @@ Partial Public Class jeua3
 
                     ' Free movement: both coordinates follow the cursor, so a piece can be pulled
                     ' up to the edges from here.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_6.Location = formNewPos
@@ -85,21 +85,21 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle43_1.Top <= Me.Top + 1 Then 'top
+                If triangle43_1.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Adds to the shared Y, whichever piece last set it.
-                    formNewPos.Y += 1
+                    ' Adds to the piece's own Top.
+                    formNewPos.Y = triangle43_1.Top + 1
                     triangle43_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle43_1.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle43_1.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_1.Location = formNewPos
                     formPos = formNewPos
@@ -108,7 +108,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_1.Location = formNewPos
@@ -132,20 +132,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle43_2.Top <= Me.Top + 1 Then 'top
+                If triangle43_2.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle43_2.Top + 1
                     triangle43_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle43_2.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle43_2.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_2.Location = formNewPos
                     formPos = formNewPos
@@ -154,7 +154,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_2.Location = formNewPos
@@ -177,20 +177,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle43_3.Top <= Me.Top + 1 Then 'top
+                If triangle43_3.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle43_3.Top + 1
                     triangle43_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle43_3.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle43_3.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_3.Location = formNewPos
                     formPos = formNewPos
@@ -199,7 +199,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_3.Location = formNewPos
@@ -222,20 +222,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle43_4.Top <= Me.Top + 1 Then 'top
+                If triangle43_4.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle43_4.Top + 1
                     triangle43_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle43_4.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle43_4.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_4.Location = formNewPos
                     formPos = formNewPos
@@ -244,7 +244,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_4.Location = formNewPos
@@ -267,20 +267,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle43_5.Top <= Me.Top + 1 Then 'top
+                If triangle43_5.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle43_5.Top + 1
                     triangle43_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle43_5.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle43_5.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_5.Location = formNewPos
                     formPos = formNewPos
@@ -289,7 +289,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_5.Location = formNewPos
@@ -312,20 +312,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle43_6.Top <= Me.Top + 1 Then 'top
+                If triangle43_6.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle43_6.Top + 1
                     triangle43_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle43_6.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle43_6.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_6.Location = formNewPos
                     formPos = formNewPos
@@ -334,7 +334,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_6.Location = formNewPos
@@ -357,20 +357,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle44_1.Top <= Me.Top + 1 Then 'top
+                If triangle44_1.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle44_1.Top + 1
                     triangle44_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle44_1.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle44_1.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_1.Location = formNewPos
                     formPos = formNewPos
@@ -379,7 +379,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_1.Location = formNewPos
@@ -402,20 +402,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle44_2.Top <= Me.Top + 1 Then 'top
+                If triangle44_2.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle44_2.Top + 1
                     triangle44_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle44_2.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle44_2.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_2.Location = formNewPos
                     formPos = formNewPos
@@ -424,7 +424,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_2.Location = formNewPos
@@ -447,20 +447,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle44_3.Top <= Me.Top + 1 Then 'top
+                If triangle44_3.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle44_3.Top + 1
                     triangle44_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle44_3.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle44_3.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_3.Location = formNewPos
                     formPos = formNewPos
@@ -469,7 +469,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_3.Location = formNewPos
@@ -492,20 +492,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle44_4.Top <= Me.Top + 1 Then 'top
+                If triangle44_4.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle44_4.Top + 1
                     triangle44_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle44_4.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle44_4.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_4.Location = formNewPos
                     formPos = formNewPos
@@ -514,7 +514,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_4.Location = formNewPos
@@ -537,20 +537,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle44_5.Top <= Me.Top + 1 Then 'top
+                If triangle44_5.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle44_5.Top + 1
                     triangle44_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle44_5.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle44_5.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_5.Location = formNewPos
                     formPos = formNewPos
@@ -559,7 +559,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_5.Location = formNewPos
@@ -582,20 +582,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle44_6.Top <= Me.Top + 1 Then 'top
+                If triangle44_6.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle44_6.Top + 1
                     triangle44_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle44_6.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle44_6.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_6.Location = formNewPos
                     formPos = formNewPos
@@ -604,7 +604,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_6.Location = formNewPos
@@ -627,20 +627,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle45_1.Top <= Me.Top + 1 Then 'top
+                If triangle45_1.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle45_1.Top + 1
                     triangle45_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle45_1.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle45_1.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_1.Location = formNewPos
                     formPos = formNewPos
@@ -649,7 +649,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_1.Location = formNewPos
@@ -672,20 +672,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle45_2.Top <= Me.Top + 1 Then 'top
+                If triangle45_2.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle45_2.Top + 1
                     triangle45_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle45_2.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle45_2.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_2.Location = formNewPos
                     formPos = formNewPos
@@ -694,7 +694,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_2.Location = formNewPos
@@ -717,20 +717,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle45_3.Top <= Me.Top + 1 Then 'top
+                If triangle45_3.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle45_3.Top + 1
                     triangle45_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle45_3.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle45_3.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_3.Location = formNewPos
                     formPos = formNewPos
@@ -739,7 +739,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_3.Location = formNewPos
@@ -762,20 +762,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle45_4.Top <= Me.Top + 1 Then 'top
+                If triangle45_4.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle45_4.Top + 1
                     triangle45_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle45_4.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle45_4.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_4.Location = formNewPos
                     formPos = formNewPos
@@ -784,7 +784,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_4.Location = formNewPos
@@ -807,20 +807,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle45_5.Top <= Me.Top + 1 Then 'top
+                If triangle45_5.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle45_5.Top + 1
                     triangle45_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle45_5.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle45_5.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_5.Location = formNewPos
                     formPos = formNewPos
@@ -829,7 +829,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_5.Location = formNewPos
@@ -852,20 +852,20 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle45_6.Top <= Me.Top + 1 Then 'top
+                If triangle45_6.Top <= 1 Then 'top
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle45_6.Top + 1
                     triangle45_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
 
-                ElseIf triangle45_6.Left <= Me.Left + 1 Then 'left
+                ElseIf triangle45_6.Left <= 1 Then 'left
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_6.Location = formNewPos
                     formPos = formNewPos
@@ -874,7 +874,7 @@ Partial Public Class jeua3
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_6.Location = formNewPos

@@ -13,28 +13,28 @@ Partial Public Class jeua3
         ' 1 stands for the left button here. Any other value leaves the piece where it is.
         If e.button = 1 Then
             If _mouseDown = True Then
-                ' Compares the piece's Top with the form's own Top plus one. With a form Top of
-                ' 100, a piece Top of 101 or less takes this branch.
-                If triangle46_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                ' Compares the piece's Top with Panel1's top edge plus one:
+                ' a piece Top of 1 or less takes this branch.
+                If triangle46_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     ' X follows the pointer here, as in the free move.
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not follow the pointer here. It steps one pixel down from the last
-                    ' stored value on each event (100 becomes 101), so each further move nudges
+                    ' Y does not follow the pointer here. It steps one pixel down from the piece's
+                    ' own Top on each event (0 becomes 1), so each further move nudges
                     ' the piece off the top edge.
-                    formNewPos.Y = formNewPos.Y + 1
-                    ' Cursor.Position is in screen coordinates and is used as it stands, so the
+                    formNewPos.Y = triangle46_1.Top + 1
+                    ' Cursor.Position is in screen coordinates and is converted to Panel1's, so the
                     ' piece's top-left corner takes these values.
                     triangle46_1.Location = formNewPos
                     ' formPos and MouseCurrentPos get copies of the new location and pointer after
                     ' every move, in all three branches.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    ' X steps one pixel right from the last stored value on each event (40 becomes
-                    ' 41), while Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    ' X steps one pixel right from the piece's own Left on each event (0 becomes
+                    ' 1), while Y follows the pointer.
+                    formNewPos.X = triangle46_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_1.Location = formNewPos
                     formPos = formNewPos
@@ -42,7 +42,7 @@ Partial Public Class jeua3
                 Else
                     ' Free move: both coordinates follow the pointer, so a cursor at (300, 250)
                     ' puts the piece's top-left corner at (300, 250).
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_1.Location = formNewPos
@@ -62,22 +62,22 @@ Partial Public Class jeua3
         triangle46_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle46_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle46_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_2.Top + 1
                     triangle46_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle46_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_2.Location = formNewPos
@@ -95,22 +95,22 @@ Partial Public Class jeua3
         triangle46_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle46_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle46_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_3.Top + 1
                     triangle46_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle46_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_3.Location = formNewPos
@@ -128,22 +128,22 @@ Partial Public Class jeua3
         triangle46_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle46_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle46_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_4.Top + 1
                     triangle46_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle46_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_4.Location = formNewPos
@@ -161,22 +161,22 @@ Partial Public Class jeua3
         triangle46_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle46_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle46_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_5.Top + 1
                     triangle46_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle46_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_5.Location = formNewPos
@@ -194,22 +194,22 @@ Partial Public Class jeua3
         triangle46_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle46_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle46_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_6.Top + 1
                     triangle46_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle46_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_6.Location = formNewPos
@@ -227,22 +227,22 @@ Partial Public Class jeua3
         triangle47_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle47_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle47_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_1.Top + 1
                     triangle47_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle47_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_1.Location = formNewPos
@@ -260,22 +260,22 @@ Partial Public Class jeua3
         triangle47_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle47_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle47_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_2.Top + 1
                     triangle47_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle47_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_2.Location = formNewPos
@@ -293,22 +293,22 @@ Partial Public Class jeua3
         triangle47_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle47_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle47_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_3.Top + 1
                     triangle47_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle47_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_3.Location = formNewPos
@@ -326,22 +326,22 @@ Partial Public Class jeua3
         triangle47_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle47_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle47_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_4.Top + 1
                     triangle47_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle47_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_4.Location = formNewPos
@@ -359,22 +359,22 @@ Partial Public Class jeua3
         triangle47_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle47_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle47_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_5.Top + 1
                     triangle47_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle47_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_5.Location = formNewPos
@@ -392,22 +392,22 @@ Partial Public Class jeua3
         triangle47_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle47_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle47_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_6.Top + 1
                     triangle47_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle47_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_6.Location = formNewPos
@@ -425,22 +425,22 @@ Partial Public Class jeua3
         triangle48_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle48_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle48_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_1.Top + 1
                     triangle48_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle48_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_1.Location = formNewPos
@@ -458,22 +458,22 @@ Partial Public Class jeua3
         triangle48_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle48_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle48_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_2.Top + 1
                     triangle48_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle48_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_2.Location = formNewPos
@@ -491,22 +491,22 @@ Partial Public Class jeua3
         triangle48_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle48_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle48_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_3.Top + 1
                     triangle48_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle48_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_3.Location = formNewPos
@@ -524,22 +524,22 @@ Partial Public Class jeua3
         triangle48_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle48_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle48_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_4.Top + 1
                     triangle48_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle48_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_4.Location = formNewPos
@@ -557,22 +557,22 @@ Partial Public Class jeua3
         triangle48_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle48_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle48_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_5.Top + 1
                     triangle48_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle48_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_5.Location = formNewPos
@@ -590,22 +590,22 @@ Partial Public Class jeua3
         triangle48_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle48_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle48_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_6.Top + 1
                     triangle48_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle48_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_6.Location = formNewPos
@@ -623,22 +623,22 @@ Partial Public Class jeua3
         triangle49_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle49_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                If triangle49_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_1.Top + 1
                     triangle49_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle49_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
+                    formNewPos.X = triangle49_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Cursor.Position 'the mouse's position on the screen
+                    MouseNewPos = Panel1.PointToClient(Cursor.Position) 'the mouse's position in Panel1
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_1.Location = formNewPos

@@ -13,33 +13,33 @@ Partial Public Class jeua3
         ' move.
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                ' The piece counts as touching the top when its Top is at most the form's Top plus
-                ' 1; the comparison uses the form's Top, not 0.
-                If triangle49_2.Top <= Me.Top + 1 Then
+                ' The piece counts as touching the top when its Top is at most Panel1's top (0)
+                ' plus 1.
+                If triangle49_2.Top <= 1 Then
                     ' The cursor is read again here rather than taken from the event arguments.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Only Y is nudged, and from the stored value, not from the cursor. With
-                    ' formNewPos.Y at 40, successive events give 41, 42, 43 while X follows the
+                    ' Only Y is nudged, and from the piece's own Top, not from the cursor. With
+                    ' Top at 0, successive events give 1, 2 while X follows the
                     ' cursor, so the piece creeps down one pixel per event until the test no
                     ' longer holds.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_2.Top + 1
                     ' Location is set straight from the cursor position with no offset, so the
                     ' point where the piece was grabbed is not kept.
                     triangle49_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle49_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' Mirror of the top case: X grows by one pixel per event from the stored value
-                    ' while Y follows the cursor, for example 15, 16, 17.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Mirror of the top case: X grows by one pixel per event from the piece's own Left
+                    ' while Y follows the cursor, for example 0, 1, 2.
+                    formNewPos.X = triangle49_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' In the free case both coordinates come from the cursor, so any earlier nudge
                     ' offset is dropped.
                     formNewPos.X = MouseNewPos.X
@@ -63,22 +63,22 @@ Partial Public Class jeua3
         triangle49_3.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle49_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle49_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_3.Top + 1
                     triangle49_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle49_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_3.Location = formNewPos
@@ -98,22 +98,22 @@ Partial Public Class jeua3
         triangle49_4.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle49_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle49_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_4.Top + 1
                     triangle49_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle49_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_4.Location = formNewPos
@@ -133,22 +133,22 @@ Partial Public Class jeua3
         triangle49_5.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle49_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle49_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_5.Top + 1
                     triangle49_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle49_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_5.Location = formNewPos
@@ -167,22 +167,22 @@ Partial Public Class jeua3
         triangle49_6.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle49_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle49_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_6.Top + 1
                     triangle49_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle49_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_6.Location = formNewPos
@@ -195,28 +195,28 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Drags triangle50_1 by the same rule as triangle49_2; nudges add 1 to the shared formNewPos.
+    ''' Drags triangle50_1 by the same rule as triangle49_2; nudges add 1 to its own Top or Left.
     ''' </summary>
     Private Sub triangle50_1_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle50_1.MouseMoveEvent
         triangle50_1.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle50_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle50_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_1.Top + 1
                     triangle50_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle50_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_1.Location = formNewPos
@@ -236,22 +236,22 @@ Partial Public Class jeua3
         triangle50_2.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle50_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle50_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_2.Top + 1
                     triangle50_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle50_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_2.Location = formNewPos
@@ -271,22 +271,22 @@ Partial Public Class jeua3
         triangle50_3.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle50_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle50_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_3.Top + 1
                     triangle50_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle50_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_3.Location = formNewPos
@@ -306,22 +306,22 @@ Partial Public Class jeua3
         triangle50_4.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle50_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle50_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_4.Top + 1
                     triangle50_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle50_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_4.Location = formNewPos
@@ -340,22 +340,22 @@ Partial Public Class jeua3
         triangle50_5.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle50_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle50_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_5.Top + 1
                     triangle50_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle50_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_5.Location = formNewPos
@@ -368,28 +368,28 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Drags triangle50_6 by the same rule as triangle49_2; nudges add 1 to the shared formNewPos.
+    ''' Drags triangle50_6 by the same rule as triangle49_2; nudges add 1 to its own Top or Left.
     ''' </summary>
     Private Sub triangle50_6_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle50_6.MouseMoveEvent
         triangle50_6.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle50_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle50_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_6.Top + 1
                     triangle50_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle50_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle50_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_6.Location = formNewPos
@@ -409,22 +409,22 @@ Partial Public Class jeua3
         triangle51_1.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle51_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle51_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_1.Top + 1
                     triangle51_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle51_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_1.Location = formNewPos
@@ -444,22 +444,22 @@ Partial Public Class jeua3
         triangle51_2.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle51_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle51_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_2.Top + 1
                     triangle51_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle51_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_2.Location = formNewPos
@@ -479,22 +479,22 @@ Partial Public Class jeua3
         triangle51_3.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle51_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle51_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_3.Top + 1
                     triangle51_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle51_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_3.Location = formNewPos
@@ -513,22 +513,22 @@ Partial Public Class jeua3
         triangle51_4.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle51_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle51_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_4.Top + 1
                     triangle51_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle51_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_4.Location = formNewPos
@@ -541,28 +541,28 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Drags triangle51_5 by the same rule as triangle49_2; nudges add 1 to the shared formNewPos.
+    ''' Drags triangle51_5 by the same rule as triangle49_2; nudges add 1 to its own Top or Left.
     ''' </summary>
     Private Sub triangle51_5_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle51_5.MouseMoveEvent
         triangle51_5.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle51_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle51_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_5.Top + 1
                     triangle51_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle51_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_5.Location = formNewPos
@@ -582,22 +582,22 @@ Partial Public Class jeua3
         triangle51_6.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle51_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle51_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_6.Top + 1
                     triangle51_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle51_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle51_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_6.Location = formNewPos
@@ -617,22 +617,22 @@ Partial Public Class jeua3
         triangle52_1.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle52_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle52_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_1.Top + 1
                     triangle52_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle52_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_1.Location = formNewPos
@@ -652,22 +652,22 @@ Partial Public Class jeua3
         triangle52_2.BringToFront()
         If e.button = 1 Then 'si bouton gauche enfonce
             If _mouseDown = True Then
-                If triangle52_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle52_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_2.Top + 1
                     triangle52_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
-                ElseIf triangle52_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos 'la position courante est la nouvelle position
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_2.Location = formNewPos

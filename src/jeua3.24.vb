@@ -27,28 +27,28 @@ Partial Public Class jeua3
 
                 ' The top test comes first. A piece touching both the top and left edges only gets
                 ' its Y nudged, while its X keeps following the cursor. The margin is one pixel:
-                ' with Me.Top at 100, a Top of 101 triggers the nudge and 102 does not.
-                If triangle52_3.Top <= Me.Top + 1 Then
+                ' a Top of 1 triggers the nudge and 2 does not.
+                If triangle52_3.Top <= 1 Then
                     ' The position is read once per pass, so the X given to the piece and the
                     ' value kept in MouseCurrentPos come from the same sample.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Here Y ignores the cursor and steps one pixel down from the previous
-                    ' formNewPos.Y on each move event, e.g. 40 becomes 41. The piece creeps inward
+                    ' Here Y ignores the cursor and steps one pixel down from the piece's
+                    ' own Top on each move event, e.g. 0 becomes 1. The piece creeps inward
                     ' only while the cursor keeps moving.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_3.Top + 1
                     ' Point is a structure, so Location receives a copy. Later changes to
                     ' formNewPos do not move the piece until it is assigned again.
                     triangle52_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle52_3.Left <= Me.Left + 1 Then
+                ElseIf triangle52_3.Left <= 1 Then
                     ' This branch is reached only when the top test failed.
-                    MouseNewPos = Control.MousePosition
-                    ' This mirrors the top case. X steps one pixel right from the previous
-                    ' formNewPos.X, e.g. 0 becomes 1, while Y follows the cursor.
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' This mirrors the top case. X steps one pixel right from the piece's
+                    ' own Left, e.g. 0 becomes 1, while Y follows the cursor.
+                    formNewPos.X = triangle52_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_3.Location = formNewPos
                     formPos = formNewPos
@@ -57,7 +57,7 @@ Partial Public Class jeua3
                 Else
                     ' Away from both edges, the piece's top-left corner goes to the cursor
                     ' position, not to the point where the piece was grabbed.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_3.Location = formNewPos
@@ -86,26 +86,25 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                ' triangle52_4's own Top is compared here. The one-pixel step still comes from the
-                ' shared formNewPos.
-                If triangle52_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                ' triangle52_4's own Top is compared here, and the one-pixel step comes from it.
+                If triangle52_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_4.Top + 1
                     triangle52_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle52_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle52_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_4.Location = formNewPos
@@ -132,24 +131,24 @@ Partial Public Class jeua3
             If _mouseDown Then
 
                 ' The top edge wins over the left edge for triangle52_5 as well.
-                If triangle52_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle52_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_5.Top + 1
                     triangle52_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle52_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle52_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_5.Location = formNewPos
@@ -176,24 +175,24 @@ Partial Public Class jeua3
             If _mouseDown Then
 
                 ' Only triangle52_6 is tested and moved here. Other pieces keep their positions.
-                If triangle52_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle52_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_6.Top + 1
                     triangle52_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle52_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle52_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_6.Location = formNewPos
@@ -218,24 +217,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle53_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle53_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_1.Top + 1
                     triangle53_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle53_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle53_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_1.Location = formNewPos
@@ -261,25 +260,25 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                ' With Me.Top at 100, triangle53_2 at Top 101 steps down by one per move.
-                If triangle53_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                ' At Top 1, triangle53_2 steps down by one per move.
+                If triangle53_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_2.Top + 1
                     triangle53_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle53_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle53_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_2.Location = formNewPos
@@ -304,24 +303,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle53_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle53_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_3.Top + 1
                     triangle53_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle53_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle53_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_3.Location = formNewPos
@@ -347,24 +346,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle53_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle53_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_4.Top + 1
                     triangle53_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle53_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle53_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_4.Location = formNewPos
@@ -389,24 +388,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle53_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle53_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_5.Top + 1
                     triangle53_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle53_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle53_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_5.Location = formNewPos
@@ -432,24 +431,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle53_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle53_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_6.Top + 1
                     triangle53_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle53_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle53_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_6.Location = formNewPos
@@ -474,24 +473,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle54_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle54_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_1.Top + 1
                     triangle54_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle54_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle54_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_1.Location = formNewPos
@@ -517,24 +516,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle54_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle54_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_2.Top + 1
                     triangle54_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle54_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle54_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_2.Location = formNewPos
@@ -559,24 +558,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle54_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle54_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_3.Top + 1
                     triangle54_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle54_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle54_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_3.Location = formNewPos
@@ -601,24 +600,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle54_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle54_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_4.Top + 1
                     triangle54_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle54_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle54_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_4.Location = formNewPos
@@ -643,24 +642,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle54_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle54_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_5.Top + 1
                     triangle54_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle54_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle54_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_5.Location = formNewPos
@@ -676,8 +675,8 @@ Partial Public Class jeua3
 
 #Region "triangle 54.6 (triangle 55-57 ) "
     ''' <summary>
-    ''' Drag handler for triangle54_6. The nudge value comes from the last position written by any
-    ''' handler, not from this piece alone.
+    ''' Drag handler for triangle54_6. The nudge value comes from this piece's own Top or
+    ''' Left.
     ''' </summary>
     Private Sub triangle54_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle54_6.MouseMoveEvent
         triangle54_6.BringToFront()
@@ -686,24 +685,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle54_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle54_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_6.Top + 1
                     triangle54_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle54_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle54_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_6.Location = formNewPos
@@ -728,24 +727,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle55_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle55_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_1.Top + 1
                     triangle55_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle55_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle55_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_1.Location = formNewPos
@@ -771,24 +770,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle55_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle55_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_2.Top + 1
                     triangle55_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle55_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle55_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_2.Location = formNewPos
@@ -814,24 +813,24 @@ Partial Public Class jeua3
 
             If _mouseDown Then
 
-                If triangle55_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle55_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_3.Top + 1
                     triangle55_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle55_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle55_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_3.Location = formNewPos

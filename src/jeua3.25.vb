@@ -21,34 +21,34 @@ Partial Public Class jeua3
         If eventArgs.button = 1 Then
             If _mouseDown Then
                 ' The top test comes first, so at the top-left corner only the vertical nudge
-                ' applies. Me.Top is the form's top in screen coordinates: with the form at 100,
-                ' this branch runs while the piece's Top is 101 or less.
-                If triangle55_4.Top <= Me.Top + 1 Then
-                    ' Control.MousePosition is read again in every branch and is in screen
-                    ' coordinates.
-                    MouseNewPos = Control.MousePosition
+                ' applies. The limit is Panel1's top edge:
+                ' this branch runs while the piece's Top is 1 or less.
+                If triangle55_4.Top <= 1 Then
+                    ' Control.MousePosition is read again in every branch and converted from
+                    ' screen to Panel1 coordinates.
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Y does not follow the pointer here. It grows by one pixel per move event
-                    ' from the last stored value, for example 40, then 41, then 42. The piece
+                    ' from the piece's own Top, for example 0, then 1, then 2. The piece
                     ' creeps downward while X still tracks the pointer.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_4.Top + 1
                     triangle55_4.Location = formNewPos
                     ' formPos and MouseCurrentPos are kept in step with each placement in all
                     ' three branches.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' For example, a last X of 10 becomes 11, then 12 on the next event, for as
+                ElseIf triangle55_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' For example, a Left of 0 becomes 1, then 2 on the next event, for as
                     ' long as the piece stays at the left edge.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle55_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Free movement: the piece's top-left corner goes to the pointer position.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_4.Location = formNewPos
@@ -70,24 +70,23 @@ Partial Public Class jeua3
         triangle55_5.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle55_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle55_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' This adds 1 to the Y left by whichever piece moved last, because formNewPos
-                    ' is shared.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' This adds 1 to the piece's own Top.
+                    formNewPos.Y = triangle55_5.Top + 1
                     triangle55_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle55_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_5.Location = formNewPos
@@ -106,24 +105,23 @@ Partial Public Class jeua3
         triangle55_6.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle55_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle55_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The one-pixel step starts from the shared formNewPos, not from this piece's
-                    ' own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The one-pixel step starts from this piece's own Top.
+                    formNewPos.Y = triangle55_6.Top + 1
                     triangle55_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle55_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_6.Location = formNewPos
@@ -142,24 +140,24 @@ Partial Public Class jeua3
         triangle56_1.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle56_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle56_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' While the top test holds, each move event moves the piece down by exactly
                     ' one pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_1.Top + 1
                     triangle56_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle56_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_1.Location = formNewPos
@@ -178,22 +176,22 @@ Partial Public Class jeua3
         triangle56_2.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle56_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle56_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_2.Top + 1
                     triangle56_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle56_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_2.Location = formNewPos
@@ -212,23 +210,23 @@ Partial Public Class jeua3
         triangle56_3.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle56_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle56_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_3.Top + 1
                     triangle56_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' X steps by one per event from the shared value, while Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' X steps by one per event from the piece's own Left, while Y follows the pointer.
+                    formNewPos.X = triangle56_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_3.Location = formNewPos
@@ -247,22 +245,22 @@ Partial Public Class jeua3
         triangle56_4.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle56_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle56_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_4.Top + 1
                     triangle56_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle56_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_4.Location = formNewPos
@@ -283,22 +281,22 @@ Partial Public Class jeua3
         triangle56_5.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle56_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle56_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_5.Top + 1
                     triangle56_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle56_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_5.Location = formNewPos
@@ -317,23 +315,23 @@ Partial Public Class jeua3
         triangle56_6.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                ' The limit is the form's screen Top plus 1, so it shifts when the form is moved.
-                If triangle56_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                ' The limit is Panel1's top edge plus 1, where the piece's Top is 0.
+                If triangle56_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_6.Top + 1
                     triangle56_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle56_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_6.Location = formNewPos
@@ -352,24 +350,23 @@ Partial Public Class jeua3
         triangle57_1.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle57_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle57_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' This adds 1 to the Y left by the last move of any piece, because formNewPos
-                    ' is shared.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' This adds 1 to the piece's own Top.
+                    formNewPos.Y = triangle57_1.Top + 1
                     triangle57_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle57_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_1.Location = formNewPos
@@ -389,22 +386,22 @@ Partial Public Class jeua3
         ' Only a button value of exactly 1 starts a move.
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle57_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle57_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_2.Top + 1
                     triangle57_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle57_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_2.Location = formNewPos
@@ -423,23 +420,23 @@ Partial Public Class jeua3
         triangle57_3.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle57_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle57_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_3.Top + 1
                     triangle57_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' For example, a last X of 10 becomes 11 on this event.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' For example, a Left of 0 becomes 1 on this event.
+                    formNewPos.X = triangle57_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_3.Location = formNewPos
@@ -459,22 +456,22 @@ Partial Public Class jeua3
         If eventArgs.button = 1 Then
             If _mouseDown Then
                 ' Top is tested before left, so at the corner only Y is nudged.
-                If triangle57_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle57_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_4.Top + 1
                     triangle57_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle57_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_4.Location = formNewPos
@@ -493,22 +490,22 @@ Partial Public Class jeua3
         triangle57_5.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle57_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle57_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_5.Top + 1
                     triangle57_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle57_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_5.Location = formNewPos
@@ -528,23 +525,23 @@ Partial Public Class jeua3
         triangle57_6.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle57_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle57_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Y creeps down one pixel per event instead of tracking the pointer.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_6.Top + 1
                     triangle57_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle57_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_6.Location = formNewPos
@@ -563,22 +560,22 @@ Partial Public Class jeua3
         triangle58_1.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle58_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle58_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_1.Top + 1
                     triangle58_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle58_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_1.Location = formNewPos
@@ -597,23 +594,23 @@ Partial Public Class jeua3
         triangle58_2.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle58_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle58_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The step builds on the shared formNewPos.Y, whichever piece set it last.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The step builds on the piece's own Top.
+                    formNewPos.Y = triangle58_2.Top + 1
                     triangle58_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle58_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_2.Location = formNewPos
@@ -632,23 +629,23 @@ Partial Public Class jeua3
         triangle58_3.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle58_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle58_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_3.Top + 1
                     triangle58_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle58_3.Left + 1
                     ' Y follows the pointer while X is stepped by one.
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_3.Location = formNewPos
@@ -669,22 +666,22 @@ Partial Public Class jeua3
         triangle58_4.BringToFront()
         If eventArgs.button = 1 Then
             If _mouseDown Then
-                If triangle58_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle58_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_4.Top + 1
                     triangle58_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle58_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_4.Location = formNewPos

@@ -16,25 +16,25 @@ Partial Public Class jeua3
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
                 ' The top test runs before the left test. A piece touching both edges gets only
-                ' the vertical step, and its X still follows the cursor. For example, with Me.Top
-                ' = 100, a piece Top of 101 counts as the edge and 102 does not.
-                If triangle58_5.Top <= Me.Top + 1 Then
+                ' the vertical step, and its X still follows the cursor. For example,
+                ' a piece Top of 1 counts as the edge and 2 does not.
+                If triangle58_5.Top <= 1 Then
                     ' The cursor is read from MousePosition, not from the event arguments. The
                     ' position is the one at the moment the handler runs.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y comes from the previous formNewPos, not the cursor. For example, if the
-                    ' last stored Y was 40, the piece goes to Y 41 while X follows the cursor.
+                    ' Y comes from the piece's own Top, not the cursor. For example, if the
+                    ' Top was 0, the piece goes to Y 1 while X follows the cursor.
                     ' Repeated events at the edge add one each time.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_5.Top + 1
                     triangle58_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' For example, a stored X of 25 places the piece at X 26. Each further event
+                ElseIf triangle58_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' For example, a Left of 0 places the piece at X 1. Each further event
                     ' that still meets the left test adds another pixel.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle58_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_5.Location = formNewPos
                     formPos = formNewPos
@@ -43,7 +43,7 @@ Partial Public Class jeua3
                     ' Away from both edges, both coordinates come straight from the cursor with no
                     ' grab offset. The piece's top-left corner jumps to the pointer rather than
                     ' keeping the spot where it was grabbed.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_5.Location = formNewPos
@@ -67,22 +67,22 @@ Partial Public Class jeua3
         triangle58_6.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle58_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_6.Top + 1
                     triangle58_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_6.Location = formNewPos
@@ -96,7 +96,7 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag rules as the triangle58_5 handler, applied to triangle59_1. The edge steps start
-    ''' from the shared formNewPos.
+    ''' from its own Top or Left.
     ''' </summary>
     Private Sub triangle59_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle59_1.MouseMoveEvent
         Const MOUSEBUTTON_LEFT As Integer = 1
@@ -104,22 +104,22 @@ Partial Public Class jeua3
         triangle59_1.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle59_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_1.Top + 1
                     triangle59_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_1.Location = formNewPos
@@ -141,22 +141,22 @@ Partial Public Class jeua3
         triangle59_2.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle59_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_2.Top + 1
                     triangle59_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_2.Location = formNewPos
@@ -178,22 +178,22 @@ Partial Public Class jeua3
         triangle59_3.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle59_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_3.Top + 1
                     triangle59_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_3.Location = formNewPos
@@ -207,7 +207,7 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag rules as the triangle58_5 handler, applied to triangle59_4. The edge steps add one
-    ''' to the shared formNewPos.
+    ''' to its own Top or Left.
     ''' </summary>
     Private Sub triangle59_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle59_4.MouseMoveEvent
         Const MOUSEBUTTON_LEFT As Integer = 1
@@ -215,22 +215,22 @@ Partial Public Class jeua3
         triangle59_4.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle59_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_4.Top + 1
                     triangle59_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_4.Location = formNewPos
@@ -252,22 +252,22 @@ Partial Public Class jeua3
         triangle59_5.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle59_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_5.Top + 1
                     triangle59_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_5.Location = formNewPos
@@ -289,22 +289,22 @@ Partial Public Class jeua3
         triangle59_6.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle59_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_6.Top + 1
                     triangle59_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle59_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle59_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_6.Location = formNewPos
@@ -318,7 +318,7 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag rules as the triangle58_5 handler, applied to triangle60_1. The edge steps start
-    ''' from the shared formNewPos.
+    ''' from its own Top or Left.
     ''' </summary>
     Private Sub triangle60_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle60_1.MouseMoveEvent
         Const MOUSEBUTTON_LEFT As Integer = 1
@@ -326,22 +326,22 @@ Partial Public Class jeua3
         triangle60_1.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle60_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_1.Top + 1
                     triangle60_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_1.Location = formNewPos
@@ -363,22 +363,22 @@ Partial Public Class jeua3
         triangle60_2.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle60_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_2.Top + 1
                     triangle60_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_2.Location = formNewPos
@@ -400,22 +400,22 @@ Partial Public Class jeua3
         triangle60_3.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle60_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_3.Top + 1
                     triangle60_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_3.Location = formNewPos
@@ -429,7 +429,7 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag rules as the triangle58_5 handler, applied to triangle60_4. The edge steps add one
-    ''' to the shared formNewPos.
+    ''' to its own Top or Left.
     ''' </summary>
     Private Sub triangle60_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle60_4.MouseMoveEvent
         Const MOUSEBUTTON_LEFT As Integer = 1
@@ -437,22 +437,22 @@ Partial Public Class jeua3
         triangle60_4.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle60_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_4.Top + 1
                     triangle60_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_4.Location = formNewPos
@@ -474,22 +474,22 @@ Partial Public Class jeua3
         triangle60_5.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle60_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_5.Top + 1
                     triangle60_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_5.Location = formNewPos
@@ -511,22 +511,22 @@ Partial Public Class jeua3
         triangle60_6.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle60_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_6.Top + 1
                     triangle60_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle60_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle60_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_6.Location = formNewPos
@@ -540,7 +540,7 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag rules as the triangle58_5 handler, applied to triangle61_1. The edge steps start
-    ''' from the shared formNewPos.
+    ''' from its own Top or Left.
     ''' </summary>
     Private Sub triangle61_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_1.MouseMoveEvent
         Const MOUSEBUTTON_LEFT As Integer = 1
@@ -548,22 +548,22 @@ Partial Public Class jeua3
         triangle61_1.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle61_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_1.Top + 1
                     triangle61_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_1.Location = formNewPos
@@ -585,22 +585,22 @@ Partial Public Class jeua3
         triangle61_2.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle61_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_2.Top + 1
                     triangle61_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_2.Location = formNewPos
@@ -622,22 +622,22 @@ Partial Public Class jeua3
         triangle61_3.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle61_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_3.Top + 1
                     triangle61_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_3.Location = formNewPos
@@ -651,7 +651,7 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Same drag rules as the triangle58_5 handler, applied to triangle61_4. The edge steps add one
-    ''' to the shared formNewPos.
+    ''' to its own Top or Left.
     ''' </summary>
     Private Sub triangle61_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle61_4.MouseMoveEvent
         Const MOUSEBUTTON_LEFT As Integer = 1
@@ -659,22 +659,22 @@ Partial Public Class jeua3
         triangle61_4.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle61_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_4.Top + 1
                     triangle61_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_4.Location = formNewPos
@@ -696,22 +696,22 @@ Partial Public Class jeua3
         triangle61_5.BringToFront()
         If (e.button = MOUSEBUTTON_LEFT) Then
             If (_mouseDown) Then
-                If triangle61_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_5.Top + 1
                     triangle61_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_5.Location = formNewPos

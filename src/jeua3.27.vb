@@ -10,28 +10,28 @@ Partial Public Class jeua3
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top-edge test comes first, so near a corner only Y is nudged.
-                If triangle61_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     If True Then
                         formNewPos.X = MouseNewPos.X
                         ' Each move event near the top moves the piece down one pixel, e.g. Y 0
                         ' becomes 1.
-                        formNewPos.Y += 1
+                        formNewPos.Y = triangle61_6.Top + 1
                         triangle61_6.Location = formNewPos
                         formPos = formNewPos
                     End If
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle61_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     If True Then
-                        formNewPos.X += 1
+                        formNewPos.X = triangle61_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle61_6.Location = formNewPos
                         formPos = formNewPos
                     End If
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     If True Then
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y

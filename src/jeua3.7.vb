@@ -820,31 +820,31 @@ Partial Public Class jeua3
                 ' Because it is a single form field, a press on any of those arms dragging here
                 ' too.
                 If _mouseDown Then
-                    ' Compares the piece's Top with the form's own Top plus one pixel. With the
-                    ' form's Top at 100, this rule applies while the piece's Top is 101 or less.
-                    If (.Top <= Me.Top + 1) Then
+                    ' Compares the piece's Top with Panel1's top edge plus one pixel: this rule
+                    ' applies while the piece's Top is 1 or less.
+                    If (.Top <= 1) Then
                         ' Read fresh from Control.MousePosition on every event instead of from the
-                        ' event arguments, so the value is in screen coordinates.
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                        ' event arguments, in screen coordinates, and converted to Panel1's.
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
 
                         ' In this rule only X follows the cursor, while Y ignores it.
                         formNewPos.X = MouseNewPos.X
-                        ' Y grows by one from the last value written to formNewPos by any handler,
+                        ' Y grows by one from the piece's own Top,
                         ' not from the cursor, so each move event while this rule holds pushes the
-                        ' piece one pixel down. From the initial (0, 0) the first step gives Y = 1
+                        ' piece one pixel down. From Top 0 the first step gives Y = 1
                         ' and the next gives Y = 2.
-                        formNewPos.Y = formNewPos.Y + 1
+                        formNewPos.Y = .Top + 1
                         ' The whole Point is assigned at once, so X and Y change together in a
                         ' single relocation.
                         .Location = formNewPos
                         formPos = formNewPos  'met la variable a jour
                         MouseCurrentPos = MouseNewPos
-                    ElseIf (.Left <= Me.Left + 10) Then
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                    ElseIf (.Left <= 10) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
 
-                        ' Mirror of the top rule: X steps one pixel right from the last written X
+                        ' Mirror of the top rule: X steps one pixel right from the piece's own Left
                         ' on every event, while Y follows the cursor.
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = .Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         .Location = formNewPos
                         formPos = formNewPos  'met la variable a jour
@@ -852,7 +852,7 @@ Partial Public Class jeua3
                     Else
                         ' Free movement: both coordinates come straight from the cursor position,
                         ' with no offset for where on the piece the press happened.
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         .Location = formNewPos
@@ -878,29 +878,27 @@ Partial Public Class jeua3
             .BringToFront()
             If eventArgs.button = 1 Then  'on appuie sur le bouton gauche de la souris
                 If _mouseDown Then
-                    If (.Top <= Me.Top + 1) Then
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                    If (.Top <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
 
                         formNewPos.X = MouseNewPos.X
-                        ' formNewPos is shared with every other piece, so the one-pixel step
-                        ' continues from whichever piece was placed last, not from this piece's
-                        ' own position.
-                        formNewPos.Y = formNewPos.Y + 1
+                        ' The one-pixel step continues from this piece's own position.
+                        formNewPos.Y = .Top + 1
                         .Location = formNewPos
                         formPos = formNewPos  'met la variable a jour
                         MouseCurrentPos = MouseNewPos
-                    ElseIf (.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                    ElseIf (.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
 
-                        ' Steps X one pixel right from the last X written by any piece, while Y
+                        ' Steps X one pixel right from this piece's own Left, while Y
                         ' follows the cursor.
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = .Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         .Location = formNewPos
                         formPos = formNewPos  'met la variable a jour
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         .Location = formNewPos
@@ -924,24 +922,24 @@ Partial Public Class jeua3
             .BringToFront()
             If eventArgs.button = 1 Then  'on appuie sur le bouton gauche de la souris
                 If _mouseDown Then
-                    If (.Top <= Me.Top + 1) Then
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                    If (.Top <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
 
                         formNewPos.X = MouseNewPos.X
-                        formNewPos.Y = formNewPos.Y + 1
+                        formNewPos.Y = .Top + 1
                         .Location = formNewPos
                         formPos = formNewPos  'met la variable a jour
                         MouseCurrentPos = MouseNewPos
-                    ElseIf (.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                    ElseIf (.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = .Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         .Location = formNewPos
                         formPos = formNewPos  'met la variable a jour
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         .Location = formNewPos
@@ -963,24 +961,24 @@ Partial Public Class jeua3
             .BringToFront()
             If eventArgs.button = 1 Then  'on appuie sur le bouton gauche de la souris
                 If _mouseDown Then
-                    If (.Top <= Me.Top + 1) Then
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                    If (.Top <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
 
                         formNewPos.X = MouseNewPos.X
-                        formNewPos.Y = formNewPos.Y + 1
+                        formNewPos.Y = .Top + 1
                         .Location = formNewPos
                         formPos = formNewPos  'met la variable a jour
                         MouseCurrentPos = MouseNewPos
-                    ElseIf (.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                    ElseIf (.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = .Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         .Location = formNewPos
                         formPos = formNewPos  'met la variable a jour
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition 'position de la souris en absolu
+                        MouseNewPos = Panel1.PointToClient(MousePosition) 'position de la souris dans Panel1
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         .Location = formNewPos

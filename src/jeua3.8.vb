@@ -17,16 +17,16 @@ Partial Public Class jeua3
         ' where it is, though it was still brought to the front.
         If e.button = 1 Then
             If _mouseDown Then
-                ' There is a one-pixel margin. With Me.Top at 100, a piece whose Top is 101 or
+                ' There is a one-pixel margin: a piece whose Top is 1 or
                 ' less takes this branch.
-                If triangle1_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle1_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the pointer here. It is stepped from the previous
-                    ' formNewPos, so each move event at the edge pushes the piece down by one.
-                    ' Example: a stored Y of 40 becomes 41, then 42 on the next event, while X
+                    ' Y is not taken from the pointer here. It is stepped from the piece's
+                    ' own Top, so each move event at the edge pushes the piece down by one.
+                    ' Example: a Top of 0 becomes 1, then 2 on the next event, while X
                     ' tracks the pointer.
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle1_5.Top + 1)
 
                     ' Location is assigned as one Point, so X and Y change in a single move rather
                     ' than two.
@@ -36,18 +36,18 @@ Partial Public Class jeua3
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle1_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top case. X steps right by one per event from the last
-                    ' stored X, while Y follows the pointer. Example: a stored X of 15 becomes 16.
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle1_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top case. X steps right by one per event from the piece's
+                    ' own Left, while Y follows the pointer. Example: a Left of 1 becomes 2.
+                    formNewPos.X = (triangle1_5.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle1_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     ' In a free drag the piece's Location is set to the pointer position itself,
                     ' with no offset from where it was grabbed, so its top-left corner jumps to
@@ -70,8 +70,8 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Applies the same drag rules to triangle1_6. It writes the same shared fields, so an edge
-    ''' nudge here starts from wherever the last handled piece was placed.
+    ''' Applies the same drag rules to triangle1_6. It writes the same shared fields; an edge
+    ''' nudge here starts from its own Top or Left.
     ''' </summary>
     Private Sub triangle1_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle1_6.MouseMoveEvent
 
@@ -79,25 +79,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle1_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle1_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle1_6.Top + 1)
 
                     triangle1_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle1_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle1_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle1_6.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle1_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -123,25 +123,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle2_1.Top + 1)
 
                     triangle2_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle2_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle2_1.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle2_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -168,25 +168,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle2_2.Top + 1)
 
                     triangle2_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle2_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle2_2.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle2_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -205,7 +205,7 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Applies the same drag rules to triangle2_3. At an edge, one coordinate steps by one from the
-    ''' shared formNewPos instead of following the pointer.
+    ''' piece's own Top or Left instead of following the pointer.
     ''' </summary>
     Private Sub triangle2_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_3.MouseMoveEvent
 
@@ -213,25 +213,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle2_3.Top + 1)
 
                     triangle2_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle2_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle2_3.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle2_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -249,8 +249,8 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Applies the same drag rules to triangle2_4, with the same one-pixel margin against Me.Top
-    ''' and Me.Left.
+    ''' Applies the same drag rules to triangle2_4, with the same one-pixel margin against Panel1's
+    ''' top and left edges.
     ''' </summary>
     Private Sub triangle2_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_4.MouseMoveEvent
 
@@ -258,25 +258,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle2_4.Top + 1)
 
                     triangle2_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle2_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle2_4.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle2_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -302,25 +302,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle2_5.Top + 1)
 
                     triangle2_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle2_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle2_5.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle2_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -346,25 +346,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle2_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle2_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle2_6.Top + 1)
 
                     triangle2_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle2_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle2_6.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle2_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -390,25 +390,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle3_1.Top + 1)
 
                     triangle3_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle3_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle3_1.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle3_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -435,25 +435,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle3_2.Top + 1)
 
                     triangle3_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle3_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle3_2.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle3_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -480,25 +480,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle3_3.Top + 1)
 
                     triangle3_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle3_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle3_3.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle3_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -525,25 +525,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle3_4.Top + 1)
 
                     triangle3_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle3_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle3_4.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle3_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -570,25 +570,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle3_5.Top + 1)
 
                     triangle3_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle3_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle3_5.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle3_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -614,25 +614,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle3_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle3_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle3_6.Top + 1)
 
                     triangle3_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle3_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle3_6.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle3_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -660,25 +660,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle4_1.Top + 1)
 
                     triangle4_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle4_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle4_1.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle4_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -696,8 +696,8 @@ Partial Public Class jeua3
     End Sub
 
     ''' <summary>
-    ''' Applies the same drag rules to triangle4_2, starting any edge nudge from the shared
-    ''' formNewPos.
+    ''' Applies the same drag rules to triangle4_2, starting any edge nudge from its own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle4_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_2.MouseMoveEvent
 
@@ -705,25 +705,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle4_2.Top + 1)
 
                     triangle4_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle4_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle4_2.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle4_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -750,25 +750,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle4_3.Top + 1)
 
                     triangle4_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle4_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle4_3.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle4_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -795,25 +795,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle4_4.Top + 1)
 
                     triangle4_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle4_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle4_4.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle4_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -840,25 +840,25 @@ Partial Public Class jeua3
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle4_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle4_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle4_5.Top + 1)
 
                     triangle4_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf triangle4_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle4_5.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle4_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y

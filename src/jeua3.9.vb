@@ -21,31 +21,31 @@ Partial Public Class jeua3
             If _mouseDown = True Then
                 ' The top test comes first, so when the piece is at both the top and left limits
                 ' only this branch runs, and X keeps following the cursor. The piece's Top is
-                ' compared with the form's own Top.
-                If triangle4_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' compared with Panel1's top edge.
+                If triangle4_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not follow the cursor here; it grows by one from the shared
-                    ' formNewPos. For example, formNewPos at (120, 30) with the cursor at (50,
-                    ' 200) gives a new location of (50, 31).
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y does not follow the cursor here; it grows by one from the piece's
+                    ' own Top. For example, the piece at (120, 0) with the cursor at (50,
+                    ' 0) gives a new location of (50, 1).
+                    formNewPos.Y = triangle4_6.Top + 1
                     triangle4_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle4_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' X does not follow the cursor here; it grows by one from the shared
-                    ' formNewPos. For example, formNewPos at (40, 80) with the cursor at (300, 90)
-                    ' gives a new location of (41, 90).
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X does not follow the cursor here; it grows by one from the piece's
+                    ' own Left. For example, the piece at (1, 80) with the cursor at (0, 90)
+                    ' gives a new location of (2, 90).
+                    formNewPos.X = triangle4_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' MousePosition gives the cursor in screen coordinates, and both values are
-                    ' copied into the piece's Location unchanged.
-                    MouseNewPos = MousePosition
+                    ' MousePosition gives the cursor in screen coordinates; converted to Panel1's,
+                    ' both values are copied into the piece's Location unchanged.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_6.Location = formNewPos
@@ -73,22 +73,22 @@ Partial Public Class jeua3
         triangle5_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle5_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_1.Top + 1
                     triangle5_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_1.Location = formNewPos
@@ -107,29 +107,29 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Drag handler for triangle5_2, with the same rules as triangle4_6. An edge step continues
-    ''' from the location last written by any piece.
+    ''' from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle5_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle5_2.MouseMoveEvent
 
         triangle5_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle5_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_2.Top + 1
                     triangle5_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_2.Location = formNewPos
@@ -155,22 +155,22 @@ Partial Public Class jeua3
         triangle5_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle5_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_3.Top + 1
                     triangle5_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_3.Location = formNewPos
@@ -196,22 +196,22 @@ Partial Public Class jeua3
         triangle5_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle5_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_4.Top + 1
                     triangle5_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_4.Location = formNewPos
@@ -237,22 +237,22 @@ Partial Public Class jeua3
         triangle5_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle5_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_5.Top + 1
                     triangle5_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_5.Location = formNewPos
@@ -278,22 +278,22 @@ Partial Public Class jeua3
         triangle5_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle5_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_6.Top + 1
                     triangle5_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle5_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle5_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_6.Location = formNewPos
@@ -312,29 +312,29 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Drag handler for triangle6_1, with the same rules as triangle4_6. An edge step continues
-    ''' from the location last written by any piece.
+    ''' from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle6_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle6_1.MouseMoveEvent
 
         triangle6_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle6_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_1.Top + 1
                     triangle6_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_1.Location = formNewPos
@@ -360,22 +360,22 @@ Partial Public Class jeua3
         triangle6_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle6_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_2.Top + 1
                     triangle6_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_2.Location = formNewPos
@@ -401,22 +401,22 @@ Partial Public Class jeua3
         triangle6_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle6_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_3.Top + 1
                     triangle6_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_3.Location = formNewPos
@@ -442,22 +442,22 @@ Partial Public Class jeua3
         triangle6_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle6_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_4.Top + 1
                     triangle6_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_4.Location = formNewPos
@@ -483,22 +483,22 @@ Partial Public Class jeua3
         triangle6_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle6_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_5.Top + 1
                     triangle6_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_5.Location = formNewPos
@@ -517,29 +517,29 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Drag handler for triangle6_6, with the same rules as triangle4_6. An edge step continues
-    ''' from the location last written by any piece.
+    ''' from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle6_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle6_6.MouseMoveEvent
 
         triangle6_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle6_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_6.Top + 1
                     triangle6_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle6_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle6_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_6.Location = formNewPos
@@ -565,22 +565,22 @@ Partial Public Class jeua3
         triangle7_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle7_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_1.Top + 1
                     triangle7_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_1.Location = formNewPos
@@ -606,22 +606,22 @@ Partial Public Class jeua3
         triangle7_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle7_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_2.Top + 1
                     triangle7_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_2.Location = formNewPos
@@ -647,22 +647,22 @@ Partial Public Class jeua3
         triangle7_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle7_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_3.Top + 1
                     triangle7_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_3.Location = formNewPos
@@ -688,22 +688,22 @@ Partial Public Class jeua3
         triangle7_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle7_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_4.Top + 1
                     triangle7_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_4.Location = formNewPos
@@ -722,29 +722,29 @@ Partial Public Class jeua3
 
     ''' <summary>
     ''' Drag handler for triangle7_5, with the same rules as triangle4_6. An edge step continues
-    ''' from the location last written by any piece.
+    ''' from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle7_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle7_5.MouseMoveEvent
 
         triangle7_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle7_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_5.Top + 1
                     triangle7_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_5.Location = formNewPos
@@ -770,22 +770,22 @@ Partial Public Class jeua3
         triangle7_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle7_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_6.Top + 1
                     triangle7_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle7_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle7_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_6.Location = formNewPos
