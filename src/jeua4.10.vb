@@ -4,8 +4,8 @@ Partial Public Class jeua4
 #Region "Evènements de déplacement des triangles"
     ''' <summary>
     ''' Moves triangle8_1 with the pointer while the left button is held. Every handler below
-    ''' repeats this body for its own tile. All of them share the five position fields, so the value
-    ''' one tile's drag last wrote into formNewPos is where the next edge nudge of any tile starts.
+    ''' repeats this body for its own tile. All of them share the five position fields; an edge
+    ''' nudge starts from the tile's own Top or Left.
     ''' </summary>
     Private Sub triangle8_1_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle8_1.MouseMoveEvent
         ' This runs before any button check, so just passing the pointer over the tile raises it
@@ -19,35 +19,35 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' The top edge is tested before the left edge. A tile in the top-left corner
                 ' therefore gets only the vertical nudge on that move, while its X still follows
-                ' the pointer. The test compares the tile's Top with the form's own Top plus one
+                ' the pointer. The test compares the tile's Top with Panel1's top edge plus one
                 ' pixel.
-                If (triangle8_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle8_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the pointer here. It grows by one from the value
-                    ' formNewPos kept from the previous move. Example: formNewPos (120, 40) with
-                    ' the pointer at (300, 5) gives a new location of (300, 41). Each further move
+                    ' Y is not taken from the pointer here. It grows by one from the tile's
+                    ' own Top. Example: the tile at (120, 0) with
+                    ' the pointer at (300, 0) gives a new location of (300, 1). Each further move
                     ' pushes the tile down one more pixel until the test above fails.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_1.Top + 1
                     triangle8_1.Location = formNewPos
                     ' In every branch, formPos and MouseCurrentPos are brought in step with the
                     ' location and pointer position just used.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle8_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
-                    ' Mirror of the top case: X grows by one from its last value while Y follows
-                    ' the pointer. Example: formNewPos (2, 80) with the pointer at (50, 200) gives
-                    ' (3, 200).
+                ElseIf (triangle8_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle8_1.Left + 1
+                    ' Mirror of the top case: X grows by one from the tile's own Left while Y follows
+                    ' the pointer. Example: the tile at (1, 80) with the pointer at (0, 200) gives
+                    ' (2, 200).
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
-                    ' Free move: the tile's top-left corner is set to the value of MousePosition,
-                    ' so the pointer sits on that corner rather than on the point where the tile
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Free move: the tile's top-left corner is set to MousePosition in Panel1's
+                    ' coordinates, so the pointer sits on that corner rather than on the point where the tile
                     ' was grabbed.
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -63,29 +63,29 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Same drag logic as triangle8_1, applied to triangle8_2. Its edge nudges start from whatever
-    ''' formNewPos the previous move of any tile left behind.
+    ''' Same drag logic as triangle8_1, applied to triangle8_2. Its edge nudges start from its own
+    ''' Top or Left.
     ''' </summary>
     Private Sub triangle8_2_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle8_2.MouseMoveEvent
         triangle8_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle8_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle8_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_2.Top + 1
                     triangle8_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle8_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle8_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle8_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_2.Location = formNewPos
@@ -105,22 +105,22 @@ Partial Public Class jeua4
         triangle8_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle8_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle8_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_3.Top + 1
                     triangle8_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle8_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle8_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle8_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_3.Location = formNewPos
@@ -140,22 +140,22 @@ Partial Public Class jeua4
         triangle8_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle8_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle8_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_4.Top + 1
                     triangle8_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle8_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle8_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle8_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_4.Location = formNewPos
@@ -175,22 +175,22 @@ Partial Public Class jeua4
         triangle8_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle8_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle8_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_5.Top + 1
                     triangle8_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle8_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle8_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle8_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_5.Location = formNewPos
@@ -210,22 +210,22 @@ Partial Public Class jeua4
         triangle8_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle8_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle8_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_6.Top + 1
                     triangle8_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle8_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle8_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle8_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle8_6.Location = formNewPos
@@ -245,22 +245,22 @@ Partial Public Class jeua4
         triangle9_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle9_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle9_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_1.Top + 1
                     triangle9_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle9_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle9_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle9_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_1.Location = formNewPos
@@ -280,22 +280,22 @@ Partial Public Class jeua4
         triangle9_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle9_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle9_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_2.Top + 1
                     triangle9_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle9_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle9_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle9_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_2.Location = formNewPos
@@ -315,22 +315,22 @@ Partial Public Class jeua4
         triangle9_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle9_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle9_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_3.Top + 1
                     triangle9_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle9_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle9_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle9_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_3.Location = formNewPos
@@ -350,22 +350,22 @@ Partial Public Class jeua4
         triangle9_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle9_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle9_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_4.Top + 1
                     triangle9_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle9_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle9_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle9_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_4.Location = formNewPos
@@ -385,22 +385,22 @@ Partial Public Class jeua4
         triangle9_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle9_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle9_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_5.Top + 1
                     triangle9_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle9_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle9_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle9_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_5.Location = formNewPos
@@ -420,22 +420,22 @@ Partial Public Class jeua4
         triangle9_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle9_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle9_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_6.Top + 1
                     triangle9_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle9_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle9_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle9_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle9_6.Location = formNewPos
@@ -455,22 +455,22 @@ Partial Public Class jeua4
         triangle10_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle10_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle10_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_1.Top + 1
                     triangle10_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle10_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle10_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle10_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_1.Location = formNewPos
@@ -490,22 +490,22 @@ Partial Public Class jeua4
         triangle10_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle10_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle10_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_2.Top + 1
                     triangle10_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle10_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle10_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle10_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_2.Location = formNewPos
@@ -525,22 +525,22 @@ Partial Public Class jeua4
         triangle10_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle10_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle10_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_3.Top + 1
                     triangle10_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle10_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle10_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle10_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_3.Location = formNewPos
@@ -560,22 +560,22 @@ Partial Public Class jeua4
         triangle10_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle10_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle10_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_4.Top + 1
                     triangle10_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle10_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle10_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle10_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_4.Location = formNewPos
@@ -595,22 +595,22 @@ Partial Public Class jeua4
         triangle10_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle10_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle10_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_5.Top + 1
                     triangle10_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle10_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle10_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle10_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_5.Location = formNewPos
@@ -630,22 +630,22 @@ Partial Public Class jeua4
         triangle10_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle10_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle10_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_6.Top + 1
                     triangle10_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle10_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle10_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle10_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle10_6.Location = formNewPos
@@ -659,28 +659,28 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Same drag logic as triangle8_1, applied to triangle11_1. Hovering alone brings it to the
-    ''' front, and its edge nudges start from the shared formNewPos.
+    ''' front, and its edge nudges start from its own Top or Left.
     ''' </summary>
     Private Sub triangle11_1_MouseMoveEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle11_1.MouseMoveEvent
         triangle11_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle11_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle11_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_1.Top + 1
                     triangle11_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle11_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle11_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_1.Location = formNewPos

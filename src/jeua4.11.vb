@@ -18,34 +18,33 @@ Partial Public Class jeua4
         ' such as left plus right gives 3 and is ignored.
         If e.button = 1 Then
             If _mouseDown = True Then
-                ' Within one pixel of the form's Top, the vertical position stops following the
-                ' cursor. Example: with Me.Top at 100, a piece Top of 101 or less takes this
+                ' Within one pixel of Panel1's top, the vertical position stops following the
+                ' cursor. Example: a piece Top of 1 or less takes this
                 ' branch.
-                If triangle11_2.Top <= Me.Top + 1 Then
-                    ' MousePosition is read again on each event, in screen coordinates.
-                    MouseNewPos = MousePosition
+                If triangle11_2.Top <= 1 Then
+                    ' MousePosition is read again on each event and converted to Panel1's coordinates.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows by 1 for each move event instead of jumping to the cursor. Example:
-                    ' a stored Y of 40 becomes 41, then 42, so five events push the piece down 5
-                    ' pixels.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y grows by 1 for each move event from the piece's own Top instead of jumping
+                    ' to the cursor. Example: a Top of 0 becomes 1, then 2.
+                    formNewPos.Y = triangle11_2.Top + 1
                     triangle11_2.Location = formNewPos
                     ' Point is a value type, so formPos takes a copy. Later changes to formNewPos
                     ' do not alter it or the control's Location.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle11_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' This mirrors the top rule on the left edge. X grows by 1 for each event from
-                    ' the last placed X, while Y follows the cursor.
-                    formNewPos.X = formNewPos.X + 1
+                    ' the piece's own Left, while Y follows the cursor.
+                    formNewPos.X = triangle11_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Away from both edges the piece follows the cursor on both axes.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_2.Location = formNewPos
@@ -69,22 +68,22 @@ Partial Public Class jeua4
         triangle11_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_3.Top + 1
                     triangle11_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_3.Location = formNewPos
@@ -105,22 +104,22 @@ Partial Public Class jeua4
         triangle11_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_4.Top + 1
                     triangle11_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_4.Location = formNewPos
@@ -141,22 +140,22 @@ Partial Public Class jeua4
         triangle11_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_5.Top + 1
                     triangle11_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_5.Location = formNewPos
@@ -177,22 +176,22 @@ Partial Public Class jeua4
         triangle11_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle11_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_6.Top + 1
                     triangle11_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_6.Location = formNewPos
@@ -213,22 +212,22 @@ Partial Public Class jeua4
         triangle12_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_1.Top + 1
                     triangle12_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_1.Location = formNewPos
@@ -249,22 +248,22 @@ Partial Public Class jeua4
         triangle12_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_2.Top + 1
                     triangle12_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_2.Location = formNewPos
@@ -285,22 +284,22 @@ Partial Public Class jeua4
         triangle12_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_3.Top + 1
                     triangle12_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_3.Location = formNewPos
@@ -321,22 +320,22 @@ Partial Public Class jeua4
         triangle12_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_4.Top + 1
                     triangle12_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_4.Location = formNewPos
@@ -357,22 +356,22 @@ Partial Public Class jeua4
         triangle12_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_5.Top + 1
                     triangle12_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_5.Location = formNewPos
@@ -393,22 +392,22 @@ Partial Public Class jeua4
         triangle12_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle12_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_6.Top + 1
                     triangle12_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_6.Location = formNewPos
@@ -429,22 +428,22 @@ Partial Public Class jeua4
         triangle13_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_1.Top + 1
                     triangle13_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_1.Location = formNewPos
@@ -465,22 +464,22 @@ Partial Public Class jeua4
         triangle13_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_2.Top + 1
                     triangle13_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_2.Location = formNewPos
@@ -501,22 +500,22 @@ Partial Public Class jeua4
         triangle13_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_3.Top + 1
                     triangle13_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_3.Location = formNewPos
@@ -537,22 +536,22 @@ Partial Public Class jeua4
         triangle13_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_4.Top + 1
                     triangle13_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_4.Location = formNewPos
@@ -573,22 +572,22 @@ Partial Public Class jeua4
         triangle13_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_5.Top + 1
                     triangle13_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_5.Location = formNewPos
@@ -609,22 +608,22 @@ Partial Public Class jeua4
         triangle13_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle13_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_6.Top + 1
                     triangle13_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_6.Location = formNewPos
@@ -645,22 +644,22 @@ Partial Public Class jeua4
         triangle14_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle14_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_1.Top + 1
                     triangle14_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_1.Location = formNewPos
@@ -681,22 +680,22 @@ Partial Public Class jeua4
         triangle14_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle14_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_2.Top + 1
                     triangle14_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_2.Location = formNewPos

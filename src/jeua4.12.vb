@@ -16,13 +16,13 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' The top test comes first. When the piece is at both the top and left limits,
                 ' only Y is nudged and the left test is never reached on that event.
-                If triangle14_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows from the stored value rather than from the pointer. With formNewPos
-                    ' at (40, 10) and the pointer at (25, 3), the piece lands at (25, 11).
+                    ' Y grows from the piece's own Top rather than from the pointer. With the piece
+                    ' at (40, 0) and the pointer at (25, 0), the piece lands at (25, 1).
                     ' Repeated events keep adding one while the test still holds.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_3.Top + 1
                     triangle14_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
@@ -30,12 +30,12 @@ Partial Public Class jeua4
                     ' nudge.
                     Exit Sub
                 End If
-                If triangle14_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top case: X is the stored X plus one, and Y follows the
-                    ' pointer. With formNewPos at (10, 40) and the pointer at (3, 60), the piece
-                    ' lands at (11, 60).
-                    formNewPos.X = formNewPos.X + 1
+                If triangle14_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top case: X is the piece's own Left plus one, and Y follows the
+                    ' pointer. With the piece at (1, 40) and the pointer at (0, 60), the piece
+                    ' lands at (2, 60).
+                    formNewPos.X = triangle14_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_3.Location = formNewPos
                     formPos = formNewPos
@@ -43,8 +43,8 @@ Partial Public Class jeua4
                     Exit Sub
                 End If
                 ' Neither edge test matched, so the location is set straight from MousePosition,
-                ' with no offset for where on the piece it was grabbed.
-                MouseNewPos = MousePosition
+                ' read in Panel1, with no offset for where on the piece it was grabbed.
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle14_3.Location = formNewPos
@@ -64,27 +64,26 @@ Partial Public Class jeua4
         triangle14_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle14_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The nudge starts from formNewPos, which may still hold the last position of
-                    ' a different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The nudge starts from the piece's own Top.
+                    formNewPos.Y = triangle14_4.Top + 1
                     triangle14_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle14_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle14_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle14_4.Location = formNewPos
@@ -103,27 +102,27 @@ Partial Public Class jeua4
         triangle14_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle14_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The stored Y plus one: a previous Y of 10 puts the piece at Y 11, with X
+                    ' The piece's own Top plus one: a Top of 0 puts the piece at Y 1, with X
                     ' taken from the pointer.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_5.Top + 1
                     triangle14_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle14_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle14_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle14_5.Location = formNewPos
@@ -142,25 +141,25 @@ Partial Public Class jeua4
         triangle14_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle14_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_6.Top + 1
                     triangle14_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle14_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle14_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle14_6.Location = formNewPos
@@ -172,34 +171,33 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Uses the same drag rule as triangle14_3, with the same shared fields, so moving this piece
-    ''' changes the base for the next nudge of any piece.
+    ''' Uses the same drag rule as triangle14_3, with the same shared fields.
     ''' </summary>
     Private Sub triangle15_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle15_1.MouseMoveEvent
         triangle15_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle15_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Repeated move events at the edge add one each time: 10, 11, 12, until the
+                    ' Repeated move events at the edge add one each time: 0, 1, 2, until the
                     ' Top test no longer holds.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_1.Top + 1
                     triangle15_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle15_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle15_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle15_1.Location = formNewPos
@@ -217,25 +215,25 @@ Partial Public Class jeua4
         triangle15_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle15_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_2.Top + 1
                     triangle15_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle15_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle15_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle15_2.Location = formNewPos
@@ -254,25 +252,25 @@ Partial Public Class jeua4
         triangle15_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle15_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_3.Top + 1
                     triangle15_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle15_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle15_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle15_3.Location = formNewPos
@@ -291,27 +289,27 @@ Partial Public Class jeua4
         triangle15_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle15_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_4.Top + 1
                     triangle15_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle15_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' The stored X plus one: a previous X of 10 puts the piece at X 11, with Y
+                If triangle15_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' The piece's own Left plus one: a Left of 0 puts the piece at X 1, with Y
                     ' taken from the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle15_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle15_4.Location = formNewPos
@@ -324,31 +322,31 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Uses the same drag rule as triangle14_3. The free branch places the piece exactly at
-    ''' MousePosition.
+    ''' MousePosition, read in Panel1.
     ''' </summary>
     Private Sub triangle15_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle15_5.MouseMoveEvent
         triangle15_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle15_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_5.Top + 1
                     triangle15_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle15_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle15_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle15_5.Location = formNewPos
@@ -366,25 +364,25 @@ Partial Public Class jeua4
         triangle15_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle15_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle15_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_6.Top + 1
                     triangle15_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle15_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle15_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle15_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle15_6.Location = formNewPos
@@ -402,25 +400,25 @@ Partial Public Class jeua4
         triangle16_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle16_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_1.Top + 1
                     triangle16_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle16_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle16_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle16_1.Location = formNewPos
@@ -439,25 +437,25 @@ Partial Public Class jeua4
         triangle16_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle16_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_2.Top + 1
                     triangle16_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle16_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle16_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle16_2.Location = formNewPos
@@ -469,32 +467,32 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Uses the same drag rule as triangle14_3. An edge nudge moves the piece by one pixel from the
-    ''' last stored position.
+    ''' Uses the same drag rule as triangle14_3. An edge nudge moves the piece by one pixel from its
+    ''' own position.
     ''' </summary>
     Private Sub triangle16_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle16_3.MouseMoveEvent
         triangle16_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle16_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_3.Top + 1
                     triangle16_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle16_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle16_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle16_3.Location = formNewPos
@@ -512,25 +510,25 @@ Partial Public Class jeua4
         triangle16_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle16_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_4.Top + 1
                     triangle16_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle16_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle16_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle16_4.Location = formNewPos
@@ -548,25 +546,25 @@ Partial Public Class jeua4
         triangle16_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle16_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_5.Top + 1
                     triangle16_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle16_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle16_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle16_5.Location = formNewPos
@@ -584,25 +582,25 @@ Partial Public Class jeua4
         triangle16_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle16_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle16_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_6.Top + 1
                     triangle16_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle16_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle16_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle16_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle16_6.Location = formNewPos
@@ -621,25 +619,25 @@ Partial Public Class jeua4
         triangle17_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle17_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_1.Top + 1
                     triangle17_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle17_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle17_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle17_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle17_1.Location = formNewPos
@@ -651,32 +649,32 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Uses the same drag rule as triangle14_3. Nudges build on formNewPos as left by the previous
-    ''' event of any piece.
+    ''' Uses the same drag rule as triangle14_3. Nudges build on the piece's own Top or
+    ''' Left.
     ''' </summary>
     Private Sub triangle17_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle17_2.MouseMoveEvent
         triangle17_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle17_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_2.Top + 1
                     triangle17_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle17_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle17_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle17_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle17_2.Location = formNewPos
@@ -695,25 +693,25 @@ Partial Public Class jeua4
         triangle17_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle17_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle17_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_3.Top + 1
                     triangle17_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                If triangle17_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                If triangle17_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle17_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     Exit Sub
                 End If
-                MouseNewPos = MousePosition
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle17_3.Location = formNewPos

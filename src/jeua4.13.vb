@@ -16,19 +16,18 @@ Partial Public Class jeua4
             ' _mouseDown set.
             If _mouseDown Then
                 ' The top edge is tested before the left edge, so a piece touching both is only
-                ' pushed down on this event. With Me.Top = 100, the branch fires while the piece's
-                ' Top is 101 or less. Me.Top is the form's own position, while the piece's Top is
-                ' measured inside its parent.
-                If triangle17_4.Top <= Me.Top + 1 Then
+                ' pushed down on this event. The branch fires while the piece's Top, measured
+                ' inside its parent, is 1 or less.
+                If triangle17_4.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     ' X still follows the cursor, but Y ignores it, so dragging upward cannot
                     ' carry the piece past the edge.
                     formNewPos.X = MouseNewPos.X
-                    ' The piece moves one pixel per move event. Starting from formNewPos.Y = 40,
-                    ' three events give 43.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The piece moves one pixel per move event. Starting from Top = 0,
+                    ' two events give 2.
+                    formNewPos.Y = triangle17_4.Top + 1
                     ' Setting Location moves the piece right away, even without the Refresh used
                     ' in the free branch.
                     triangle17_4.Location = formNewPos
@@ -36,23 +35,23 @@ Partial Public Class jeua4
                     ' and the cursor sample.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_4.Left <= Me.Left + 1 Then
+                ElseIf triangle17_4.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     ' This mirrors the top case, with X growing by one per event and Y following
-                    ' the cursor. From X = 10, two events give 12.
-                    formNewPos.X = formNewPos.X + 1
+                    ' the cursor. From Left = 0, two events give 2.
+                    formNewPos.X = triangle17_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
-                    ' Control.MousePosition is in screen coordinates and is copied unchanged. A
-                    ' cursor at (300, 200) puts the piece's top-left corner at (300, 200) in its
-                    ' parent, wherever inside the piece it was grabbed.
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' Control.MousePosition is converted from screen coordinates to the parent's. A
+                    ' cursor at (300, 200) in the parent puts the piece's top-left corner at (300, 200)
+                    ' there, wherever inside the piece it was grabbed.
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_4.Location = formNewPos
@@ -77,29 +76,29 @@ Partial Public Class jeua4
             ' triangle17_5 follows the same rules as triangle17_4. It moves only while _mouseDown
             ' is True and the button value is 1, and hovering alone still raises it.
             If _mouseDown Then
-                ' The top edge wins over the left edge. Y then steps up by one from the shared
-                ' formNewPos, not from this piece's Top.
-                If triangle17_5.Top <= Me.Top + 1 Then
+                ' The top edge wins over the left edge. Y then steps up by one from this
+                ' piece's Top.
+                If triangle17_5.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_5.Top + 1
                     triangle17_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_5.Left <= Me.Left + 1 Then
+                ElseIf triangle17_5.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle17_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_5.Location = formNewPos
@@ -124,28 +123,28 @@ Partial Public Class jeua4
             ' of 1, while BringToFront runs on any move.
             If _mouseDown Then
                 ' The top test comes first. The left branch is reached only when the piece is
-                ' below Me.Top + 1.
-                If triangle17_6.Top <= Me.Top + 1 Then
+                ' below Top 1.
+                If triangle17_6.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_6.Top + 1
                     triangle17_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle17_6.Left <= Me.Left + 1 Then
+                ElseIf triangle17_6.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle17_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_6.Location = formNewPos
@@ -168,29 +167,29 @@ Partial Public Class jeua4
             ' triangle18_1 follows the same rules. Nothing moves unless _mouseDown is True and the
             ' button value is 1.
             If _mouseDown Then
-                ' At the top edge, Y grows by one per event from the value any piece last left in
-                ' formNewPos.
-                If triangle18_1.Top <= Me.Top + 1 Then
+                ' At the top edge, Y grows by one per event from the piece's own
+                ' Top.
+                If triangle18_1.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_1.Top + 1
                     triangle18_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_1.Left <= Me.Left + 1 Then
+                ElseIf triangle18_1.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle18_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_1.Location = formNewPos
@@ -214,27 +213,27 @@ Partial Public Class jeua4
             ' value of 1.
             If _mouseDown Then
                 ' The top edge is checked before the left edge, one pixel per event.
-                If triangle18_2.Top <= Me.Top + 1 Then
+                If triangle18_2.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_2.Top + 1
                     triangle18_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_2.Left <= Me.Left + 1 Then
+                ElseIf triangle18_2.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle18_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_2.Location = formNewPos
@@ -257,29 +256,28 @@ Partial Public Class jeua4
             ' triangle18_3 follows the same rules. Hovering raises it, but only a button value of
             ' 1 with _mouseDown set moves it.
             If _mouseDown Then
-                ' The top edge has priority. The push comes from the shared formNewPos, so its
-                ' start depends on the last piece moved.
-                If triangle18_3.Top <= Me.Top + 1 Then
+                ' The top edge has priority. The push comes from the piece's own Top.
+                If triangle18_3.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_3.Top + 1
                     triangle18_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_3.Left <= Me.Left + 1 Then
+                ElseIf triangle18_3.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle18_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_3.Location = formNewPos
@@ -304,27 +302,27 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' Top comes first, then left. Each branch moves the piece by one pixel on the axis
                 ' that does not follow the cursor.
-                If triangle18_4.Top <= Me.Top + 1 Then
+                If triangle18_4.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_4.Top + 1
                     triangle18_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_4.Left <= Me.Left + 1 Then
+                ElseIf triangle18_4.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle18_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_4.Location = formNewPos
@@ -349,27 +347,27 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' The top edge wins over the left edge. In that branch Y is never taken from the
                 ' cursor.
-                If triangle18_5.Top <= Me.Top + 1 Then
+                If triangle18_5.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_5.Top + 1
                     triangle18_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_5.Left <= Me.Left + 1 Then
+                ElseIf triangle18_5.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle18_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_5.Location = formNewPos
@@ -392,29 +390,29 @@ Partial Public Class jeua4
             ' triangle18_6 follows the same rules. The drag needs _mouseDown and a button value of
             ' 1, and hovering still raises the piece.
             If _mouseDown Then
-                ' Top before left, one pixel per event, with the top branch building on the shared
-                ' formNewPos.Y.
-                If triangle18_6.Top <= Me.Top + 1 Then
+                ' Top before left, one pixel per event, with the top branch building on the
+                ' piece's own Top.
+                If triangle18_6.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle18_6.Top + 1
                     triangle18_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle18_6.Left <= Me.Left + 1 Then
+                ElseIf triangle18_6.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle18_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_6.Location = formNewPos
@@ -438,27 +436,27 @@ Partial Public Class jeua4
             ' 1.
             If _mouseDown Then
                 ' The top test has priority. A piece at both edges is pushed down only.
-                If triangle19_1.Top <= Me.Top + 1 Then
+                If triangle19_1.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_1.Top + 1
                     triangle19_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_1.Left <= Me.Left + 1 Then
+                ElseIf triangle19_1.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle19_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_1.Location = formNewPos
@@ -482,27 +480,27 @@ Partial Public Class jeua4
             ' button value of 1.
             If _mouseDown Then
                 ' The top edge is checked first, then the left, each adding one pixel per event.
-                If triangle19_2.Top <= Me.Top + 1 Then
+                If triangle19_2.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_2.Top + 1
                     triangle19_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_2.Left <= Me.Left + 1 Then
+                ElseIf triangle19_2.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle19_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_2.Location = formNewPos
@@ -525,29 +523,29 @@ Partial Public Class jeua4
             ' triangle19_3 follows the same rules, with the drag gated by _mouseDown and a button
             ' value of 1.
             If _mouseDown Then
-                ' At the top edge, X follows the cursor while Y steps by one from the shared
-                ' formNewPos.
-                If triangle19_3.Top <= Me.Top + 1 Then
+                ' At the top edge, X follows the cursor while Y steps by one from the
+                ' piece's own Top.
+                If triangle19_3.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_3.Top + 1
                     triangle19_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_3.Left <= Me.Left + 1 Then
+                ElseIf triangle19_3.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle19_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_3.Location = formNewPos
@@ -571,27 +569,27 @@ Partial Public Class jeua4
             ' _mouseDown and a button value of 1.
             If _mouseDown Then
                 ' Top before left. Only the free-follow branch below repaints the form.
-                If triangle19_4.Top <= Me.Top + 1 Then
+                If triangle19_4.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_4.Top + 1
                     triangle19_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_4.Left <= Me.Left + 1 Then
+                ElseIf triangle19_4.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle19_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_4.Location = formNewPos
@@ -615,27 +613,27 @@ Partial Public Class jeua4
             ' 1.
             If _mouseDown Then
                 ' The top edge wins over the left edge, pushing one pixel per event.
-                If triangle19_5.Top <= Me.Top + 1 Then
+                If triangle19_5.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_5.Top + 1
                     triangle19_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_5.Left <= Me.Left + 1 Then
+                ElseIf triangle19_5.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle19_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_5.Location = formNewPos
@@ -658,28 +656,28 @@ Partial Public Class jeua4
             ' triangle19_6 follows the same rules. Nothing moves unless _mouseDown is True and the
             ' button value is 1.
             If _mouseDown Then
-                ' The top test comes first. Its Y starts from whatever formNewPos last held.
-                If triangle19_6.Top <= Me.Top + 1 Then
+                ' The top test comes first. Its Y starts from the piece's own Top.
+                If triangle19_6.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle19_6.Top + 1
                     triangle19_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle19_6.Left <= Me.Left + 1 Then
+                ElseIf triangle19_6.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle19_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_6.Location = formNewPos
@@ -704,27 +702,27 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' Top before left. In the edge branches one axis steps by one pixel instead of
                 ' following the cursor.
-                If triangle20_1.Top <= Me.Top + 1 Then
+                If triangle20_1.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_1.Top + 1
                     triangle20_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_1.Left <= Me.Left + 1 Then
+                ElseIf triangle20_1.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle20_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_1.Location = formNewPos
@@ -748,27 +746,27 @@ Partial Public Class jeua4
             ' _mouseDown and a button value of 1.
             If _mouseDown Then
                 ' The top edge has priority over the left edge, one pixel per event.
-                If triangle20_2.Top <= Me.Top + 1 Then
+                If triangle20_2.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_2.Top + 1
                     triangle20_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_2.Left <= Me.Left + 1 Then
+                ElseIf triangle20_2.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle20_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_2.Location = formNewPos
@@ -791,28 +789,28 @@ Partial Public Class jeua4
             ' triangle20_3 follows the same drag rules, gated by _mouseDown and a button value of
             ' 1.
             If _mouseDown Then
-                ' The top test comes first. The push builds on the shared formNewPos.Y.
-                If triangle20_3.Top <= Me.Top + 1 Then
+                ' The top test comes first. The push builds on the piece's own Top.
+                If triangle20_3.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_3.Top + 1
                     triangle20_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_3.Left <= Me.Left + 1 Then
+                ElseIf triangle20_3.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle20_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_3.Location = formNewPos
@@ -837,27 +835,27 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' Top wins over left. Each edge branch adds one pixel per event, and only the free
                 ' branch repaints.
-                If triangle20_4.Top <= Me.Top + 1 Then
+                If triangle20_4.Top <= 1 Then
                     '  Haut :
                     ' Vers le bas
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_4.Top + 1
                     triangle20_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_4.Left <= Me.Left + 1 Then
+                ElseIf triangle20_4.Left <= 1 Then
                     '  Gauche :
                     ' Vers la droite
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle20_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     '  Autres parois : on continue de suivre
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_4.Location = formNewPos

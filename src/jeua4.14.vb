@@ -19,23 +19,23 @@ Partial Public Class jeua4
 
                 ' The top-edge test runs first. When the piece meets both the top and left
                 ' conditions, only Y is nudged and X keeps following the pointer. The test
-                ' includes a one-pixel margin: if Me.Top is 100, any piece Top of 101 or less
+                ' includes a one-pixel margin: any piece Top of 1 or less
                 ' takes this branch.
-                If triangle20_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle20_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows from the stored formNewPos.Y, not from the pointer. Each move event
-                    ' at the edge pushes the piece down one more pixel: 40, then 41, then 42.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y grows from the piece's own Top, not from the pointer. Each move event
+                    ' at the edge pushes the piece down one more pixel: 0, then 1, then 2.
+                    formNewPos.Y = triangle20_5.Top + 1
                     triangle20_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    ' X grows from the stored formNewPos.X, not from the pointer, while Y follows
+                ElseIf triangle20_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    ' X grows from the piece's own Left, not from the pointer, while Y follows
                     ' the pointer. Each move event at the left edge shifts the piece one more
                     ' pixel to the right.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle20_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_5.Location = formNewPos
                     formPos = formNewPos
@@ -43,7 +43,7 @@ Partial Public Class jeua4
                 Else
                     ' Away from both edges, the piece's Location is set straight to the pointer
                     ' position, so both axes follow it.
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_5.Location = formNewPos
@@ -66,24 +66,23 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                ' Top wins over left here too, and the nudge adds to the shared formNewPos, which
-                ' may hold another piece's last location.
-                If triangle20_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                ' Top wins over left here too, and the nudge adds to the piece's own Top.
+                If triangle20_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle20_6.Top + 1
                     triangle20_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle20_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle20_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle20_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_6.Location = formNewPos
@@ -106,22 +105,22 @@ Partial Public Class jeua4
 
                 ' The top-edge branch comes first, so a piece at both edges is nudged only
                 ' downward.
-                If triangle21_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle21_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_1.Top + 1
                     triangle21_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle21_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_1.Location = formNewPos
@@ -141,22 +140,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle21_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle21_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_2.Top + 1
                     triangle21_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle21_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_2.Location = formNewPos
@@ -176,22 +175,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle21_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle21_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_3.Top + 1
                     triangle21_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle21_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_3.Location = formNewPos
@@ -212,22 +211,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle21_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle21_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_4.Top + 1
                     triangle21_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle21_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_4.Location = formNewPos
@@ -247,22 +246,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle21_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle21_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_5.Top + 1
                     triangle21_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle21_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_5.Location = formNewPos
@@ -282,22 +281,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle21_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle21_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_6.Top + 1
                     triangle21_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle21_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle21_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle21_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_6.Location = formNewPos
@@ -318,22 +317,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle22_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle22_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_1.Top + 1
                     triangle22_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle22_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_1.Location = formNewPos
@@ -354,22 +353,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle22_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle22_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_2.Top + 1
                     triangle22_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle22_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_2.Location = formNewPos
@@ -382,7 +381,7 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Drags triangle22_3 the same way as triangle20_5. The nudges add to the stored location, not
+    ''' Drags triangle22_3 the same way as triangle20_5. The nudges add to its own location, not
     ''' to the pointer.
     ''' </summary>
     Private Sub triangle22_3_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_3.MouseMoveEvent
@@ -390,22 +389,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle22_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle22_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_3.Top + 1
                     triangle22_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle22_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_3.Location = formNewPos
@@ -425,22 +424,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle22_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle22_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_4.Top + 1
                     triangle22_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle22_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_4.Location = formNewPos
@@ -460,22 +459,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle22_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle22_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_5.Top + 1
                     triangle22_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle22_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_5.Location = formNewPos
@@ -495,22 +494,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle22_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle22_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_6.Top + 1
                     triangle22_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle22_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle22_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle22_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_6.Location = formNewPos
@@ -531,22 +530,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle23_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle23_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_1.Top + 1
                     triangle23_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle23_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_1.Location = formNewPos
@@ -567,22 +566,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle23_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle23_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_2.Top + 1
                     triangle23_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle23_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_2.Location = formNewPos
@@ -602,22 +601,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle23_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle23_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_3.Top + 1
                     triangle23_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle23_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_3.Location = formNewPos
@@ -630,7 +629,7 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Drags triangle23_4 the same way as triangle20_5. The nudges build on the previous stored
+    ''' Drags triangle23_4 the same way as triangle20_5. The nudges build on its own
     ''' location.
     ''' </summary>
     Private Sub triangle23_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle23_4.MouseMoveEvent
@@ -638,22 +637,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle23_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle23_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_4.Top + 1
                     triangle23_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle23_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_4.Location = formNewPos
@@ -674,22 +673,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle23_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle23_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_5.Top + 1
                     triangle23_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle23_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle23_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle23_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_5.Location = formNewPos

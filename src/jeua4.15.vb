@@ -17,36 +17,35 @@ Partial Public Class jeua4
             Dim OT As Point
             ' The top test comes first. If the piece is at both the top and left edges, only this
             ' branch runs: Y is nudged and X follows the pointer. The comparison is inclusive with
-            ' a one-pixel margin, so with Me.Top = 100 a Top of 101 triggers the nudge and a Top
-            ' of 102 does not.
-            If triangle23_6.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            ' a one-pixel margin, so a Top of 1 triggers the nudge and a Top
+            ' of 2 does not.
+            If triangle23_6.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 ' X follows the pointer, but Y ignores the pointer and goes one pixel past the
-                ' last stored Y. For example, with formNewPos at (120, 40) and the pointer at
-                ' (150, 10), the piece goes to (150, 41). Each move event while the test holds
+                ' piece's own Top. For example, with the piece at (120, 0) and the pointer at
+                ' (150, 0), the piece goes to (150, 1). Each move event while the test holds
                 ' adds one more pixel.
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle23_6.Top + 1
                 triangle23_6.Location = formNewPos
-                ' Both fields are overwritten on every branch, so the next event, for any piece,
-                ' starts from this location and this pointer.
+                ' Both fields are overwritten on every branch.
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle23_6.Left <= Me.Left + 1 Then
+            ElseIf triangle23_6.Left <= 1 Then
                 ' Reached only when the top test failed. Here Y follows the pointer and X goes one
-                ' pixel past the last stored X. For example, stored (40, 90) and pointer (10, 200)
-                ' give (41, 200).
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+                ' pixel past the piece's own Left. For example, the piece at (1, 90) and pointer (0, 200)
+                ' give (2, 200).
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle23_6.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle23_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
                 ' Neither edge test matched, so the piece is placed at the pointer's
-                ' Control.MousePosition, taken as is with no offset. The pointer therefore sits at
+                ' Control.MousePosition, read in Panel1 with no offset. The pointer therefore sits at
                 ' the piece's top-left corner, not where it was grabbed.
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle23_6.Location = formNewPos
@@ -67,22 +66,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle24_1.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle24_1.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle24_1.Top + 1
                 triangle24_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle24_1.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle24_1.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle24_1.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_1.Location = formNewPos
@@ -101,22 +100,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle24_2.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle24_2.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle24_2.Top + 1
                 triangle24_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle24_2.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle24_2.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle24_2.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_2.Location = formNewPos
@@ -135,22 +134,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle24_3.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle24_3.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle24_3.Top + 1
                 triangle24_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle24_3.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle24_3.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle24_3.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_3.Location = formNewPos
@@ -169,22 +168,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle24_4.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle24_4.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle24_4.Top + 1
                 triangle24_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle24_4.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle24_4.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle24_4.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_4.Location = formNewPos
@@ -203,22 +202,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle24_5.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle24_5.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle24_5.Top + 1
                 triangle24_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle24_5.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle24_5.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle24_5.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_5.Location = formNewPos
@@ -237,22 +236,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle24_6.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle24_6.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle24_6.Top + 1
                 triangle24_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle24_6.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle24_6.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle24_6.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle24_6.Location = formNewPos
@@ -271,22 +270,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle25_1.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle25_1.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle25_1.Top + 1
                 triangle25_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle25_1.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle25_1.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle25_1.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_1.Location = formNewPos
@@ -305,22 +304,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle25_2.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle25_2.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle25_2.Top + 1
                 triangle25_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle25_2.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle25_2.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle25_2.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_2.Location = formNewPos
@@ -339,22 +338,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle25_3.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle25_3.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle25_3.Top + 1
                 triangle25_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle25_3.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle25_3.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle25_3.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_3.Location = formNewPos
@@ -373,22 +372,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle25_4.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle25_4.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle25_4.Top + 1
                 triangle25_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle25_4.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle25_4.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle25_4.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_4.Location = formNewPos
@@ -407,22 +406,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle25_5.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle25_5.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle25_5.Top + 1
                 triangle25_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle25_5.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle25_5.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle25_5.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_5.Location = formNewPos
@@ -441,22 +440,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle25_6.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle25_6.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle25_6.Top + 1
                 triangle25_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle25_6.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle25_6.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle25_6.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle25_6.Location = formNewPos
@@ -475,22 +474,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle26_1.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle26_1.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle26_1.Top + 1
                 triangle26_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle26_1.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle26_1.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle26_1.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_1.Location = formNewPos
@@ -509,22 +508,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle26_2.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle26_2.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle26_2.Top + 1
                 triangle26_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle26_2.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle26_2.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle26_2.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_2.Location = formNewPos
@@ -543,22 +542,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle26_3.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle26_3.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle26_3.Top + 1
                 triangle26_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle26_3.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle26_3.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle26_3.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_3.Location = formNewPos
@@ -577,22 +576,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle26_4.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle26_4.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle26_4.Top + 1
                 triangle26_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle26_4.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle26_4.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle26_4.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_4.Location = formNewPos
@@ -611,22 +610,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle26_5.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle26_5.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle26_5.Top + 1
                 triangle26_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle26_5.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle26_5.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle26_5.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_5.Location = formNewPos
@@ -646,22 +645,22 @@ Partial Public Class jeua4
         If e.button <> 1 Then Return
         If _mouseDown = True Then
             Dim OT As Point
-            If triangle26_6.Top <= Me.Top + 1 Then
-                MouseNewPos = Control.MousePosition
+            If triangle26_6.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y = formNewPos.Y + 1
+                formNewPos.Y = triangle26_6.Top + 1
                 triangle26_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
-            ElseIf triangle26_6.Left <= Me.Left + 1 Then
-                MouseNewPos = Control.MousePosition
-                formNewPos.X = formNewPos.X + 1
+            ElseIf triangle26_6.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                formNewPos.X = triangle26_6.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
             Else
-                MouseNewPos = Control.MousePosition
+                MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                 formNewPos.X = MouseNewPos.X
                 formNewPos.Y = MouseNewPos.Y
                 triangle26_6.Location = formNewPos

@@ -4,9 +4,8 @@ Partial Public Class jeua4
     'Déclaration des variables
 
     ''' <summary>
-    ''' Drags triangle27_1. All eighteen handlers share the position fields declared above, so an
-    ''' edge step continues from the last location set for whichever piece moved before, not
-    ''' necessarily this one.
+    ''' Drags triangle27_1. All eighteen handlers share the position fields declared above; an
+    ''' edge step continues from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle27_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle27_1.MouseMoveEvent
         ' Runs before the button test, so simply passing the pointer over a piece raises it above
@@ -19,27 +18,27 @@ Partial Public Class jeua4
             If _mouseDown = True Then
                 ' The top test comes first, so at the top-left corner this branch wins: X keeps
                 ' following the pointer and only Y is pushed back. A piece counts as at the top
-                ' once its Top is at most one pixel below Me.Top.
-                If triangle27_1.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                ' once its Top is at most one pixel below Panel1's top.
+                If triangle27_1.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     ' X still tracks the pointer, so the piece can slide sideways along the top
                     ' edge.
                     formNewPos.X = MouseNewPos.X
-                    ' Y ignores the pointer and steps down one pixel from the previous
-                    ' formNewPos.Y on each move event. Example: with formNewPos at (200, 50) and
-                    ' the pointer at (230, 40), the new location is (230, 51).
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y ignores the pointer and steps down one pixel from the piece's
+                    ' own Top on each move event. Example: with the piece at (200, 0) and
+                    ' the pointer at (230, 0), the new location is (230, 1).
+                    formNewPos.Y = triangle27_1.Top + 1
                     triangle27_1.Location = formNewPos
                     ' formPos and MouseCurrentPos are updated the same way in all three branches,
                     ' so after any move they hold the last location set and the last pointer read.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_1.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    ' Mirror of the top case: X steps right one pixel from formNewPos.X on each
-                    ' event while Y tracks the pointer. Example: with formNewPos at (20, 300) and
-                    ' the pointer at (5, 320), the new location is (21, 320).
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_1.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    ' Mirror of the top case: X steps right one pixel from the piece's own Left on each
+                    ' event while Y tracks the pointer. Example: with the piece at (1, 300) and
+                    ' the pointer at (0, 320), the new location is (2, 320).
+                    formNewPos.X = triangle27_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_1.Location = formNewPos
                     formPos = formNewPos
@@ -48,7 +47,7 @@ Partial Public Class jeua4
                     ' Away from both edges, the piece's top-left corner goes straight to the
                     ' pointer position from MousePosition, so the point where the piece was
                     ' grabbed is not kept.
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_1.Location = formNewPos
@@ -70,22 +69,22 @@ Partial Public Class jeua4
         triangle27_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle27_2.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle27_2.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_2.Top + 1
                     triangle27_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_2.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_2.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle27_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_2.Location = formNewPos
@@ -105,22 +104,22 @@ Partial Public Class jeua4
         triangle27_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle27_3.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle27_3.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_3.Top + 1
                     triangle27_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_3.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_3.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle27_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_3.Location = formNewPos
@@ -133,29 +132,29 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Drag handler for triangle27_4. Edge branches step one pixel from the shared formNewPos, as
+    ''' Drag handler for triangle27_4. Edge branches step one pixel from its own Top or Left, as
     ''' in triangle27_1.
     ''' </summary>
     Private Sub triangle27_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle27_4.MouseMoveEvent
         triangle27_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle27_4.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle27_4.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_4.Top + 1
                     triangle27_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_4.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_4.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle27_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_4.Location = formNewPos
@@ -175,22 +174,22 @@ Partial Public Class jeua4
         triangle27_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle27_5.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle27_5.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_5.Top + 1
                     triangle27_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_5.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_5.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle27_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_5.Location = formNewPos
@@ -209,22 +208,22 @@ Partial Public Class jeua4
         triangle27_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle27_6.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle27_6.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_6.Top + 1
                     triangle27_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle27_6.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle27_6.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle27_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle27_6.Location = formNewPos
@@ -244,22 +243,22 @@ Partial Public Class jeua4
         triangle28_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle28_1.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle28_1.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_1.Top + 1
                     triangle28_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_1.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_1.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle28_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_1.Location = formNewPos
@@ -278,22 +277,22 @@ Partial Public Class jeua4
         triangle28_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle28_2.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle28_2.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_2.Top + 1
                     triangle28_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_2.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_2.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle28_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_2.Location = formNewPos
@@ -313,22 +312,22 @@ Partial Public Class jeua4
         triangle28_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle28_3.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle28_3.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_3.Top + 1
                     triangle28_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_3.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_3.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle28_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_3.Location = formNewPos
@@ -347,22 +346,22 @@ Partial Public Class jeua4
         triangle28_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle28_4.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle28_4.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_4.Top + 1
                     triangle28_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_4.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_4.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle28_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_4.Location = formNewPos
@@ -375,29 +374,29 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Drag handler for triangle28_5. It shares formNewPos with every other piece, so its edge
-    ''' steps start from the last piece moved.
+    ''' Drag handler for triangle28_5. It shares formNewPos with every other piece; its edge
+    ''' steps start from its own Top or Left.
     ''' </summary>
     Private Sub triangle28_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle28_5.MouseMoveEvent
         triangle28_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle28_5.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle28_5.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_5.Top + 1
                     triangle28_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_5.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_5.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle28_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_5.Location = formNewPos
@@ -416,22 +415,22 @@ Partial Public Class jeua4
         triangle28_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle28_6.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle28_6.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_6.Top + 1
                     triangle28_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle28_6.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle28_6.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle28_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle28_6.Location = formNewPos
@@ -451,22 +450,22 @@ Partial Public Class jeua4
         triangle29_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle29_1.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle29_1.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_1.Top + 1
                     triangle29_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_1.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_1.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle29_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_1.Location = formNewPos
@@ -485,22 +484,22 @@ Partial Public Class jeua4
         triangle29_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle29_2.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle29_2.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_2.Top + 1
                     triangle29_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_2.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_2.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle29_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_2.Location = formNewPos
@@ -519,22 +518,22 @@ Partial Public Class jeua4
         triangle29_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle29_3.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle29_3.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_3.Top + 1
                     triangle29_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_3.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_3.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle29_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_3.Location = formNewPos
@@ -547,29 +546,29 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Drag handler for triangle29_4. It uses the same one-pixel margin against Me.Top and Me.Left
-    ''' as triangle27_1.
+    ''' Drag handler for triangle29_4. It uses the same one-pixel margin against Panel1's top and left
+    ''' edges as triangle27_1.
     ''' </summary>
     Private Sub triangle29_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle29_4.MouseMoveEvent
         triangle29_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle29_4.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle29_4.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_4.Top + 1
                     triangle29_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_4.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_4.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle29_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_4.Location = formNewPos
@@ -588,22 +587,22 @@ Partial Public Class jeua4
         triangle29_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle29_5.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle29_5.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_5.Top + 1
                     triangle29_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_5.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_5.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle29_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_5.Location = formNewPos
@@ -622,22 +621,22 @@ Partial Public Class jeua4
         triangle29_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle29_6.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle29_6.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_6.Top + 1
                     triangle29_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle29_6.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle29_6.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle29_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle29_6.Location = formNewPos
@@ -657,22 +656,22 @@ Partial Public Class jeua4
         triangle30_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle30_1.Top <= Me.Top + 1 Then 'Au plafond
-                    MouseNewPos = MousePosition()
+                If triangle30_1.Top <= 1 Then 'Au plafond
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_1.Top + 1
                     triangle30_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_1.Left <= Me.Left + 1 Then 'A gauche
-                    MouseNewPos = MousePosition()
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle30_1.Left <= 1 Then 'A gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
+                    formNewPos.X = triangle30_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition()
+                    MouseNewPos = Panel1.PointToClient(MousePosition())
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_1.Location = formNewPos

@@ -18,36 +18,36 @@ Partial Public Class jeua4
 
 
                 ' The tile is treated as on the top edge when its Top is at most one pixel past
-                ' the form's Top. For example, with Me.Top = 100, a Top of 101 counts and 102 does
-                ' not. The comparison uses the form's own Top, not the board's client area.
-                If triangle33_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' the top of Panel1, the board's client area. For example, a Top of 1 counts and 2 does
+                ' not.
+                If triangle33_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the pointer here. It grows by one from the last
-                    ' formNewPos, so three move events on the edge starting from Y = 0 leave it at
-                    ' 3, while X still follows the pointer.
-                    formNewPos.Y += 1
+                    ' Y is not taken from the pointer here. It grows by one from the tile's
+                    ' own Top, so two move events on the edge starting from Y = 0 leave it at
+                    ' 2, while X still follows the pointer.
+                    formNewPos.Y = triangle33_3.Top + 1
                     triangle33_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' This is reached only when the top-edge test failed, so the left edge never
                     ' wins over the top edge.
-                    If triangle33_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' This mirrors the top edge. X grows by one per event from the last
-                        ' formNewPos, while Y follows the pointer.
-                        formNewPos.X += 1
+                    If triangle33_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' This mirrors the top edge. X grows by one per event from the tile's
+                        ' own Left, while Y follows the pointer.
+                        formNewPos.X = triangle33_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        ' Control.MousePosition is in screen coordinates. It is assigned to
-                        ' Location unchanged, with no offset for where on the tile it was grabbed,
+                        ' Control.MousePosition is in screen coordinates. It is converted to Panel1's
+                        ' and assigned to Location with no offset for where on the tile it was grabbed,
                         ' so the tile's top-left corner jumps to the pointer.
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_3.Location = formNewPos
@@ -74,24 +74,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle33_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle33_4.Top + 1
                     triangle33_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle33_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle33_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle33_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_4.Location = formNewPos
@@ -115,24 +115,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle33_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle33_5.Top + 1
                     triangle33_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle33_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle33_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle33_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_5.Location = formNewPos
@@ -156,24 +156,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle33_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle33_6.Top + 1
                     triangle33_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle33_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle33_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle33_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle33_6.Location = formNewPos
@@ -197,24 +197,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle34_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle34_1.Top + 1
                     triangle34_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle34_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle34_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_1.Location = formNewPos
@@ -238,24 +238,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle34_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle34_2.Top + 1
                     triangle34_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle34_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle34_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_2.Location = formNewPos
@@ -279,24 +279,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle34_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle34_3.Top + 1
                     triangle34_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle34_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle34_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_3.Location = formNewPos
@@ -320,24 +320,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle34_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle34_4.Top + 1
                     triangle34_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle34_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle34_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_4.Location = formNewPos
@@ -361,24 +361,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle34_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle34_5.Top + 1
                     triangle34_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle34_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle34_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_5.Location = formNewPos
@@ -402,24 +402,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle34_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle34_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle34_6.Top + 1
                     triangle34_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle34_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle34_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle34_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle34_6.Location = formNewPos
@@ -443,24 +443,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle35_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle35_1.Top + 1
                     triangle35_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle35_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle35_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_1.Location = formNewPos
@@ -484,24 +484,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle35_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle35_2.Top + 1
                     triangle35_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle35_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle35_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_2.Location = formNewPos
@@ -525,24 +525,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle35_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle35_3.Top + 1
                     triangle35_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle35_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle35_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_3.Location = formNewPos
@@ -566,24 +566,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle35_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle35_4.Top + 1
                     triangle35_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle35_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle35_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_4.Location = formNewPos
@@ -607,24 +607,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle35_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle35_5.Top + 1
                     triangle35_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle35_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle35_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_5.Location = formNewPos
@@ -648,24 +648,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle35_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle35_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle35_6.Top + 1
                     triangle35_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle35_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle35_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle35_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle35_6.Location = formNewPos
@@ -689,24 +689,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle36_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle36_1.Top + 1
                     triangle36_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle36_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle36_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle36_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle36_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle36_1.Location = formNewPos
@@ -730,24 +730,24 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                If triangle36_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle36_2.Top + 1
                     triangle36_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle36_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle36_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle36_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle36_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle36_2.Location = formNewPos
@@ -771,28 +771,27 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
 
-                ' Like every handler, this tests its own tile's Top against the form's Top, so
+                ' Like every handler, this tests its own tile's Top against Panel1's top, so
                 ' each tile is pushed back on its own.
-                If triangle36_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The shared formNewPos.Y is what grows here. If another tile was moved last,
-                    ' the step starts from that tile's Y, not this one's.
-                    formNewPos.Y += 1
+                    ' This tile's own Top is what grows here.
+                    formNewPos.Y = triangle36_3.Top + 1
                     triangle36_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle36_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X += 1
+                    If triangle36_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle36_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle36_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
 
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle36_3.Location = formNewPos

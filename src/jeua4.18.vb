@@ -12,32 +12,32 @@ Partial Public Class jeua4
         ' Only a button value of exactly 1 moves the tile. Any other value leaves it where it is.
         If e.button = 1 Then
             If _mouseDown = True Then
-                ' Example: with Me.Top = 100, a tile whose Top is 101 or less takes this branch.
+                ' Example: a tile whose Top is 1 or less takes this branch.
                 ' Because this test comes first, a tile at the top-left corner gets only the
                 ' downward nudge, and the left rule applies only once the top test fails.
-                If triangle36_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle36_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     ' X still follows the pointer, so the tile can slide sideways along the top
                     ' edge while it is being pushed down.
                     formNewPos.X = MouseNewPos.X
                     ' Y does not take the pointer's value. It grows by one pixel per move event,
-                    ' starting from the last target of any tile. Example: a previous target of
-                    ' (200, 5) and a pointer at (230, 2) give (230, 6).
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' starting from the tile's own Top. Example: the tile at
+                    ' (200, 0) and a pointer at (230, 0) give (230, 1).
+                    formNewPos.Y = triangle36_4.Top + 1
                     triangle36_4.Location = formNewPos
 
                     ' Both pairs are updated in every branch, so they always match the last
                     ' placement and the last pointer reading.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle36_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    ' The same nudge on the other axis. Example: a previous target of (3, 150) and
-                    ' a pointer at (1, 180) give (4, 180), so the tile moves right one pixel per
+                    ' The same nudge on the other axis. Example: the tile at (1, 150) and
+                    ' a pointer at (0, 180) give (2, 180), so the tile moves right one pixel per
                     ' event while Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_4.Location = formNewPos
 
@@ -46,7 +46,7 @@ Partial Public Class jeua4
                 Else
                     ' Away from both edges, the tile's Location is set directly to the pointer
                     ' position. No offset between the grab point and the tile's corner is kept.
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -64,33 +64,33 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle36_4. A nudge here starts from the target last set for whichever
-    ''' tile moved before.
+    ''' Same drag rules as triangle36_4. A nudge here starts from the tile's own Top or
+    ''' Left.
     ''' </summary>
     Private Sub triangle36_5_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle36_5.MouseMoveEvent
         triangle36_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle36_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle36_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_5.Top + 1
                     triangle36_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle36_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -112,26 +112,26 @@ Partial Public Class jeua4
         triangle36_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle36_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle36_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_6.Top + 1
                     triangle36_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle36_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -154,26 +154,26 @@ Partial Public Class jeua4
         triangle37_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle37_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle37_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_1.Top + 1
                     triangle37_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle37_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle37_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -195,26 +195,26 @@ Partial Public Class jeua4
         triangle37_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle37_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle37_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_2.Top + 1
                     triangle37_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle37_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle37_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -236,26 +236,26 @@ Partial Public Class jeua4
         triangle37_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle37_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle37_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_3.Top + 1
                     triangle37_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle37_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle37_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -277,26 +277,26 @@ Partial Public Class jeua4
         triangle37_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle37_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle37_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_4.Top + 1
                     triangle37_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle37_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle37_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -318,26 +318,26 @@ Partial Public Class jeua4
         triangle37_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle37_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle37_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_5.Top + 1
                     triangle37_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle37_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle37_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -359,26 +359,26 @@ Partial Public Class jeua4
         triangle37_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle37_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle37_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_6.Top + 1
                     triangle37_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle37_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle37_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -401,26 +401,26 @@ Partial Public Class jeua4
         triangle38_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle38_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle38_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_1.Top + 1
                     triangle38_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle38_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle38_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -442,26 +442,26 @@ Partial Public Class jeua4
         triangle38_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle38_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle38_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_2.Top + 1
                     triangle38_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle38_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle38_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -483,26 +483,26 @@ Partial Public Class jeua4
         triangle38_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle38_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle38_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_3.Top + 1
                     triangle38_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle38_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle38_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -524,26 +524,26 @@ Partial Public Class jeua4
         triangle38_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle38_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle38_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_4.Top + 1
                     triangle38_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle38_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle38_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -565,26 +565,26 @@ Partial Public Class jeua4
         triangle38_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle38_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle38_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_5.Top + 1
                     triangle38_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle38_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle38_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -606,26 +606,26 @@ Partial Public Class jeua4
         triangle38_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle38_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle38_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_6.Top + 1
                     triangle38_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle38_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle38_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -647,26 +647,26 @@ Partial Public Class jeua4
         triangle39_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle39_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle39_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_1.Top + 1
                     triangle39_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle39_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle39_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -688,26 +688,26 @@ Partial Public Class jeua4
         triangle39_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle39_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle39_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_2.Top + 1
                     triangle39_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle39_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle39_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -729,26 +729,26 @@ Partial Public Class jeua4
         triangle39_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle39_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle39_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_3.Top + 1
                     triangle39_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle39_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle39_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -770,26 +770,26 @@ Partial Public Class jeua4
         triangle39_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle39_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                If triangle39_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_4.Top + 1
                     triangle39_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition()
+                ElseIf triangle39_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle39_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition()
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y

@@ -22,29 +22,29 @@ Partial Public Class jeua4
       If _mouseDown Then
         ' The top test comes first, so a piece at both the top and the left edge gets only the
         ' downward nudge, while X keeps following the cursor.
-        If triangle39_5.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle39_5.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          ' Y is the last value stored in formNewPos plus one, not the cursor's Y. With formNewPos
-          ' at (250, 12) and the cursor at (260, 40), the piece goes to (260, 13). Each further
+          ' Y is the piece's own Top plus one, not the cursor's Y. With the piece
+          ' at (250, 0) and the cursor at (260, 0), the piece goes to (260, 1). Each further
           ' event at the edge adds another pixel.
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle39_5.Top + 1
           triangle39_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle39_5.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          ' X is nudged the same way: formNewPos at (7, 90) with the cursor at (300, 95) gives (8,
+        ElseIf triangle39_5.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          ' X is nudged the same way: the piece at (1, 90) with the cursor at (0, 95) gives (2,
           ' 95).
-          formNewPos.X = formNewPos.X + 1
+          formNewPos.X = triangle39_5.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle39_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          ' Control.MousePosition is in screen coordinates. The piece's top-left corner is set to
+          ' Control.MousePosition is read in Panel1's coordinates. The piece's top-left corner is set to
           ' that point as it stands, with no offset for where the piece was grabbed.
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle39_5.Location = formNewPos
@@ -71,22 +71,22 @@ Partial Public Class jeua4
 
       If _mouseDown Then
         ' Top is tested before Left, so in the corner only the downward nudge applies.
-        If triangle39_6.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle39_6.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle39_6.Top + 1
           triangle39_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle39_6.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle39_6.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle39_6.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle39_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle39_6.Location = formNewPos
@@ -111,16 +111,16 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle40_1.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle40_1.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle40_1.Top + 1
           triangle40_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle40_1.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle40_1.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle40_1.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle40_1.Location = formNewPos
           formPos = formNewPos
@@ -129,7 +129,7 @@ Partial Public Class jeua4
           ' Only this piece repaints before moving as well as after, so the form is first redrawn
           ' with the piece still at its old place.
           Me.Refresh()  ' sollicite les triangles en-dessous pour les apparitions (Figure 42 en particulier)
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle40_1.Location = formNewPos
@@ -153,24 +153,23 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle40_2.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle40_2.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          ' Starts from formNewPos, which any piece may have written last, so the first nudge
-          ' after switching pieces builds on the other piece's position.
-          formNewPos.Y = formNewPos.Y + 1
+          ' Starts from the piece's own Top.
+          formNewPos.Y = triangle40_2.Top + 1
           triangle40_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle40_2.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle40_2.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle40_2.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle40_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle40_2.Location = formNewPos
@@ -194,22 +193,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle40_3.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle40_3.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle40_3.Top + 1
           triangle40_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle40_3.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle40_3.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle40_3.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle40_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle40_3.Location = formNewPos
@@ -233,22 +232,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle40_4.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle40_4.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle40_4.Top + 1
           triangle40_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle40_4.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle40_4.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle40_4.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle40_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle40_4.Location = formNewPos
@@ -272,22 +271,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle40_5.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle40_5.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle40_5.Top + 1
           triangle40_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle40_5.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle40_5.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle40_5.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle40_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle40_5.Location = formNewPos
@@ -311,22 +310,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle40_6.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle40_6.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle40_6.Top + 1
           triangle40_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle40_6.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle40_6.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle40_6.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle40_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle40_6.Location = formNewPos
@@ -350,24 +349,24 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle41_1.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle41_1.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
           ' One pixel per move event: the push inward depends on how many events arrive, not on
           ' how far the cursor travels.
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle41_1.Top + 1
           triangle41_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle41_1.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle41_1.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle41_1.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle41_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle41_1.Location = formNewPos
@@ -391,22 +390,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle41_2.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle41_2.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle41_2.Top + 1
           triangle41_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle41_2.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle41_2.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle41_2.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle41_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle41_2.Location = formNewPos
@@ -430,22 +429,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle41_3.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle41_3.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle41_3.Top + 1
           triangle41_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle41_3.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle41_3.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle41_3.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle41_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle41_3.Location = formNewPos
@@ -469,22 +468,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle41_4.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle41_4.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle41_4.Top + 1
           triangle41_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle41_4.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle41_4.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle41_4.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle41_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle41_4.Location = formNewPos
@@ -508,22 +507,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle41_5.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle41_5.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle41_5.Top + 1
           triangle41_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle41_5.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle41_5.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle41_5.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle41_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle41_5.Location = formNewPos
@@ -547,22 +546,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle41_6.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle41_6.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle41_6.Top + 1
           triangle41_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle41_6.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle41_6.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle41_6.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle41_6.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle41_6.Location = formNewPos
@@ -586,22 +585,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle42_1.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle42_1.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle42_1.Top + 1
           triangle42_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle42_1.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle42_1.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle42_1.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle42_1.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle42_1.Location = formNewPos
@@ -625,22 +624,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle42_2.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle42_2.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle42_2.Top + 1
           triangle42_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle42_2.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle42_2.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle42_2.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle42_2.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle42_2.Location = formNewPos
@@ -664,22 +663,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle42_3.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle42_3.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle42_3.Top + 1
           triangle42_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle42_3.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle42_3.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle42_3.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle42_3.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle42_3.Location = formNewPos
@@ -703,22 +702,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle42_4.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle42_4.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle42_4.Top + 1
           triangle42_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle42_4.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle42_4.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle42_4.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle42_4.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle42_4.Location = formNewPos
@@ -743,22 +742,22 @@ Partial Public Class jeua4
     If e.button = 1 Then
 
       If _mouseDown Then
-        If triangle42_5.Top <= Me.Top + 1 Then 'Bord en haut
-          MouseNewPos = Control.MousePosition   'déplacement vers le bas
+        If triangle42_5.Top <= 1 Then 'Bord en haut
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)   'déplacement vers le bas
           formNewPos.X = MouseNewPos.X
-          formNewPos.Y = formNewPos.Y + 1
+          formNewPos.Y = triangle42_5.Top + 1
           triangle42_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
-        ElseIf triangle42_5.Left <= Me.Left + 1 Then 'Bord à gauche
-          MouseNewPos = Control.MousePosition 'déplacement vers la droite
-          formNewPos.X = formNewPos.X + 1
+        ElseIf triangle42_5.Left <= 1 Then 'Bord à gauche
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition) 'déplacement vers la droite
+          formNewPos.X = triangle42_5.Left + 1
           formNewPos.Y = MouseNewPos.Y
           triangle42_5.Location = formNewPos
           formPos = formNewPos
           MouseCurrentPos = MouseNewPos
         Else
-          MouseNewPos = Control.MousePosition
+          MouseNewPos = Panel1.PointToClient(Control.MousePosition)
           formNewPos.X = MouseNewPos.X
           formNewPos.Y = MouseNewPos.Y
           triangle42_5.Location = formNewPos

@@ -16,27 +16,27 @@ Partial Public Class jeua4
             ' The flag and the button must both hold; either one alone does nothing.
             If _mouseDown = True Then
                 ' The top edge is tested before the left, so in the corner only Y is nudged while
-                ' X follows the pointer. The piece's Top is compared with the form's Top exactly
-                ' as both properties stand, with no conversion between them.
-                If triangle42_6.Top <= Me.Top + 1 Then
-                    ' MousePosition is the pointer in screen coordinates. It is read once here, so
-                    ' the stored pointer and the new X agree.
-                    MouseNewPos = MousePosition
+                ' X follows the pointer. The piece's Top is compared with Panel1's top edge, 0,
+                ' in the coordinates the Top is given in.
+                If triangle42_6.Top <= 1 Then
+                    ' MousePosition is the pointer in screen coordinates, converted to Panel1's. It is
+                    ' read once here, so the stored pointer and the new X agree.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows from the previous target, not from the pointer. With formNewPos at
-                    ' (200, 30) and the pointer at (250, 4), the piece goes to (250, 31). Each
+                    ' Y grows from the piece's own Top, not from the pointer. With the piece at
+                    ' (200, 0) and the pointer at (250, 0), the piece goes to (250, 1). Each
                     ' further move event while the test holds adds another pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_6.Top + 1
                     triangle42_6.Location = formNewPos
                     ' Point is a structure, so formPos receives a copy. Later edits to formNewPos
                     ' do not reach it.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top case. With formNewPos at (15, 80) and the pointer at
-                    ' (3, 120), the piece goes to (16, 120), and each later event adds one to X.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top case. With the piece at (1, 80) and the pointer at
+                    ' (0, 120), the piece goes to (2, 120), and each later event adds one to X.
+                    formNewPos.X = triangle42_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_6.Location = formNewPos
                     formPos = formNewPos
@@ -45,7 +45,7 @@ Partial Public Class jeua4
                     ' Away from both edges, the piece's Location is the pointer position itself.
                     ' Its top-left corner jumps under the pointer instead of keeping the offset at
                     ' which it was grabbed.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_6.Location = formNewPos
@@ -60,30 +60,30 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle42_6, applied to triangle43_1. The shared formNewPos means an
-    ''' edge nudge continues from the last piece moved.
+    ''' Same drag rules as triangle42_6, applied to triangle43_1. An
+    ''' edge nudge continues from its own Top or Left.
     ''' </summary>
     Private Sub triangle43_1_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle43_1.MouseMoveEvent
         triangle43_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
                 ' As with every piece, the top test wins over the left test when both hold.
-                If triangle43_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_1.Top + 1
                     triangle43_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_1.Location = formNewPos
@@ -102,22 +102,22 @@ Partial Public Class jeua4
         triangle43_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle43_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_2.Top + 1
                     triangle43_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_2.Location = formNewPos
@@ -138,22 +138,22 @@ Partial Public Class jeua4
         triangle43_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle43_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_3.Top + 1
                     triangle43_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_3.Location = formNewPos
@@ -172,22 +172,22 @@ Partial Public Class jeua4
         triangle43_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle43_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_4.Top + 1
                     triangle43_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_4.Location = formNewPos
@@ -206,22 +206,22 @@ Partial Public Class jeua4
         triangle43_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle43_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_5.Top + 1
                     triangle43_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_5.Location = formNewPos
@@ -240,22 +240,22 @@ Partial Public Class jeua4
         triangle43_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle43_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_6.Top + 1
                     triangle43_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_6.Location = formNewPos
@@ -275,22 +275,22 @@ Partial Public Class jeua4
         triangle44_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle44_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_1.Top + 1
                     triangle44_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_1.Location = formNewPos
@@ -309,22 +309,22 @@ Partial Public Class jeua4
         triangle44_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle44_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_2.Top + 1
                     triangle44_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_2.Location = formNewPos
@@ -343,22 +343,22 @@ Partial Public Class jeua4
         triangle44_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle44_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_3.Top + 1
                     triangle44_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_3.Location = formNewPos
@@ -377,22 +377,22 @@ Partial Public Class jeua4
         triangle44_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle44_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_4.Top + 1
                     triangle44_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_4.Location = formNewPos
@@ -411,22 +411,22 @@ Partial Public Class jeua4
         triangle44_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle44_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_5.Top + 1
                     triangle44_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_5.Location = formNewPos
@@ -445,22 +445,22 @@ Partial Public Class jeua4
         triangle44_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle44_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_6.Top + 1
                     triangle44_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_6.Location = formNewPos
@@ -474,28 +474,28 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Same drag rules as triangle42_6, applied to triangle45_1. A nudge at the left edge adds one
-    ''' pixel to the shared X per move event.
+    ''' pixel to its own Left per move event.
     ''' </summary>
     Private Sub triangle45_1_MouseMoveEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle45_1.MouseMoveEvent
         triangle45_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle45_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_1.Top + 1
                     triangle45_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_1.Location = formNewPos
@@ -514,22 +514,22 @@ Partial Public Class jeua4
         triangle45_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle45_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_2.Top + 1
                     triangle45_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_2.Location = formNewPos
@@ -548,22 +548,22 @@ Partial Public Class jeua4
         triangle45_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle45_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_3.Top + 1
                     triangle45_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_3.Location = formNewPos
@@ -582,22 +582,22 @@ Partial Public Class jeua4
         triangle45_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle45_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_4.Top + 1
                     triangle45_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_4.Location = formNewPos
@@ -616,22 +616,22 @@ Partial Public Class jeua4
         triangle45_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle45_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_5.Top + 1
                     triangle45_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_5.Location = formNewPos
@@ -651,22 +651,22 @@ Partial Public Class jeua4
         triangle45_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If triangle45_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_6.Top + 1
                     triangle45_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_6.Location = formNewPos

@@ -17,34 +17,34 @@ Partial Public Class jeua4
             If _mouseDown = True Then
                 ' The top test comes first, so a piece at both the top and the left limit gets
                 ' only the vertical nudge, and its X keeps following the pointer. The limit is
-                ' Me.Top, the form's own position, plus one pixel.
-                If triangle46_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                ' Panel1's top edge plus one pixel.
+                If triangle46_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     ' Along the top limit, X still follows the pointer freely.
                     formNewPos.X = MouseNewPos.X
-                    ' Y is the last stored Y plus 1, not the pointer's Y. If the previous move
-                    ' left formNewPos.Y at 40, the piece goes to 41, and each further move event
+                    ' Y is the piece's own Top plus 1, not the pointer's Y. If the piece
+                    ' is at Top 0, it goes to 1, and each further move event
                     ' while at the limit adds one more pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_1.Top + 1
                     ' Point is a structure, so Location receives a copy. Later changes to
                     ' formNewPos do not move the piece until it is assigned again.
                     triangle46_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    ' This mirrors the top case. X steps one pixel from its last stored value, for
-                    ' example 12 becomes 13, while Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' This mirrors the top case. X steps one pixel from the piece's own Left, for
+                    ' example 1 becomes 2, while Y follows the pointer.
+                    formNewPos.X = triangle46_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' Control.MousePosition is in screen coordinates and is used as the piece's
-                    ' Location unchanged. The piece's top-left corner, not the point that was
+                    ' Control.MousePosition is converted from screen to Panel1 coordinates and used
+                    ' as the piece's Location. The piece's top-left corner, not the point that was
                     ' grabbed, goes to those numbers.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_1.Location = formNewPos
@@ -62,28 +62,28 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Drags triangle46_2 under the same rules as triangle46_1. It uses the same shared position
-    ''' fields, so its edge nudges continue from whatever formNewPos the last moved piece left.
+    ''' fields; its edge nudges continue from its own Top or Left.
     ''' </summary>
     Private Sub triangle46_2_MouseMoveEvent(sender As Object, e As __TransPictureCtl_MouseMoveEvent) Handles triangle46_2.MouseMoveEvent
         triangle46_2.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle46_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle46_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_2.Top + 1
                     triangle46_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle46_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_2.Location = formNewPos
@@ -104,22 +104,22 @@ Partial Public Class jeua4
         triangle46_3.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle46_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle46_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_3.Top + 1
                     triangle46_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle46_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_3.Location = formNewPos
@@ -140,22 +140,22 @@ Partial Public Class jeua4
         triangle46_4.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle46_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle46_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_4.Top + 1
                     triangle46_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle46_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_4.Location = formNewPos
@@ -175,22 +175,22 @@ Partial Public Class jeua4
         triangle46_5.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle46_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle46_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_5.Top + 1
                     triangle46_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle46_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_5.Location = formNewPos
@@ -205,28 +205,28 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Drags triangle46_6 with the same rules as triangle46_1. At the top limit its Y comes from
-    ''' the shared formNewPos plus 1, not from its own Top.
+    ''' its own Top plus 1.
     ''' </summary>
     Private Sub triangle46_6_MouseMoveEvent(sender As Object, e As __TransPictureCtl_MouseMoveEvent) Handles triangle46_6.MouseMoveEvent
         triangle46_6.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle46_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle46_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_6.Top + 1
                     triangle46_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle46_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_6.Location = formNewPos
@@ -241,28 +241,28 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Drags triangle47_1 exactly as triangle46_1 does. Its top-left corner is placed at the
-    ''' pointer's screen coordinates.
+    ''' pointer's Panel1 coordinates.
     ''' </summary>
     Private Sub triangle47_1_MouseMoveEvent(sender As Object, e As __TransPictureCtl_MouseMoveEvent) Handles triangle47_1.MouseMoveEvent
         triangle47_1.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle47_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle47_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_1.Top + 1
                     triangle47_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle47_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_1.Location = formNewPos
@@ -283,22 +283,22 @@ Partial Public Class jeua4
         triangle47_2.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle47_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle47_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_2.Top + 1
                     triangle47_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle47_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_2.Location = formNewPos
@@ -319,22 +319,22 @@ Partial Public Class jeua4
         triangle47_3.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle47_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle47_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_3.Top + 1
                     triangle47_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle47_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_3.Location = formNewPos
@@ -349,28 +349,28 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Drags triangle47_4 with the same rules as triangle46_1. The left limit moves X one pixel
-    ''' from the shared formNewPos while Y follows the pointer.
+    ''' from its own Left while Y follows the pointer.
     ''' </summary>
     Private Sub triangle47_4_MouseMoveEvent(sender As Object, e As __TransPictureCtl_MouseMoveEvent) Handles triangle47_4.MouseMoveEvent
         triangle47_4.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle47_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle47_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_4.Top + 1
                     triangle47_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle47_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_4.Location = formNewPos
@@ -391,22 +391,22 @@ Partial Public Class jeua4
         triangle47_5.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle47_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle47_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_5.Top + 1
                     triangle47_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle47_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_5.Location = formNewPos
@@ -426,22 +426,22 @@ Partial Public Class jeua4
         triangle47_6.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle47_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle47_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle47_6.Top + 1
                     triangle47_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle47_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_6.Location = formNewPos
@@ -455,29 +455,29 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Drags triangle48_1 as triangle46_1 does. Its limit tests compare its Top and Left with the
-    ''' form's Top and Left plus one pixel.
+    ''' Drags triangle48_1 as triangle46_1 does. Its limit tests compare its Top and Left with
+    ''' Panel1's top and left edges plus one pixel.
     ''' </summary>
     Private Sub triangle48_1_MouseMoveEvent(sender As Object, e As __TransPictureCtl_MouseMoveEvent) Handles triangle48_1.MouseMoveEvent
         triangle48_1.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle48_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle48_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_1.Top + 1
                     triangle48_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle48_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_1.Location = formNewPos
@@ -498,22 +498,22 @@ Partial Public Class jeua4
         triangle48_2.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle48_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle48_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_2.Top + 1
                     triangle48_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle48_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_2.Location = formNewPos
@@ -534,22 +534,22 @@ Partial Public Class jeua4
         triangle48_3.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle48_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle48_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_3.Top + 1
                     triangle48_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle48_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_3.Location = formNewPos
@@ -570,22 +570,22 @@ Partial Public Class jeua4
         triangle48_4.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle48_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle48_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_4.Top + 1
                     triangle48_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle48_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_4.Location = formNewPos
@@ -606,22 +606,22 @@ Partial Public Class jeua4
         triangle48_5.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle48_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle48_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_5.Top + 1
                     triangle48_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle48_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_5.Location = formNewPos
@@ -635,29 +635,29 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' Drags triangle48_6 with the same rules as triangle46_1. Its edge nudges start from the
-    ''' formNewPos left by whichever piece moved last.
+    ''' Drags triangle48_6 with the same rules as triangle46_1. Its edge nudges start from its
+    ''' own Top or Left.
     ''' </summary>
     Private Sub triangle48_6_MouseMoveEvent(sender As Object, e As __TransPictureCtl_MouseMoveEvent) Handles triangle48_6.MouseMoveEvent
         triangle48_6.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle48_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle48_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle48_6.Top + 1
                     triangle48_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle48_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_6.Location = formNewPos
@@ -678,22 +678,22 @@ Partial Public Class jeua4
         triangle49_1.BringToFront()
         If e.button = 1 Then 'left click only 
             If _mouseDown = True Then
-                If triangle49_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle49_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_1.Top + 1
                     triangle49_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle49_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle49_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_1.Location = formNewPos

@@ -19,30 +19,30 @@ Partial Public Class jeua4
             If _mouseDown Then
 
                 ' The top edge is tested first. A piece touching both the top and the left edge is
-                ' only nudged down, and its X still follows the pointer. With Me.Top = 100, any
-                ' Top up to 101 takes this branch.
-                If triangle49_2.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                ' only nudged down, and its X still follows the pointer. Any
+                ' Top up to 1 takes this branch.
+                If triangle49_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' The step is relative. Y grows by 1 on each move event while the piece stays
-                    ' in the edge band, so 101 becomes 102, rather than being set to a fixed
+                    ' in the edge band, so 1 becomes 2, rather than being set to a fixed
                     ' margin. The next event tests Top again, so several moves can pass before the
                     ' piece leaves the band.
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle49_2.Top + 1
                     triangle49_2.Location = formNewPos
                     ' These are kept in step in all three branches, so both fields always hold the
                     ' last placed position and the pointer reading that produced it.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle49_2.Left <= (Me.Left + 1) Then
+                ElseIf triangle49_2.Left <= 1 Then
                     ' This branch is reached only when the top test failed. It mirrors the top
                     ' branch with the axes swapped: X grows by 1 per move event and Y follows the
                     ' pointer.
-                    MouseNewPos = Control.MousePosition
-                    ' Like the Y step above, this adds to the value left in the shared formNewPos.
-                    ' For example, an X of 40 becomes 41.
-                    formNewPos.X += 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' Like the Y step above, this adds to the piece's own Left.
+                    ' For example, an X of 0 becomes 1.
+                    formNewPos.X = triangle49_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_2.Location = formNewPos
                     formPos = formNewPos
@@ -50,7 +50,7 @@ Partial Public Class jeua4
                 Else
                     ' Free movement. Both coordinates come straight from the pointer reading, so
                     ' that reading becomes the piece's top-left corner, not its centre.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_2.Location = formNewPos
@@ -73,23 +73,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle49_3.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle49_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle49_3.Top + 1
                     triangle49_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle49_3.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle49_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle49_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_3.Location = formNewPos
@@ -111,23 +111,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle49_4.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle49_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle49_4.Top + 1
                     triangle49_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle49_4.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle49_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle49_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_4.Location = formNewPos
@@ -149,23 +149,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle49_5.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle49_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle49_5.Top + 1
                     triangle49_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle49_5.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle49_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle49_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_5.Location = formNewPos
@@ -187,23 +187,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle49_6.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle49_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle49_6.Top + 1
                     triangle49_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle49_6.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle49_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle49_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_6.Location = formNewPos
@@ -225,23 +225,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle50_1.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle50_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle50_1.Top + 1
                     triangle50_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle50_1.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle50_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle50_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_1.Location = formNewPos
@@ -263,23 +263,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle50_2.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle50_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle50_2.Top + 1
                     triangle50_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle50_2.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle50_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle50_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_2.Location = formNewPos
@@ -301,23 +301,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle50_3.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle50_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle50_3.Top + 1
                     triangle50_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle50_3.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle50_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle50_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_3.Location = formNewPos
@@ -339,23 +339,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle50_4.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle50_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle50_4.Top + 1
                     triangle50_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle50_4.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle50_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle50_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_4.Location = formNewPos
@@ -377,23 +377,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle50_5.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle50_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle50_5.Top + 1
                     triangle50_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle50_5.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle50_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle50_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_5.Location = formNewPos
@@ -415,23 +415,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle50_6.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle50_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle50_6.Top + 1
                     triangle50_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle50_6.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle50_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle50_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_6.Location = formNewPos
@@ -453,23 +453,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle51_1.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle51_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle51_1.Top + 1
                     triangle51_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle51_1.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle51_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle51_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_1.Location = formNewPos
@@ -491,23 +491,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle51_2.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle51_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle51_2.Top + 1
                     triangle51_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle51_2.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle51_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle51_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_2.Location = formNewPos
@@ -529,23 +529,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle51_3.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle51_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle51_3.Top + 1
                     triangle51_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle51_3.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle51_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle51_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_3.Location = formNewPos
@@ -567,23 +567,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle51_4.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle51_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle51_4.Top + 1
                     triangle51_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle51_4.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle51_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle51_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_4.Location = formNewPos
@@ -605,23 +605,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle51_5.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle51_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle51_5.Top + 1
                     triangle51_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle51_5.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle51_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle51_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_5.Location = formNewPos
@@ -643,23 +643,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle51_6.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle51_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle51_6.Top + 1
                     triangle51_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle51_6.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle51_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle51_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_6.Location = formNewPos
@@ -681,23 +681,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle52_1.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle52_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle52_1.Top + 1
                     triangle52_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle52_1.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle52_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle52_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_1.Location = formNewPos
@@ -719,23 +719,23 @@ Partial Public Class jeua4
 
             If _mouseDown Then
 
-                If triangle52_2.Top <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If triangle52_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y += 1
+                    formNewPos.Y = triangle52_2.Top + 1
                     triangle52_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle52_2.Left <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X += 1
+                ElseIf triangle52_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle52_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_2.Location = formNewPos

@@ -14,22 +14,21 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' The top edge is tested first. A piece touching both the top and the left edge
                 ' takes only this branch, so Y is nudged while X keeps following the pointer. The
-                ' +1 lets a piece within one pixel of the limit count as at the edge. With Me.Top
-                ' = 100, a Top of 101 triggers the nudge and 102 does not.
-                If triangle52_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' +1 lets a piece within one pixel of the limit count as at the edge. A Top
+                ' of 1 triggers the nudge and 2 does not.
+                If triangle52_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' The piece moves down one pixel per mouse-move event, so it creeps back in
                     ' only as further events arrive.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_3.Top + 1
                     triangle52_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' As with Y above, the step builds on the shared point's previous X, not on
-                    ' this piece's Left.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' As with Y above, the step builds on this piece's own Left.
+                    formNewPos.X = triangle52_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_3.Location = formNewPos
                     formPos = formNewPos
@@ -37,7 +36,7 @@ Partial Public Class jeua4
                 Else
                     ' This is the free-move case, with the piece clear of both edges. Its location
                     ' is set straight from the pointer position.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_3.Location = formNewPos
@@ -59,22 +58,22 @@ Partial Public Class jeua4
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top edge takes priority over the left edge here as well.
-                If triangle52_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle52_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_4.Top + 1
                     triangle52_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_4.Location = formNewPos
@@ -93,22 +92,22 @@ Partial Public Class jeua4
         triangle52_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle52_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle52_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_5.Top + 1
                     triangle52_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_5.Location = formNewPos
@@ -127,22 +126,22 @@ Partial Public Class jeua4
         triangle52_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle52_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle52_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_6.Top + 1
                     triangle52_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle52_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle52_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_6.Location = formNewPos
@@ -161,24 +160,23 @@ Partial Public Class jeua4
         triangle53_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                ' The nudge continues from the shared point, which the previous piece may have
-                ' left.
-                If triangle53_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' The nudge continues from the piece's own position.
+                If triangle53_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_1.Top + 1
                     triangle53_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_1.Location = formNewPos
@@ -197,22 +195,22 @@ Partial Public Class jeua4
         triangle53_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle53_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_2.Top + 1
                     triangle53_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_2.Location = formNewPos
@@ -231,22 +229,22 @@ Partial Public Class jeua4
         triangle53_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle53_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_3.Top + 1
                     triangle53_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_3.Location = formNewPos
@@ -265,22 +263,22 @@ Partial Public Class jeua4
         triangle53_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle53_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_4.Top + 1
                     triangle53_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_4.Location = formNewPos
@@ -299,22 +297,22 @@ Partial Public Class jeua4
         triangle53_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle53_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_5.Top + 1
                     triangle53_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_5.Location = formNewPos
@@ -333,22 +331,22 @@ Partial Public Class jeua4
         triangle53_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle53_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle53_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle53_6.Top + 1
                     triangle53_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle53_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle53_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle53_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle53_6.Location = formNewPos
@@ -367,22 +365,22 @@ Partial Public Class jeua4
         triangle54_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle54_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_1.Top + 1
                     triangle54_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_1.Location = formNewPos
@@ -401,22 +399,22 @@ Partial Public Class jeua4
         triangle54_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle54_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_2.Top + 1
                     triangle54_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_2.Location = formNewPos
@@ -435,22 +433,22 @@ Partial Public Class jeua4
         triangle54_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle54_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_3.Top + 1
                     triangle54_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_3.Location = formNewPos
@@ -469,22 +467,22 @@ Partial Public Class jeua4
         triangle54_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle54_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_4.Top + 1
                     triangle54_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_4.Location = formNewPos
@@ -503,22 +501,22 @@ Partial Public Class jeua4
         triangle54_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle54_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_5.Top + 1
                     triangle54_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_5.Location = formNewPos
@@ -537,22 +535,22 @@ Partial Public Class jeua4
         triangle54_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle54_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle54_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle54_6.Top + 1
                     triangle54_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle54_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle54_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle54_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle54_6.Location = formNewPos
@@ -571,22 +569,22 @@ Partial Public Class jeua4
         triangle55_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle55_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_1.Top + 1
                     triangle55_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_1.Location = formNewPos
@@ -605,22 +603,22 @@ Partial Public Class jeua4
         triangle55_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle55_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_2.Top + 1
                     triangle55_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_2.Location = formNewPos
@@ -640,22 +638,22 @@ Partial Public Class jeua4
         triangle55_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle55_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_3.Top + 1
                     triangle55_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_3.Location = formNewPos

@@ -3,7 +3,7 @@ Partial Public Class jeua4
 
     ''' <summary>
     ''' Drags triangle55_4 while the left button is held and _mouseDown is True. A piece at or above
-    ''' Me.Top + 1 is stepped down one pixel per move, and one at or left of Me.Left + 1 is stepped
+    ''' Top 1 is stepped down one pixel per move, and one at or left of Left 1 is stepped
     ''' right one pixel per move. Otherwise the piece goes straight to the pointer.
     ''' </summary>
     Private Sub triangle55_4_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle55_4.MouseMoveEvent
@@ -16,28 +16,28 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' The top check runs before the left check, so a piece touching both edges is
                 ' pushed down first and is only pushed right on a later move, once its Top is past
-                ' Me.Top + 1. Because the test is <=, a Top exactly equal to Me.Top + 1 still
+                ' 1. Because the test is <=, a Top exactly equal to 1 still
                 ' counts as touching the edge.
-                If triangle55_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not come from the pointer here. It is the last stored formNewPos.Y
+                    ' Y does not come from the pointer here. It is the piece's own Top
                     ' plus one, so each mouse move nudges the piece one pixel down while X follows
-                    ' the pointer. With Me.Top = 100, a piece at Top 101 and formNewPos = (300,
-                    ' 101), a move with the pointer at (320, 90) places it at (320, 102), and the
+                    ' the pointer. With a piece at Top 1, a move with the pointer
+                    ' at (320, 0) places it at (320, 2), and the
                     ' next event takes the Else branch.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_4.Top + 1
                     triangle55_4.Location = formNewPos
                     ' formPos and MouseCurrentPos are updated in all three branches, so after any
                     ' move they hold the last placed location and the last pointer position.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top edge. X is the last stored formNewPos.X plus one and Y
-                    ' follows the pointer. With Me.Left = 50, a piece at Left 51 and formNewPos.X
-                    ' = 51, a move with the pointer at (30, 200) places it at (52, 200).
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top edge. X is the piece's own Left plus one and Y
+                    ' follows the pointer. With a piece at Left 1, a move with the pointer at
+                    ' (0, 200) places it at (2, 200).
+                    formNewPos.X = triangle55_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_4.Location = formNewPos
                     formPos = formNewPos
@@ -45,7 +45,7 @@ Partial Public Class jeua4
                 Else
                     ' The Location is set straight to the pointer position. No offset from the
                     ' point where the piece was grabbed is kept.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_4.Location = formNewPos
@@ -66,22 +66,22 @@ Partial Public Class jeua4
         triangle55_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle55_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_5.Top + 1
                     triangle55_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_5.Location = formNewPos
@@ -100,22 +100,22 @@ Partial Public Class jeua4
         triangle55_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle55_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle55_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle55_6.Top + 1
                     triangle55_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle55_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle55_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle55_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle55_6.Location = formNewPos
@@ -134,22 +134,22 @@ Partial Public Class jeua4
         triangle56_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle56_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_1.Top + 1
                     triangle56_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_1.Location = formNewPos
@@ -168,22 +168,22 @@ Partial Public Class jeua4
         triangle56_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle56_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_2.Top + 1
                     triangle56_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_2.Location = formNewPos
@@ -202,22 +202,22 @@ Partial Public Class jeua4
         triangle56_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle56_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_3.Top + 1
                     triangle56_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_3.Location = formNewPos
@@ -236,22 +236,22 @@ Partial Public Class jeua4
         triangle56_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle56_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_4.Top + 1
                     triangle56_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_4.Location = formNewPos
@@ -270,22 +270,22 @@ Partial Public Class jeua4
         triangle56_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle56_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_5.Top + 1
                     triangle56_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_5.Location = formNewPos
@@ -304,22 +304,22 @@ Partial Public Class jeua4
         triangle56_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle56_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle56_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle56_6.Top + 1
                     triangle56_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle56_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle56_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle56_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle56_6.Location = formNewPos
@@ -338,22 +338,22 @@ Partial Public Class jeua4
         triangle57_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle57_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_1.Top + 1
                     triangle57_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_1.Location = formNewPos
@@ -372,22 +372,22 @@ Partial Public Class jeua4
         triangle57_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle57_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_2.Top + 1
                     triangle57_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_2.Location = formNewPos
@@ -406,22 +406,22 @@ Partial Public Class jeua4
         triangle57_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle57_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_3.Top + 1
                     triangle57_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_3.Location = formNewPos
@@ -440,22 +440,22 @@ Partial Public Class jeua4
         triangle57_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle57_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_4.Top + 1
                     triangle57_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_4.Location = formNewPos
@@ -474,22 +474,22 @@ Partial Public Class jeua4
         triangle57_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle57_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_5.Top + 1
                     triangle57_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_5.Location = formNewPos
@@ -508,22 +508,22 @@ Partial Public Class jeua4
         triangle57_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle57_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle57_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle57_6.Top + 1
                     triangle57_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle57_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle57_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle57_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle57_6.Location = formNewPos
@@ -542,22 +542,22 @@ Partial Public Class jeua4
         triangle58_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle58_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_1.Top + 1
                     triangle58_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_1.Location = formNewPos
@@ -576,22 +576,22 @@ Partial Public Class jeua4
         triangle58_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle58_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_2.Top + 1
                     triangle58_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_2.Location = formNewPos
@@ -610,22 +610,22 @@ Partial Public Class jeua4
         triangle58_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle58_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_3.Top + 1
                     triangle58_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_3.Location = formNewPos
@@ -644,22 +644,22 @@ Partial Public Class jeua4
         triangle58_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle58_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle58_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_4.Top + 1
                     triangle58_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle58_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle58_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_4.Location = formNewPos

@@ -22,23 +22,23 @@ Partial Public Class jeua4
                 ' The top rule is tested first, so when the piece is at both the top and left
                 ' limits only the top nudge applies on this event; the left nudge can apply on a
                 ' later one. The + 1 gives a one-pixel margin.
-                If (triangle58_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle58_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Y ignores the mouse and grows by 1 per event while X still follows the
-                    ' mouse. With formNewPos.Y at 40 the piece lands at Y 41, then 42 on the next
+                    ' mouse. With the piece's Top at 0 it lands at Y 1, then 2 on the next
                     ' move, until the top test fails and the mouse takes over again.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_5.Top + 1
                     triangle58_5.Location = formNewPos
                     ' Every branch leaves formPos and MouseCurrentPos equal to this event's
                     ' placement and mouse position.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle58_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
+                ElseIf (triangle58_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' X ignores the mouse and grows by 1 per event while Y follows the mouse, e.g.
-                    ' from X 12 to 13, then 14.
-                    formNewPos.X = formNewPos.X + 1
+                    ' from X 0 to 1, then 2.
+                    formNewPos.X = triangle58_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_5.Location = formNewPos
                     formPos = formNewPos
@@ -46,7 +46,7 @@ Partial Public Class jeua4
                 Else
                     ' Away from both edges, the piece is placed straight at the mouse position
                     ' read at this moment, not at a position taken from e.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_5.Location = formNewPos
@@ -68,22 +68,22 @@ Partial Public Class jeua4
             If _mouseDown = True Then
                 ' Top rule first, then left, then free movement, in the same order as the first
                 ' handler.
-                If (triangle58_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle58_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle58_6.Top + 1
                     triangle58_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle58_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle58_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle58_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle58_6.Location = formNewPos
@@ -101,22 +101,22 @@ Partial Public Class jeua4
         triangle59_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle59_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle59_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_1.Top + 1
                     triangle59_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle59_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle59_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_1.Location = formNewPos
@@ -134,22 +134,22 @@ Partial Public Class jeua4
         triangle59_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle59_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle59_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_2.Top + 1
                     triangle59_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle59_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle59_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_2.Location = formNewPos
@@ -167,22 +167,22 @@ Partial Public Class jeua4
         triangle59_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle59_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle59_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_3.Top + 1
                     triangle59_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle59_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle59_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_3.Location = formNewPos
@@ -200,22 +200,22 @@ Partial Public Class jeua4
         triangle59_4.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle59_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle59_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_4.Top + 1
                     triangle59_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle59_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle59_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_4.Location = formNewPos
@@ -233,22 +233,22 @@ Partial Public Class jeua4
         triangle59_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle59_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle59_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_5.Top + 1
                     triangle59_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle59_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle59_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_5.Location = formNewPos
@@ -266,22 +266,22 @@ Partial Public Class jeua4
         triangle59_6.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle59_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle59_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_6.Top + 1
                     triangle59_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle59_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle59_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle59_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle59_6.Location = formNewPos
@@ -299,22 +299,22 @@ Partial Public Class jeua4
         triangle60_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle60_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle60_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_1.Top + 1
                     triangle60_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle60_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle60_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_1.Location = formNewPos
@@ -332,22 +332,22 @@ Partial Public Class jeua4
         triangle60_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle60_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle60_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_2.Top + 1
                     triangle60_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle60_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle60_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_2.Location = formNewPos
@@ -365,22 +365,22 @@ Partial Public Class jeua4
         triangle60_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle60_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle60_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_3.Top + 1
                     triangle60_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle60_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle60_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_3.Location = formNewPos
@@ -398,22 +398,22 @@ Partial Public Class jeua4
         triangle60_4.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle60_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle60_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_4.Top + 1
                     triangle60_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle60_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle60_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_4.Location = formNewPos
@@ -431,22 +431,22 @@ Partial Public Class jeua4
         triangle60_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle60_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle60_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_5.Top + 1
                     triangle60_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle60_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle60_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_5.Location = formNewPos
@@ -464,22 +464,22 @@ Partial Public Class jeua4
         triangle60_6.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle60_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle60_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_6.Top + 1
                     triangle60_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle60_6.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle60_6.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle60_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle60_6.Location = formNewPos
@@ -497,22 +497,22 @@ Partial Public Class jeua4
         triangle61_1.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle61_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle61_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_1.Top + 1
                     triangle61_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle61_1.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle61_1.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_1.Location = formNewPos
@@ -530,22 +530,22 @@ Partial Public Class jeua4
         triangle61_2.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle61_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle61_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_2.Top + 1
                     triangle61_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle61_2.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle61_2.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_2.Location = formNewPos
@@ -563,22 +563,22 @@ Partial Public Class jeua4
         triangle61_3.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle61_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle61_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_3.Top + 1
                     triangle61_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle61_3.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle61_3.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_3.Location = formNewPos
@@ -596,22 +596,22 @@ Partial Public Class jeua4
         triangle61_4.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle61_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle61_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_4.Top + 1
                     triangle61_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle61_4.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle61_4.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_4.Location = formNewPos
@@ -629,22 +629,22 @@ Partial Public Class jeua4
         triangle61_5.BringToFront()
         If (e.button = 1) Then
             If _mouseDown = True Then
-                If (triangle61_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle61_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_5.Top + 1
                     triangle61_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle61_5.Left <= Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle61_5.Left <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle61_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_5.Location = formNewPos

@@ -12,24 +12,24 @@ Partial Public Class jeua4
 			If _mouseDown Then
                 ' Top edge takes priority: the horizontal position follows the mouse, and each
                 ' move steps Y down by one pixel instead of tracking the cursor vertically.
-                If triangle61_6.Top <= Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle61_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_6.Top + 1
                     triangle61_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle61_6.Left <= Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle61_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle61_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' Away from both edges, the piece follows the cursor's screen position on both
+                    ' Away from both edges, the piece follows the cursor's position in Panel1 on both
                     ' axes.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle61_6.Location = formNewPos

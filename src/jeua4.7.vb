@@ -854,23 +854,20 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' The top-edge test comes before the left-edge test. A piece that touches both
                 ' edges is pushed down only, and its X follows the cursor. Top is measured
-                ' relative to the piece's container, while Me.Top is the form's position on the
-                ' screen. The test fires when the first is at most the second plus 1.
-                If (triangle1_1.Top) <= (Me.Top + 1) Then
+                ' relative to the piece's container, Panel1, whose top edge is 0. The test
+                ' fires when Top is at most 1.
+                If (triangle1_1.Top) <= 1 Then
                     ' The position is read fresh from Control.MousePosition rather than taken from
-                    ' e. The value is therefore in screen coordinates, whatever coordinates the
-                    ' control's event arguments use.
-                    MouseNewPos = Control.MousePosition()
+                    ' e, and converted from screen coordinates to Panel1's, those of the piece's
+                    ' Location.
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     ' The piece moves down by one pixel for each move event that it spends at the
-                    ' top edge. The step starts from the last stored Y, not from the piece's own
-                    ' Top. For example, if the last Y written was 40, this sets 41, even when this
-                    ' piece sits higher than that.
-                    formNewPos.Y = formNewPos.Y + 1
-                    ' The screen-based X from Control.MousePosition is assigned directly as the
-                    ' piece's Location, which is relative to its container. The piece lands at
-                    ' that number, not under the cursor, unless the container's origin is at the
-                    ' screen origin.
+                    ' top edge. The step starts from the piece's own
+                    ' Top. For example, at Top 0 this sets 1.
+                    formNewPos.Y = triangle1_1.Top + 1
+                    ' The X from Control.MousePosition, converted to the container's coordinates,
+                    ' is assigned directly as the piece's X, so the piece stays under the cursor.
                     triangle1_1.Location = formNewPos
                     ' formPos takes the same value as formNewPos, since Point is a value type.
                     ' Later changes to formNewPos do not alter this copy.
@@ -878,16 +875,15 @@ Partial Public Class jeua4
 
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' This piece treats the left edge as reached within 10 pixels of Me.Left. The
+                    ' This piece treats the left edge as reached within 10 pixels of Panel1's left edge. The
                     ' other three triangle1 pieces use a margin of 1, so each piece gets a
                     ' different-sized zone along the left side.
-                    If (triangle1_1.Left) <= (Me.Left + 10) Then
-                        MouseNewPos = Control.MousePosition()
+                    If (triangle1_1.Left) <= 10 Then
+                        MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                         ' The piece moves right by one pixel for each move event that it spends at
-                        ' the left edge. The step starts from the last stored X. For example, if
-                        ' the last X was 200, the piece jumps to X 201 and the cursor's Y,
-                        ' wherever the piece was before.
-                        formNewPos.X = formNewPos.X + 1
+                        ' the left edge. The step starts from the piece's own Left. For
+                        ' example, at Left 5 the piece goes to X 6 and the cursor's Y.
+                        formNewPos.X = triangle1_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         ' This branch does not call Refresh, unlike the free-drag branch.
                         ' Repainting after an edge nudge waits for normal painting.
@@ -899,10 +895,10 @@ Partial Public Class jeua4
                         ' When the piece touches neither edge, it follows the cursor freely. Both
                         ' axes are taken from the current mouse position, so any value left over
                         ' in formNewPos is overwritten.
-                        MouseNewPos = Control.MousePosition()
+                        MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
-                        ' The piece's top-left corner is placed at the cursor's screen
+                        ' The piece's top-left corner is placed at the cursor's Panel1
                         ' coordinates. The drag does not keep the offset between the cursor and
                         ' the corner at the moment of the press, so the piece jumps on the first
                         ' move.
@@ -933,13 +929,12 @@ Partial Public Class jeua4
         If (e.button = 1) Then
             If _mouseDown Then
                 ' The top test takes precedence over the left test, as for the other pieces. It
-                ' compares the container-relative Top with the form's screen Top plus 1.
-                If (triangle1_2.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition()
+                ' compares the container-relative Top with the container's top edge plus 1.
+                If (triangle1_2.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    ' This is a one-pixel downward step from the shared stored Y. It does not use
-                    ' this piece's own Top, so switching pieces can make it jump.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' This is a one-pixel downward step from this piece's own Top.
+                    formNewPos.Y = triangle1_2.Top + 1
                     triangle1_2.Location = formNewPos
                     formPos = formNewPos
 
@@ -947,21 +942,21 @@ Partial Public Class jeua4
                 Else
                     ' The left-edge margin for this piece is 1 pixel, not the 10 used by
                     ' triangle1_1.
-                    If (triangle1_2.Left) <= (Me.Left + 1) Then
-                        MouseNewPos = Control.MousePosition()
-                        ' This is a one-pixel step to the right from the shared stored X. For
-                        ' example, if the last stored X was 120, the piece goes to 121.
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle1_2.Left) <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                        ' This is a one-pixel step to the right from this piece's own Left. For
+                        ' example, at Left 1 the piece goes to 2.
+                        formNewPos.X = triangle1_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle1_2.Location = formNewPos
                         formPos = formNewPos
 
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = Control.MousePosition()
+                        MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
-                        ' The top-left corner is set to the cursor's screen coordinates, as in the
+                        ' The top-left corner is set to the cursor's Panel1 coordinates, as in the
                         ' other handlers.
                         triangle1_2.Location = formNewPos
                         formPos = formNewPos
@@ -986,30 +981,29 @@ Partial Public Class jeua4
             If _mouseDown Then
                 ' When the piece touches both edges, only the downward nudge applies, because this
                 ' test runs first.
-                If (triangle1_3.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition()
+                If (triangle1_3.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    ' The Y step builds on whatever Y the last moved piece stored. It does not
-                    ' build on this piece's position.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The Y step builds on this piece's own Top.
+                    formNewPos.Y = triangle1_3.Top + 1
                     triangle1_3.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' The margin is 1 pixel, matching triangle1_2 and triangle1_4.
-                    If (triangle1_3.Left) <= (Me.Left + 1) Then
-                        MouseNewPos = Control.MousePosition()
-                        ' The X step builds on the shared stored X. For example, 75 becomes 76,
+                    If (triangle1_3.Left) <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                        ' The X step builds on this piece's own Left. For example, 1 becomes 2,
                         ' and Y follows the cursor.
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle1_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle1_3.Location = formNewPos
                         formPos = formNewPos
 
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = Control.MousePosition()
+                        MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle1_3.Location = formNewPos
@@ -1036,30 +1030,30 @@ Partial Public Class jeua4
         If (e.button = 1) Then
             If _mouseDown Then
                 ' Top is tested before Left, so a piece in the corner is only pushed down.
-                If (triangle1_4.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition()
+                If (triangle1_4.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
-                    ' This adds one pixel to the shared stored Y. Repeated move events at the top
-                    ' keep adding to it, for example 10, then 11, then 12.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' This adds one pixel to the piece's own Top. Repeated move events at the top
+                    ' keep adding to it, for example 0, then 1, then 2.
+                    formNewPos.Y = triangle1_4.Top + 1
                     triangle1_4.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
                 Else
-                    ' The margin is 1 pixel past the form's screen Left.
-                    If (triangle1_4.Left) <= (Me.Left + 1) Then
-                        MouseNewPos = Control.MousePosition()
-                        ' This adds one pixel to the shared stored X, and Y is taken from the
+                    ' The margin is 1 pixel past Panel1's left edge.
+                    If (triangle1_4.Left) <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(Control.MousePosition())
+                        ' This adds one pixel to the piece's own Left, and Y is taken from the
                         ' cursor.
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle1_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle1_4.Location = formNewPos
                         formPos = formNewPos
 
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = Control.MousePosition()
+                        MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle1_4.Location = formNewPos

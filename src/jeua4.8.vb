@@ -22,14 +22,14 @@ Partial Public Class jeua4
 
                 ' The top-edge test comes before the left-edge test, so a tile touching both edges
                 ' is only nudged downward while its X keeps following the pointer.
-                If triangle1_5.Top <= (Me.Top + 1) Then
-                    ' MousePosition is read fresh on each event and is in screen coordinates.
-                    MouseNewPos = MousePosition
+                If triangle1_5.Top <= 1 Then
+                    ' MousePosition is read fresh on each event and converted to Panel1 coordinates.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows by 1 from the last location written, not from the pointer, so while
+                    ' Y grows by 1 from the tile's own Top, not from the pointer, so while
                     ' the test above holds the tile creeps down one pixel per mouse event.
-                    ' Example: last location (200, 5) with the pointer at x 230 gives (230, 6).
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Example: the tile at (200, 0) with the pointer at x 230 gives (230, 1).
+                    formNewPos.Y = triangle1_5.Top + 1
                     ' Location is replaced with a whole Point because Point is a structure;
                     ' assigning to Location.X directly would only change a copy.
                     triangle1_5.Location = formNewPos
@@ -40,12 +40,12 @@ Partial Public Class jeua4
                     ' in this event.
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle1_5.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top branch: X grows by 1 from the last location written
-                    ' while Y follows the pointer. Example: last location (3, 80) with the pointer
-                    ' at y 95 gives (4, 95).
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle1_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top branch: X grows by 1 from the tile's own Left
+                    ' while Y follows the pointer. Example: the tile at (1, 80) with the pointer
+                    ' at y 95 gives (2, 95).
+                    formNewPos.X = triangle1_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_5.Location = formNewPos
                     formPos = formNewPos
@@ -53,7 +53,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' Away from both edges, the tile's top-left corner goes straight to the
                     ' pointer position, with no offset for where inside the tile the drag started.
                     formNewPos.X = MouseNewPos.X
@@ -82,18 +82,18 @@ Partial Public Class jeua4
             If _mouseDown = True Then
 
                 ' As with every tile, a tile at both edges takes the top nudge only.
-                If triangle1_6.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle1_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle1_6.Top + 1
                     triangle1_6.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle1_6.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle1_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle1_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_6.Location = formNewPos
                     formPos = formNewPos
@@ -101,7 +101,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_6.Location = formNewPos
@@ -124,20 +124,19 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle2_1.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle2_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The +1 starts from the shared formNewPos, which may hold another tile's last
-                    ' location.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The +1 starts from the tile's own Top.
+                    formNewPos.Y = triangle2_1.Top + 1
                     triangle2_1.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_1.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_1.Location = formNewPos
                     formPos = formNewPos
@@ -145,7 +144,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_1.Location = formNewPos
@@ -168,18 +167,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle2_2.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle2_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_2.Top + 1
                     triangle2_2.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_2.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_2.Location = formNewPos
                     formPos = formNewPos
@@ -187,7 +186,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_2.Location = formNewPos
@@ -210,18 +209,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle2_3.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle2_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_3.Top + 1
                     triangle2_3.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_3.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_3.Location = formNewPos
                     formPos = formNewPos
@@ -229,7 +228,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_3.Location = formNewPos
@@ -252,18 +251,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle2_4.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle2_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_4.Top + 1
                     triangle2_4.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_4.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_4.Location = formNewPos
                     formPos = formNewPos
@@ -271,7 +270,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_4.Location = formNewPos
@@ -294,18 +293,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle2_5.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle2_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_5.Top + 1
                     triangle2_5.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_5.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_5.Location = formNewPos
                     formPos = formNewPos
@@ -313,7 +312,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_5.Location = formNewPos
@@ -336,18 +335,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle2_6.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle2_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_6.Top + 1
                     triangle2_6.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_6.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle2_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_6.Location = formNewPos
                     formPos = formNewPos
@@ -355,7 +354,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_6.Location = formNewPos
@@ -378,18 +377,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle3_1.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle3_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_1.Top + 1
                     triangle3_1.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_1.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_1.Location = formNewPos
                     formPos = formNewPos
@@ -397,7 +396,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_1.Location = formNewPos
@@ -420,18 +419,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle3_2.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle3_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_2.Top + 1
                     triangle3_2.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_2.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_2.Location = formNewPos
                     formPos = formNewPos
@@ -439,7 +438,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_2.Location = formNewPos
@@ -462,18 +461,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle3_3.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle3_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_3.Top + 1
                     triangle3_3.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_3.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_3.Location = formNewPos
                     formPos = formNewPos
@@ -481,7 +480,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_3.Location = formNewPos
@@ -504,18 +503,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle3_4.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle3_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_4.Top + 1
                     triangle3_4.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_4.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_4.Location = formNewPos
                     formPos = formNewPos
@@ -523,7 +522,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_4.Location = formNewPos
@@ -546,18 +545,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle3_5.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle3_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_5.Top + 1
                     triangle3_5.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_5.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_5.Location = formNewPos
                     formPos = formNewPos
@@ -565,7 +564,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_5.Location = formNewPos
@@ -588,18 +587,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle3_6.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle3_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_6.Top + 1
                     triangle3_6.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_6.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle3_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_6.Location = formNewPos
                     formPos = formNewPos
@@ -607,7 +606,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_6.Location = formNewPos
@@ -632,18 +631,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle4_1.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle4_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_1.Top + 1
                     triangle4_1.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_1.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_1.Location = formNewPos
                     formPos = formNewPos
@@ -651,7 +650,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_1.Location = formNewPos
@@ -674,18 +673,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle4_2.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle4_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_2.Top + 1
                     triangle4_2.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_2.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_2.Location = formNewPos
                     formPos = formNewPos
@@ -693,7 +692,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_2.Location = formNewPos
@@ -716,18 +715,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle4_3.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle4_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_3.Top + 1
                     triangle4_3.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_3.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_3.Location = formNewPos
                     formPos = formNewPos
@@ -735,7 +734,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_3.Location = formNewPos
@@ -758,18 +757,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle4_4.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle4_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_4.Top + 1
                     triangle4_4.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_4.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_4.Location = formNewPos
                     formPos = formNewPos
@@ -777,7 +776,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_4.Location = formNewPos
@@ -800,18 +799,18 @@ Partial Public Class jeua4
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
 
-                If triangle4_5.Top <= (Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If triangle4_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_5.Top + 1
                     triangle4_5.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_5.Left <= (Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle4_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_5.Location = formNewPos
                     formPos = formNewPos
@@ -819,7 +818,7 @@ Partial Public Class jeua4
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_5.Location = formNewPos

@@ -14,16 +14,16 @@ Partial Public Class jeua4
             ' _mouseDown is False.
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle4_6.Top <= Me.Top + 1 Then
+                If triangle4_6.Top <= 1 Then
                     ' The top edge is tested before the left edge. A piece that meets both
                     ' conditions takes this branch only. X follows the pointer and Y does not.
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is the last shared Y plus one, not the pointer's Y. Example: formNewPos
-                    ' (300, 100) and pointer at (310, 225) give Location (310, 101). Each further
-                    ' move event here adds one more pixel. With Me.Top at 100, this continues
-                    ' while Top stays at or below 101, then the free branch takes over.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y is the piece's own Top plus one, not the pointer's Y. Example: the piece
+                    ' at (300, 0) and pointer at (310, 0) give Location (310, 1). Each further
+                    ' move event here adds one more pixel. This continues
+                    ' while Top stays at or below 1, then the free branch takes over.
+                    formNewPos.Y = triangle4_6.Top + 1
                     ' Location takes a copy of the structure, so the next change to formNewPos
                     ' does not move the piece by itself.
                     triangle4_6.Location = formNewPos
@@ -32,13 +32,13 @@ Partial Public Class jeua4
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle4_6.Left <= Me.Left + 1 Then
+                ElseIf triangle4_6.Left <= 1 Then
                     ' Left edge branch, the mirror of the top one. Y follows the pointer and X is
-                    ' the last shared X plus one. Example: formNewPos (4, 200) and pointer at (2,
-                    ' 230) give Location (5, 230), then (6, …) on the next event while Left stays
-                    ' at or below Me.Left + 1.
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    ' the piece's own Left plus one. Example: the piece at (0, 200) and pointer at (0,
+                    ' 230) give Location (1, 230), then (2, …) on the next event while Left stays
+                    ' at or below 1.
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle4_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_6.Location = formNewPos
                     formPos = formNewPos
@@ -48,7 +48,7 @@ Partial Public Class jeua4
                     ' Free branch: the piece's top-left corner goes to the pointer reading itself.
                     ' The offset between the pointer and the corner at the moment of the grab is
                     ' not kept. Example: pointer at (300, 220) gives Location (300, 220).
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_6.Location = formNewPos
@@ -70,24 +70,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle5_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle5_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_1.Top + 1
                     triangle5_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle5_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle5_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_1.Location = formNewPos
@@ -99,32 +99,31 @@ Partial Public Class jeua4
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle4_6. It writes to the same shared position fields, so it
-    ''' continues from whatever any other piece left there.
+    ''' Same drag rules as triangle4_6. It writes to the same shared position fields.
     ''' </summary>
     Private Sub triangle5_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle5_2.MouseMoveEvent
         triangle5_2.BringToFront()
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle5_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle5_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_2.Top + 1
                     triangle5_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle5_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle5_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_2.Location = formNewPos
@@ -144,24 +143,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle5_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle5_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_3.Top + 1
                     triangle5_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle5_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle5_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_3.Location = formNewPos
@@ -180,24 +179,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle5_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle5_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_4.Top + 1
                     triangle5_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle5_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle5_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_4.Location = formNewPos
@@ -216,24 +215,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle5_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle5_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_5.Top + 1
                     triangle5_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle5_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle5_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_5.Location = formNewPos
@@ -252,24 +251,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle5_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle5_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_6.Top + 1
                     triangle5_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle5_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle5_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle5_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle5_6.Location = formNewPos
@@ -289,24 +288,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle6_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle6_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_1.Top + 1
                     triangle6_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle6_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle6_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_1.Location = formNewPos
@@ -325,24 +324,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle6_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle6_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_2.Top + 1
                     triangle6_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle6_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle6_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_2.Location = formNewPos
@@ -361,24 +360,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle6_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle6_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_3.Top + 1
                     triangle6_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle6_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle6_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_3.Location = formNewPos
@@ -397,24 +396,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle6_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle6_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_4.Top + 1
                     triangle6_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle6_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle6_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_4.Location = formNewPos
@@ -433,24 +432,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle6_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle6_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_5.Top + 1
                     triangle6_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle6_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle6_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_5.Location = formNewPos
@@ -469,24 +468,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle6_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle6_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_6.Top + 1
                     triangle6_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle6_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle6_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle6_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle6_6.Location = formNewPos
@@ -506,24 +505,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle7_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle7_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_1.Top + 1
                     triangle7_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle7_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle7_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_1.Location = formNewPos
@@ -542,24 +541,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle7_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle7_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_2.Top + 1
                     triangle7_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle7_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle7_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_2.Location = formNewPos
@@ -578,24 +577,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle7_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle7_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_3.Top + 1
                     triangle7_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle7_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle7_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_3.Location = formNewPos
@@ -614,24 +613,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle7_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle7_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_4.Top + 1
                     triangle7_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle7_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle7_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_4.Location = formNewPos
@@ -650,24 +649,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle7_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle7_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_5.Top + 1
                     triangle7_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle7_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle7_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_5.Location = formNewPos
@@ -686,24 +685,24 @@ Partial Public Class jeua4
         If e.button = 1 Then 'si clic gauche
             If _mouseDown Then
                 ' si triangle est contre bord supérieur de la forme
-                If triangle7_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                If triangle7_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_6.Top + 1
                     triangle7_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est contre bord gauche de la forme
-                ElseIf triangle7_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle7_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
+                    formNewPos.X = triangle7_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                     ' si triangle est libre
                 Else
-                    MouseNewPos = System.Windows.Forms.Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(System.Windows.Forms.Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle7_6.Location = formNewPos

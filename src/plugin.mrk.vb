@@ -24,18 +24,16 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle30_2.Top <= Me.Top + 1 Then
+        If triangle30_2.Top <= 1 Then
             ' The top check runs before the left check, so in the top-left corner only Y is nudged
-            ' while X still follows the cursor. The limit is one pixel past Me.Top and is read on
-            ' every event. With Me.Top = 100, this branch fires once the piece's Top is 101 or
+            ' while X still follows the cursor. The limit is one pixel past Panel1's top edge:
+            ' this branch fires once the piece's Top is 1 or
             ' less.
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            ' Y builds on the previous formNewPos rather than on the cursor, so each move event at
-            ' the edge pushes the piece one more pixel down: a stored Y of 10 becomes 11, then 12.
-            ' Because formNewPos is shared, that previous value may come from whichever piece was
-            ' placed last.
-            formNewPos.Y = formNewPos.Y + 1
+            ' Y builds on the piece's own Top rather than on the cursor, so each move event at
+            ' the edge pushes the piece one more pixel down: a Top of 0 becomes 1, then 2.
+            formNewPos.Y = triangle30_2.Top + 1
             ' Point is a value type, so the control receives a copy. Later edits to formNewPos do
             ' not move this piece until it is assigned again.
             triangle30_2.Location = formNewPos
@@ -44,21 +42,21 @@ Partial Public Class jeua4
             ' cursor reading and the location just applied.
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle30_2.Left <= Me.Left + 1 Then
+        ElseIf triangle30_2.Left <= 1 Then
             ' This branch is reached only when the top check failed. It mirrors that check on the
-            ' other axis: Y follows the cursor and X steps one pixel right per event from its
-            ' previous value, so 5 becomes 6.
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+            ' other axis: Y follows the cursor and X steps one pixel right per event from the
+            ' piece's own Left, so 0 becomes 1.
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle30_2.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle30_2.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            ' Away from both edges, both coordinates are taken from MousePosition as they stand,
+            ' Away from both edges, both coordinates are taken from MousePosition, read in Panel1,
             ' with no offset added.
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -88,24 +86,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle30_3.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle30_3.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle30_3.Top + 1
             triangle30_3.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle30_3.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle30_3.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle30_3.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle30_3.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -133,24 +131,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle30_4.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle30_4.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle30_4.Top + 1
             triangle30_4.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle30_4.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle30_4.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle30_4.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle30_4.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -178,24 +176,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle30_5.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle30_5.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle30_5.Top + 1
             triangle30_5.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle30_5.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle30_5.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle30_5.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle30_5.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -223,24 +221,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle30_6.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle30_6.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle30_6.Top + 1
             triangle30_6.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle30_6.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle30_6.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle30_6.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle30_6.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -268,24 +266,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle31_1.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle31_1.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle31_1.Top + 1
             triangle31_1.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle31_1.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle31_1.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle31_1.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle31_1.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -313,24 +311,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle31_2.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle31_2.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle31_2.Top + 1
             triangle31_2.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle31_2.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle31_2.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle31_2.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle31_2.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -358,24 +356,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle31_3.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle31_3.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle31_3.Top + 1
             triangle31_3.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle31_3.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle31_3.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle31_3.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle31_3.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -403,24 +401,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle31_4.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle31_4.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle31_4.Top + 1
             triangle31_4.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle31_4.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle31_4.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle31_4.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle31_4.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -448,24 +446,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle31_5.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle31_5.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle31_5.Top + 1
             triangle31_5.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle31_5.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle31_5.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle31_5.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle31_5.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -493,24 +491,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle31_6.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle31_6.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle31_6.Top + 1
             triangle31_6.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle31_6.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle31_6.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle31_6.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle31_6.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -538,24 +536,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle32_1.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle32_1.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle32_1.Top + 1
             triangle32_1.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle32_1.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle32_1.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle32_1.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle32_1.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -583,24 +581,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle32_2.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle32_2.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle32_2.Top + 1
             triangle32_2.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle32_2.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle32_2.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle32_2.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle32_2.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -628,24 +626,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle32_3.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle32_3.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle32_3.Top + 1
             triangle32_3.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle32_3.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle32_3.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle32_3.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle32_3.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -673,24 +671,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle32_4.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle32_4.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle32_4.Top + 1
             triangle32_4.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle32_4.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle32_4.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle32_4.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle32_4.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -718,24 +716,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle32_5.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle32_5.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle32_5.Top + 1
             triangle32_5.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle32_5.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle32_5.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle32_5.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle32_5.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -763,24 +761,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle32_6.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle32_6.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle32_6.Top + 1
             triangle32_6.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle32_6.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle32_6.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle32_6.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle32_6.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -808,24 +806,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle33_1.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle33_1.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle33_1.Top + 1
             triangle33_1.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle33_1.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle33_1.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle33_1.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle33_1.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
@@ -853,24 +851,24 @@ Partial Public Class jeua4
         End If
 
         'top border
-        If triangle33_2.Top <= Me.Top + 1 Then
-            MouseNewPos = MousePosition
+        If triangle33_2.Top <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
-            formNewPos.Y = formNewPos.Y + 1
+            formNewPos.Y = triangle33_2.Top + 1
             triangle33_2.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'left border
-        ElseIf triangle33_2.Left <= Me.Left + 1 Then
-            MouseNewPos = MousePosition
-            formNewPos.X = formNewPos.X + 1
+        ElseIf triangle33_2.Left <= 1 Then
+            MouseNewPos = Panel1.PointToClient(MousePosition)
+            formNewPos.X = triangle33_2.Left + 1
             formNewPos.Y = MouseNewPos.Y
             triangle33_2.Location = formNewPos
             formPos = formNewPos
             MouseCurrentPos = MouseNewPos
             'else
         Else
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
 
