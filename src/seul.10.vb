@@ -15,18 +15,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                ' The threshold allows one pixel. With Me.Top = 100, a tile Top of 101 creeps and
-                ' 102 moves freely. The top test runs first, so a tile near both edges only creeps
+                ' The threshold allows one pixel: a tile Top of 1 creeps and
+                ' 2 moves freely. The top test runs first, so a tile near both edges only creeps
                 ' in Y.
-                If triangle1_6.Top <= Me.Top + 1 Then
-                    ' Control.MousePosition is in screen coordinates and is written unchanged into
-                    ' Location.
-                    MouseNewPos = Control.MousePosition
+                If triangle1_6.Top <= 1 Then
+                    ' Control.MousePosition is in screen coordinates and is converted to Panel1's,
+                    ' those of Location.
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y steps down by one from the previous formNewPos instead of following the
-                    ' pointer, while X follows the pointer. With formNewPos = (40, 10) and the
-                    ' pointer at (120, 300), the tile goes to (120, 11).
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y steps down by one from the tile's own Top instead of following the
+                    ' pointer, while X follows the pointer. With the tile at (40, 0) and the
+                    ' pointer at (120, 0), the tile goes to (120, 1).
+                    formNewPos.Y = triangle1_6.Top + 1
                     triangle1_6.Location = formNewPos
 
                     ' Both stored positions are updated on every branch so they always reflect the
@@ -34,13 +34,13 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle1_6.Left <= Me.Left + 1 Then
+                ElseIf triangle1_6.Left <= 1 Then
                     ' Mirror of the top-edge case on the left edge. X creeps by one while Y
                     ' follows the pointer.
-                    MouseNewPos = Control.MousePosition
-                    ' With formNewPos = (40, 10) and the pointer at (120, 300), the tile goes to
-                    ' (41, 300).
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' With the tile at (1, 10) and the pointer at (0, 300), the tile goes to
+                    ' (2, 300).
+                    formNewPos.X = triangle1_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_6.Location = formNewPos
 
@@ -52,7 +52,7 @@ Partial Public Class seul
                     ' Free move: the tile's top-left corner is placed at the pointer, so any
                     ' offset from where the tile was grabbed is not kept. With the pointer at
                     ' (120, 300), Location becomes (120, 300).
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle1_6.Location = formNewPos
@@ -69,8 +69,7 @@ Partial Public Class seul
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle1_6, applied to triangle2_1. It shares the same position fields,
-    ''' so it continues from wherever the last drag left formNewPos.
+    ''' Same drag rules as triangle1_6, applied to triangle2_1. It shares the same position fields.
     ''' </summary>
     Private Sub triangle2_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle2_1.MouseMoveEvent
         triangle2_1.BringToFront()
@@ -79,18 +78,18 @@ Partial Public Class seul
 
                 ' The top-edge test has priority over the left-edge test, as in every tile
                 ' handler.
-                If triangle2_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle2_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_1.Top + 1
                     triangle2_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle2_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_1.Location = formNewPos
 
@@ -99,7 +98,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_1.Location = formNewPos
@@ -121,19 +120,19 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                ' The edge test compares the tile's Top with the form's Top plus one pixel.
-                If triangle2_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                ' The edge test compares the tile's Top with Panel1's top plus one pixel.
+                If triangle2_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_2.Top + 1
                     triangle2_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle2_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_2.Location = formNewPos
 
@@ -142,7 +141,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_2.Location = formNewPos
@@ -164,18 +163,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle2_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle2_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_3.Top + 1
                     triangle2_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle2_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_3.Location = formNewPos
 
@@ -184,7 +183,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_3.Location = formNewPos
@@ -206,18 +205,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle2_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle2_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_4.Top + 1
                     triangle2_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle2_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_4.Location = formNewPos
 
@@ -226,7 +225,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_4.Location = formNewPos
@@ -248,18 +247,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle2_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle2_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_5.Top + 1
                     triangle2_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle2_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_5.Location = formNewPos
 
@@ -268,7 +267,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_5.Location = formNewPos
@@ -290,18 +289,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle2_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle2_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle2_6.Top + 1
                     triangle2_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle2_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle2_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle2_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_6.Location = formNewPos
 
@@ -310,7 +309,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle2_6.Location = formNewPos
@@ -332,18 +331,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle3_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle3_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_1.Top + 1
                     triangle3_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle3_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_1.Location = formNewPos
 
@@ -352,7 +351,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_1.Location = formNewPos
@@ -374,18 +373,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle3_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle3_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_2.Top + 1
                     triangle3_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle3_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_2.Location = formNewPos
 
@@ -394,7 +393,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_2.Location = formNewPos
@@ -416,18 +415,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle3_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle3_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_3.Top + 1
                     triangle3_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle3_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_3.Location = formNewPos
 
@@ -436,7 +435,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_3.Location = formNewPos
@@ -458,18 +457,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle3_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle3_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_4.Top + 1
                     triangle3_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle3_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_4.Location = formNewPos
 
@@ -478,7 +477,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_4.Location = formNewPos
@@ -500,18 +499,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle3_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle3_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_5.Top + 1
                     triangle3_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle3_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_5.Location = formNewPos
 
@@ -520,7 +519,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_5.Location = formNewPos
@@ -542,18 +541,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle3_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle3_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle3_6.Top + 1
                     triangle3_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle3_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle3_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle3_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_6.Location = formNewPos
 
@@ -562,7 +561,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle3_6.Location = formNewPos
@@ -584,18 +583,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle4_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle4_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_1.Top + 1
                     triangle4_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle4_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_1.Location = formNewPos
 
@@ -604,7 +603,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_1.Location = formNewPos
@@ -626,18 +625,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle4_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle4_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_2.Top + 1
                     triangle4_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle4_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_2.Location = formNewPos
 
@@ -646,7 +645,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_2.Location = formNewPos
@@ -671,20 +670,19 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle4_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle4_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' This edge step starts from the shared formNewPos, which may hold another
-                    ' tile's last position.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' This edge step starts from the tile's own position.
+                    formNewPos.Y = triangle4_3.Top + 1
                     triangle4_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle4_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_3.Location = formNewPos
 
@@ -693,7 +691,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_3.Location = formNewPos
@@ -716,18 +714,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle4_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle4_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_4.Top + 1
                     triangle4_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle4_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_4.Location = formNewPos
 
@@ -736,7 +734,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_4.Location = formNewPos
@@ -759,18 +757,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle4_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle4_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_5.Top + 1
                     triangle4_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle4_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_5.Location = formNewPos
 
@@ -779,7 +777,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_5.Location = formNewPos
@@ -802,18 +800,18 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle4_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = Control.MousePosition
+                If triangle4_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle4_6.Top + 1
                     triangle4_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle4_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle4_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle4_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_6.Location = formNewPos
 
@@ -822,7 +820,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle4_6.Location = formNewPos

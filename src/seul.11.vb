@@ -17,34 +17,34 @@ Partial Public Class seul
             If _mouseDown Then
                 ' The top edge is tested first. A piece in the top-left corner is therefore only
                 ' pushed down, and its X keeps following the cursor. The test allows one pixel of
-                ' slack: with Me.Top at 100, a Top of 101 already counts as being at the edge.
-                If triangle5_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' slack: a Top of 1 already counts as being at the edge.
+                If triangle5_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows from the last stored location, not from this piece's Top or the
-                    ' cursor. Example: if the last move stored (250, 40) and the cursor is now at
-                    ' (300, 10), the piece goes to (300, 41). Each further event at the edge adds
+                    ' Y grows from this piece's own Top, not from the
+                    ' cursor. Example: if the piece is at (250, 0) and the cursor is now at
+                    ' (300, 0), the piece goes to (300, 1). Each further event at the edge adds
                     ' one more pixel, and the cursor's Y is ignored until the piece leaves the
                     ' edge.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_1.Top + 1
                     triangle5_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' This is reached only when the piece is not at the top edge. The same
-                    ' one-pixel slack applies, now against Me.Left.
-                    If triangle5_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' This mirrors the top edge. Example: with a stored (25, 180) and the
-                        ' cursor at (5, 200), the piece goes to (26, 200).
-                        formNewPos.X = formNewPos.X + 1
+                    ' one-pixel slack applies, now against Panel1's left edge.
+                    If triangle5_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' This mirrors the top edge. Example: with the piece at (1, 180) and the
+                        ' cursor at (0, 200), the piece goes to (2, 200).
+                        formNewPos.X = triangle5_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
-                        ' MousePosition is in screen coordinates and is copied straight into the
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
+                        ' MousePosition, converted to Panel1's coordinates, is copied straight into the
                         ' piece's Location. No offset between the cursor and the point where the
                         ' piece was grabbed is kept.
                         formNewPos.X = MouseNewPos.X
@@ -68,23 +68,23 @@ Partial Public Class seul
         triangle5_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle5_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_2.Top + 1
                     triangle5_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle5_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle5_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle5_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_2.Location = formNewPos                                'nouvelle position du formulaire
@@ -104,25 +104,24 @@ Partial Public Class seul
         triangle5_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle5_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' As in every handler, the one-pixel push starts from the shared formNewPos,
-                    ' which may have been written while another piece was being moved.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' As in every handler, the one-pixel push starts from the piece's own Top.
+                    formNewPos.Y = triangle5_3.Top + 1
                     triangle5_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle5_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle5_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle5_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_3.Location = formNewPos                                'nouvelle position du formulaire
@@ -141,23 +140,23 @@ Partial Public Class seul
         triangle5_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle5_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_4.Top + 1
                     triangle5_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle5_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle5_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle5_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_4.Location = formNewPos                                'nouvelle position du formulaire
@@ -176,23 +175,23 @@ Partial Public Class seul
         triangle5_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle5_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_5.Top + 1
                     triangle5_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle5_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle5_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle5_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_5.Location = formNewPos                                'nouvelle position du formulaire
@@ -211,23 +210,23 @@ Partial Public Class seul
         triangle5_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle5_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle5_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle5_6.Top + 1
                     triangle5_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle5_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle5_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle5_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle5_6.Location = formNewPos                                'nouvelle position du formulaire
@@ -246,23 +245,23 @@ Partial Public Class seul
         triangle6_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle6_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_1.Top + 1
                     triangle6_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle6_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle6_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle6_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_1.Location = formNewPos                                'nouvelle position du formulaire
@@ -282,23 +281,23 @@ Partial Public Class seul
         triangle6_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle6_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_2.Top + 1
                     triangle6_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle6_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle6_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle6_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_2.Location = formNewPos                                'nouvelle position du formulaire
@@ -317,23 +316,23 @@ Partial Public Class seul
         triangle6_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle6_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_3.Top + 1
                     triangle6_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle6_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle6_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle6_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_3.Location = formNewPos                                'nouvelle position du formulaire
@@ -352,23 +351,23 @@ Partial Public Class seul
         triangle6_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle6_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_4.Top + 1
                     triangle6_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle6_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle6_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle6_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_4.Location = formNewPos                                'nouvelle position du formulaire
@@ -388,23 +387,23 @@ Partial Public Class seul
         triangle6_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle6_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_5.Top + 1
                     triangle6_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle6_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle6_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle6_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_5.Location = formNewPos                                'nouvelle position du formulaire
@@ -423,23 +422,23 @@ Partial Public Class seul
         triangle6_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle6_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle6_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle6_6.Top + 1
                     triangle6_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle6_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle6_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle6_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle6_6.Location = formNewPos                                'nouvelle position du formulaire
@@ -458,23 +457,23 @@ Partial Public Class seul
         triangle7_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle7_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_1.Top + 1
                     triangle7_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle7_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle7_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle7_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_1.Location = formNewPos                                'nouvelle position du formulaire
@@ -494,23 +493,23 @@ Partial Public Class seul
         triangle7_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle7_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_2.Top + 1
                     triangle7_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle7_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle7_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle7_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_2.Location = formNewPos                                'nouvelle position du formulaire
@@ -529,23 +528,23 @@ Partial Public Class seul
         triangle7_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle7_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_3.Top + 1
                     triangle7_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle7_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle7_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle7_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_3.Location = formNewPos                                'nouvelle position du formulaire
@@ -564,23 +563,23 @@ Partial Public Class seul
         triangle7_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle7_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_4.Top + 1
                     triangle7_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle7_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle7_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle7_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_4.Location = formNewPos                                'nouvelle position du formulaire
@@ -599,23 +598,23 @@ Partial Public Class seul
         triangle7_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle7_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_5.Top + 1
                     triangle7_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle7_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle7_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle7_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_5.Location = formNewPos                                'nouvelle position du formulaire
@@ -634,23 +633,23 @@ Partial Public Class seul
         triangle7_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle7_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle7_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle7_6.Top + 1
                     triangle7_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle7_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle7_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle7_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle7_6.Location = formNewPos                                'nouvelle position du formulaire
@@ -671,23 +670,23 @@ Partial Public Class seul
             If _mouseDown Then
                 ' The top test still comes before the left test here, so a piece at both edges is
                 ' only pushed down.
-                If triangle8_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_1.Top + 1
                     triangle8_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle8_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle8_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle8_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition                                      'nouvelle position de la souris
+                        MouseNewPos = Panel1.PointToClient(MousePosition)                                      'nouvelle position de la souris
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle8_1.Location = formNewPos                                'nouvelle position du formulaire

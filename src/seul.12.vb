@@ -13,19 +13,19 @@ Partial Public Class seul
         ' buttons or combinations leave the piece where it is.
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                ' Near the top edge, which includes one pixel of slack: with Me.Top = 100, a piece
-                ' whose Top is 101 or less counts as on the edge.
-                If triangle8_2.Top <= Me.Top + 1 Then
-                    ' MousePosition is in screen coordinates, and that value is copied straight
-                    ' into the piece's Location.
-                    MouseNewPos = MousePosition
+                ' Near the top edge, which includes one pixel of slack: a piece
+                ' whose Top is 1 or less counts as on the edge.
+                If triangle8_2.Top <= 1 Then
+                    ' MousePosition is in screen coordinates; converted to Panel1's, that value is
+                    ' copied straight into the piece's Location.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     ' Along the top edge, X follows the pointer, and Y ignores the pointer and
-                    ' moves down one pixel from the previous formNewPos.Y.
+                    ' moves down one pixel from the piece's own Top.
                     formNewPos.X = MouseNewPos.X
-                    ' Worked example: with formNewPos = (200, 5) and the pointer at (300, 40), the
-                    ' piece goes to (300, 6). Each event adds one more pixel.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Worked example: with the piece at (200, 0) and the pointer at (300, 0), the
+                    ' piece goes to (300, 1). Each event adds one more pixel.
+                    formNewPos.Y = triangle8_2.Top + 1
 
                     ' Location is the piece's top-left corner, so the corner, not the point where
                     ' the piece was grabbed, jumps to the computed point.
@@ -33,14 +33,14 @@ Partial Public Class seul
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle8_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle8_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    ' Along the left edge the roles swap: X moves one pixel right of the previous
-                    ' formNewPos.X, and Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
-                    ' Worked example: with formNewPos = (5, 200) and the pointer at (40, 300), the
-                    ' piece goes to (6, 300).
+                    ' Along the left edge the roles swap: X moves one pixel right of the piece's
+                    ' own Left, and Y follows the pointer.
+                    formNewPos.X = triangle8_2.Left + 1
+                    ' Worked example: with the piece at (1, 200) and the pointer at (0, 300), the
+                    ' piece goes to (2, 300).
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle8_2.Location = formNewPos
@@ -50,7 +50,7 @@ Partial Public Class seul
                 Else
                     ' Free movement: both coordinates come from the pointer, so the piece's corner
                     ' sits on the pointer position.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -74,24 +74,22 @@ Partial Public Class seul
         triangle8_3.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle8_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    ' Y continues from the shared formNewPos, which another piece may have set
-                    ' last.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y continues from the piece's own Top.
+                    formNewPos.Y = triangle8_3.Top + 1
 
                     triangle8_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle8_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle8_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    ' X continues from the shared formNewPos, which another piece may have set
-                    ' last.
-                    formNewPos.X = formNewPos.X + 1
+                    ' X continues from the piece's own Left.
+                    formNewPos.X = triangle8_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle8_3.Location = formNewPos
@@ -99,7 +97,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -121,21 +119,21 @@ Partial Public Class seul
         triangle8_4.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle8_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     ' The +1 step makes each event at the top edge move the piece one pixel lower.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_4.Top + 1
 
                     triangle8_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle8_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle8_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle8_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle8_4.Location = formNewPos
@@ -143,7 +141,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -165,22 +163,22 @@ Partial Public Class seul
         triangle8_5.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle8_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_5.Top + 1
 
                     triangle8_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle8_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle8_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     ' The +1 step makes each event at the left edge move the piece one pixel to
                     ' the right.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle8_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle8_5.Location = formNewPos
@@ -188,7 +186,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -210,20 +208,20 @@ Partial Public Class seul
         triangle8_6.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle8_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle8_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle8_6.Top + 1
 
                     triangle8_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle8_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle8_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle8_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle8_6.Location = formNewPos
@@ -231,7 +229,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -253,20 +251,20 @@ Partial Public Class seul
         triangle9_1.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle9_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_1.Top + 1
 
                     triangle9_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle9_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle9_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle9_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle9_1.Location = formNewPos
@@ -274,7 +272,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -296,20 +294,20 @@ Partial Public Class seul
         triangle9_2.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle9_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_2.Top + 1
 
                     triangle9_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle9_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle9_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle9_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle9_2.Location = formNewPos
@@ -317,7 +315,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -339,20 +337,20 @@ Partial Public Class seul
         triangle9_3.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle9_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_3.Top + 1
 
                     triangle9_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle9_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle9_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle9_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle9_3.Location = formNewPos
@@ -360,7 +358,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -382,20 +380,20 @@ Partial Public Class seul
         triangle9_4.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle9_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_4.Top + 1
 
                     triangle9_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle9_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle9_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle9_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle9_4.Location = formNewPos
@@ -403,7 +401,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -425,20 +423,20 @@ Partial Public Class seul
         triangle9_5.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle9_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_5.Top + 1
 
                     triangle9_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle9_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle9_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle9_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle9_5.Location = formNewPos
@@ -446,7 +444,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -468,20 +466,20 @@ Partial Public Class seul
         triangle9_6.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle9_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle9_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle9_6.Top + 1
 
                     triangle9_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle9_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle9_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle9_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle9_6.Location = formNewPos
@@ -489,7 +487,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -511,20 +509,20 @@ Partial Public Class seul
         triangle10_1.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle10_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_1.Top + 1
 
                     triangle10_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle10_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle10_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle10_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle10_1.Location = formNewPos
@@ -532,7 +530,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -554,20 +552,20 @@ Partial Public Class seul
         triangle10_2.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle10_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_2.Top + 1
 
                     triangle10_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle10_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle10_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle10_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle10_2.Location = formNewPos
@@ -575,7 +573,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -597,20 +595,20 @@ Partial Public Class seul
         triangle10_3.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle10_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_3.Top + 1
 
                     triangle10_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle10_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle10_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle10_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle10_3.Location = formNewPos
@@ -618,7 +616,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -640,20 +638,20 @@ Partial Public Class seul
         triangle10_4.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle10_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_4.Top + 1
 
                     triangle10_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle10_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle10_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle10_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle10_4.Location = formNewPos
@@ -661,7 +659,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -683,20 +681,20 @@ Partial Public Class seul
         triangle10_5.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle10_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_5.Top + 1
 
                     triangle10_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle10_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle10_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle10_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle10_5.Location = formNewPos
@@ -704,7 +702,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -726,20 +724,20 @@ Partial Public Class seul
         triangle10_6.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle10_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle10_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle10_6.Top + 1
 
                     triangle10_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle10_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle10_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle10_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle10_6.Location = formNewPos
@@ -747,7 +745,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -769,22 +767,22 @@ Partial Public Class seul
         triangle11_1.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                ' The edge tests compare the piece's Top and Left with the form's own Top and
-                ' Left, so they depend on where the form sits on screen.
-                If triangle11_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' The edge tests compare the piece's Top and Left with Panel1's top and
+                ' left edges, in the coordinates the piece's Top and Left are given in.
+                If triangle11_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_1.Top + 1
 
                     triangle11_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle11_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle11_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle11_1.Location = formNewPos
@@ -792,7 +790,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -814,20 +812,20 @@ Partial Public Class seul
         triangle11_2.BringToFront()
         If e.button = 1 Then
             If (_mouseDown = True) Then
-                If triangle11_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_2.Top + 1
 
                     triangle11_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
+                ElseIf triangle11_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle11_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle11_2.Location = formNewPos
@@ -835,7 +833,7 @@ Partial Public Class seul
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y

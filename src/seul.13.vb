@@ -28,29 +28,29 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle11_3.Top <= Me.Top + 1 Then
-                    ' Top-edge case, reached when Top is at most Me.Top + 1. With Me.Top = 100, a
-                    ' Top of 101 is pushed but 102 is not. It is tested before the left edge, so a
+                If triangle11_3.Top <= 1 Then
+                    ' Top-edge case, reached when Top is at most 1. A
+                    ' Top of 1 is pushed but 2 is not. It is tested before the left edge, so a
                     ' piece in the corner is pushed down first and moves right only on later
                     ' events.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y adds one pixel to the previous value instead of reading the cursor. The
-                    ' piece moves down exactly 1 per move event: Y 40 becomes 41, then 42, until
-                    ' Top passes Me.Top + 1.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y adds one pixel to the piece's own Top instead of reading the cursor. The
+                    ' piece moves down exactly 1 per move event: Y 0 becomes 1, then 2, until
+                    ' Top passes 1.
+                    formNewPos.Y = triangle11_3.Top + 1
                     ' Point is a value type, so Location receives a copy. Later changes to
                     ' formNewPos do not move this piece.
                     triangle11_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_3.Left <= Me.Left + 1 Then
+                ElseIf triangle11_3.Left <= 1 Then
                     ' Left-edge case, reached only when the top test failed. The threshold rule is
-                    ' the same, with Left at most Me.Left + 1.
-                    MouseNewPos = MousePosition
-                    ' X adds one pixel to the previous value: X 15 becomes 16 on this event, while
+                    ' the same, with Left at most 1.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X adds one pixel to the piece's own Left: X 1 becomes 2 on this event, while
                     ' Y still tracks the cursor.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle11_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_3.Location = formNewPos
                     formPos = formNewPos
@@ -58,7 +58,7 @@ Partial Public Class seul
                 Else
                     ' Free move: both coordinates come from the cursor, with no offset kept
                     ' between the grab point and the piece corner.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_3.Location = formNewPos
@@ -81,22 +81,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle11_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_4.Top + 1
                     triangle11_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_4.Location = formNewPos
@@ -117,22 +117,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle11_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_5.Top + 1
                     triangle11_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_5.Location = formNewPos
@@ -153,22 +153,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle11_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle11_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle11_6.Top + 1
                     triangle11_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle11_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle11_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle11_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle11_6.Location = formNewPos
@@ -189,22 +189,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle12_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_1.Top + 1
                     triangle12_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_1.Location = formNewPos
@@ -225,22 +225,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle12_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_2.Top + 1
                     triangle12_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_2.Location = formNewPos
@@ -261,22 +261,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle12_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_3.Top + 1
                     triangle12_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_3.Location = formNewPos
@@ -297,22 +297,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle12_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_4.Top + 1
                     triangle12_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_4.Location = formNewPos
@@ -333,22 +333,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle12_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_5.Top + 1
                     triangle12_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_5.Location = formNewPos
@@ -369,22 +369,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle12_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle12_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle12_6.Top + 1
                     triangle12_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle12_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle12_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle12_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle12_6.Location = formNewPos
@@ -406,22 +406,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle13_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_1.Top + 1
                     triangle13_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_1.Location = formNewPos
@@ -443,22 +443,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle13_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_2.Top + 1
                     triangle13_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_2.Location = formNewPos
@@ -480,22 +480,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle13_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_3.Top + 1
                     triangle13_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_3.Location = formNewPos
@@ -517,22 +517,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle13_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_4.Top + 1
                     triangle13_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_4.Location = formNewPos
@@ -554,22 +554,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle13_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_5.Top + 1
                     triangle13_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_5.Location = formNewPos
@@ -591,22 +591,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle13_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle13_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle13_6.Top + 1
                     triangle13_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle13_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle13_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle13_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle13_6.Location = formNewPos
@@ -627,22 +627,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle14_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_1.Top + 1
                     triangle14_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_1.Location = formNewPos
@@ -664,22 +664,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle14_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_2.Top + 1
                     triangle14_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_2.Location = formNewPos
@@ -701,22 +701,22 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' Calculate new position
-                If triangle14_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle14_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_3.Top + 1
                     triangle14_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle14_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle14_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle14_3.Location = formNewPos

@@ -15,19 +15,17 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                ' Top is measured from the piece's parent, while Me.Top is the form's position on
-                ' screen. The test also fires one pixel below that value: with Me.Top = 100 it
-                ' fires for a Top of 101 or less.
-                If triangle14_4.Top <= Me.Top + 1 Then
+                ' Top is measured from the piece's parent, whose top edge is 0. The test also
+                ' fires one pixel below that value: it fires for a Top of 1 or less.
+                If triangle14_4.Top <= 1 Then
 
-                    ' MousePosition gives the pointer in screen coordinates.
-                    MouseNewPos = MousePosition
+                    ' MousePosition gives the pointer in screen coordinates, converted to Panel1's.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the pointer here. It steps one pixel past the last
-                    ' placed Y, so each event at the edge pushes the piece down by one: a last Y
-                    ' of 40 gives 41 while X tracks the pointer. Because formNewPos is shared, the
-                    ' step starts from the last point any piece was placed at.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y is not taken from the pointer here. It steps one pixel past the piece's
+                    ' own Top, so each event at the edge pushes the piece down by one: a Top
+                    ' of 0 gives 1 while X tracks the pointer.
+                    formNewPos.Y = triangle14_4.Top + 1
 
                     ' The piece's top-left corner goes to the computed point, with no offset for
                     ' where inside the piece it was grabbed.
@@ -38,13 +36,13 @@ Partial Public Class seul
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle14_4.Left <= Me.Left + 1 Then
+                ElseIf triangle14_4.Left <= 1 Then
 
                     ' This is the top rule with the axes swapped, and it is reached only when the
-                    ' top test failed. X steps one pixel past the last placed X and Y follows the
-                    ' pointer: a last X of 12 gives 13.
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    ' top test failed. X steps one pixel past the piece's own Left and Y follows the
+                    ' pointer: a Left of 1 gives 2.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle14_4.Location = formNewPos
@@ -55,7 +53,7 @@ Partial Public Class seul
                 Else
                     ' Away from both edges, the piece's corner goes straight to the pointer's
                     ' point.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -83,21 +81,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle14_5.Top <= Me.Top + 1 Then
+                If triangle14_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_5.Top + 1
 
                     triangle14_5.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle14_5.Left <= Me.Left + 1 Then
+                ElseIf triangle14_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle14_5.Location = formNewPos
@@ -106,7 +104,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -132,21 +130,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle14_6.Top <= Me.Top + 1 Then
+                If triangle14_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle14_6.Top + 1
 
                     triangle14_6.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle14_6.Left <= Me.Left + 1 Then
+                ElseIf triangle14_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle14_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle14_6.Location = formNewPos
@@ -155,7 +153,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -174,28 +172,28 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Same drag rule as the triangle14_4 handler, applied to triangle15_1. The edge steps start
-    ''' from whatever formNewPos another piece left.
+    ''' from its own Top or Left.
     ''' </summary>
     Private Sub triangle15_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle15_1.MouseMoveEvent
         triangle15_1.BringToFront()
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle15_1.Top <= Me.Top + 1 Then
+                If triangle15_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_1.Top + 1
 
                     triangle15_1.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle15_1.Left <= Me.Left + 1 Then
+                ElseIf triangle15_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle15_1.Location = formNewPos
@@ -204,7 +202,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -230,21 +228,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle15_2.Top <= Me.Top + 1 Then
+                If triangle15_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_2.Top + 1
 
                     triangle15_2.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle15_2.Left <= Me.Left + 1 Then
+                ElseIf triangle15_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle15_2.Location = formNewPos
@@ -253,7 +251,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -279,21 +277,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle15_3.Top <= Me.Top + 1 Then
+                If triangle15_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_3.Top + 1
 
                     triangle15_3.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle15_3.Left <= Me.Left + 1 Then
+                ElseIf triangle15_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle15_3.Location = formNewPos
@@ -302,7 +300,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -328,21 +326,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle15_4.Top <= Me.Top + 1 Then
+                If triangle15_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_4.Top + 1
 
                     triangle15_4.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle15_4.Left <= Me.Left + 1 Then
+                ElseIf triangle15_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle15_4.Location = formNewPos
@@ -351,7 +349,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -377,21 +375,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle15_5.Top <= Me.Top + 1 Then
+                If triangle15_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_5.Top + 1
 
                     triangle15_5.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle15_5.Left <= Me.Left + 1 Then
+                ElseIf triangle15_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle15_5.Location = formNewPos
@@ -400,7 +398,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -426,21 +424,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle15_6.Top <= Me.Top + 1 Then
+                If triangle15_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle15_6.Top + 1
 
                     triangle15_6.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle15_6.Left <= Me.Left + 1 Then
+                ElseIf triangle15_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle15_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle15_6.Location = formNewPos
@@ -449,7 +447,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -475,21 +473,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle16_1.Top <= Me.Top + 1 Then
+                If triangle16_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_1.Top + 1
 
                     triangle16_1.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle16_1.Left <= Me.Left + 1 Then
+                ElseIf triangle16_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle16_1.Location = formNewPos
@@ -498,7 +496,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -524,21 +522,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle16_2.Top <= Me.Top + 1 Then
+                If triangle16_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_2.Top + 1
 
                     triangle16_2.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle16_2.Left <= Me.Left + 1 Then
+                ElseIf triangle16_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle16_2.Location = formNewPos
@@ -547,7 +545,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -573,21 +571,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle16_3.Top <= Me.Top + 1 Then
+                If triangle16_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_3.Top + 1
 
                     triangle16_3.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle16_3.Left <= Me.Left + 1 Then
+                ElseIf triangle16_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle16_3.Location = formNewPos
@@ -596,7 +594,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -622,21 +620,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle16_4.Top <= Me.Top + 1 Then
+                If triangle16_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_4.Top + 1
 
                     triangle16_4.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle16_4.Left <= Me.Left + 1 Then
+                ElseIf triangle16_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle16_4.Location = formNewPos
@@ -645,7 +643,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -671,21 +669,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle16_5.Top <= Me.Top + 1 Then
+                If triangle16_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_5.Top + 1
 
                     triangle16_5.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle16_5.Left <= Me.Left + 1 Then
+                ElseIf triangle16_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle16_5.Location = formNewPos
@@ -694,7 +692,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -720,21 +718,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle16_6.Top <= Me.Top + 1 Then
+                If triangle16_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle16_6.Top + 1
 
                     triangle16_6.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle16_6.Left <= Me.Left + 1 Then
+                ElseIf triangle16_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle16_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle16_6.Location = formNewPos
@@ -743,7 +741,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -769,21 +767,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle17_1.Top <= Me.Top + 1 Then
+                If triangle17_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_1.Top + 1
 
                     triangle17_1.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle17_1.Left <= Me.Left + 1 Then
+                ElseIf triangle17_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle17_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle17_1.Location = formNewPos
@@ -792,7 +790,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -818,21 +816,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle17_2.Top <= Me.Top + 1 Then
+                If triangle17_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_2.Top + 1
 
                     triangle17_2.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle17_2.Left <= Me.Left + 1 Then
+                ElseIf triangle17_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle17_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle17_2.Location = formNewPos
@@ -841,7 +839,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -867,21 +865,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle17_3.Top <= Me.Top + 1 Then
+                If triangle17_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_3.Top + 1
 
                     triangle17_3.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle17_3.Left <= Me.Left + 1 Then
+                ElseIf triangle17_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle17_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle17_3.Location = formNewPos
@@ -890,7 +888,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 
@@ -916,21 +914,21 @@ Partial Public Class seul
         If e.button = 1 Then
             If (_mouseDown) Then
 
-                If triangle17_4.Top <= Me.Top + 1 Then
+                If triangle17_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle17_4.Top + 1
 
                     triangle17_4.Location = formNewPos
                     formPos = formNewPos
 
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle17_4.Left <= Me.Left + 1 Then
+                ElseIf triangle17_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle17_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
 
                     triangle17_4.Location = formNewPos
@@ -939,7 +937,7 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
 

@@ -17,18 +17,16 @@ Partial Public Class seul
             ' it does not say which piece was pressed.
             If _mouseDown = True Then
                 ' Top is tested before left, so at the corner only the top nudge runs and X keeps
-                ' following the pointer. The margin is 1 pixel: with Me.Top at 100, a Top of 101
-                ' nudges and a Top of 102 moves freely.
-                If (triangle17_5.Top <= Me.Top + 1) Then 'haut
-                    ' Control.MousePosition gives the pointer in screen pixels and is read again
-                    ' on each event.
-                    MouseNewPos = MousePosition
+                ' following the pointer. The margin is 1 pixel: a Top of 1
+                ' nudges and a Top of 2 moves freely.
+                If (triangle17_5.Top <= 1) Then 'haut
+                    ' Control.MousePosition gives the pointer in screen pixels; it is read again
+                    ' on each event and converted to Panel1's.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The step starts from the Y last stored in formNewPos, not from this piece's
-                    ' own Y. formNewPos is shared by every piece, so right after another piece was
-                    ' dragged, the first nudge starts from that piece's last Y. Example: a stored
-                    ' Y of 10 gives 11, and each further move event at the edge adds 1 more.
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    ' The step starts from this piece's own Top. Example: a Top
+                    ' of 0 gives 1, and each further move event at the edge adds 1 more.
+                    formNewPos.Y = (triangle17_5.Top + 1)
                     ' The piece's top-left corner is placed on the computed point. The offset at
                     ' which it was grabbed is not kept.
                     triangle17_5.Location = formNewPos
@@ -36,11 +34,11 @@ Partial Public Class seul
                     ' not alter formPos.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle17_5.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    ' This mirrors the top case. X steps right by 1 from the last stored X while Y
-                    ' follows the pointer. Example: a stored X of 5 gives 6.
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle17_5.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' This mirrors the top case. X steps right by 1 from the piece's own Left while Y
+                    ' follows the pointer. Example: a Left of 0 gives 1.
+                    formNewPos.X = (triangle17_5.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_5.Location = formNewPos
                     formPos = formNewPos
@@ -48,7 +46,7 @@ Partial Public Class seul
                 Else
                     ' Both coordinates follow the pointer. No bound is checked on the right or
                     ' bottom edge.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_5.Location = formNewPos
@@ -62,28 +60,28 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle17_5. formNewPos may still hold the last point of another piece.
+    ''' Same drag rules as triangle17_5.
     ''' </summary>
     Private Sub triangle17_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle17_6.MouseMoveEvent
         triangle17_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle17_6.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle17_6.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle17_6.Top + 1)
                     triangle17_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle17_6.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle17_6.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle17_6.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle17_6.Location = formNewPos
@@ -95,28 +93,28 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle17_5. formNewPos may still hold the last point of another piece.
+    ''' Same drag rules as triangle17_5.
     ''' </summary>
     Private Sub triangle18_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle18_1.MouseMoveEvent
         triangle18_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle18_1.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle18_1.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle18_1.Top + 1)
                     triangle18_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle18_1.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle18_1.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle18_1.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_1.Location = formNewPos
@@ -128,28 +126,28 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle17_5. The edge nudges step from the shared formNewPos.
+    ''' Same drag rules as triangle17_5. The edge nudges step from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle18_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle18_2.MouseMoveEvent
         triangle18_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle18_2.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle18_2.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle18_2.Top + 1)
                     triangle18_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle18_2.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle18_2.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle18_2.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_2.Location = formNewPos
@@ -161,28 +159,28 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle17_5. The edge nudges step from the shared formNewPos.
+    ''' Same drag rules as triangle17_5. The edge nudges step from the piece's own Top or Left.
     ''' </summary>
     Private Sub triangle18_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle18_3.MouseMoveEvent
         triangle18_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle18_3.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle18_3.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle18_3.Top + 1)
                     triangle18_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle18_3.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle18_3.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle18_3.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_3.Location = formNewPos
@@ -200,22 +198,22 @@ Partial Public Class seul
         triangle18_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle18_4.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle18_4.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle18_4.Top + 1)
                     triangle18_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle18_4.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle18_4.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle18_4.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_4.Location = formNewPos
@@ -233,22 +231,22 @@ Partial Public Class seul
         triangle18_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle18_5.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle18_5.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle18_5.Top + 1)
                     triangle18_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle18_5.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle18_5.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle18_5.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_5.Location = formNewPos
@@ -266,22 +264,22 @@ Partial Public Class seul
         triangle18_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle18_6.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle18_6.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle18_6.Top + 1)
                     triangle18_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle18_6.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle18_6.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle18_6.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle18_6.Location = formNewPos
@@ -299,22 +297,22 @@ Partial Public Class seul
         triangle19_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle19_1.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle19_1.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle19_1.Top + 1)
                     triangle19_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle19_1.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle19_1.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle19_1.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_1.Location = formNewPos
@@ -332,22 +330,22 @@ Partial Public Class seul
         triangle19_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle19_2.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle19_2.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle19_2.Top + 1)
                     triangle19_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle19_2.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle19_2.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle19_2.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_2.Location = formNewPos
@@ -365,22 +363,22 @@ Partial Public Class seul
         triangle19_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle19_3.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle19_3.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle19_3.Top + 1)
                     triangle19_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle19_3.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle19_3.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle19_3.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_3.Location = formNewPos
@@ -398,22 +396,22 @@ Partial Public Class seul
         triangle19_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle19_4.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle19_4.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle19_4.Top + 1)
                     triangle19_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle19_4.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle19_4.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle19_4.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_4.Location = formNewPos
@@ -431,22 +429,22 @@ Partial Public Class seul
         triangle19_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle19_5.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle19_5.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle19_5.Top + 1)
                     triangle19_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle19_5.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle19_5.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle19_5.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_5.Location = formNewPos
@@ -464,22 +462,22 @@ Partial Public Class seul
         triangle19_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle19_6.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle19_6.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle19_6.Top + 1)
                     triangle19_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle19_6.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle19_6.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle19_6.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle19_6.Location = formNewPos
@@ -497,22 +495,22 @@ Partial Public Class seul
         triangle20_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle20_1.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle20_1.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle20_1.Top + 1)
                     triangle20_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle20_1.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle20_1.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle20_1.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_1.Location = formNewPos
@@ -530,22 +528,22 @@ Partial Public Class seul
         triangle20_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle20_2.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle20_2.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle20_2.Top + 1)
                     triangle20_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle20_2.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle20_2.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle20_2.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_2.Location = formNewPos
@@ -563,22 +561,22 @@ Partial Public Class seul
         triangle20_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle20_3.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle20_3.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle20_3.Top + 1)
                     triangle20_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle20_3.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle20_3.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle20_3.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_3.Location = formNewPos
@@ -590,28 +588,28 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle17_5. formNewPos may still hold the last point of another piece.
+    ''' Same drag rules as triangle17_5.
     ''' </summary>
     Private Sub triangle20_4_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle20_4.MouseMoveEvent
         triangle20_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle20_4.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle20_4.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle20_4.Top + 1)
                     triangle20_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle20_4.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle20_4.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle20_4.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_4.Location = formNewPos
@@ -629,22 +627,22 @@ Partial Public Class seul
         triangle20_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If (triangle20_5.Top <= Me.Top + 1) Then 'haut
-                    MouseNewPos = MousePosition
+                If (triangle20_5.Top <= 1) Then 'haut
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = (formNewPos.Y + 1)
+                    formNewPos.Y = (triangle20_5.Top + 1)
                     triangle20_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle20_5.Left <= Me.Left + 1) Then 'gauche
-                    MouseNewPos = MousePosition
-                    formNewPos.X = (formNewPos.X + 1)
+                ElseIf (triangle20_5.Left <= 1) Then 'gauche
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = (triangle20_5.Left + 1)
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_5.Location = formNewPos

@@ -16,27 +16,24 @@ Partial Public Class seul
             If _mouseDown Then
                 ' This test runs before the left-edge test. A piece in the top-left corner
                 ' therefore takes only this branch, where X tracks the cursor and Y steps down.
-                If (triangle20_6.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle20_6.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the cursor here. It grows by 1 from the stored value on
-                    ' each move event. Example: formNewPos.Y at 5 gives 6, then 7 on the next
-                    ' event, until the piece's Top exceeds Me.Top + 1 and the branch stops
+                    ' Y is not taken from the cursor here. It grows by 1 from the piece's own Top on
+                    ' each move event. Example: a Top of 0 gives 1, then 2 on the next
+                    ' event, when the piece's Top exceeds 1 and the branch stops
                     ' applying.
-                    formNewPos.Y = formNewPos.Y + 1
-                    ' Because formNewPos is shared, the stepped Y builds on the last placement of
-                    ' whichever piece moved before. Example: if another piece was last put at Y
-                    ' 40, this piece lands at Y 41.
+                    formNewPos.Y = triangle20_6.Top + 1
                     triangle20_6.Location = formNewPos
                     ' Both records are updated in every branch, so they hold the latest placement
                     ' and cursor whichever branch ran.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle20_6.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    ' Example: formNewPos.X at 3 becomes 4. Repeated events step it right until
-                    ' Left exceeds Me.Left + 1.
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle20_6.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    ' Example: a Left of 0 becomes 1. Repeated events step it right until
+                    ' Left exceeds 1.
+                    formNewPos.X = triangle20_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_6.Location = formNewPos
                     formPos = formNewPos
@@ -44,7 +41,7 @@ Partial Public Class seul
                 Else
                     ' Free movement puts the piece's top-left corner at the cursor position on
                     ' both axes.
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle20_6.Location = formNewPos
@@ -65,22 +62,22 @@ Partial Public Class seul
         triangle21_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle21_1.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle21_1.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_1.Top + 1
                     triangle21_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle21_1.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle21_1.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_1.Location = formNewPos
@@ -93,28 +90,28 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Same drag rule as triangle20_6_MouseMoveEvent, applied to triangle21_2. Its edge steps also
-    ''' build on the shared formNewPos.
+    ''' build on its own Top or Left.
     ''' </summary>
     Private Sub triangle21_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle21_2.MouseMoveEvent
         triangle21_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle21_2.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle21_2.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_2.Top + 1
                     triangle21_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle21_2.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle21_2.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_2.Location = formNewPos
@@ -133,22 +130,22 @@ Partial Public Class seul
         triangle21_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle21_3.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle21_3.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_3.Top + 1
                     triangle21_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle21_3.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle21_3.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_3.Location = formNewPos
@@ -167,22 +164,22 @@ Partial Public Class seul
         triangle21_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle21_4.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle21_4.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_4.Top + 1
                     triangle21_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle21_4.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle21_4.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_4.Location = formNewPos
@@ -201,22 +198,22 @@ Partial Public Class seul
         triangle21_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle21_5.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle21_5.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_5.Top + 1
                     triangle21_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle21_5.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle21_5.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_5.Location = formNewPos
@@ -235,22 +232,22 @@ Partial Public Class seul
         triangle21_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle21_6.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle21_6.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle21_6.Top + 1
                     triangle21_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle21_6.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle21_6.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle21_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle21_6.Location = formNewPos
@@ -263,28 +260,28 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Same drag rule as triangle20_6_MouseMoveEvent, applied to triangle22_1. Its edge steps also
-    ''' build on the shared formNewPos.
+    ''' build on its own Top or Left.
     ''' </summary>
     Private Sub triangle22_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_1.MouseMoveEvent
         triangle22_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle22_1.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle22_1.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_1.Top + 1
                     triangle22_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle22_1.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle22_1.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_1.Location = formNewPos
@@ -303,22 +300,22 @@ Partial Public Class seul
         triangle22_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle22_2.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle22_2.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_2.Top + 1
                     triangle22_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle22_2.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle22_2.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_2.Location = formNewPos
@@ -337,22 +334,22 @@ Partial Public Class seul
         triangle22_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle22_3.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle22_3.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_3.Top + 1
                     triangle22_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle22_3.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle22_3.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_3.Location = formNewPos
@@ -371,22 +368,22 @@ Partial Public Class seul
         triangle22_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle22_4.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle22_4.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_4.Top + 1
                     triangle22_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle22_4.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle22_4.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_4.Location = formNewPos
@@ -405,22 +402,22 @@ Partial Public Class seul
         triangle22_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle22_5.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle22_5.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_5.Top + 1
                     triangle22_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle22_5.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle22_5.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_5.Location = formNewPos
@@ -433,28 +430,28 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Same drag rule as triangle20_6_MouseMoveEvent, applied to triangle22_6. Its edge steps also
-    ''' build on the shared formNewPos.
+    ''' build on its own Top or Left.
     ''' </summary>
     Private Sub triangle22_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle22_6.MouseMoveEvent
         triangle22_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle22_6.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle22_6.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle22_6.Top + 1
                     triangle22_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle22_6.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle22_6.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle22_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle22_6.Location = formNewPos
@@ -473,22 +470,22 @@ Partial Public Class seul
         triangle23_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle23_1.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle23_1.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_1.Top + 1
                     triangle23_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle23_1.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle23_1.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_1.Location = formNewPos
@@ -507,22 +504,22 @@ Partial Public Class seul
         triangle23_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle23_2.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle23_2.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_2.Top + 1
                     triangle23_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle23_2.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle23_2.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_2.Location = formNewPos
@@ -541,22 +538,22 @@ Partial Public Class seul
         triangle23_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle23_3.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle23_3.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_3.Top + 1
                     triangle23_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle23_3.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle23_3.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_3.Location = formNewPos
@@ -575,22 +572,22 @@ Partial Public Class seul
         triangle23_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle23_4.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle23_4.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_4.Top + 1
                     triangle23_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle23_4.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle23_4.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_4.Location = formNewPos
@@ -603,28 +600,28 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Same drag rule as triangle20_6_MouseMoveEvent, applied to triangle23_5. Its edge steps also
-    ''' build on the shared formNewPos.
+    ''' build on its own Top or Left.
     ''' </summary>
     Private Sub triangle23_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle23_5.MouseMoveEvent
         triangle23_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle23_5.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle23_5.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_5.Top + 1
                     triangle23_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle23_5.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle23_5.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_5.Location = formNewPos
@@ -643,22 +640,22 @@ Partial Public Class seul
         triangle23_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle23_6.Top) <= (Me.Top + 1) Then
-                    MouseNewPos = Control.MousePosition
+                If (triangle23_6.Top) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle23_6.Top + 1
                     triangle23_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf (triangle23_6.Left) <= (Me.Left + 1) Then
-                    MouseNewPos = Control.MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf (triangle23_6.Left) <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
+                    formNewPos.X = triangle23_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = Control.MousePosition
+                    MouseNewPos = Panel1.PointToClient(Control.MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle23_6.Location = formNewPos

@@ -17,28 +17,28 @@ Partial Public Class seul
         If e.button = 1 Then
             If Me._mouseDown = True Then
                 ' The piece counts as at the top edge when its Top is no more than one pixel below
-                ' Me.Top. With Me.Top = 100, a Top of 101 takes this branch and a Top of 102 does
+                ' Panel1's top. A Top of 1 takes this branch and a Top of 2 does
                 ' not.
-                If triangle24_1.Top <= Me.Top + 1 Then
+                If triangle24_1.Top <= 1 Then
                     ' MousePosition is the cursor's screen position, read at the moment of the
-                    ' call rather than taken from e.
-                    MouseNewPos = MousePosition
+                    ' call rather than taken from e, and converted to Panel1's.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Here Y ignores the pointer and grows by one per event from the last stored
-                    ' formNewPos.Y, for example 40, then 41, then 42. The piece moves down a pixel
+                    ' Here Y ignores the pointer and grows by one per event from the piece's
+                    ' own Top, for example 0, then 1, then 2. The piece moves down a pixel
                     ' at a time while X still follows the pointer.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_1.Top + 1
                     triangle24_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Reached only when the piece is clear of the top edge. It uses the same
-                    ' one-pixel tolerance, this time against Me.Left.
-                    If triangle24_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        ' This mirrors the top case. X grows by one per event from the last stored
-                        ' formNewPos.X, for example 15, then 16, while Y follows the pointer.
-                        formNewPos.X = formNewPos.X + 1
+                    ' one-pixel tolerance, this time against Panel1's left edge.
+                    If triangle24_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' This mirrors the top case. X grows by one per event from the piece's
+                        ' own Left, for example 0, then 1, while Y follows the pointer.
+                        formNewPos.X = triangle24_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_1.Location = formNewPos
                         formPos = formNewPos
@@ -46,7 +46,7 @@ Partial Public Class seul
                     Else
                         ' Free movement: both coordinates come straight from the cursor, so the
                         ' piece's top-left corner is placed at the cursor position.
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_1.Location = formNewPos
@@ -69,23 +69,23 @@ Partial Public Class seul
         triangle24_2.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle24_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_2.Top + 1
                     triangle24_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle24_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle24_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle24_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_2.Location = formNewPos
@@ -106,23 +106,23 @@ Partial Public Class seul
         triangle24_3.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle24_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_3.Top + 1
                     triangle24_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle24_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle24_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle24_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_3.Location = formNewPos
@@ -143,23 +143,23 @@ Partial Public Class seul
         triangle24_4.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle24_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_4.Top + 1
                     triangle24_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle24_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle24_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle24_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_4.Location = formNewPos
@@ -180,23 +180,23 @@ Partial Public Class seul
         triangle24_5.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle24_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_5.Top + 1
                     triangle24_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle24_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle24_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle24_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_5.Location = formNewPos
@@ -217,23 +217,23 @@ Partial Public Class seul
         triangle24_6.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle24_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle24_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle24_6.Top + 1
                     triangle24_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle24_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle24_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle24_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle24_6.Location = formNewPos
@@ -253,23 +253,23 @@ Partial Public Class seul
         triangle25_1.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle25_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_1.Top + 1
                     triangle25_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle25_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle25_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle25_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_1.Location = formNewPos
@@ -289,23 +289,23 @@ Partial Public Class seul
         triangle25_2.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle25_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_2.Top + 1
                     triangle25_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle25_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle25_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle25_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_2.Location = formNewPos
@@ -326,23 +326,23 @@ Partial Public Class seul
         triangle25_3.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle25_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_3.Top + 1
                     triangle25_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle25_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle25_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle25_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_3.Location = formNewPos
@@ -363,23 +363,23 @@ Partial Public Class seul
         triangle25_4.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle25_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_4.Top + 1
                     triangle25_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle25_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle25_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle25_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_4.Location = formNewPos
@@ -400,23 +400,23 @@ Partial Public Class seul
         triangle25_5.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle25_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_5.Top + 1
                     triangle25_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle25_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle25_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle25_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_5.Location = formNewPos
@@ -437,23 +437,23 @@ Partial Public Class seul
         triangle25_6.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle25_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle25_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle25_6.Top + 1
                     triangle25_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle25_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle25_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle25_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle25_6.Location = formNewPos
@@ -473,23 +473,23 @@ Partial Public Class seul
         triangle26_1.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle26_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_1.Top + 1
                     triangle26_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle26_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle26_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle26_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_1.Location = formNewPos
@@ -509,23 +509,23 @@ Partial Public Class seul
         triangle26_2.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle26_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_2.Top + 1
                     triangle26_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle26_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle26_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle26_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_2.Location = formNewPos
@@ -546,23 +546,23 @@ Partial Public Class seul
         triangle26_3.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle26_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_3.Top + 1
                     triangle26_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle26_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle26_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle26_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_3.Location = formNewPos
@@ -583,23 +583,23 @@ Partial Public Class seul
         triangle26_4.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle26_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_4.Top + 1
                     triangle26_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle26_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle26_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle26_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_4.Location = formNewPos
@@ -620,23 +620,23 @@ Partial Public Class seul
         triangle26_5.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle26_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_5.Top + 1
                     triangle26_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle26_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle26_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle26_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_5.Location = formNewPos
@@ -657,23 +657,23 @@ Partial Public Class seul
         triangle26_6.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle26_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle26_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle26_6.Top + 1
                     triangle26_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle26_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle26_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle26_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle26_6.Location = formNewPos
@@ -694,23 +694,23 @@ Partial Public Class seul
         triangle27_1.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If triangle27_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle27_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_1.Top + 1
                     triangle27_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle27_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If triangle27_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_1.Location = formNewPos

@@ -14,36 +14,36 @@ Partial Public Class seul
         ' the middle button or a combination such as left plus right (3) skips the move.
         If e.button = 1 Then
             If _mouseDown Then
-                ' Me.Top is the form's top in screen coordinates, with a 1-pixel margin. With the
-                ' form at Top 100, the piece is held here once its Top is 101 or less.
-                If (triangle27_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                ' The limit is Panel1's top edge, with a 1-pixel margin: the piece is held
+                ' here once its Top is 1 or less.
+                If (triangle27_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Here Y does not follow the pointer; it grows by one pixel per move event.
-                    ' With formNewPos.Y at 101, three events give 102, 103 and 104, so the piece
+                    ' Here Y does not follow the pointer; it grows by one pixel per move event
+                    ' from the piece's own Top. With Top at 0, two events give 1 and 2, so the piece
                     ' creeps downward until the test above fails.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_2.Top + 1
                     triangle27_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' This is reached only when the top test failed. The same 1-pixel margin
-                    ' applies on the left: with the form at Left 50, the piece is held at Left 51
+                    ' applies on the left: the piece is held at Left 1
                     ' or less.
-                    If (triangle27_2.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        ' X advances one pixel per event from the last value written, while Y
+                    If (triangle27_2.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        ' X advances one pixel per event from the piece's own Left, while Y
                         ' follows the pointer.
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle27_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        ' In free movement the pointer's screen point is assigned to Location
-                        ' unchanged, so the piece's top-left corner goes to those numbers in its
-                        ' parent's coordinate space.
-                        MouseNewPos = MousePosition
+                        ' In free movement the pointer's point, converted to its parent's coordinate
+                        ' space, is assigned to Location, so the piece's top-left corner goes to
+                        ' the pointer.
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_2.Location = formNewPos
@@ -65,23 +65,23 @@ Partial Public Class seul
         triangle27_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle27_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle27_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_3.Top + 1
                     triangle27_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle27_3.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle27_3.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_3.Location = formNewPos
@@ -95,29 +95,29 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Uses the same drag rule as triangle27_2. Near the top or left edge, the one-pixel step
-    ''' builds on the shared formNewPos, not on this piece's own Location.
+    ''' builds on this piece's own Location.
     ''' </summary>
     Private Sub triangle27_4_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle27_4.MouseMoveEvent
         triangle27_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle27_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle27_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_4.Top + 1
                     triangle27_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle27_4.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle27_4.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_4.Location = formNewPos
@@ -137,23 +137,23 @@ Partial Public Class seul
         triangle27_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle27_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle27_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_5.Top + 1
                     triangle27_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle27_5.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle27_5.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_5.Location = formNewPos
@@ -173,23 +173,23 @@ Partial Public Class seul
         triangle27_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle27_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle27_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle27_6.Top + 1
                     triangle27_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle27_6.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle27_6.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle27_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle27_6.Location = formNewPos
@@ -202,30 +202,30 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Uses the same drag rule as triangle27_2. The margin is 1 pixel, so with the form at Top 100
-    ''' the piece is held from Top 101 down.
+    ''' Uses the same drag rule as triangle27_2. The margin is 1 pixel, so the piece is held
+    ''' at Top 1 or less.
     ''' </summary>
     Private Sub triangle28_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle28_1.MouseMoveEvent
         triangle28_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle28_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle28_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_1.Top + 1
                     triangle28_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle28_1.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle28_1.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_1.Location = formNewPos
@@ -244,23 +244,23 @@ Partial Public Class seul
         triangle28_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle28_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle28_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_2.Top + 1
                     triangle28_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle28_2.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle28_2.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_2.Location = formNewPos
@@ -280,23 +280,23 @@ Partial Public Class seul
         triangle28_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle28_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle28_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_3.Top + 1
                     triangle28_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle28_3.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle28_3.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_3.Location = formNewPos
@@ -316,23 +316,23 @@ Partial Public Class seul
         triangle28_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle28_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle28_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_4.Top + 1
                     triangle28_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle28_4.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle28_4.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_4.Location = formNewPos
@@ -352,23 +352,23 @@ Partial Public Class seul
         triangle28_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle28_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle28_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_5.Top + 1
                     triangle28_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle28_5.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle28_5.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_5.Location = formNewPos
@@ -381,30 +381,30 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Uses the same drag rule as triangle27_2. The pointer's screen coordinates go straight into
+    ''' Uses the same drag rule as triangle27_2. The pointer's coordinates in Panel1 go straight into
     ''' Location in the free branch.
     ''' </summary>
     Private Sub triangle28_6_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle28_6.MouseMoveEvent
         triangle28_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle28_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle28_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle28_6.Top + 1
                     triangle28_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle28_6.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle28_6.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle28_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle28_6.Location = formNewPos
@@ -417,30 +417,29 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Uses the same drag rule as triangle27_2. The shared fields are overwritten here, so the next
-    ''' piece dragged starts from this piece's last position.
+    ''' Uses the same drag rule as triangle27_2. The shared fields are overwritten here.
     ''' </summary>
     Private Sub triangle29_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle29_1.MouseMoveEvent
         triangle29_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle29_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle29_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_1.Top + 1
                     triangle29_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle29_1.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle29_1.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_1.Location = formNewPos
@@ -460,23 +459,23 @@ Partial Public Class seul
         triangle29_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle29_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle29_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_2.Top + 1
                     triangle29_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle29_2.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle29_2.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_2.Location = formNewPos
@@ -496,23 +495,23 @@ Partial Public Class seul
         triangle29_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle29_3.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle29_3.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_3.Top + 1
                     triangle29_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle29_3.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle29_3.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_3.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_3.Location = formNewPos
@@ -531,23 +530,23 @@ Partial Public Class seul
         triangle29_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle29_4.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle29_4.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_4.Top + 1
                     triangle29_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle29_4.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle29_4.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_4.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_4.Location = formNewPos
@@ -561,29 +560,29 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Uses the same drag rule as triangle27_2. The edge tests compare this piece's Top and Left
-    ''' with the form's own Top and Left.
+    ''' with Panel1's top and left edges.
     ''' </summary>
     Private Sub triangle29_5_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle29_5.MouseMoveEvent
         triangle29_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle29_5.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle29_5.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_5.Top + 1
                     triangle29_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle29_5.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle29_5.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_5.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_5.Location = formNewPos
@@ -603,23 +602,23 @@ Partial Public Class seul
         triangle29_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle29_6.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle29_6.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle29_6.Top + 1
                     triangle29_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle29_6.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle29_6.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle29_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_6.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle29_6.Location = formNewPos
@@ -639,23 +638,23 @@ Partial Public Class seul
         triangle30_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle30_1.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle30_1.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_1.Top + 1
                     triangle30_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle30_1.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle30_1.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle30_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_1.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_1.Location = formNewPos
@@ -668,30 +667,29 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Uses the same drag rule as triangle27_2. This is the last piece in the set, and it has the
-    ''' same shared-state dependence as all the others.
+    ''' Uses the same drag rule as triangle27_2. This is the last piece in the set.
     ''' </summary>
     Private Sub triangle30_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle30_2.MouseMoveEvent
         triangle30_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If (triangle30_2.Top <= Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If (triangle30_2.Top <= 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_2.Top + 1
                     triangle30_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If (triangle30_2.Left <= Me.Left + 1) Then
-                        MouseNewPos = MousePosition
-                        formNewPos.X = formNewPos.X + 1
+                    If (triangle30_2.Left <= 1) Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
+                        formNewPos.X = triangle30_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_2.Location = formNewPos
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
                         triangle30_2.Location = formNewPos

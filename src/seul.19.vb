@@ -17,27 +17,27 @@ Partial Public Class seul
 
                 ' The top check comes first. If the piece meets both edges at once, only Y is
                 ' nudged on this event. The left nudge can happen only on a later event, once Top
-                ' is past the threshold. With Me.Top = 100, this branch runs while the piece's Top
-                ' is 101 or less.
-                If triangle30_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                ' is past the threshold. This branch runs while the piece's Top
+                ' is 1 or less.
+                If triangle30_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y builds on the last stored formNewPos, not on the cursor. With formNewPos
-                    ' at (200, 50) and the cursor at (230, 48), the piece goes to (230, 51). The
-                    ' next event in this branch gives (x, 52). So the piece moves down one pixel
+                    ' Y builds on the piece's own Top, not on the cursor. With the piece
+                    ' at (200, 0) and the cursor at (230, 0), the piece goes to (230, 1). The
+                    ' next event in this branch gives (x, 2). So the piece moves down one pixel
                     ' per event until it clears the threshold, while X keeps following the cursor.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_3.Top + 1
                     triangle30_3.Location = formNewPos
                     ' All three branches write the same four fields in the same order, so every
                     ' branch leaves the shared state alike.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' X builds on the last stored formNewPos. From (50, 200) with the cursor at
-                    ' (48, 230), the piece goes to (51, 230). It steps one pixel right per event
+                ElseIf triangle30_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X builds on the piece's own Left. From (1, 200) with the cursor at
+                    ' (0, 230), the piece goes to (2, 230). It steps one pixel right per event
                     ' while Y follows the cursor.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle30_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_3.Location = formNewPos
                     formPos = formNewPos
@@ -45,7 +45,7 @@ Partial Public Class seul
                 Else
                     ' In the free move, both coordinates are taken straight from the cursor, with
                     ' no grab offset. The piece's top-left corner jumps to the cursor position.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_3.Location = formNewPos
@@ -67,22 +67,22 @@ Partial Public Class seul
         triangle30_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle30_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_4.Top + 1
                     triangle30_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle30_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle30_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_4.Location = formNewPos
@@ -102,22 +102,22 @@ Partial Public Class seul
         triangle30_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle30_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_5.Top + 1
                     triangle30_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle30_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle30_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_5.Location = formNewPos
@@ -138,22 +138,22 @@ Partial Public Class seul
             If _mouseDown Then
 
 
-                If triangle30_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle30_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle30_6.Top + 1
                     triangle30_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle30_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle30_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle30_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle30_6.Location = formNewPos
@@ -174,22 +174,22 @@ Partial Public Class seul
         triangle31_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle31_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_1.Top + 1
                     triangle31_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle31_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_1.Location = formNewPos
@@ -208,22 +208,22 @@ Partial Public Class seul
         triangle31_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle31_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_2.Top + 1
                     triangle31_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle31_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_2.Location = formNewPos
@@ -242,22 +242,22 @@ Partial Public Class seul
         triangle31_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle31_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_3.Top + 1
                     triangle31_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle31_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_3.Location = formNewPos
@@ -276,23 +276,23 @@ Partial Public Class seul
         triangle31_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle31_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_4.Top + 1
                     triangle31_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle31_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_4.Location = formNewPos
@@ -311,23 +311,23 @@ Partial Public Class seul
         triangle31_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle31_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_5.Top + 1
                     triangle31_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle31_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_5.Location = formNewPos
@@ -348,23 +348,23 @@ Partial Public Class seul
             If _mouseDown Then
 
 
-                If triangle31_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle31_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle31_6.Top + 1
                     triangle31_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle31_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle31_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle31_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle31_6.Location = formNewPos
@@ -387,25 +387,25 @@ Partial Public Class seul
             If _mouseDown Then
 
 
-                If triangle32_1.Top <= Me.Top + 1 Then
+                If triangle32_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_1.Top + 1
                     triangle32_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf triangle32_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle32_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_1.Location = formNewPos
@@ -426,22 +426,22 @@ Partial Public Class seul
         triangle32_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle32_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_2.Top + 1
                     triangle32_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle32_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_2.Location = formNewPos
@@ -462,22 +462,22 @@ Partial Public Class seul
             If _mouseDown Then
 
 
-                If triangle32_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_3.Top + 1
                     triangle32_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle32_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_3.Location = formNewPos
@@ -498,22 +498,22 @@ Partial Public Class seul
 
 
             If _mouseDown Then
-                If triangle32_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_4.Top + 1
                     triangle32_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle32_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_4.Location = formNewPos
@@ -535,22 +535,22 @@ Partial Public Class seul
             If _mouseDown Then
 
 
-                If triangle32_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_5.Top + 1
                     triangle32_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle32_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_5.Location = formNewPos
@@ -570,22 +570,22 @@ Partial Public Class seul
         triangle32_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle32_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle32_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle32_6.Top + 1
                     triangle32_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle32_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle32_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle32_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle32_6.Location = formNewPos
@@ -610,22 +610,22 @@ Partial Public Class seul
             If _mouseDown Then
 
 
-                If triangle33_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_1.Top + 1
                     triangle33_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle33_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle33_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_1.Location = formNewPos
@@ -647,22 +647,22 @@ Partial Public Class seul
             If _mouseDown Then
 
 
-                If triangle33_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_2.Top + 1
                     triangle33_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle33_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle33_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_2.Location = formNewPos
@@ -684,22 +684,22 @@ Partial Public Class seul
             If _mouseDown Then
 
 
-                If triangle33_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle33_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_3.Top + 1
                     triangle33_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle33_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle33_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_3.Location = formNewPos

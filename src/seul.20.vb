@@ -23,43 +23,41 @@ Partial Public Class seul
         ' is an equality test, a left drag with another button also held does not move the tile.
         If e.button = 1 Then
             If _mouseDown Then
-                ' The one-pixel margin means a Top equal to Me.Top + 1 still counts as touching
+                ' The one-pixel margin means a Top equal to 1 still counts as touching
                 ' the top edge.
-                If triangle33_4.Top <= Me.Top + 1 Then
+                If triangle33_4.Top <= 1 Then
 
-                    ' MousePosition gives the pointer in screen coordinates and is read fresh here
-                    ' rather than taken from e.
-                    MouseNewPos = MousePosition
+                    ' MousePosition gives the pointer in screen coordinates, converted here to Panel1's;
+                    ' it is read fresh rather than taken from e.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     ' Horizontal movement keeps following the pointer while the vertical position
                     ' is held back.
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows by one from the last value written to formNewPos, not from the
+                    ' Y grows by one from the tile's own Top, not from the
                     ' pointer, so each move event at the edge pushes the tile one pixel down. For
-                    ' example, if the last placed Y was 40, the tile goes to 41. formNewPos is
-                    ' shared by all tile handlers, so this starting Y is whatever tile was placed
-                    ' last.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' example, at Top 0 the tile goes to 1.
+                    formNewPos.Y = triangle33_4.Top + 1
                     ' Location receives a copy of the Point structure, so later changes to
                     ' formNewPos do not move this tile. formNewPos must stay a field, because the
                     ' X and Y members of a structure cannot be set through a property.
                     triangle33_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_4.Left <= Me.Left + 1 Then
+                ElseIf triangle33_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    ' This mirrors the top-edge branch: X is pushed one pixel right from the last
-                    ' placed X, for example from 12 to 13, while Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                    ' This mirrors the top-edge branch: X is pushed one pixel right from the tile's
+                    ' own Left, for example from 1 to 2, while Y follows the pointer.
+                    formNewPos.X = triangle33_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     ' The tile's top-left corner goes to the pointer position itself, so the
                     ' offset between the pointer and the point where the tile was grabbed is not
@@ -91,27 +89,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle33_5.Top <= Me.Top + 1 Then
+                If triangle33_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_5.Top + 1
                     triangle33_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_5.Left <= Me.Left + 1 Then
+                ElseIf triangle33_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle33_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -137,27 +135,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle33_6.Top <= Me.Top + 1 Then
+                If triangle33_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle33_6.Top + 1
                     triangle33_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle33_6.Left <= Me.Left + 1 Then
+                ElseIf triangle33_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle33_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle33_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -183,27 +181,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_1.Top <= Me.Top + 1 Then
+                If triangle34_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_1.Top + 1
                     triangle34_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_1.Left <= Me.Left + 1 Then
+                ElseIf triangle34_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -229,27 +227,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_2.Top <= Me.Top + 1 Then
+                If triangle34_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_2.Top + 1
                     triangle34_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_2.Left <= Me.Left + 1 Then
+                ElseIf triangle34_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -275,27 +273,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_3.Top <= Me.Top + 1 Then
+                If triangle34_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_3.Top + 1
                     triangle34_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_3.Left <= Me.Left + 1 Then
+                ElseIf triangle34_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -321,27 +319,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_4.Top <= Me.Top + 1 Then
+                If triangle34_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_4.Top + 1
                     triangle34_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_4.Left <= Me.Left + 1 Then
+                ElseIf triangle34_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -367,27 +365,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_5.Top <= Me.Top + 1 Then
+                If triangle34_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_5.Top + 1
                     triangle34_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_5.Left <= Me.Left + 1 Then
+                ElseIf triangle34_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -413,27 +411,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle34_6.Top <= Me.Top + 1 Then
+                If triangle34_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle34_6.Top + 1
                     triangle34_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle34_6.Left <= Me.Left + 1 Then
+                ElseIf triangle34_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle34_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle34_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -459,27 +457,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_1.Top <= Me.Top + 1 Then
+                If triangle35_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_1.Top + 1
                     triangle35_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_1.Left <= Me.Left + 1 Then
+                ElseIf triangle35_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -505,27 +503,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_2.Top <= Me.Top + 1 Then
+                If triangle35_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_2.Top + 1
                     triangle35_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_2.Left <= Me.Left + 1 Then
+                ElseIf triangle35_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -551,27 +549,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_3.Top <= Me.Top + 1 Then
+                If triangle35_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_3.Top + 1
                     triangle35_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_3.Left <= Me.Left + 1 Then
+                ElseIf triangle35_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -597,27 +595,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_4.Top <= Me.Top + 1 Then
+                If triangle35_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_4.Top + 1
                     triangle35_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_4.Left <= Me.Left + 1 Then
+                ElseIf triangle35_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -643,27 +641,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_5.Top <= Me.Top + 1 Then
+                If triangle35_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_5.Top + 1
                     triangle35_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_5.Left <= Me.Left + 1 Then
+                ElseIf triangle35_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -689,27 +687,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle35_6.Top <= Me.Top + 1 Then
+                If triangle35_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle35_6.Top + 1
                     triangle35_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle35_6.Left <= Me.Left + 1 Then
+                ElseIf triangle35_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle35_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle35_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -735,27 +733,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_1.Top <= Me.Top + 1 Then
+                If triangle36_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_1.Top + 1
                     triangle36_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_1.Left <= Me.Left + 1 Then
+                ElseIf triangle36_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -781,27 +779,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_2.Top <= Me.Top + 1 Then
+                If triangle36_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_2.Top + 1
                     triangle36_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_2.Left <= Me.Left + 1 Then
+                ElseIf triangle36_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -827,27 +825,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_3.Top <= Me.Top + 1 Then
+                If triangle36_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_3.Top + 1
                     triangle36_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_3.Left <= Me.Left + 1 Then
+                ElseIf triangle36_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
@@ -873,27 +871,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle36_4.Top <= Me.Top + 1 Then
+                If triangle36_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_4.Top + 1
                     triangle36_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_4.Left <= Me.Left + 1 Then
+                ElseIf triangle36_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle36_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y

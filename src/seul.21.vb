@@ -19,27 +19,27 @@ Partial Public Class seul
                 ' The top edge is tested before the left edge, so in a corner only this branch
                 ' runs and X keeps following the cursor. The extra 1 means a tile within one pixel
                 ' of the limit already counts as being at the edge.
-                If triangle36_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' The tile is pushed one pixel down per move event instead of following the
-                    ' cursor vertically. For example, with formNewPos.Y at 40, three move events
-                    ' here give 41, 42 and 43, wherever the cursor is. Once Top passes the limit,
+                    ' cursor vertically. For example, with its Top at 0, two move events
+                    ' here give 1 and 2, wherever the cursor is. Once Top passes the limit,
                     ' the next event falls through to the last branch and Y follows the cursor
                     ' again.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_5.Top + 1
                     triangle36_5.Location = formNewPos
                     ' This is recorded in every branch, so formPos always matches the location
                     ' last set on a tile.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_5.Left <= Me.Left + 1 Then
+                ElseIf triangle36_5.Left <= 1 Then
                     ' This branch is reached only when the top test failed. It mirrors the top
                     ' case: Y follows the cursor while X is pushed right.
-                    MouseNewPos = MousePosition
-                    ' One pixel per move event. For example, formNewPos.X at 12 becomes 13, then
-                    ' 14, until Left passes the limit and the last branch takes over.
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' One pixel per move event. For example, a Left of 0 becomes 1, then
+                    ' 2, until Left passes the limit and the last branch takes over.
+                    formNewPos.X = triangle36_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_5.Location = formNewPos
                     formPos = formNewPos
@@ -49,7 +49,7 @@ Partial Public Class seul
                     ' Free movement: the tile's top-left corner goes straight to the cursor
                     ' position, so the point where the tile was grabbed does not stay under the
                     ' cursor.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_5.Location = formNewPos
@@ -73,23 +73,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle36_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle36_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle36_6.Top + 1
                     triangle36_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle36_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle36_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle36_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle36_6.Location = formNewPos
@@ -103,8 +103,8 @@ Partial Public Class seul
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle36_5. Because formNewPos is shared, an edge push here starts from
-    ''' the location the previously dragged tile was given.
+    ''' Same drag rules as triangle36_5. An edge push here starts from
+    ''' the tile's own Top or Left.
     ''' </summary>
     Private Sub triangle37_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle37_1.MouseMoveEvent
         triangle37_1.BringToFront()
@@ -112,23 +112,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle37_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_1.Top + 1
                     triangle37_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle37_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_1.Location = formNewPos
@@ -151,23 +151,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle37_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_2.Top + 1
                     triangle37_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle37_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_2.Location = formNewPos
@@ -189,23 +189,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle37_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_3.Top + 1
                     triangle37_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle37_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_3.Location = formNewPos
@@ -228,23 +228,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle37_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_4.Top + 1
                     triangle37_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle37_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_4.Location = formNewPos
@@ -267,23 +267,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle37_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_5.Top + 1
                     triangle37_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle37_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_5.Location = formNewPos
@@ -305,23 +305,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle37_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle37_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle37_6.Top + 1
                     triangle37_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle37_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle37_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle37_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle37_6.Location = formNewPos
@@ -343,23 +343,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle38_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_1.Top + 1
                     triangle38_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle38_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_1.Location = formNewPos
@@ -382,23 +382,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle38_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_2.Top + 1
                     triangle38_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle38_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_2.Location = formNewPos
@@ -420,23 +420,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle38_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_3.Top + 1
                     triangle38_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle38_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_3.Location = formNewPos
@@ -459,23 +459,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle38_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_4.Top + 1
                     triangle38_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle38_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_4.Location = formNewPos
@@ -497,23 +497,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle38_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_5.Top + 1
                     triangle38_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle38_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_5.Location = formNewPos
@@ -535,23 +535,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle38_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle38_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle38_6.Top + 1
                     triangle38_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle38_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle38_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle38_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle38_6.Location = formNewPos
@@ -573,23 +573,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle39_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_1.Top + 1
                     triangle39_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle39_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_1.Location = formNewPos
@@ -603,7 +603,7 @@ Partial Public Class seul
     End Sub
 
     ''' <summary>
-    ''' Same drag rules as triangle36_5. An edge push continues from the shared formNewPos, not from
+    ''' Same drag rules as triangle36_5. An edge push continues from
     ''' this tile's own location.
     ''' </summary>
     Private Sub triangle39_2_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle39_2.MouseMoveEvent
@@ -612,23 +612,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle39_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_2.Top + 1
                     triangle39_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle39_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_2.Location = formNewPos
@@ -650,23 +650,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle39_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_3.Top + 1
                     triangle39_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle39_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_3.Location = formNewPos
@@ -688,23 +688,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle39_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_4.Top + 1
                     triangle39_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle39_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_4.Location = formNewPos
@@ -726,23 +726,23 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
 
-                If triangle39_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle39_5.Top + 1
                     triangle39_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle39_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle39_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_5.Location = formNewPos

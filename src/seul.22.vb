@@ -16,32 +16,32 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top test comes first, so a piece near both the top and the left edge takes
-                ' the top branch. The piece's Top is compared with the form's own Top property
+                ' the top branch. The piece's Top is compared with Panel1's top edge
                 ' plus one pixel.
-                If triangle39_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle39_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows from the stored formNewPos rather than from the piece itself. If the
-                    ' last move left formNewPos at (250, 40), successive events here give Y = 41,
-                    ' 42, and so on, while X tracks the pointer.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y grows from the piece's own Top. If the
+                    ' piece is at (250, 0), successive events here give Y = 1,
+                    ' 2, and so on, while X tracks the pointer.
+                    formNewPos.Y = triangle39_6.Top + 1
                     triangle39_6.Location = formNewPos
                     ' The edge branches do not call Refresh; only a free move redraws the form.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle39_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    ' Mirror of the top case. With formNewPos at (10, 300), X becomes 11, 12, and
+                ElseIf triangle39_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Mirror of the top case. With the piece at (0, 300), X becomes 1, 2, and
                     ' so on, while Y tracks the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle39_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
-                    ' Control.MousePosition is in screen coordinates and goes into Location
-                    ' unchanged, with no offset for where the piece was grabbed.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' Control.MousePosition, converted to Panel1's coordinates, goes into Location
+                    ' with no offset for where the piece was grabbed.
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle39_6.Location = formNewPos
@@ -61,16 +61,16 @@ Partial Public Class seul
         triangle40_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_1.Top + 1
                     triangle40_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_1.Location = formNewPos
                     formPos = formNewPos
@@ -79,7 +79,7 @@ Partial Public Class seul
                     ' Only this handler also redraws before moving, which adds a second
                     ' synchronous repaint to every free move.
                     Me.Refresh()
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_1.Location = formNewPos
@@ -97,22 +97,22 @@ Partial Public Class seul
         triangle40_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_2.Top + 1
                     triangle40_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_2.Location = formNewPos
@@ -130,22 +130,22 @@ Partial Public Class seul
         triangle40_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_3.Top + 1
                     triangle40_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_3.Location = formNewPos
@@ -163,22 +163,22 @@ Partial Public Class seul
         triangle40_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_4.Top + 1
                     triangle40_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_4.Location = formNewPos
@@ -196,22 +196,22 @@ Partial Public Class seul
         triangle40_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_5.Top + 1
                     triangle40_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_5.Location = formNewPos
@@ -229,22 +229,22 @@ Partial Public Class seul
         triangle40_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle40_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle40_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle40_6.Top + 1
                     triangle40_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle40_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle40_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle40_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle40_6.Location = formNewPos
@@ -262,22 +262,22 @@ Partial Public Class seul
         triangle41_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_1.Top + 1
                     triangle41_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_1.Location = formNewPos
@@ -295,22 +295,22 @@ Partial Public Class seul
         triangle41_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_2.Top + 1
                     triangle41_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_2.Location = formNewPos
@@ -328,22 +328,22 @@ Partial Public Class seul
         triangle41_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_3.Top + 1
                     triangle41_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_3.Location = formNewPos
@@ -361,22 +361,22 @@ Partial Public Class seul
         triangle41_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_4.Top + 1
                     triangle41_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_4.Location = formNewPos
@@ -394,22 +394,22 @@ Partial Public Class seul
         triangle41_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_5.Top + 1
                     triangle41_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_5.Location = formNewPos
@@ -427,22 +427,22 @@ Partial Public Class seul
         triangle41_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle41_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle41_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle41_6.Top + 1
                     triangle41_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle41_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle41_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle41_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle41_6.Location = formNewPos
@@ -460,22 +460,22 @@ Partial Public Class seul
         triangle42_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_1.Top + 1
                     triangle42_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_1.Location = formNewPos
@@ -493,22 +493,22 @@ Partial Public Class seul
         triangle42_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_2.Top + 1
                     triangle42_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_2.Location = formNewPos
@@ -526,22 +526,22 @@ Partial Public Class seul
         triangle42_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_3.Top + 1
                     triangle42_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_3.Location = formNewPos
@@ -559,22 +559,22 @@ Partial Public Class seul
         triangle42_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_4.Top + 1
                     triangle42_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_4.Location = formNewPos
@@ -592,22 +592,22 @@ Partial Public Class seul
         triangle42_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_5.Top + 1
                     triangle42_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_5.Location = formNewPos
@@ -625,22 +625,22 @@ Partial Public Class seul
         triangle42_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle42_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle42_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle42_6.Top + 1
                     triangle42_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle42_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle42_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle42_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle42_6.Location = formNewPos

@@ -21,32 +21,30 @@ Partial Public Class seul
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
                 ' The top check comes before the left check. A piece that is past both limits
-                ' takes only this branch, and its X still follows the pointer. Me.Top is the
-                ' form's own position, not 0, so the limit moves when the form is moved.
-                If triangle43_1.Top <= Me.Top + 1 Then
+                ' takes only this branch, and its X still follows the pointer. The limit is
+                ' Panel1's top edge, 0, where the piece's Top is measured.
+                If triangle43_1.Top <= 1 Then
                     ' MousePosition is Control.MousePosition in screen coordinates. It is read
-                    ' when this line runs, not taken from e.
-                    MouseNewPos = MousePosition
+                    ' when this line runs, not taken from e, and converted to Panel1's.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y steps one pixel down from the last stored formNewPos.Y instead of
-                    ' following the pointer. For example, with Me.Top = 50, a piece whose Top is
-                    ' 40 is caught by the check (40 <= 51), and a stored Y of 40 becomes 41.
-                    ' formNewPos is one field for the whole form, so the step starts from the
-                    ' position last set for whichever piece moved before.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y steps one pixel down from the piece's own Top instead of
+                    ' following the pointer. For example, a piece whose Top is
+                    ' 0 is caught by the check (0 <= 1), and goes to 1.
+                    formNewPos.Y = triangle43_1.Top + 1
                     ' Location takes the whole Point, so X and Y change in one assignment.
                     triangle43_1.Location = formNewPos
                     ' formPos and MouseCurrentPos keep the last placed position and pointer
                     ' position. Every branch sets them the same way.
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_1.Left <= Me.Left + 1 Then
+                ElseIf triangle43_1.Left <= 1 Then
                     ' This branch is reached only when the piece is below the top limit.
-                    MouseNewPos = MousePosition
-                    ' X steps one pixel right from the last stored formNewPos.X, while Y follows
-                    ' the pointer. For example, with Me.Left = 200, a piece whose Left is 150 is
-                    ' caught (150 <= 201), and a stored X of 150 becomes 151.
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X steps one pixel right from the piece's own Left, while Y follows
+                    ' the pointer. For example, a piece whose Left is 0 is
+                    ' caught (0 <= 1), and goes to 1.
+                    formNewPos.X = triangle43_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_1.Location = formNewPos
                     formPos = formNewPos
@@ -54,7 +52,7 @@ Partial Public Class seul
                 Else
                     ' Free move: the piece's top-left corner goes straight to the pointer
                     ' position. There is no offset for where on the piece it was grabbed.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_1.Location = formNewPos
@@ -78,22 +76,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle43_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_2.Top + 1
                     triangle43_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_2.Location = formNewPos
@@ -115,22 +113,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle43_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_3.Top + 1
                     triangle43_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_3.Location = formNewPos
@@ -151,24 +149,23 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle43_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' The one-pixel step starts from the shared formNewPos, not from this piece's
-                    ' own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The one-pixel step starts from this piece's own Top.
+                    formNewPos.Y = triangle43_4.Top + 1
                     triangle43_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_4.Location = formNewPos
@@ -189,22 +186,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle43_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_5.Top + 1
                     triangle43_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_5.Location = formNewPos
@@ -225,22 +222,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle43_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle43_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle43_6.Top + 1
                     triangle43_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle43_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle43_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle43_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle43_6.Location = formNewPos
@@ -261,22 +258,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle44_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_1.Top + 1
                     triangle44_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_1.Location = formNewPos
@@ -297,22 +294,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle44_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_2.Top + 1
                     triangle44_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_2.Location = formNewPos
@@ -333,22 +330,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle44_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_3.Top + 1
                     triangle44_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_3.Location = formNewPos
@@ -369,22 +366,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle44_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_4.Top + 1
                     triangle44_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_4.Location = formNewPos
@@ -405,22 +402,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle44_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_5.Top + 1
                     triangle44_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_5.Location = formNewPos
@@ -441,22 +438,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle44_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle44_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle44_6.Top + 1
                     triangle44_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle44_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle44_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle44_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle44_6.Location = formNewPos
@@ -477,22 +474,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle45_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_1.Top + 1
                     triangle45_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_1.Location = formNewPos
@@ -513,22 +510,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle45_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_2.Top + 1
                     triangle45_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_2.Location = formNewPos
@@ -549,22 +546,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle45_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_3.Top + 1
                     triangle45_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_3.Location = formNewPos
@@ -585,22 +582,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle45_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_4.Top + 1
                     triangle45_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_4.Location = formNewPos
@@ -621,22 +618,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle45_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_5.Top + 1
                     triangle45_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_5.Location = formNewPos
@@ -657,22 +654,22 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                If triangle45_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle45_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle45_6.Top + 1
                     triangle45_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle45_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle45_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle45_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle45_6.Location = formNewPos
@@ -694,24 +691,24 @@ Partial Public Class seul
         If e.button = 1 Then
             'vérifiez si la sourie a été déjà pressé
             If _mouseDown Then
-                ' The limits compare this piece's Top and Left with the form's Top and Left plus
+                ' The limits compare this piece's Top and Left with Panel1's top and left edges plus
                 ' one pixel.
-                If triangle46_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle46_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_1.Top + 1
                     triangle46_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_1.Location = formNewPos

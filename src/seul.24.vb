@@ -18,32 +18,32 @@ Partial Public Class seul
             If _mouseDown Then
                 ' The top test comes before the left test. A piece that is near both edges at once
                 ' takes only the top branch, and its X still follows the pointer.
-                If triangle46_2.Top <= Me.Top + 1 Then
+                If triangle46_2.Top <= 1 Then
                     ' The pointer is sampled freshly on each event rather than taken from e, so X
                     ' follows the pointer's position at the moment the handler runs.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Near the top, Y is not taken from the pointer. It is pushed 1 pixel down
-                    ' from the last stored Y, so each move event while in this zone adds exactly 1
+                    ' from the piece's own Top, so each move event while in this zone adds exactly 1
                     ' pixel, however far the pointer travels.
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle46_2.Top + 1
                     triangle46_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_2.Left <= Me.Left + 1 Then
-                    ' Near the left edge, X is pushed 1 pixel right from the last stored X per
+                ElseIf triangle46_2.Left <= 1 Then
+                    ' Near the left edge, X is pushed 1 pixel right from the piece's own Left per
                     ' move event, while Y still follows the pointer.
-                    MouseNewPos = MousePosition
-                    ' X comes from the shared field, not from this piece. Starting from (120, 80),
-                    ' three move events in this branch give X = 121, 122, 123.
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X comes from this piece's own Left. Starting from (0, 80),
+                    ' two move events in this branch give X = 1, 2.
+                    formNewPos.X = triangle46_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
-                    ' In the free branch both coordinates come straight from MousePosition. The
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' In the free branch both coordinates come from MousePosition in Panel1. The
                     ' pointer's position becomes the piece's top-left corner, with no grab offset
                     ' kept.
                     formNewPos.X = MouseNewPos.X
@@ -67,24 +67,23 @@ Partial Public Class seul
         triangle46_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle46_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle46_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle46_3.Top + 1
                     triangle46_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_3.Location = formNewPos
@@ -103,24 +102,23 @@ Partial Public Class seul
         triangle46_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle46_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle46_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle46_4.Top + 1
                     triangle46_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_4.Location = formNewPos
@@ -139,24 +137,23 @@ Partial Public Class seul
         triangle46_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle46_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle46_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle46_5.Top + 1
                     triangle46_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_5.Location = formNewPos
@@ -175,24 +172,23 @@ Partial Public Class seul
         triangle46_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle46_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle46_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle46_6.Top + 1
                     triangle46_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle46_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle46_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle46_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle46_6.Location = formNewPos
@@ -211,24 +207,23 @@ Partial Public Class seul
         triangle47_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle47_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle47_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle47_1.Top + 1
                     triangle47_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_1.Location = formNewPos
@@ -247,24 +242,23 @@ Partial Public Class seul
         triangle47_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle47_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle47_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle47_2.Top + 1
                     triangle47_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_2.Location = formNewPos
@@ -283,24 +277,23 @@ Partial Public Class seul
         triangle47_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle47_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle47_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle47_3.Top + 1
                     triangle47_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_3.Location = formNewPos
@@ -319,24 +312,23 @@ Partial Public Class seul
         triangle47_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle47_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle47_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle47_4.Top + 1
                     triangle47_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_4.Location = formNewPos
@@ -355,24 +347,23 @@ Partial Public Class seul
         triangle47_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle47_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle47_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle47_5.Top + 1
                     triangle47_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_5.Location = formNewPos
@@ -391,24 +382,23 @@ Partial Public Class seul
         triangle47_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle47_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle47_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle47_6.Top + 1
                     triangle47_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle47_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle47_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle47_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle47_6.Location = formNewPos
@@ -427,24 +417,23 @@ Partial Public Class seul
         triangle48_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle48_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle48_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle48_1.Top + 1
                     triangle48_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_1.Location = formNewPos
@@ -463,24 +452,23 @@ Partial Public Class seul
         triangle48_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle48_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle48_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle48_2.Top + 1
                     triangle48_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_2.Location = formNewPos
@@ -499,24 +487,23 @@ Partial Public Class seul
         triangle48_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle48_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle48_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle48_3.Top + 1
                     triangle48_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_3.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_3.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_3.Location = formNewPos
@@ -535,24 +522,23 @@ Partial Public Class seul
         triangle48_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle48_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle48_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle48_4.Top + 1
                     triangle48_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_4.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_4.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_4.Location = formNewPos
@@ -571,24 +557,23 @@ Partial Public Class seul
         triangle48_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle48_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle48_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle48_5.Top + 1
                     triangle48_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_5.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_5.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_5.Location = formNewPos
@@ -607,24 +592,23 @@ Partial Public Class seul
         triangle48_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle48_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle48_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle48_6.Top + 1
                     triangle48_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle48_6.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle48_6.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle48_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle48_6.Location = formNewPos
@@ -643,24 +627,23 @@ Partial Public Class seul
         triangle49_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle49_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle49_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle49_1.Top + 1
                     triangle49_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle49_1.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_1.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_1.Location = formNewPos
@@ -679,24 +662,23 @@ Partial Public Class seul
         triangle49_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle49_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle49_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Increments the shared formNewPos.Y, which may have last been set by a
-                    ' different piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Increments the piece's own Top.
+                    formNewPos.Y = triangle49_2.Top + 1
                     triangle49_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf triangle49_2.Left <= Me.Left + 1 Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf triangle49_2.Left <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_2.Location = formNewPos

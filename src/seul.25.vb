@@ -15,34 +15,34 @@ Partial Public Class seul
         ' button together with the left one gives a different value and the piece does not move.
         If e.button = 1 Then
             If _mouseDown = True Then
-                ' Me.Top is the form's top on the screen. This case applies when the piece's Top
-                ' is at most one pixel below it. With Me.Top = 100, a piece at Top 101 takes this
-                ' case and one at 102 does not.
-                If Not (triangle49_3.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                ' The limit is Panel1's top edge. This case applies when the piece's Top
+                ' is at most one pixel below it: a piece at Top 1 takes this
+                ' case and one at 2 does not.
+                If Not (triangle49_3.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Here Y ignores the pointer and steps down one pixel per move event, while X
-                    ' still follows the pointer. For example, formNewPos.Y = 100 becomes 101, then
-                    ' 102 on the next event, until the top test stops matching.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' still follows the pointer. For example, a Top of 0 becomes 1, then
+                    ' 2 on the next event, until the top test stops matching.
+                    formNewPos.Y = triangle49_3.Top + 1
                     triangle49_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle49_3.Left > Me.Left + 1) Then
+                ElseIf Not (triangle49_3.Left > 1) Then
                     ' Left-edge case, reached only when the top test failed. It uses the same
-                    ' one-pixel rule as above, with Left and Me.Left in place of Top and Me.Top.
-                    MouseNewPos = MousePosition
-                    ' X steps right one pixel per event and is taken from formNewPos rather than
+                    ' one-pixel rule as above, with Left in place of Top.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    ' X steps right one pixel per event and is taken from the piece's own Left rather than
                     ' the pointer, while Y follows the pointer.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = triangle49_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' Free movement puts the piece's top-left corner exactly at the pointer's
-                    ' screen position, with no offset for where inside the piece it was grabbed.
-                    MouseNewPos = MousePosition
+                    ' position in Panel1, with no offset for where inside the piece it was grabbed.
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_3.Location = formNewPos
@@ -64,22 +64,22 @@ Partial Public Class seul
         triangle49_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle49_4.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle49_4.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_4.Top + 1
                     triangle49_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle49_4.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle49_4.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_4.Location = formNewPos
@@ -99,22 +99,22 @@ Partial Public Class seul
         triangle49_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle49_5.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle49_5.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_5.Top + 1
                     triangle49_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle49_5.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle49_5.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_5.Location = formNewPos
@@ -134,22 +134,22 @@ Partial Public Class seul
         triangle49_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle49_6.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle49_6.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle49_6.Top + 1
                     triangle49_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle49_6.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle49_6.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle49_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle49_6.Location = formNewPos
@@ -169,22 +169,22 @@ Partial Public Class seul
         triangle50_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle50_1.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle50_1.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_1.Top + 1
                     triangle50_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle50_1.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle50_1.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_1.Location = formNewPos
@@ -198,28 +198,28 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Drag handler for triangle50_2, matching triangle49_3_MouseMoveEvent. The one-pixel nudges
-    ''' build on the shared formNewPos.
+    ''' build on its own Top or Left.
     ''' </summary>
     Private Sub triangle50_2_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle50_2.MouseMoveEvent
         triangle50_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle50_2.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle50_2.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_2.Top + 1
                     triangle50_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle50_2.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle50_2.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_2.Location = formNewPos
@@ -238,22 +238,22 @@ Partial Public Class seul
         triangle50_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle50_3.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle50_3.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_3.Top + 1
                     triangle50_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle50_3.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle50_3.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_3.Location = formNewPos
@@ -273,22 +273,22 @@ Partial Public Class seul
         triangle50_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle50_4.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle50_4.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_4.Top + 1
                     triangle50_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle50_4.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle50_4.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_4.Location = formNewPos
@@ -308,22 +308,22 @@ Partial Public Class seul
         triangle50_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle50_5.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle50_5.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_5.Top + 1
                     triangle50_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle50_5.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle50_5.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_5.Location = formNewPos
@@ -343,22 +343,22 @@ Partial Public Class seul
         triangle50_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle50_6.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle50_6.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle50_6.Top + 1
                     triangle50_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle50_6.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle50_6.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle50_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle50_6.Location = formNewPos
@@ -377,22 +377,22 @@ Partial Public Class seul
         triangle51_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle51_1.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle51_1.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_1.Top + 1
                     triangle51_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle51_1.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle51_1.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_1.Location = formNewPos
@@ -412,22 +412,22 @@ Partial Public Class seul
         triangle51_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle51_2.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle51_2.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_2.Top + 1
                     triangle51_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle51_2.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle51_2.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_2.Location = formNewPos
@@ -447,22 +447,22 @@ Partial Public Class seul
         triangle51_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle51_3.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle51_3.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_3.Top + 1
                     triangle51_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle51_3.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle51_3.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_3.Location = formNewPos
@@ -481,22 +481,22 @@ Partial Public Class seul
         triangle51_4.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle51_4.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle51_4.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_4.Top + 1
                     triangle51_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle51_4.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle51_4.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_4.Location = formNewPos
@@ -515,22 +515,22 @@ Partial Public Class seul
         triangle51_5.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle51_5.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle51_5.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_5.Top + 1
                     triangle51_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle51_5.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle51_5.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_5.Location = formNewPos
@@ -550,22 +550,22 @@ Partial Public Class seul
         triangle51_6.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle51_6.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle51_6.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle51_6.Top + 1
                     triangle51_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle51_6.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle51_6.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle51_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle51_6.Location = formNewPos
@@ -579,28 +579,28 @@ Partial Public Class seul
 
     ''' <summary>
     ''' Same drag rules as triangle49_3_MouseMoveEvent, for triangle52_1. In the free case the
-    ''' pointer's screen position becomes the piece's Location as is.
+    ''' pointer's position in Panel1 becomes the piece's Location as is.
     ''' </summary>
     Private Sub triangle52_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle52_1.MouseMoveEvent
         triangle52_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle52_1.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle52_1.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_1.Top + 1
                     triangle52_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle52_1.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle52_1.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_1.Location = formNewPos
@@ -619,22 +619,22 @@ Partial Public Class seul
         triangle52_2.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle52_2.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle52_2.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_2.Top + 1
                     triangle52_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle52_2.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle52_2.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_2.Location = formNewPos
@@ -654,22 +654,22 @@ Partial Public Class seul
         triangle52_3.BringToFront()
         If e.button = 1 Then
             If _mouseDown = True Then
-                If Not (triangle52_3.Top > Me.Top + 1) Then
-                    MouseNewPos = MousePosition
+                If Not (triangle52_3.Top > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle52_3.Top + 1
                     triangle52_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
-                ElseIf Not (triangle52_3.Left > Me.Left + 1) Then
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                ElseIf Not (triangle52_3.Left > 1) Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
+                    formNewPos.X = triangle52_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     triangle52_3.Location = formNewPos

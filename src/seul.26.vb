@@ -20,24 +20,24 @@ Partial Public Class seul
                 ' The top test comes first. When the piece is within a pixel of both the top and
                 ' left limits, only this branch runs, so X keeps following the cursor and the left
                 ' limit is not applied.
-                If Me.triangle52_4.Top <= Me.Top + 1 Then
+                If Me.triangle52_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Y does not follow the cursor here. It moves one pixel down per move event
-                    ' from the last stored value, so it cannot move up while this branch holds.
-                    ' For example, five events at the edge take Y from 10 to 15.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' from the piece's own Top, so it cannot move up while this branch holds.
+                    ' For example, two events at the edge take Y from 0 to 2.
+                    formNewPos.Y = Me.triangle52_4.Top + 1
                     Me.triangle52_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle52_4.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle52_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     ' X does not follow the cursor here. It steps one pixel right per move event,
                     ' the mirror of the top branch. For example, X = 3 becomes 4.
-                    formNewPos.X = formNewPos.X + 1
+                    formNewPos.X = Me.triangle52_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle52_4.Location = formNewPos
                     formPos = formNewPos
@@ -46,7 +46,7 @@ Partial Public Class seul
                 Else
 
                     ' Free drag: both coordinates come straight from MousePosition.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle52_4.Location = formNewPos
@@ -74,23 +74,21 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle52_5.Top <= Me.Top + 1 Then
+                If Me.triangle52_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' As in every handler, the one-pixel step starts from the shared formNewPos,
-                    ' not from this piece's own Y.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' As in every handler, the one-pixel step starts from this piece's own Y.
+                    formNewPos.Y = Me.triangle52_5.Top + 1
                     Me.triangle52_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle52_5.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle52_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    ' The one-pixel step starts from the shared formNewPos, not from this piece's
-                    ' own X.
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    ' The one-pixel step starts from this piece's own X.
+                    formNewPos.X = Me.triangle52_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle52_5.Location = formNewPos
                     formPos = formNewPos
@@ -98,7 +96,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle52_5.Location = formNewPos
@@ -126,19 +124,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle52_6.Top <= Me.Top + 1 Then
+                If Me.triangle52_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle52_6.Top + 1
                     Me.triangle52_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle52_6.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle52_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle52_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle52_6.Location = formNewPos
                     formPos = formNewPos
@@ -146,7 +144,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle52_6.Location = formNewPos
@@ -172,19 +170,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle53_1.Top <= Me.Top + 1 Then
+                If Me.triangle53_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle53_1.Top + 1
                     Me.triangle53_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle53_1.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle53_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle53_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_1.Location = formNewPos
                     formPos = formNewPos
@@ -192,7 +190,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_1.Location = formNewPos
@@ -218,19 +216,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle53_2.Top <= Me.Top + 1 Then
+                If Me.triangle53_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle53_2.Top + 1
                     Me.triangle53_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle53_2.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle53_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle53_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_2.Location = formNewPos
                     formPos = formNewPos
@@ -238,7 +236,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_2.Location = formNewPos
@@ -264,19 +262,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle53_3.Top <= Me.Top + 1 Then
+                If Me.triangle53_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle53_3.Top + 1
                     Me.triangle53_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle53_3.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle53_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle53_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_3.Location = formNewPos
                     formPos = formNewPos
@@ -284,7 +282,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_3.Location = formNewPos
@@ -310,19 +308,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle53_4.Top <= Me.Top + 1 Then
+                If Me.triangle53_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle53_4.Top + 1
                     Me.triangle53_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle53_4.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle53_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle53_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_4.Location = formNewPos
                     formPos = formNewPos
@@ -330,7 +328,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_4.Location = formNewPos
@@ -356,19 +354,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle53_5.Top <= Me.Top + 1 Then
+                If Me.triangle53_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle53_5.Top + 1
                     Me.triangle53_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle53_5.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle53_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle53_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_5.Location = formNewPos
                     formPos = formNewPos
@@ -376,7 +374,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_5.Location = formNewPos
@@ -402,19 +400,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle53_6.Top <= Me.Top + 1 Then
+                If Me.triangle53_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle53_6.Top + 1
                     Me.triangle53_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle53_6.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle53_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle53_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_6.Location = formNewPos
                     formPos = formNewPos
@@ -422,7 +420,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle53_6.Location = formNewPos
@@ -448,19 +446,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle54_1.Top <= Me.Top + 1 Then
+                If Me.triangle54_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle54_1.Top + 1
                     Me.triangle54_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle54_1.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle54_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle54_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_1.Location = formNewPos
                     formPos = formNewPos
@@ -468,7 +466,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_1.Location = formNewPos
@@ -494,19 +492,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle54_2.Top <= Me.Top + 1 Then
+                If Me.triangle54_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle54_2.Top + 1
                     Me.triangle54_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle54_2.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle54_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle54_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_2.Location = formNewPos
                     formPos = formNewPos
@@ -514,7 +512,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_2.Location = formNewPos
@@ -540,19 +538,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle54_3.Top <= Me.Top + 1 Then
+                If Me.triangle54_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle54_3.Top + 1
                     Me.triangle54_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle54_3.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle54_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle54_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_3.Location = formNewPos
                     formPos = formNewPos
@@ -560,7 +558,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_3.Location = formNewPos
@@ -586,19 +584,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle54_4.Top <= Me.Top + 1 Then
+                If Me.triangle54_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle54_4.Top + 1
                     Me.triangle54_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle54_4.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle54_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle54_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_4.Location = formNewPos
                     formPos = formNewPos
@@ -606,7 +604,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_4.Location = formNewPos
@@ -632,19 +630,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle54_5.Top <= Me.Top + 1 Then
+                If Me.triangle54_5.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle54_5.Top + 1
                     Me.triangle54_5.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle54_5.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle54_5.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle54_5.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_5.Location = formNewPos
                     formPos = formNewPos
@@ -652,7 +650,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_5.Location = formNewPos
@@ -678,19 +676,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle54_6.Top <= Me.Top + 1 Then
+                If Me.triangle54_6.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle54_6.Top + 1
                     Me.triangle54_6.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle54_6.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle54_6.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle54_6.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_6.Location = formNewPos
                     formPos = formNewPos
@@ -698,7 +696,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle54_6.Location = formNewPos
@@ -724,19 +722,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle55_1.Top <= Me.Top + 1 Then
+                If Me.triangle55_1.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle55_1.Top + 1
                     Me.triangle55_1.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle55_1.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle55_1.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle55_1.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle55_1.Location = formNewPos
                     formPos = formNewPos
@@ -744,7 +742,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle55_1.Location = formNewPos
@@ -770,19 +768,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle55_2.Top <= Me.Top + 1 Then
+                If Me.triangle55_2.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle55_2.Top + 1
                     Me.triangle55_2.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle55_2.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle55_2.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle55_2.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle55_2.Location = formNewPos
                     formPos = formNewPos
@@ -790,7 +788,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle55_2.Location = formNewPos
@@ -816,19 +814,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle55_3.Top <= Me.Top + 1 Then
+                If Me.triangle55_3.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle55_3.Top + 1
                     Me.triangle55_3.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle55_3.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle55_3.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle55_3.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle55_3.Location = formNewPos
                     formPos = formNewPos
@@ -836,7 +834,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle55_3.Location = formNewPos
@@ -863,19 +861,19 @@ Partial Public Class seul
 
             If _mouseDown = True Then
 
-                If Me.triangle55_4.Top <= Me.Top + 1 Then
+                If Me.triangle55_4.Top <= 1 Then
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = Me.triangle55_4.Top + 1
                     Me.triangle55_4.Location = formNewPos
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
 
-                ElseIf Me.triangle55_4.Left <= Me.Left + 1 Then
+                ElseIf Me.triangle55_4.Left <= 1 Then
 
-                    MouseNewPos = MousePosition
-                    formNewPos.X = formNewPos.X + 1
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    formNewPos.X = Me.triangle55_4.Left + 1
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle55_4.Location = formNewPos
                     formPos = formNewPos
@@ -883,7 +881,7 @@ Partial Public Class seul
 
                 Else
 
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     formNewPos.Y = MouseNewPos.Y
                     Me.triangle55_4.Location = formNewPos

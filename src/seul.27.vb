@@ -15,15 +15,15 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            ' Compares the piece's Top with the form's own Top plus one pixel. Once the piece
+            ' Compares the piece's Top with Panel1's top edge plus one pixel. Once the piece
             ' reaches that line, it stops following the pointer vertically.
-            If triangle55_5.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle55_5.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                ' Moves the piece down one pixel per move event from its last set Y, instead of
-                ' taking the pointer's Y. Example: formNewPos (120, 40) with the pointer at (130,
-                ' 35) gives (130, 41).
-                formNewPos.Y += 1
+                ' Moves the piece down one pixel per move event from its own Top, instead of
+                ' taking the pointer's Y. Example: the piece at (120, 0) with the pointer at (130,
+                ' 0) gives (130, 1).
+                formNewPos.Y = triangle55_5.Top + 1
                 triangle55_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
@@ -32,17 +32,17 @@ Partial Public Class seul
             End If
             ' Same rule on the left side: X steps right one pixel per event and Y follows the
             ' pointer. This is reached only when the top check did not apply.
-            If triangle55_5.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                ' Example: formNewPos (40, 200) with the pointer at (30, 210) gives (41, 210).
-                formNewPos.X += 1
+            If triangle55_5.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                ' Example: the piece at (1, 200) with the pointer at (0, 210) gives (2, 210).
+                formNewPos.X = triangle55_5.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle55_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             ' Free move: the piece's top-left corner goes to the pointer position as read, with no
             ' offset for where inside the piece it was grabbed. A pointer at (300, 250) puts the
             ' piece at (300, 250).
@@ -65,25 +65,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle55_6.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle55_6.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle55_6.Top + 1
                 triangle55_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle55_6.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle55_6.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle55_6.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle55_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle55_6.Location = formNewPos
@@ -94,7 +94,7 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Same drag rules as triangle55_5, applied to triangle56_1. It shares formNewPos with every
-    ''' other piece, so an edge nudge starts from the last placement of any piece.
+    ''' other piece; an edge nudge starts from its own Top or Left.
     ''' </summary>
     Private Sub triangle56_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle56_1.MouseMoveEvent
         triangle56_1.BringToFront()
@@ -102,25 +102,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle56_1.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle56_1.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle56_1.Top + 1
                 triangle56_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle56_1.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle56_1.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle56_1.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle56_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle56_1.Location = formNewPos
@@ -139,25 +139,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle56_2.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle56_2.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle56_2.Top + 1
                 triangle56_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle56_2.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle56_2.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle56_2.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle56_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle56_2.Location = formNewPos
@@ -176,25 +176,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle56_3.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle56_3.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle56_3.Top + 1
                 triangle56_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle56_3.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle56_3.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle56_3.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle56_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle56_3.Location = formNewPos
@@ -212,25 +212,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle56_4.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle56_4.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle56_4.Top + 1
                 triangle56_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle56_4.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle56_4.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle56_4.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle56_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle56_4.Location = formNewPos
@@ -249,25 +249,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle56_5.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle56_5.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle56_5.Top + 1
                 triangle56_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle56_5.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle56_5.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle56_5.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle56_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle56_5.Location = formNewPos
@@ -278,7 +278,7 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Same drag rules as triangle55_5, applied to triangle56_6. Edge limits are measured against
-    ''' the form's Top and Left plus one.
+    ''' Panel1's top and left edges plus one.
     ''' </summary>
     Private Sub triangle56_6_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle56_6.MouseMoveEvent
         triangle56_6.BringToFront()
@@ -286,25 +286,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle56_6.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle56_6.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle56_6.Top + 1
                 triangle56_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle56_6.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle56_6.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle56_6.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle56_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle56_6.Location = formNewPos
@@ -323,25 +323,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle57_1.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle57_1.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle57_1.Top + 1
                 triangle57_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle57_1.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle57_1.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle57_1.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle57_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle57_1.Location = formNewPos
@@ -360,25 +360,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle57_2.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle57_2.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle57_2.Top + 1
                 triangle57_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle57_2.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle57_2.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle57_2.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle57_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle57_2.Location = formNewPos
@@ -388,8 +388,8 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle55_5. It shares formNewPos with every other piece, so an edge
-    ''' nudge starts from the last placement of any piece.
+    ''' Same drag rules as triangle55_5. It shares formNewPos with every other piece; an edge
+    ''' nudge starts from its own Top or Left.
     ''' </summary>
     Private Sub triangle57_3_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle57_3.MouseMoveEvent
         triangle57_3.BringToFront()
@@ -397,25 +397,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle57_3.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle57_3.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle57_3.Top + 1
                 triangle57_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle57_3.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle57_3.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle57_3.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle57_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle57_3.Location = formNewPos
@@ -434,25 +434,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle57_4.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle57_4.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle57_4.Top + 1
                 triangle57_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle57_4.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle57_4.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle57_4.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle57_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle57_4.Location = formNewPos
@@ -470,25 +470,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle57_5.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle57_5.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle57_5.Top + 1
                 triangle57_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle57_5.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle57_5.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle57_5.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle57_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle57_5.Location = formNewPos
@@ -507,25 +507,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle57_6.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle57_6.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle57_6.Top + 1
                 triangle57_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle57_6.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle57_6.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle57_6.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle57_6.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle57_6.Location = formNewPos
@@ -536,7 +536,7 @@ Partial Public Class seul
     End Sub
     ''' <summary>
     ''' Same drag rules as triangle55_5, applied to triangle58_1. Edge limits are measured against
-    ''' the form's Top and Left plus one.
+    ''' Panel1's top and left edges plus one.
     ''' </summary>
     Private Sub triangle58_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle58_1.MouseMoveEvent
         triangle58_1.BringToFront()
@@ -544,25 +544,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle58_1.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle58_1.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle58_1.Top + 1
                 triangle58_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle58_1.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle58_1.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle58_1.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle58_1.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle58_1.Location = formNewPos
@@ -581,25 +581,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle58_2.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle58_2.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle58_2.Top + 1
                 triangle58_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle58_2.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle58_2.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle58_2.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle58_2.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle58_2.Location = formNewPos
@@ -618,25 +618,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle58_3.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle58_3.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle58_3.Top + 1
                 triangle58_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle58_3.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle58_3.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle58_3.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle58_3.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle58_3.Location = formNewPos
@@ -646,8 +646,8 @@ Partial Public Class seul
         End If
     End Sub
     ''' <summary>
-    ''' Same drag rules as triangle55_5. It shares formNewPos with every other piece, so an edge
-    ''' nudge starts from the last placement of any piece.
+    ''' Same drag rules as triangle55_5. It shares formNewPos with every other piece; an edge
+    ''' nudge starts from its own Top or Left.
     ''' </summary>
     Private Sub triangle58_4_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle58_4.MouseMoveEvent
         triangle58_4.BringToFront()
@@ -655,25 +655,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle58_4.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle58_4.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle58_4.Top + 1
                 triangle58_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle58_4.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle58_4.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle58_4.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle58_4.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle58_4.Location = formNewPos
@@ -692,25 +692,25 @@ Partial Public Class seul
             Return
         End If
         If _mouseDown Then
-            If triangle58_5.Top <= Top + 1 Then
-                MouseNewPos = MousePosition
+            If triangle58_5.Top <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
                 formNewPos.X = MouseNewPos.X
-                formNewPos.Y += 1
+                formNewPos.Y = triangle58_5.Top + 1
                 triangle58_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            If triangle58_5.Left <= Left + 1 Then
-                MouseNewPos = MousePosition
-                formNewPos.X += 1
+            If triangle58_5.Left <= 1 Then
+                MouseNewPos = Panel1.PointToClient(MousePosition)
+                formNewPos.X = triangle58_5.Left + 1
                 formNewPos.Y = MouseNewPos.Y
                 triangle58_5.Location = formNewPos
                 formPos = formNewPos
                 MouseCurrentPos = MouseNewPos
                 Return
             End If
-            MouseNewPos = MousePosition
+            MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             formNewPos.Y = MouseNewPos.Y
             triangle58_5.Location = formNewPos

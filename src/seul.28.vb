@@ -17,20 +17,19 @@ Partial Public Class seul
         If e.button = 1 Then
             If _mouseDown Then
                 ' The top test comes first. When the piece is at both edges, this event only
-                ' nudges it downward and never reaches the left test. Example: with Me.Top = 100,
-                ' a piece Top of 101 takes this branch and 102 does not.
-                If triangle58_6.Top <= Me.Top + 1 Then
+                ' nudges it downward and never reaches the left test. Example:
+                ' a piece Top of 1 takes this branch and 2 does not.
+                If triangle58_6.Top <= 1 Then
                     ' The cursor is read fresh from MousePosition, not taken from e.
-                    MouseNewPos = MousePosition
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     ' X follows the cursor but Y ignores it.
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows by one from the last written value. Each move event while the test
-                    ' holds pushes the piece one pixel down. Example: with formNewPos at (120, 40)
-                    ' and the cursor at (300, 15), the piece goes to (300, 41), and the next such
-                    ' event gives (x, 42). Because formNewPos is shared, the starting Y is the one
-                    ' last written for any piece.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' Y grows by one from the piece's own Top. Each move event while the test
+                    ' holds pushes the piece one pixel down. Example: with the piece at (120, 0)
+                    ' and the cursor at (300, 0), the piece goes to (300, 1), and the next such
+                    ' event gives (x, 2).
+                    formNewPos.Y = triangle58_6.Top + 1
                     triangle58_6.Location = formNewPos
 
                     ' These copies record the position just applied and the cursor that produced
@@ -39,13 +38,13 @@ Partial Public Class seul
                     MouseCurrentPos = MouseNewPos
                 Else
                     ' This is reached only when the top test failed. It uses the same one-pixel
-                    ' margin, against the form's Left.
-                    If triangle58_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    ' margin, against Panel1's left edge.
+                    If triangle58_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        ' This mirrors the top case with the axes swapped. Example: formNewPos at
-                        ' (5, 200) and the cursor at (2, 260) put the piece at (6, 260).
-                        formNewPos.X = formNewPos.X + 1
+                        ' This mirrors the top case with the axes swapped. Example: the piece at
+                        ' (1, 200) and the cursor at (0, 260) put the piece at (2, 260).
+                        formNewPos.X = triangle58_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle58_6.Location = formNewPos
 
@@ -53,7 +52,7 @@ Partial Public Class seul
                         MouseCurrentPos = MouseNewPos
                     Else
                         ' Away from both edges, the piece follows the cursor directly.
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -80,29 +79,28 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle59_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    ' This nudge starts from the Y last written for any piece, not from
-                    ' triangle59_1's own Top.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' This nudge starts from triangle59_1's own Top.
+                    formNewPos.Y = triangle59_1.Top + 1
                     triangle59_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle59_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle59_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle59_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle59_1.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -124,28 +122,28 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle59_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    ' The one-pixel step builds on the shared formNewPos.Y.
-                    formNewPos.Y = formNewPos.Y + 1
+                    ' The one-pixel step builds on the piece's own Top.
+                    formNewPos.Y = triangle59_2.Top + 1
                     triangle59_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle59_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle59_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle59_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle59_2.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -168,27 +166,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle59_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_3.Top + 1
                     triangle59_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle59_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle59_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle59_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle59_3.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -211,27 +209,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle59_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_4.Top + 1
                     triangle59_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle59_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle59_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle59_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle59_4.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -254,27 +252,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle59_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_5.Top + 1
                     triangle59_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle59_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle59_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle59_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle59_5.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -296,29 +294,28 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle59_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle59_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle59_6.Top + 1
                     triangle59_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle59_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle59_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        ' The X nudge starts from the shared formNewPos.X, which may have been set
-                        ' while another piece was dragged.
-                        formNewPos.X = formNewPos.X + 1
+                        ' The X nudge starts from the piece's own Left.
+                        formNewPos.X = triangle59_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle59_6.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -340,27 +337,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle60_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_1.Top + 1
                     triangle60_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle60_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle60_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle60_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle60_1.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -382,27 +379,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle60_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_2.Top + 1
                     triangle60_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle60_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle60_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle60_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle60_2.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -424,27 +421,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle60_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_3.Top + 1
                     triangle60_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle60_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle60_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle60_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle60_3.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -466,27 +463,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle60_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_4.Top + 1
                     triangle60_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle60_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle60_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle60_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle60_4.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -509,27 +506,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle60_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_5.Top + 1
                     triangle60_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle60_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle60_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle60_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle60_5.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -551,27 +548,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle60_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle60_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle60_6.Top + 1
                     triangle60_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle60_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle60_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle60_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle60_6.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -593,27 +590,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle61_1.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_1.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_1.Top + 1
                     triangle61_1.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle61_1.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle61_1.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle61_1.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle61_1.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -635,27 +632,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle61_2.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_2.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_2.Top + 1
                     triangle61_2.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle61_2.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle61_2.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle61_2.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle61_2.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -677,27 +674,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle61_3.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_3.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_3.Top + 1
                     triangle61_3.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle61_3.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle61_3.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle61_3.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle61_3.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -719,27 +716,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle61_4.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_4.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_4.Top + 1
                     triangle61_4.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle61_4.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle61_4.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle61_4.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle61_4.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -761,27 +758,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle61_5.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_5.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_5.Top + 1
                     triangle61_5.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle61_5.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle61_5.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle61_5.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle61_5.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y
@@ -804,27 +801,27 @@ Partial Public Class seul
 
         If e.button = 1 Then
             If _mouseDown Then
-                If triangle61_6.Top <= Me.Top + 1 Then
-                    MouseNewPos = MousePosition
+                If triangle61_6.Top <= 1 Then
+                    MouseNewPos = Panel1.PointToClient(MousePosition)
 
                     formNewPos.X = MouseNewPos.X
-                    formNewPos.Y = formNewPos.Y + 1
+                    formNewPos.Y = triangle61_6.Top + 1
                     triangle61_6.Location = formNewPos
 
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 Else
-                    If triangle61_6.Left <= Me.Left + 1 Then
-                        MouseNewPos = MousePosition
+                    If triangle61_6.Left <= 1 Then
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
-                        formNewPos.X = formNewPos.X + 1
+                        formNewPos.X = triangle61_6.Left + 1
                         formNewPos.Y = MouseNewPos.Y
                         triangle61_6.Location = formNewPos
 
                         formPos = formNewPos
                         MouseCurrentPos = MouseNewPos
                     Else
-                        MouseNewPos = MousePosition
+                        MouseNewPos = Panel1.PointToClient(MousePosition)
 
                         formNewPos.X = MouseNewPos.X
                         formNewPos.Y = MouseNewPos.Y

@@ -678,14 +678,14 @@ Partial Public Class seul
                 ' The top test runs before the left test. A tile that meets both conditions gets
                 ' only the vertical nudge in that event. The left-edge rule applies only in events
                 ' where this test fails.
-                If Me.triangle1_1.Top <= Me.Top + 1 Then
+                If Me.triangle1_1.Top <= 1 Then
                     ' The cursor is still sampled so that X keeps tracking it along the edge.
-                    Me.MouseNewPos = MousePosition
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
-                    ' Y ignores the cursor here and moves down one pixel from the previous target
-                    ' on each event. For example, a previous target Y of 40 gives 41, and a
-                    ' further move gives 42. This repeats until the top test no longer matches.
-                    Me.formNewPos.Y = Me.formNewPos.Y + 1
+                    ' Y ignores the cursor here and moves down one pixel from the tile's own Top
+                    ' on each event. For example, a Top of 0 gives 1, and a
+                    ' further move gives 2. This repeats until the top test no longer matches.
+                    Me.formNewPos.Y = Me.triangle1_1.Top + 1
                     ' Location is assigned as a whole Point, so X and Y change together in one
                     ' move.
                     Me.triangle1_1.Location = formNewPos
@@ -693,12 +693,12 @@ Partial Public Class seul
                     ' just applied.
                     Me.formPos = formNewPos
                     Me.MouseCurrentPos = MouseNewPos
-                ElseIf Me.triangle1_1.Left <= Me.Left + 10 Then
-                    Me.MouseNewPos = MousePosition
+                ElseIf Me.triangle1_1.Left <= 10 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     ' This mirrors the top-edge rule on the other axis. X moves right one pixel
-                    ' from the previous target, while Y follows the cursor. For example, a
-                    ' previous target X of 5 gives 6.
-                    Me.formNewPos.X = Me.formNewPos.X + 1
+                    ' from the tile's own Left, while Y follows the cursor. For example, a
+                    ' Left of 5 gives 6.
+                    Me.formNewPos.X = Me.triangle1_1.Left + 1
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_1.Location = formNewPos
                     Me.formPos = formNewPos
@@ -707,7 +707,7 @@ Partial Public Class seul
                     ' Neither edge rule matched. The tile's top-left corner goes straight to the
                     ' cursor position, so the point where the tile was grabbed is not kept under
                     ' the cursor.
-                    Me.MouseNewPos = MousePosition
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_1.Location = formNewPos
@@ -731,19 +731,18 @@ Partial Public Class seul
         Me.triangle1_2.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If Me.triangle1_2.Top <= Me.Top + 1 Then
-                    Me.MouseNewPos = MousePosition
+                If Me.triangle1_2.Top <= 1 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
-                    ' The one-pixel step starts from the shared target, which may have been last
-                    ' written while another tile was being moved.
-                    Me.formNewPos.Y = Me.formNewPos.Y + 1
+                    ' The one-pixel step starts from the tile's own Top.
+                    Me.formNewPos.Y = Me.triangle1_2.Top + 1
                     Me.triangle1_2.Location = formNewPos
                     Me.formPos = formNewPos
                     Me.MouseCurrentPos = MouseNewPos
-                ElseIf Me.triangle1_2.Left <= Me.Left + 1 Then
-                    Me.MouseNewPos = MousePosition
-                    ' X moves right one pixel from the shared target, and Y follows the cursor.
-                    Me.formNewPos.X = Me.formNewPos.X + 1
+                ElseIf Me.triangle1_2.Left <= 1 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    ' X moves right one pixel from the tile's own Left, and Y follows the cursor.
+                    Me.formNewPos.X = Me.triangle1_2.Left + 1
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_2.Location = formNewPos
                     Me.formPos = formNewPos
@@ -751,7 +750,7 @@ Partial Public Class seul
                 Else
                     ' Free follow: the tile's top-left corner is placed at the sampled cursor
                     ' position.
-                    Me.MouseNewPos = MousePosition
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_2.Location = formNewPos
@@ -773,26 +772,26 @@ Partial Public Class seul
         Me.triangle1_3.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If Me.triangle1_3.Top <= Me.Top + 1 Then
-                    Me.MouseNewPos = MousePosition
+                If Me.triangle1_3.Top <= 1 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
-                    ' Y moves down one pixel from the shared target, and X keeps following the
+                    ' Y moves down one pixel from the tile's own Top, and X keeps following the
                     ' cursor.
-                    Me.formNewPos.Y = Me.formNewPos.Y + 1
+                    Me.formNewPos.Y = Me.triangle1_3.Top + 1
                     Me.triangle1_3.Location = formNewPos
                     Me.formPos = formNewPos
                     Me.MouseCurrentPos = MouseNewPos
-                ElseIf Me.triangle1_3.Left <= Me.Left + 1 Then
-                    Me.MouseNewPos = MousePosition
-                    ' X moves right one pixel from the shared target, and Y keeps following the
+                ElseIf Me.triangle1_3.Left <= 1 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    ' X moves right one pixel from the tile's own Left, and Y keeps following the
                     ' cursor.
-                    Me.formNewPos.X = Me.formNewPos.X + 1
+                    Me.formNewPos.X = Me.triangle1_3.Left + 1
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_3.Location = formNewPos
                     Me.formPos = formNewPos
                     Me.MouseCurrentPos = MouseNewPos
                 Else
-                    Me.MouseNewPos = MousePosition
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_3.Location = formNewPos
@@ -814,26 +813,26 @@ Partial Public Class seul
         Me.triangle1_4.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If Me.triangle1_4.Top <= Me.Top + 1 Then
-                    Me.MouseNewPos = MousePosition
+                If Me.triangle1_4.Top <= 1 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
-                    ' Y moves down one pixel from the shared target, and X keeps following the
+                    ' Y moves down one pixel from the tile's own Top, and X keeps following the
                     ' cursor.
-                    Me.formNewPos.Y = Me.formNewPos.Y + 1
+                    Me.formNewPos.Y = Me.triangle1_4.Top + 1
                     Me.triangle1_4.Location = formNewPos
                     Me.formPos = formNewPos
                     Me.MouseCurrentPos = MouseNewPos
-                ElseIf Me.triangle1_4.Left <= Me.Left + 1 Then
-                    Me.MouseNewPos = MousePosition
-                    ' X moves right one pixel from the shared target, and Y keeps following the
+                ElseIf Me.triangle1_4.Left <= 1 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    ' X moves right one pixel from the tile's own Left, and Y keeps following the
                     ' cursor.
-                    Me.formNewPos.X = Me.formNewPos.X + 1
+                    Me.formNewPos.X = Me.triangle1_4.Left + 1
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_4.Location = formNewPos
                     Me.formPos = formNewPos
                     Me.MouseCurrentPos = MouseNewPos
                 Else
-                    Me.MouseNewPos = MousePosition
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_4.Location = formNewPos
@@ -855,26 +854,26 @@ Partial Public Class seul
         Me.triangle1_5.BringToFront()
         If e.button = 1 Then
             If Me._mouseDown = True Then
-                If Me.triangle1_5.Top <= Me.Top + 1 Then
-                    Me.MouseNewPos = MousePosition
+                If Me.triangle1_5.Top <= 1 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
-                    ' Y moves down one pixel from the shared target, and X keeps following the
+                    ' Y moves down one pixel from the tile's own Top, and X keeps following the
                     ' cursor.
-                    Me.formNewPos.Y = Me.formNewPos.Y + 1
+                    Me.formNewPos.Y = Me.triangle1_5.Top + 1
                     Me.triangle1_5.Location = formNewPos
                     Me.formPos = formNewPos
                     Me.MouseCurrentPos = MouseNewPos
-                ElseIf Me.triangle1_5.Left <= Me.Left + 1 Then
-                    Me.MouseNewPos = MousePosition
-                    ' X moves right one pixel from the shared target, and Y keeps following the
+                ElseIf Me.triangle1_5.Left <= 1 Then
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
+                    ' X moves right one pixel from the tile's own Left, and Y keeps following the
                     ' cursor.
-                    Me.formNewPos.X = Me.formNewPos.X + 1
+                    Me.formNewPos.X = Me.triangle1_5.Left + 1
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_5.Location = formNewPos
                     Me.formPos = formNewPos
                     Me.MouseCurrentPos = MouseNewPos
                 Else
-                    Me.MouseNewPos = MousePosition
+                    Me.MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     Me.formNewPos.X = Me.MouseNewPos.X
                     Me.formNewPos.Y = Me.MouseNewPos.Y
                     Me.triangle1_5.Location = formNewPos
