@@ -103,4 +103,28 @@ Public Class MissingHandlerTests
         End Try
     End Sub
 
+    ' Issue 19: a left press, then a move of the cursor over the board; the tile's MouseMove puts
+    ' its top-left corner on the cursor, wherever the board sits on the screen.
+    <Fact>
+    Public Sub Jeua2DraggedTileFollowsTheCursor()
+        FromExeFolder()
+        Dim p As New jeua2
+        p.Show()
+        Application.DoEvents()
+        Dim curseur = Cursor.Position
+        Try
+            Dim tuile = p.triangle8_2
+            tuile.Visible = True
+            tuile.Location = New Drawing.Point(300, 300)
+            Dim appuie = New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)
+            GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(tuile, {appuie})
+            Cursor.Position = p.Panel1.PointToScreen(New Drawing.Point(400, 350))
+            GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(tuile, {appuie})
+            Assert.Equal(Cursor.Position, tuile.Parent.PointToScreen(tuile.Location))
+        Finally
+            Cursor.Position = curseur
+            p.Close()
+        End Try
+    End Sub
+
 End Class
