@@ -18,7 +18,7 @@ Partial Public Class seul
             Exit Sub
         End If
 
-        ' The left button ends the drag. The drop is evaluated whichever button was released.
+        ' The left button ends the drag. The drop is evaluated for any button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -2,11 +2,12 @@ Partial Public Class jeua2
     Inherits Form
 
     ''' <summary>
-    ''' Handles every mouse release on triangle13_1. It snaps the piece next to an already placed
-    ''' piece whose touching edge has a matching colour, checks its other neighbours, and opens a
-    ''' calculseul window with the exercises those edges form. The three placements are tried in
-    ''' order: next to a piece on its left (trg1), next to a piece on its right (trg2), then above a
-    ''' piece (trg3). A later one is tried only when no earlier one snapped.
+    ''' Handles every mouse release on triangle13_1. After a left release it snaps the piece next to
+    ''' an already placed piece whose touching edge has a matching colour, checks its other
+    ''' neighbours, and opens a calculseul window with the exercises those edges form. The three
+    ''' placements are tried in order: next to a piece on its left (trg1), next to a piece on its
+    ''' right (trg2), then above a piece (trg3). A later one is tried only when no earlier one
+    ''' snapped.
     ''' </summary>
     Private Sub triangle13_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle13_1.MouseUpEvent
         ' A right-button release swaps triangle13_1 for triangle13_2. The placement logic below does

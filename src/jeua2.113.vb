@@ -27,8 +27,8 @@ Partial Public Class jeua2
         End If
 
 
-        ' Button value 1 only clears _mouseDown; the code below handles placement whatever the
-        ' button.
+        ' Button value 1 only clears _mouseDown; the code below handles placement for any button but
+        ' the right one.
         If (e.button = 1) Then
             _mouseDown = False
         End If

@@ -17,7 +17,8 @@ Partial Public Class jeua2
         End If
 
         If e.button = 1 Then
-            ' A left release ends the drag. The placement test that follows runs for any button.
+            ' A left release ends the drag. The placement test that follows runs for any button but
+            ' the right one.
             _mouseDown = False
 
 

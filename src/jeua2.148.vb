@@ -22,7 +22,7 @@ Partial Public Class jeua2
 
         If eventArgs.Button = 1 Then
 
-            ' The placement checks below run for any button, not only after a left-button release.
+            ' The placement checks below run for any button but the right one.
             _mouseDown = False
 
         End If

@@ -15,8 +15,8 @@ Partial Public Class jeua2
             triangle29_2.BringToFront()
             Exit Sub
         End If
-        ' Button 1 only clears _mouseDown to end the drag. The placement checks below run
-        ' whichever button was released.
+        ' Button 1 only clears _mouseDown to end the drag. The placement checks below run for any
+        ' button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

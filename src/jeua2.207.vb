@@ -12,7 +12,8 @@ Partial Public Class jeua2
             triangle30_6.BringToFront()
             Exit Sub
         End If
-        ' Only a left release ends the drag; the placement checks below run for either button.
+        ' Only a left release ends the drag; the placement checks below run for any button but the
+        ' right one.
         If e.button = 1 Then _mouseDown = False
         ' All nine flags are reset on every release. The later blocks and the counter read them to
         ' know which placement and which neighbours were found during this drop.

@@ -19,7 +19,8 @@ Partial Public Class jeua2
             triangle33_2.BringToFront()
             Exit Sub
         End If
-        ' A left release ends the drag. The placement logic below still runs for either button.
+        ' A left release ends the drag. The placement logic below runs for any button but the right
+        ' one.
         If e.button = 1 Then _mouseDown = False
         ' These flags are not local to this sub and keep their values between releases, so all
         ' nine are cleared first. For each of the three ways to attach, they record whether the

@@ -18,8 +18,8 @@ Partial Public Class jeua2
 
 
 
-            ' The left button ends the drag. The placement checks below still run for either
-            ' button.
+            ' The left button ends the drag. The placement checks below run for any button but the
+            ' right one.
             _mouseDown = False
 
         End If

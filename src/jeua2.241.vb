@@ -20,7 +20,8 @@ Partial Public Class jeua2
             Exit Sub
         End If
 
-        ' Button 1 ends the drag started on mouse down. The placement logic runs for every button.
+        ' Button 1 ends the drag started on mouse down. The placement logic runs for every button
+        ' but the right one.
         If e.button = 1 Then
             _mouseDown = False
 

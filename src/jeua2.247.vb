@@ -878,8 +878,7 @@ Partial Public Class jeua2
             compteur.Text = compteurtriangle
         End If
 
-        ' When no anchor is found, the piece returns to triangle37_2's position. This also happens
-        ' after a right-click, since that branch does not leave the handler.
+        ' When no anchor is found, the piece returns to triangle37_2's position.
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             triangle37_3.Top = triangle37_2.Top
             triangle37_3.Left = triangle37_2.Left

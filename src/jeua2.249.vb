@@ -17,8 +17,8 @@ Partial Public Class jeua2
             Exit Sub
         End If
         If e.button = 1 Then
-            ' Only a left-button release clears _mouseDown. The snap logic below runs for either
-            ' button.
+            ' Only a left-button release clears _mouseDown. The snap logic below runs for any button
+            ' but the right one.
             _mouseDown = False
         End If
         ' These flags are form-level and would otherwise carry over from the previous drop. They

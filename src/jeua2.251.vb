@@ -2,10 +2,10 @@ Partial Public Class jeua2
     Inherits Form
 
     ''' <summary>
-    ''' Runs on every mouse release over triangle38_1. It tries to snap the piece beside, or above,
-    ''' a placed piece, checks edge colours against every neighbour it would touch, then opens one
-    ''' calculation window and counts the piece. A colour mismatch or an overlap sends the piece
-    ''' back to triangle38_2's position and leaves the counter unchanged.
+    ''' Runs on every mouse release over triangle38_1. After a left release it tries to snap the
+    ''' piece beside, or above, a placed piece, checks edge colours against every neighbour it would
+    ''' touch, then opens one calculation window and counts the piece. A colour mismatch or an
+    ''' overlap sends the piece back to triangle38_2's position and leaves the counter unchanged.
     ''' </summary>
     Private Sub triangle38_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle38_1.MouseUpEvent
         ' The right button swaps the visible control for triangle38_2, and the placement checks

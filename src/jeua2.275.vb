@@ -16,8 +16,7 @@ Partial Public Class jeua2
             triangle42_2.BringToFront()
             Exit Sub
         End If
-        ' Button 1 ends the drag. The placement checks below still run on every mouse-up, whatever
-        ' the button.
+        ' Button 1 ends the drag. The placement checks below run for any button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

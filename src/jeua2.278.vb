@@ -2,9 +2,9 @@ Partial Public Class jeua2
     Inherits Form
 
     ''' <summary>
-    ''' This runs on every release over triangle42_4. It checks where the piece landed against
-    ''' placed pieces, snaps it, and opens a calculseul window with one to three operations built
-    ''' from the touching edge digits.
+    ''' This runs on every release over triangle42_4. After a left release it checks where the piece
+    ''' landed against placed pieces, snaps it, and opens a calculseul window with one to three
+    ''' operations built from the touching edge digits.
     ''' </summary>
     Private Sub triangle42_4_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle42_4.MouseUpEvent
 

@@ -18,7 +18,8 @@ Partial Public Class jeua2
             Exit Sub
 
         End If
-        ' The left-button release ends the drag. Placement is checked for every button.
+        ' The left-button release ends the drag. Placement is checked for every button but the right
+        ' one.
         If e.button = 1 Then
 
             _mouseDown = False

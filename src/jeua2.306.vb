@@ -11,8 +11,8 @@ Partial Public Class jeua2
             Exit Sub
         End If
 
-        ' Only a left-button release clears the drag flag. Everything after this line runs
-        ' whichever button was released.
+        ' Only a left-button release clears the drag flag. Everything after this line runs for any
+        ' button but the right one.
         If e.button = 1 Then _mouseDown = False
         ' These flags are not declared in this handler, so they still hold the last drop's values.
         ' Clearing them first stops an earlier result from opening a worksheet or raising the

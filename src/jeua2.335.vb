@@ -2,9 +2,9 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Runs on each mouse release over triangle52_1. The tile is first tried against the right
-    ''' side of a placed tile, then its left side, then its top. Each later attempt runs only
-    ''' when the earlier ones found no snap.
+    ''' Runs on each mouse release over triangle52_1. After a left release the tile is first tried
+    ''' against the right side of a placed tile, then its left side, then its top. Each later
+    ''' attempt runs only when the earlier ones found no snap.
     ''' </summary>
     Private Sub triangle52_1_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle52_1.MouseUpEvent
         ' A right click swaps in triangle52_2 and brings it to the front. The snapping checks below

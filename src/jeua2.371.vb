@@ -19,8 +19,8 @@ Partial Public Class jeua2
 
         End If
 
-        ' The left button release clears _mouseDown. The placement checks below run whatever
-        ' button was released.
+        ' The left button release clears _mouseDown. The placement checks below run for any button
+        ' but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -20,8 +20,8 @@ Partial Public Class jeua2
             triangle58_4.BringToFront()
             Exit Sub
         End If
-        ' The left button ends the drag; the placement checks below run whichever button was
-        ' released.
+        ' The left button ends the drag; the placement checks below run for any button but the right
+        ' one.
         If e.button = 1 Then
             _mouseDown = False
         End If

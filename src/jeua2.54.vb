@@ -17,7 +17,7 @@ Partial Public Class jeua2
             Exit Sub
         End If
 
-        ' The left button only ends the drag. The snap logic runs for any button.
+        ' The left button only ends the drag. The snap logic runs for any button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

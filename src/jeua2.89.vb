@@ -15,8 +15,8 @@ Partial Public Class jeua2
         End If
 
         If e.button = 1 Then ' clic gauche de la souris
-            ' A left click ends the drag. The placement checks below run whichever button was
-            ' released.
+            ' A left click ends the drag. The placement checks below run for any button but the
+            ' right one.
             _mouseDown = False
         End If
 

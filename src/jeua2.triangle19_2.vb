@@ -906,8 +906,7 @@ Partial Public Class jeua2
         End If
 
 
-        ' If no snap happened in any direction, the tile returns to triangle19_1's position,
-        ' whichever button was released.
+        ' If no snap happened in any direction, the tile returns to triangle19_1's position.
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             triangle19_2.Top = triangle19_1.Top
             triangle19_2.Left = triangle19_1.Left

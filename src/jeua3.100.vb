@@ -14,7 +14,8 @@ Partial Public Class jeua3
             Exit Sub
         End If
 
-        ' Button 1 clears _mouseDown. The placement checks below run whatever the button.
+        ' Button 1 clears _mouseDown. The placement checks below run for any button but the right
+        ' one.
         If eventArgs.button = 1 Then
             _mouseDown = False
         End If

@@ -16,7 +16,7 @@ Partial Public Class jeua3
             triangle13_6.BringToFront()
             Exit Sub
         End If
-        ' Left button ends the drag; everything after this runs for any button.
+        ' Left button ends the drag; everything after this runs for any button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

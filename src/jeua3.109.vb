@@ -16,7 +16,7 @@ Partial Public Class jeua3
 			Exit Sub
 		End If
 
-		' The placement checks below run for any button, not only after a left-button release.
+		' The placement checks below run for any button but the right one.
 		If eventArgs.button = 1 Then
 			_mouseDown = False
 		End If

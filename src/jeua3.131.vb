@@ -3,10 +3,10 @@ Partial Public Class jeua3
 
     'FONCTIONNEMENT TRIANGLE18
     Private Sub triangle18_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle18_3.MouseUpEvent
-        ' Handles every mouse release on triangle18_3. It tries three placements in turn (right of
-        ' a placed piece, left of one, above one), checks the other neighbours, opens a
-        ' calculation window and counts the triangle. On any refusal it sends the triangle back to
-        ' triangle18_2's position.
+        ' Handles every mouse release on triangle18_3. After a left release it tries three
+        ' placements in turn (right of a placed piece, left of one, above one), checks the other
+        ' neighbours, opens a calculation window and counts the triangle. On any refusal it sends
+        ' the triangle back to triangle18_2's position.
         If e.button = 2 Then
             ' A right-click swaps this piece for triangle18_4 in front of it. The placement checks
             ' below do not run for triangle18_3 on the same release.
@@ -917,8 +917,7 @@ Partial Public Class jeua3
         End If
 
 
-        ' No placement matched: the triangle returns to triangle18_2's position. This also runs
-        ' after a right-click, which has already hidden triangle18_3.
+        ' No placement matched: the triangle returns to triangle18_2's position.
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             triangle18_3.Top = triangle18_2.Top
             triangle18_3.Left = triangle18_2.Left

@@ -7,9 +7,10 @@ Partial Public Class jeua3
     Inherits Form
 
     ''' <summary>
-    ''' Runs on every button release over triangle27_3. It snaps the piece beside a locked piece on
-    ''' the board, checks the colours on each touching edge, and opens one calculseul window for the
-    ''' matching numbers. Any rejected drop sends the piece back to triangle27_2's position.
+    ''' Runs on every button release over triangle27_3. After a left release it snaps the piece
+    ''' beside a locked piece on the board, checks the colours on each touching edge, and opens one
+    ''' calculseul window for the matching numbers. Any rejected drop sends the piece back to
+    ''' triangle27_2's position.
     ''' </summary>
     Private Sub triangle27_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle27_3.MouseUpEvent
         ' A right-button release swaps which of triangle27_3 and triangle27_4 is visible.

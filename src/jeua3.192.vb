@@ -15,8 +15,8 @@ Partial Public Class jeua3
             triangle28_5.BringToFront()
             Exit Sub
         End If
-        ' The left button only ends the drag here. Placement is decided below on every mouse-up,
-        ' whichever button was released.
+        ' The left button only ends the drag here. Placement is decided below for any button but the
+        ' right one.
         If (e.button = 1) Then
             _mouseDown = False
         End If

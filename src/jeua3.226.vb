@@ -19,7 +19,7 @@ Partial Public Class jeua3
             Exit Sub
         End If
         ' Clears _mouseDown only on a left-button release. The placement checks below run for any
-        ' button.
+        ' button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -17,8 +17,8 @@ Partial Public Class jeua3
             triangle36_2.BringToFront()
             Exit Sub
         End If
-        ' Only a left-button release clears _mouseDown. The placement checks below run for either
-        ' button.
+        ' Only a left-button release clears _mouseDown. The placement checks below run for any
+        ' button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

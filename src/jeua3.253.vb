@@ -10,8 +10,8 @@ Partial Public Class jeua3
             triangle38_6.BringToFront()
             Exit Sub
         End If
-        ' A left release clears _mouseDown. The placement checks below run whichever button was
-        ' released.
+        ' A left release clears _mouseDown. The placement checks below run for any button but the
+        ' right one.
         If e.button = 1 Then _mouseDown = False
         ' après la gestion des clics  
         ' résolution

@@ -11,7 +11,8 @@ Partial Public Class jeua3
             Exit Sub
         End If
 
-        ' Only button 1 ends the drag. The placement code below runs for either button.
+        ' Only button 1 ends the drag. The placement code below runs for any button but the right
+        ' one.
         If e.button = 1 Then _mouseDown = False
 
         Dim calcul As calculseul

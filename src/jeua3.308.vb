@@ -12,8 +12,8 @@ Partial Public Class jeua3
             triangle48_2.BringToFront()
             Exit Sub
         End If
-        ' A left release only clears the drag flag. Snapping and checking below run for either
-        ' button.
+        ' A left release only clears the drag flag. Snapping and checking below run for any button
+        ' but the right one.
         If e.button = 1 Then 'Left-click
             _mouseDown = False
         End If

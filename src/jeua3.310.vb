@@ -11,8 +11,8 @@ Partial Public Class jeua3
             Exit Sub
         End If
 
-        ' The left button ends the drag by clearing _mouseDown. Everything below runs on either
-        ' button.
+        ' The left button ends the drag by clearing _mouseDown. Everything below runs on any button
+        ' but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

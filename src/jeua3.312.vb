@@ -17,8 +17,8 @@ Partial Public Class jeua3
             Exit Sub
         End If
 
-        ' Only the left button clears _mouseDown, but the placement logic below runs whichever
-        ' button was released.
+        ' Only the left button clears _mouseDown, but the placement logic below runs for any button
+        ' but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

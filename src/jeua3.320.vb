@@ -2,9 +2,9 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Handles every mouse release on triangle50_1. It snaps the tile beside an already placed
-    ''' tile, checks the other touching edges, opens one exercise window and counts the tile. Any
-    ''' rejection puts the tile back at triangle50_2's position.
+    ''' Handles every mouse release on triangle50_1. After a left release it snaps the tile beside
+    ''' an already placed tile, checks the other touching edges, opens one exercise window and
+    ''' counts the tile. Any rejection puts the tile back at triangle50_2's position.
     ''' </summary>
     Private Sub triangle50_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_1.MouseUpEvent
         ' A right-click swaps this tile for triangle50_2, brought to the front so it is the one

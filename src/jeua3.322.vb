@@ -2,10 +2,11 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Runs on every mouse release over triangle50_3. It tries to dock the piece against a settled
-    ''' piece in three ways, in order: to its right, to its left, then above it. A later way is
-    ''' tried only if the earlier ones found nothing. On success it opens a calculation window and
-    ''' adds one to the counter. Otherwise the piece goes back to where triangle50_2 sits.
+    ''' Runs on every mouse release over triangle50_3. After a left release it tries to dock the
+    ''' piece against a settled piece in three ways, in order: to its right, to its left, then above
+    ''' it. A later way is tried only if the earlier ones found nothing. On success it opens a
+    ''' calculation window and adds one to the counter. Otherwise the piece goes back to where
+    ''' triangle50_2 sits.
     ''' </summary>
     Private Sub triangle50_3_MouseUpEvent(ByVal sender As System.Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle50_3.MouseUpEvent
         ' A right click shows triangle50_4 in place of this piece. The handler leaves here, so the

@@ -22,7 +22,8 @@ Partial Public Class jeua3
 
         End If
 
-        ' The left button ends the drag, while the placement logic below runs for either button.
+        ' The left button ends the drag, while the placement logic below runs for any button but the
+        ' right one.
         If e.button = 1 Then
             _mouseDown = False
 

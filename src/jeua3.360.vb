@@ -20,7 +20,8 @@ Partial Public Class jeua3
 
 
         If e.button = 1 Then
-            ' Left release clears _mouseDown; the placement scan below runs whatever the button.
+            ' Left release clears _mouseDown; the placement scan below runs for any button but the
+            ' right one.
             _mouseDown = False
         End If
         ' All result flags are cleared on every release, so flags from an earlier drop can neither

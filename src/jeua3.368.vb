@@ -1069,8 +1069,7 @@ Partial Public Class jeua3
             compteur.Text = compteurtriangle
         End If
 
-        ' When nothing matched, including after a right click, the tile goes back to
-        ' triangle58_2's position.
+        ' When nothing matched, the tile goes back to triangle58_2's position.
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             triangle58_1.Top = triangle58_2.Top
             triangle58_1.Left = triangle58_2.Left

@@ -996,7 +996,7 @@ Partial Public Class jeua3
         End If
 
         ' When none of the three attempts found an anchor, the tile returns to triangle60_2's
-        ' position. This also runs after a right-button release.
+        ' position.
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             triangle60_3.Top = triangle60_2.Top
             triangle60_3.Left = triangle60_2.Left

@@ -3,10 +3,10 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Runs on every mouse release over triangle4_1. It tries three ways of attaching the tile in
-    ''' order: right of a neighbour, left of one, then above one. It then checks the other edges the
-    ''' tile touches, and on success opens one exercise window and counts the placement. Any
-    ''' mismatch puts the tile back at triangle4_2's position.
+    ''' Runs on every mouse release over triangle4_1. After a left release it tries three ways of
+    ''' attaching the tile in order: right of a neighbour, left of one, then above one. It then
+    ''' checks the other edges the tile touches, and on success opens one exercise window and counts
+    ''' the placement. Any mismatch puts the tile back at triangle4_2's position.
     ''' </summary>
     Private Sub triangle4_1_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle4_1.MouseUpEvent 'rappel des triangles
 

@@ -920,8 +920,8 @@ Partial Public Class jeua3
             compteurtriangle = compteurtriangle + 1
         End If
 
-        ' The counter display is refreshed on every release that gets this far, including right
-        ' clicks and drops that found no anchor.
+        ' The counter display is refreshed on every release that gets this far, including drops that
+        ' found no anchor.
         compteur.Text = compteurtriangle
     End Sub
 End Class

@@ -14,9 +14,8 @@ Partial Public Class jeua3
 
         'clic droit de la souris pour bon calcul
         If e.button = 2 Then triangle10_1.Visible = False : triangle10_2.Visible = True : triangle10_2.BringToFront() : Exit Sub
-        ' The right button swaps this tile for triangle10_2. The handler then runs the full
-        ' placement search for either button, so a right click can still snap the tile or open a
-        ' question.
+        ' The right button swaps this tile for triangle10_2. The handler then leaves, so a right
+        ' click cannot snap the tile or open a question.
         If e.button = 1 Then _mouseDown = False
 
         'efface les chiffres créés au lancement

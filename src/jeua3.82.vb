@@ -17,8 +17,7 @@ Partial Public Class jeua3
         End If
 
         ' These fields keep their values between drops, so all nine flags are cleared on every
-        ' release, including a right click. Each branch's g/d/h flags decide which exercise rows
-        ' are filled.
+        ' release. Each branch's g/d/h flags decide which exercise rows are filled.
         trg1 = 0 : trd1 = 0 : trh1 = 0 ' indique qu'aucune direction n'a été choisie autour de l'un des chiffres
         trg2 = 0 : trd2 = 0 : trh2 = 0
         trg3 = 0 : trd3 = 0 : trh3 = 0

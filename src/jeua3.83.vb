@@ -17,7 +17,8 @@ Partial Public Class jeua3
             Exit Sub
 
         End If
-        ' Only button 1 clears _mouseDown. The placement logic below runs for either button.
+        ' Only button 1 clears _mouseDown. The placement logic below runs for any button but the
+        ' right one.
         If e.button = 1 Then _mouseDown = False
         ' The flags are not declared in this handler, so they keep their values between calls.
         ' They must be cleared on every release or an earlier drop would leak into this drop's

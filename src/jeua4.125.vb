@@ -12,8 +12,8 @@ Partial Public Class jeua4
             triangle17_4.BringToFront()
             Exit Sub
         End If
-        ' Only a left release clears _mouseDown. The placement checks below run for any button,
-        ' including the right click that just swapped the tile.
+        ' Only a left release clears _mouseDown. The placement checks below run for any button but
+        ' the right one, which just swapped the tile.
         If e.button = 1 Then
 
             _mouseDown = False

@@ -14,8 +14,8 @@ Partial Public Class jeua4
             Return
         End If
         If e.button = 1 Then
-            ' The left button ends the drag by clearing _mouseDown. The checks below run whichever
-            ' button was released.
+            ' The left button ends the drag by clearing _mouseDown. The checks below run for any
+            ' button but the right one.
             _mouseDown = False
         End If
 

@@ -10,8 +10,8 @@ Partial Public Class jeua4
             triangle21_4.BringToFront()
             Exit Sub
         End If
-        ' Only the left button ends the drag. The fit checks below run whichever button was
-        ' released.
+        ' Only the left button ends the drag. The fit checks below run for any button but the right
+        ' one.
         If e.button = 1 Then
             _mouseDown = False
         End If

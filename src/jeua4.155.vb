@@ -16,7 +16,8 @@ Partial Public Class jeua4
             Me.triangle22_4.BringToFront()
             Exit Sub
         End If
-        ' The snapping logic below runs for either button. Only the left button clears _mouseDown.
+        ' The snapping logic below runs for any button but the right one. Only the left button
+        ' clears _mouseDown.
         If e.button = 1 Then
             _mouseDown = 0
         End If

@@ -17,8 +17,8 @@ Partial Public Class jeua4
 
         'remise du triangle à 0 après le deplacement 
         If (e.button = 1) Then
-            ' Only a left button release ends the drag state, but the placement checks below run
-            ' for any button.
+            ' Only a left button release ends the drag state, but the placement checks below run for
+            ' any button except the right one.
             _mouseDown = False
 
         End If

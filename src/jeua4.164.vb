@@ -12,8 +12,8 @@ Partial Public Class jeua4
 
 
         ' This is a single-line If, so only _mouseDown depends on the button. The flag resets and
-        ' every placement check below also run after a right click, when this piece has just been
-        ' hidden.
+        ' the placement checks below do not run after a right click, which has already left the
+        ' handler.
         If e.button = 1 Then _mouseDown = False
         ' Nothing below resets these flags. They are cleared on each release, before the scans
         ' read them.

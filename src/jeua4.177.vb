@@ -19,8 +19,8 @@ Partial Public Class jeua4
             triangle26_2.BringToFront()
             Exit Sub
         End If
-        ' Only button 1 clears the drag flag. The placement logic below runs whichever button is
-        ' released.
+        ' Only button 1 clears the drag flag. The placement logic below runs for any button but the
+        ' right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -19,7 +19,7 @@ Partial Public Class jeua4
 
 
         ' Button code 1 is the left button, which clears _mouseDown. The rest of the handler runs
-        ' for either button.
+        ' for any button but the right one.
         If e.button = 1 Then
 
             _mouseDown = False

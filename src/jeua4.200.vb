@@ -21,8 +21,8 @@ Partial Public Class jeua4
 
         End If
 
-        ' Only a left-button release ends the drag; the placement search below runs for either
-        ' button.
+        ' Only a left-button release ends the drag; the placement search below runs for any button
+        ' but the right one.
         If e.button = 1 Then _mouseDown = False
         ' All nine flags must start at 0 on every release. Every later block picks its branch and
         ' fills the window only from them, so a value left over from an earlier drop would show

@@ -852,8 +852,7 @@ Partial Public Class jeua4
             compteurtriangle = compteurtriangle + 1
             compteur.Text = compteurtriangle
         End If
-        ' When nothing snapped, the piece goes back to triangle32_2's position. This also happens
-        ' after a right-click when no snap occurred.
+        ' When nothing snapped, the piece goes back to triangle32_2's position.
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             triangle32_1.Top = triangle32_2.Top 'Esthetic
             triangle32_1.Left = triangle32_2.Left

@@ -10,7 +10,7 @@ Partial Public Class jeua4
             triangle32_5.BringToFront()
             Exit Sub
         End If
-        ' Left button (1) ends the drag. Everything below runs for any button.
+        ' Left button (1) ends the drag. Everything below runs for any button but the right one.
         If (e.button = 1) Then
             _mouseDown = False
         End If

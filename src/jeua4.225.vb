@@ -13,7 +13,8 @@ Partial Public Class jeua4
         End If
         If e.button = 1 Then
 
-            ' A left release ends the drag. The placement checks below run for both buttons.
+            ' A left release ends the drag. The placement checks below run for any button but the
+            ' right one.
             _mouseDown = False
 
         End If

@@ -21,8 +21,8 @@ Partial Public Class jeua4
         End If
 
 
-        ' Releasing the left button ends the drag. The placement logic below still runs for any
-        ' button.
+        ' Releasing the left button ends the drag. The placement logic below runs for any button but
+        ' the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

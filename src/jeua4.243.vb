@@ -17,8 +17,8 @@ Partial Public Class jeua4
             Exit Sub
         End If
 
-        ' A left-button release only clears _mouseDown. The placement checks below run for either
-        ' button.
+        ' A left-button release only clears _mouseDown. The placement checks below run for any
+        ' button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

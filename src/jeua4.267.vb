@@ -926,8 +926,7 @@ Partial Public Class jeua4
             compteurtriangle = compteurtriangle + 1
             compteur.Text = compteurtriangle
         End If
-        ' With no attachment the piece returns to triangle41_2's position. A right-click release
-        ' also ends here when nothing matched.
+        ' With no attachment the piece returns to triangle41_2's position.
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             triangle41_1.Top = triangle41_2.Top
             triangle41_1.Left = triangle41_2.Left

@@ -5,9 +5,9 @@ Partial Public Class jeua4
     Inherits Form
 
     ''' <summary>
-    ''' This handler runs on every mouse release over triangle1_3. It tries to snap the tile beside
-    ''' an already placed tile with matching edge colours, rejects overlaps, opens one exercise
-    ''' window per accepted drop and counts the placement.
+    ''' This handler runs on every mouse release over triangle1_3. After a left release it tries to
+    ''' snap the tile beside an already placed tile with matching edge colours, rejects overlaps,
+    ''' opens one exercise window per accepted drop and counts the placement.
     ''' </summary>
     Private Sub triangle1_3_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle1_3.MouseUpEvent
         ' A right-button release swaps this tile for triangle1_4 and brings that tile to the

@@ -19,8 +19,8 @@ Partial Public Class jeua4
             triangle44_1.BringToFront()
             Exit Sub
         End If
-        ' Only the left button clears _mouseDown. The placement checks below run for either
-        ' button.
+        ' Only the left button clears _mouseDown. The placement checks below run for any button but
+        ' the right one.
         If eventArgs.button = 1 Then _mouseDown = False
         ' These flags are cleared on every drop so a match from the previous drop cannot carry
         ' over. The later branches test trg1 and trg2 for zero to decide whether to try the next

@@ -14,7 +14,7 @@ Partial Public Class jeua4
             Exit Sub
         End If
         ' Left button release ends the drag that _mouseDown tracks. The placement logic below runs
-        ' for any button.
+        ' for any button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -2,11 +2,11 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Runs on any button release over triangle45_2. The tile is tried against locked neighbours in
-    ''' three layouts, in order: neighbour to the left, neighbour to the right, neighbour above. The
-    ''' first layout that snaps decides which two other edges are checked, and only that layout
-    ''' fills a calculseul window. A colour mismatch or an overlap sends the tile back to
-    ''' triangle45_1's position and leaves before any window opens or the counter moves.
+    ''' Runs on any button release over triangle45_2. After a left release the tile is tried against
+    ''' locked neighbours in three layouts, in order: neighbour to the left, neighbour to the right,
+    ''' neighbour above. The first layout that snaps decides which two other edges are checked, and
+    ''' only that layout fills a calculseul window. A colour mismatch or an overlap sends the tile
+    ''' back to triangle45_1's position and leaves before any window opens or the counter moves.
     ''' </summary>
     Private Sub triangle45_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle45_2.MouseUpEvent
         ' Button 2 is the right button. It swaps in triangle45_3, and the placement search below

@@ -22,7 +22,8 @@ Partial Public Class jeua4
             triangle46_2.BringToFront()
             Exit Sub
         End If
-        ' Left button ends the drag. The placement checks below run for either button.
+        ' Left button ends the drag. The placement checks below run for any button but the right
+        ' one.
         If e.button = 1 Then
             _mouseDown = False
         End If

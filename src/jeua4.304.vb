@@ -22,8 +22,8 @@ Partial Public Class jeua4
         End If
 
 
-        ' The flags are cleared on every release, whichever button was used, so a result from an
-        ' earlier drop cannot open a sheet or raise the counter.
+        ' The flags are cleared on every release, so a result from an earlier drop cannot open a
+        ' sheet or raise the counter.
         trg1 = 0
         trd1 = 0
         trh1 = 0

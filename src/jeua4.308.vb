@@ -14,8 +14,8 @@ Partial Public Class jeua4
             triangle47_1.BringToFront()
             Exit Sub
         End If
-        ' Only the left button clears _mouseDown. The placement checks below run after a release
-        ' of either button.
+        ' Only the left button clears _mouseDown. The placement checks below run after a release of
+        ' any button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

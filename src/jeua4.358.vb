@@ -19,8 +19,8 @@ Partial Public Class jeua4
             Exit Sub
         End If
         ' A left-button release ends the drag; a right-button release instead hides this piece and
-        ' shows triangle56_3 in front. The placement tests below still run for this piece in both
-        ' cases.
+        ' shows triangle56_3 in front. The placement tests below run for this piece only in the
+        ' first case.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -16,8 +16,8 @@ Partial Public Class jeua4
             triangle56_1.BringToFront()
             Exit Sub
         End If
-        ' Button 1 ends the drag by clearing _mouseDown. The tests below run whichever button was
-        ' released.
+        ' Button 1 ends the drag by clearing _mouseDown. The tests below run for any button but the
+        ' right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -17,8 +17,8 @@ Partial Public Class jeua4
             Return
         End If
 
-        ' Only the left button clears _mouseDown. The placement checks below run for every button,
-        ' including a right click.
+        ' Only the left button clears _mouseDown. The placement checks below run for every button
+        ' except a right click.
         If e.button = vbLeftButton Then
             _mouseDown = False
         End If

@@ -974,8 +974,6 @@ Partial Public Class jeua4
         'Aucun triangle posé
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             ' When no anchor was in range, the triangle goes back to triangle60_2's position.
-            ' After a right-click, this also puts the hidden triangle60_1 at the same spot as the
-            ' triangle60_2 just shown.
             triangle60_1.Top = triangle60_2.Top
             triangle60_1.Left = triangle60_2.Left
         End If

@@ -17,7 +17,7 @@ Partial Public Class jeua4
         End If
         If e.button = 1 Then
             ' Button code 1 is the left button. Releasing it ends the drag. The placement search
-            ' below runs for either button.
+            ' below runs for any button but the right one.
             _mouseDown = False
         End If
         ' There is one window variable per placement path. Only one path can succeed, so at most

@@ -19,8 +19,8 @@ Partial Public Class jeua4
             triangle12_5.BringToFront()
             Exit Sub
         End If
-        ' Only the left button ends the drag. Every other step of the handler runs whatever button
-        ' was released.
+        ' Only the left button ends the drag. Every other step of the handler runs for any button
+        ' but the right one.
         If e.button = 1 Then _mouseDown = False
         ' These flags are reset on every drop. trg/trd/trh 1, 2 and 3 belong to the right-of,
         ' left-of and below branches. In each branch, trg marks the snap and trd/trh mark the two

@@ -22,7 +22,7 @@ Partial Public Class seul
             Exit Sub
         End If
 
-        ' Button 1 only clears _mouseDown; the same checks follow for either button.
+        ' Button 1 only clears _mouseDown; the same checks follow for any button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -19,8 +19,8 @@ Partial Public Class seul
 
         End If
 
-        ' Only a left-button release clears _mouseDown. The placement check below runs for either
-        ' button.
+        ' Only a left-button release clears _mouseDown. The placement check below runs for any
+        ' button but the right one.
         If e.button = 1 Then _mouseDown = False
         ' These flags are not local, so they must be reset on every release. Later branches test
         ' them, for example trg1 = 0 gates the left-side attempt.

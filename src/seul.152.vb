@@ -11,8 +11,8 @@ Partial Public Class seul
             triangle22_2.BringToFront()
             Exit Sub
         End If
-        ' Only a left-button release clears _mouseDown. Both buttons then go through the same snap
-        ' search.
+        ' Only a left-button release clears _mouseDown. Every button but the right one then goes
+        ' through the same snap search.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -14,8 +14,8 @@ Partial Public Class seul
             Exit Sub
         End If
         If e.button = 1 Then
-            ' Releasing the left button ends the drag. The snap logic below runs for either
-            ' button.
+            ' Releasing the left button ends the drag. The snap logic below runs for any button but
+            ' the right one.
             _mouseDown = False
         End If
 

@@ -21,7 +21,8 @@ Partial Public Class seul
             Exit Sub
         End If
 
-        ' Releasing button 1 clears _mouseDown. The placement checks below run for either button.
+        ' Releasing button 1 clears _mouseDown. The placement checks below run for any button but
+        ' the right one.
         If e.button = 1 Then
 
             _mouseDown = False

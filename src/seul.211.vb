@@ -18,7 +18,8 @@ Partial Public Class seul
 
         End If
 
-        ' A left-button release ends the drag. Position checks follow for either button.
+        ' A left-button release ends the drag. Position checks follow for any button but the right
+        ' one.
         If (e.button = 1) Then
             _mouseDown = False
         End If

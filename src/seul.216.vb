@@ -23,8 +23,8 @@ Partial Public Class seul
             Exit Sub
         End If
 
-        ' A left release ends the drag. The placement checks below run whichever button was
-        ' released.
+        ' A left release ends the drag. The placement checks below run for any button but the right
+        ' one.
         If e.button = 1 Then
             _mouseDown = False
 

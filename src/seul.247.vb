@@ -16,7 +16,8 @@ Partial Public Class seul
             triangle37_1.BringToFront()
             Exit Sub
         End If
-        ' Only the left button clears _mouseDown; the placement checks below run for any button.
+        ' Only the left button clears _mouseDown; the placement checks below run for any button but
+        ' the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -3,9 +3,9 @@ Partial Public Class seul
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Runs on every mouse-up over triangle39_1, whatever the button. It tries three placements in
-    ''' a fixed order: to the right of a fixed tile, then to its left, then above it. Each later
-    ''' placement is tried only when no earlier one snapped.
+    ''' Runs on every mouse-up over triangle39_1, whatever the button. After a left release it tries
+    ''' three placements in a fixed order: to the right of a fixed tile, then to its left, then
+    ''' above it. Each later placement is tried only when no earlier one snapped.
     ''' </summary>
     Private Sub triangle39_1_MouseUpEvent(sender As System.Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle39_1.MouseUpEvent
         ' The right button hides this tile and shows triangle39_2 in front of it. The placement

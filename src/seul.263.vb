@@ -19,7 +19,8 @@ Partial Public Class seul
             Exit Sub
         End If
 
-        ' Only the left button clears _mouseDown. Snapping is attempted on release of any button.
+        ' Only the left button clears _mouseDown. Snapping is attempted on release of any button but
+        ' the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

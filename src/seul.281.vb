@@ -15,7 +15,7 @@ Partial Public Class seul
             triangle43_6.BringToFront()
             Exit Sub
         End If
-        ' Button 1 ends the drag. The fit tests below run whichever button was released.
+        ' Button 1 ends the drag. The fit tests below run for any button but the right one.
         If e.button = 1 Then
             _mouseDown = False
         End If

@@ -10,7 +10,7 @@ Partial Public Class seul
             Exit Sub
         End If
 
-        ' Button 1 ends the drag. The snap logic below runs for either button.
+        ' Button 1 ends the drag. The snap logic below runs for any button but the right one.
         If e.button = 1 Then _mouseDown = False
 
         ' These flags are cleared on every release so that a match from an earlier drop cannot

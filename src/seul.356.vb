@@ -9,7 +9,7 @@ Partial Public Class seul
             Exit Sub
         End If
         ' Only the left button ends the drag. A right-click swaps triangle56_2 for triangle56_3
-        ' but still falls through to all the placement checks below.
+        ' and does not fall through to the placement checks below.
         If e.button = 1 Then _mouseDown = False
         ' These flags are fields that persist between drops, so all nine are cleared first. Row 1
         ' of an exercise comes from trg*, row 2 from trd* and row 3 from trh*.

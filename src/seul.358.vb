@@ -19,7 +19,7 @@ Partial Public Class seul
             _mouseDown = False
         End If
         ' All flags are cleared on every button release, so a result from an earlier drop never
-        ' carries into this one. A right click also runs the whole placement scan.
+        ' carries into this one. A right click does not run the placement scan.
         trg1 = 0
         trd1 = 0
         trh1 = 0

@@ -11,8 +11,8 @@ Partial Public Class seul
             Exit Sub
         End If
 
-        ' Only this assignment depends on the left button. Every line below runs for any button,
-        ' so the placement checks also run after a right click.
+        ' Only this assignment depends on the left button. Every line below runs for any button but
+        ' the right one.
         If (e.button = 1) Then _mouseDown = False
         ' All attempt flags start at 0 because each branch below tests them. trg1, trg2 and trg3
         ' record which anchor (left, right, below) snapped the piece. trd* and trh* record whether

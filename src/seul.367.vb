@@ -911,8 +911,7 @@ Partial Public Class seul
             compteur.Text = compteurtriangle
         End If
 
-        ' When no anchor was found, the tile returns to triangle58_2's position. The same happens
-        ' after a right-click with no snap.
+        ' When no anchor was found, the tile returns to triangle58_2's position.
         If trg1 = 0 And trg2 = 0 And trg3 = 0 Then
             Me.triangle58_1.Top = Me.triangle58_2.Top
             Me.triangle58_1.Left = Me.triangle58_2.Left

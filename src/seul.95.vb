@@ -18,8 +18,8 @@ Partial Public Class seul
             Exit Sub
 
         End If
-        ' Only the left button ends a drag; the placement check below runs whatever the
-        ' button.
+        ' Only the left button ends a drag; the placement check below runs for any button but the
+        ' right one.
         If e.button = 1 Then _mouseDown = False 'switch mouse button state to up
         ' The per-drop flags must start at 0, because every branch below tests them. Stage 1,
         ' 2 and 3 match the three ways the tile can be attached: right of, left of or above a
