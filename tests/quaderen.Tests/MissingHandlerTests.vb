@@ -84,12 +84,7 @@ Public Class MissingHandlerTests
         Application.DoEvents()
         Try
             Dim tours = compteurtriangle
-            Dim avant = Application.OpenForms.OfType(Of calculseul)().ToList()
-            p.triangle1_3.Top = 100 : p.triangle1_3.Left = 200 : p.triangle1_3.Visible = True : p.triangle1_3.Enabled = False
-            p.triangle15_4.Visible = True : p.triangle15_4.Top = 103 : p.triangle15_4.Left = 227
-            Relache(p.triangle15_4, MouseButtons.Right)
-            Application.DoEvents()
-            Dim ouvertes = Application.OpenForms.OfType(Of calculseul)().Except(avant).ToList()
+            Dim ouvertes = Deposer(p.triangle15_4, p.triangle1_3, 30, 0, MouseButtons.Right)
             For Each fenetre As calculseul In ouvertes
                 fenetre.Close()
             Next
@@ -103,10 +98,10 @@ Public Class MissingHandlerTests
         End Try
     End Sub
 
-    ' Issue 19: a left press, then a move of the cursor over the board; the tile's MouseMove puts
-    ' its top-left corner on the cursor, wherever the board sits on the screen.
     <Fact>
     Public Sub Jeua2DraggedTileFollowsTheCursor()
+        ' Issue 19: a left press, then a move of the cursor over the board; the tile's MouseMove puts
+        ' its top-left corner on the cursor, wherever the board sits on the screen.
         FromExeFolder()
         Dim p As New jeua2
         p.Show()

@@ -24,9 +24,10 @@ Public Module TestSetup
     End Sub
 
     ' Lays ancre where Load lays a placed tile (disabled, above the stand), leaves tuile gauche, haut
-    ' from it as a drag does, 3 px off so the snap shows, and releases the left button on it.
-    ' Returns the exercise windows the drop opened.
-    Public Function Deposer(ByVal tuile As Control, ByVal ancre As Control, ByVal gauche As Integer, ByVal haut As Integer) As List(Of calculseul)
+    ' from it as a drag does, 3 px off so the snap shows, and releases the button (left unless
+    ' given) on it. Returns the exercise windows the release opened.
+    Public Function Deposer(ByVal tuile As Control, ByVal ancre As Control, ByVal gauche As Integer, ByVal haut As Integer,
+                            Optional ByVal bouton As MouseButtons = MouseButtons.Left) As List(Of calculseul)
         ancre.Top = 100
         ancre.Left = 200
         ancre.Visible = True
@@ -36,7 +37,7 @@ Public Module TestSetup
         tuile.Top = ancre.Top + haut + 3
         tuile.Left = ancre.Left + gauche - 3
         Dim avant = Application.OpenForms.OfType(Of calculseul)().ToList()
-        Relache(tuile, MouseButtons.Left)
+        Relache(tuile, bouton)
         Application.DoEvents()
         Return Application.OpenForms.OfType(Of calculseul)().Except(avant).ToList()
     End Function
