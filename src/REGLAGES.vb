@@ -1061,8 +1061,8 @@ Public Class REGLAGES
     End Sub
 
     ''' <summary>
-    ''' Digits, "." and Backspace pass through. Every other typed character is discarded by setting Handled to
-    ''' True. With MaxLength 4, the box holds at most four characters, for example "12.5".
+    ''' Digits, "." and Backspace pass through. Every other typed character is discarded by setting
+    ''' Handled to True. With MaxLength 4, the box holds at most four characters, for example "12.5".
     ''' </summary>
     Private Sub nombre_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles nombre.KeyPress
         If IsNumeric(e.KeyChar) = True Or e.KeyChar = "." Or e.KeyChar = ControlChars.Back Then

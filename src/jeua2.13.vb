@@ -27,8 +27,8 @@ Partial Public Class jeua2
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Y does not follow the pointer here. It grows by one from the piece's own Top,
-                    ' so a piece at Y 0 goes to 1, then to 2 on the
-                    ' next move, while X still follows the pointer.
+                    ' so a piece at Y 0 goes to 1, then to 2 on the next move, while X still follows
+                    ' the pointer.
                     formNewPos.Y = triangle5_1.Top + 1
                     triangle5_1.Location = formNewPos
                     ' All three branches overwrite formPos and MouseCurrentPos with the values

@@ -17,10 +17,9 @@ Partial Public Class jeua2
         If e.button = 1 Then
             If Me._mouseDown Then
                 ' The top edge is tested before the left edge, so at a corner only the downward
-                ' nudge applies and X still follows the pointer. The test compares the piece's
-                ' Top, which is relative to Panel1, with Panel1's top edge plus
-                ' one. Example: any piece whose Top is 1 or less
-                ' takes this branch.
+                ' nudge applies and X still follows the pointer. The test compares the piece's Top,
+                ' which is relative to Panel1, with Panel1's top edge plus one. Example: any piece
+                ' whose Top is 1 or less takes this branch.
                 If Me.triangle14_4.Top <= 1 Then
                     MouseNewPos = Me.Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X

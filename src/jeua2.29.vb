@@ -21,10 +21,9 @@ Partial Public Class jeua2
                 If triangle55_5.Top <= 1 Then
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is one more than the piece's current Top. For
-                    ' example, with Top = 0, the piece goes to Y = 1 while X
-                    ' jumps to the pointer's X. Each further event in this branch adds another
-                    ' pixel.
+                    ' Y is one more than the piece's current Top. For example, with Top = 0, the
+                    ' piece goes to Y = 1 while X jumps to the pointer's X. Each further event in
+                    ' this branch adds another pixel.
                     formNewPos.Y = triangle55_5.Top + 1
                     triangle55_5.Location = formNewPos
                     formPos = formNewPos

@@ -23,10 +23,9 @@ Partial Public Class jeua3
                     ' tile follows where the cursor is when the handler runs.
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the cursor here. It is the tile's own Top plus one.
-                    ' Each move event in this
-                    ' branch pushes the tile one pixel further down: 0 becomes 1, then 2, and
-                    ' so on while the test above stays true.
+                    ' Y is not taken from the cursor here. It is the tile's own Top plus one. Each
+                    ' move event in this branch pushes the tile one pixel further down: 0 becomes 1,
+                    ' then 2, and so on while the test above stays true.
                     formNewPos.Y = triangle27_1.Top + 1
                     triangle27_1.Location = formNewPos
                     ' formPos and MouseCurrentPos are overwritten in every branch. After the
@@ -35,9 +34,8 @@ Partial Public Class jeua3
                     formPos = formNewPos
                     MouseCurrentPos = MouseNewPos
                 ElseIf triangle27_1.Left <= 1 Then
-                    ' This branch is reached only when the top test failed and the tile's Left is
-                    ' at most 1: a Left of 1 or less
-                    ' lands here.
+                    ' This branch is reached only when the top test failed and the tile's Left is at
+                    ' most 1: a Left of 1 or less lands here.
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     ' This mirrors the top-edge case. X steps right by one from the tile's own
                     ' Left on each move event, for example 1 to 2, while Y follows the

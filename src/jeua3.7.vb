@@ -829,10 +829,9 @@ Partial Public Class jeua3
 
                         ' In this rule only X follows the cursor, while Y ignores it.
                         formNewPos.X = MouseNewPos.X
-                        ' Y grows by one from the piece's own Top,
-                        ' not from the cursor, so each move event while this rule holds pushes the
-                        ' piece one pixel down. From Top 0 the first step gives Y = 1
-                        ' and the next gives Y = 2.
+                        ' Y grows by one from the piece's own Top, not from the cursor, so each move
+                        ' event while this rule holds pushes the piece one pixel down. From Top 0
+                        ' the first step gives Y = 1 and the next gives Y = 2.
                         formNewPos.Y = .Top + 1
                         ' The whole Point is assigned at once, so X and Y change together in a
                         ' single relocation.

@@ -24,10 +24,10 @@ Partial Public Class jeua4
                 If (triangle8_1.Top <= 1) Then
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y is not taken from the pointer here. It grows by one from the tile's
-                    ' own Top. Example: the tile at (120, 0) with
-                    ' the pointer at (300, 0) gives a new location of (300, 1). Each further move
-                    ' pushes the tile down one more pixel until the test above fails.
+                    ' Y is not taken from the pointer here. It grows by one from the tile's own Top.
+                    ' Example: the tile at (120, 0) with the pointer at (300, 0) gives a new
+                    ' location of (300, 1). Each further move pushes the tile down one more pixel
+                    ' until the test above fails.
                     formNewPos.Y = triangle8_1.Top + 1
                     triangle8_1.Location = formNewPos
                     ' In every branch, formPos and MouseCurrentPos are brought in step with the

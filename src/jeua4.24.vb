@@ -21,11 +21,10 @@ Partial Public Class jeua4
                 If triangle55_4.Top <= 1 Then
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y does not come from the pointer here. It is the piece's own Top
-                    ' plus one, so each mouse move nudges the piece one pixel down while X follows
-                    ' the pointer. With a piece at Top 1, a move with the pointer
-                    ' at (320, 0) places it at (320, 2), and the
-                    ' next event takes the Else branch.
+                    ' Y does not come from the pointer here. It is the piece's own Top plus one, so
+                    ' each mouse move nudges the piece one pixel down while X follows the pointer.
+                    ' With a piece at Top 1, a move with the pointer at (320, 0) places it at
+                    ' (320, 2), and the next event takes the Else branch.
                     formNewPos.Y = triangle55_4.Top + 1
                     triangle55_4.Location = formNewPos
                     ' formPos and MouseCurrentPos are updated in all three branches, so after any

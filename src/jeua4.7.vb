@@ -863,8 +863,8 @@ Partial Public Class jeua4
                     MouseNewPos = Panel1.PointToClient(Control.MousePosition())
                     formNewPos.X = MouseNewPos.X
                     ' The piece moves down by one pixel for each move event that it spends at the
-                    ' top edge. The step starts from the piece's own
-                    ' Top. For example, at Top 0 this sets 1.
+                    ' top edge. The step starts from the piece's own Top. For example, at Top 0 this
+                    ' sets 1.
                     formNewPos.Y = triangle1_1.Top + 1
                     ' The X from Control.MousePosition, converted to the container's coordinates,
                     ' is assigned directly as the piece's X, so the piece stays under the cursor.

@@ -26,9 +26,8 @@ Partial Public Class jeua4
         'top border
         If triangle30_2.Top <= 1 Then
             ' The top check runs before the left check, so in the top-left corner only Y is nudged
-            ' while X still follows the cursor. The limit is one pixel past Panel1's top edge:
-            ' this branch fires once the piece's Top is 1 or
-            ' less.
+            ' while X still follows the cursor. The limit is one pixel past Panel1's top edge: this
+            ' branch fires once the piece's Top is 1 or less.
             MouseNewPos = Panel1.PointToClient(MousePosition)
             formNewPos.X = MouseNewPos.X
             ' Y builds on the piece's own Top rather than on the cursor, so each move event at

@@ -21,11 +21,10 @@ Partial Public Class seul
                 If triangle5_1.Top <= 1 Then
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows from this piece's own Top, not from the
-                    ' cursor. Example: if the piece is at (250, 0) and the cursor is now at
-                    ' (300, 0), the piece goes to (300, 1). Each further event at the edge adds
-                    ' one more pixel, and the cursor's Y is ignored until the piece leaves the
-                    ' edge.
+                    ' Y grows from this piece's own Top, not from the cursor. Example: if the piece
+                    ' is at (250, 0) and the cursor is now at (300, 0), the piece goes to (300, 1).
+                    ' Each further event at the edge adds one more pixel, and the cursor's Y is
+                    ' ignored until the piece leaves the edge.
                     formNewPos.Y = triangle5_1.Top + 1
                     triangle5_1.Location = formNewPos
                     formPos = formNewPos

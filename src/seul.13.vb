@@ -29,10 +29,9 @@ Partial Public Class seul
             If _mouseDown Then
                 ' Calculate new position
                 If triangle11_3.Top <= 1 Then
-                    ' Top-edge case, reached when Top is at most 1. A
-                    ' Top of 1 is pushed but 2 is not. It is tested before the left edge, so a
-                    ' piece in the corner is pushed down first and moves right only on later
-                    ' events.
+                    ' Top-edge case, reached when Top is at most 1. A Top of 1 is pushed but 2 is
+                    ' not. It is tested before the left edge, so a piece in the corner is pushed
+                    ' down first and moves right only on later events.
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
                     ' Y adds one pixel to the piece's own Top instead of reading the cursor. The

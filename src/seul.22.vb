@@ -21,9 +21,8 @@ Partial Public Class seul
                 If triangle39_6.Top <= 1 Then
                     MouseNewPos = Panel1.PointToClient(MousePosition)
                     formNewPos.X = MouseNewPos.X
-                    ' Y grows from the piece's own Top. If the
-                    ' piece is at (250, 0), successive events here give Y = 1,
-                    ' 2, and so on, while X tracks the pointer.
+                    ' Y grows from the piece's own Top. If the piece is at (250, 0), successive
+                    ' events here give Y = 1, 2, and so on, while X tracks the pointer.
                     formNewPos.Y = triangle39_6.Top + 1
                     triangle39_6.Location = formNewPos
                     ' The edge branches do not call Refresh; only a free move redraws the form.
