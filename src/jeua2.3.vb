@@ -1,4 +1,0 @@
-Partial Public Class jeua2
-    Inherits System.Windows.Forms.Form
-
-End Class
