@@ -1,4 +1,0 @@
-Partial Public Class seul
-    Inherits System.Windows.Forms.Form
-
-End Class
