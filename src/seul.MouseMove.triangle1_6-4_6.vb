@@ -578,7 +578,7 @@ Partial Public Class seul
     ''' <summary>
     ''' Same drag rules as triangle1_6, applied to triangle4_1.
     ''' </summary>
-    Private Sub triangle4_1_MouseMveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_1.MouseMoveEvent
+    Private Sub triangle4_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_1.MouseMoveEvent
         triangle4_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
