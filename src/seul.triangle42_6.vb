@@ -47,7 +47,7 @@ Partial Public Class seul
         'TRIANGLE BASE
         For a = 1 To 61
             For b = 1 To 5 Step 2
-                triangle = CStr("triangle" + CStr(a) + "_" + CStr(b))
+                triangle = "triangle" + CStr(a) + "_" + CStr(b)
                 For Each ctrl In Panel1.Controls
                     If ctrl.Name = triangle Then
                         If ctrl.Enabled = False And triangle42_6.Top < socle1.Top - triangle1_1.Height Then
@@ -108,7 +108,7 @@ Partial Public Class seul
         If trg1 = 1 Then
             For c = 1 To 61
                 For d = 1 To 5 Step 2
-                    triangle2 = CStr("triangle" + CStr(c) + "_" + CStr(d))
+                    triangle2 = "triangle" + CStr(c) + "_" + CStr(d)
                     For Each ctrl2 In Panel1.Controls
                         If ctrl2.Name = triangle2 Then
                             If ctrl2.Enabled = False Then
@@ -145,7 +145,7 @@ Partial Public Class seul
         If trg1 = 1 Then
             For f = 1 To 61
                 For g = 1 To 5 Step 2
-                    triangle3 = CStr("triangle" + CStr(f) + "_" + CStr(g))
+                    triangle3 = "triangle" + CStr(f) + "_" + CStr(g)
                     For Each ctrl3 In Panel1.Controls
                         If ctrl3.Name = triangle3 Then
                             If ctrl3.Enabled = False Then
@@ -181,11 +181,11 @@ Partial Public Class seul
             ' neighbour values were read, so an occupied spot returns the piece and no window
             ' opens for them.
             For i = 2 To 6 Step 2
-                triangle4 = CStr("triangle" + CStr(h) + "_" + CStr(i))
+                triangle4 = "triangle" + CStr(h) + "_" + CStr(i)
                 For Each ctrl4 In Panel1.Controls
                     If ctrl4.Name = triangle4 Then
                         If ctrl4.Enabled = False Then
-                            If triangle42_6.Top = ctrl4.Top And triangle42_6.Left = ctrl4.Left And ctrl4.Name <> CStr("triangle42_6") Then
+                            If triangle42_6.Top = ctrl4.Top And triangle42_6.Left = ctrl4.Left And ctrl4.Name <> "triangle42_6" Then
                                 triangle42_6.Enabled = True
                                 'on remet le triangle sur l'interface
                                 triangle42_6.Top = triangle42_1.Top
@@ -369,7 +369,7 @@ Partial Public Class seul
             'TRIANGLE BASE
             For a = 1 To 61
                 For b = 1 To 5 Step 2
-                    triangle = CStr("triangle" + CStr(a) + "_" + CStr(b))
+                    triangle = "triangle" + CStr(a) + "_" + CStr(b)
                     For Each ctrl In Panel1.Controls
                         If ctrl.Name = triangle Then
                             If ctrl.Enabled = False And triangle42_6.Top < socle1.Top - triangle1_1.Height Then
@@ -413,7 +413,7 @@ Partial Public Class seul
             If trg2 = 1 Then
                 For c = 1 To 61
                     For d = 1 To 5 Step 2
-                        triangle2 = CStr("triangle" + CStr(c) + "_" + CStr(d))
+                        triangle2 = "triangle" + CStr(c) + "_" + CStr(d)
                         For Each ctrl2 In Panel1.Controls
                             If ctrl2.Name = triangle2 Then
                                 If ctrl2.Enabled = False Then
@@ -445,7 +445,7 @@ Partial Public Class seul
             If trg2 = 1 Then
                 For f = 1 To 61
                     For g = 1 To 5 Step 2
-                        triangle3 = CStr("triangle" + CStr(f) + "_" + CStr(g))
+                        triangle3 = "triangle" + CStr(f) + "_" + CStr(g)
                         For Each ctrl3 In Panel1.Controls
                             If ctrl3.Name = triangle3 Then
                                 If ctrl3.Enabled = False Then
@@ -475,11 +475,11 @@ Partial Public Class seul
             'TRIANGLE SOMMET
             For h = 1 To 61
                 For i = 2 To 6 Step 2
-                    triangle4 = CStr("triangle" + CStr(h) + "_" + CStr(i))
+                    triangle4 = "triangle" + CStr(h) + "_" + CStr(i)
                     For Each ctrl4 In Panel1.Controls
                         If ctrl4.Name = triangle4 Then
                             If ctrl4.Enabled = False Then
-                                If triangle42_6.Top = ctrl4.Top And triangle42_6.Left = ctrl4.Left And ctrl4.Name <> CStr("triangle42_6") Then
+                                If triangle42_6.Top = ctrl4.Top And triangle42_6.Left = ctrl4.Left And ctrl4.Name <> "triangle42_6" Then
                                     triangle42_6.Enabled = True
                                     'on remet le triangle sur l'interface
                                     triangle42_6.Top = triangle42_1.Top
@@ -649,7 +649,7 @@ Partial Public Class seul
             ' 2 or 4.
             For a = 1 To 61
                 For b = 1 To 5 Step 2
-                    triangle = CStr("triangle" + CStr(a) + "_" + CStr(b))
+                    triangle = "triangle" + CStr(a) + "_" + CStr(b)
                     For Each ctrl In Panel1.Controls
                         If ctrl.Name = triangle Then
                             If ctrl.Enabled = False And triangle42_6.Top < socle1.Top - triangle1_1.Height Then
@@ -689,7 +689,7 @@ Partial Public Class seul
             If trg3 = 1 Then
                 For c = 1 To 61
                     For d = 1 To 5 Step 2
-                        triangle2 = CStr("triangle" + CStr(c) + "_" + CStr(d))
+                        triangle2 = "triangle" + CStr(c) + "_" + CStr(d)
                         For Each ctrl2 In Panel1.Controls
                             If ctrl2.Name = triangle2 Then
                                 If ctrl2.Enabled = False Then
@@ -721,7 +721,7 @@ Partial Public Class seul
             If trg3 = 1 Then
                 For f = 1 To 61
                     For g = 1 To 5 Step 2
-                        triangle3 = CStr("triangle" + CStr(f) + "_" + CStr(g))
+                        triangle3 = "triangle" + CStr(f) + "_" + CStr(g)
                         For Each ctrl3 In Panel1.Controls
                             If ctrl3.Name = triangle3 Then
                                 If ctrl3.Enabled = False Then
@@ -752,11 +752,11 @@ Partial Public Class seul
             'TRIANGLE SOMMET
             For h = 1 To 61
                 For i = 2 To 6 Step 2
-                    triangle4 = CStr("triangle" + CStr(h) + "_" + CStr(i))
+                    triangle4 = "triangle" + CStr(h) + "_" + CStr(i)
                     For Each ctrl4 In Panel1.Controls
                         If ctrl4.Name = triangle4 Then
                             If ctrl4.Enabled = False Then
-                                If triangle42_6.Top = ctrl4.Top And triangle42_6.Left = ctrl4.Left And ctrl4.Name <> CStr("triangle42_6") Then
+                                If triangle42_6.Top = ctrl4.Top And triangle42_6.Left = ctrl4.Left And ctrl4.Name <> "triangle42_6" Then
                                     triangle42_6.Enabled = True
                                     'on remet le triangle sur l'interface
                                     triangle42_6.Top = triangle42_1.Top
