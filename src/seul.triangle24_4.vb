@@ -208,7 +208,7 @@ Partial Public Class seul
 
                         ' Rnd lies in [0, 1), so this yields 1 or 2 with equal odds and the factor
                         ' order is random. Example: Rnd 0.73 gives Int(2.46) = 2.
-                        mul = Int(2.0F * Rnd() + 1)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             oui.chiffre1.Text = chiffre2d
                             oui.chiffre2.Text = chiffre1g
@@ -253,7 +253,7 @@ Partial Public Class seul
                     Else
                         If operation = 3 Then
                             Randomize()
-                            mul = Int(2.0F * Rnd() + 1)
+                            mul = Int(2 * Rnd() + 1)
                             If mul = 1 Then
                                 oui.chiffre3.Text = chiffre3g
                                 oui.chiffre4.Text = chiffre1d
@@ -297,7 +297,7 @@ Partial Public Class seul
                     Else
                         If operation = 3 Then
                             Randomize()
-                            mul = Int(2.0F * Rnd() + 1)
+                            mul = Int(2 * Rnd() + 1)
                             If mul = 1 Then
                                 oui.chiffre5.Text = chiffre4b
                                 oui.chiffre6.Text = chiffre1h
@@ -509,7 +509,7 @@ Partial Public Class seul
                         If operation = 3 Then
                             Randomize()
 
-                            mul = Int(2.0F * Rnd() + 1)
+                            mul = Int(2 * Rnd() + 1)
                             If mul = 1 Then
                                 oui.chiffre1.Text = chiffre2g
                                 oui.chiffre2.Text = chiffre1d
@@ -551,7 +551,7 @@ Partial Public Class seul
                         Else
                             If operation = 3 Then
                                 Randomize()
-                                mul = Int(2.0F * Rnd() + 1)
+                                mul = Int(2 * Rnd() + 1)
                                 If mul = 1 Then
                                     oui.chiffre3.Text = chiffre3d
                                     oui.chiffre4.Text = chiffre1g
@@ -595,7 +595,7 @@ Partial Public Class seul
                         Else
                             If operation = 3 Then
                                 Randomize()
-                                mul = Int(2.0F * Rnd() + 1)
+                                mul = Int(2 * Rnd() + 1)
                                 If mul = 1 Then
                                     oui.chiffre5.Text = chiffre4b
                                     oui.chiffre6.Text = chiffre1h
@@ -800,7 +800,7 @@ Partial Public Class seul
                         If operation = 3 Then
                             Randomize()
 
-                            mul = Int(2.0F * Rnd() + 1)
+                            mul = Int(2 * Rnd() + 1)
                             If mul = 1 Then
                                 oui.chiffre1.Text = chiffre2b
                                 oui.chiffre2.Text = chiffre1h
@@ -842,7 +842,7 @@ Partial Public Class seul
                         Else
                             If operation = 3 Then
                                 Randomize()
-                                mul = Int(2.0F * Rnd() + 1)
+                                mul = Int(2 * Rnd() + 1)
                                 If mul = 1 Then
                                     oui.chiffre3.Text = chiffre3d
                                     oui.chiffre4.Text = chiffre1g
@@ -886,7 +886,7 @@ Partial Public Class seul
                         Else
                             If operation = 3 Then
                                 Randomize()
-                                mul = Int(2.0F * Rnd() + 1)
+                                mul = Int(2 * Rnd() + 1)
                                 If mul = 1 Then
                                     oui.chiffre5.Text = chiffre4g
                                     oui.chiffre6.Text = chiffre1d

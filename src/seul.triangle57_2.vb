@@ -4,7 +4,7 @@ Partial Public Class seul
     Private Sub triangle57_2_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle57_2.MouseUpEvent
         ' The right button swaps triangle57_2 for triangle57_3. The placement checks below do not
         ' run for triangle57_2 afterwards.
-        If e.button = 2% Then
+        If e.button = 2 Then
             triangle57_2.Visible = False
             triangle57_3.Visible = True
             triangle57_3.BringToFront()
@@ -12,7 +12,7 @@ Partial Public Class seul
         End If
 
         ' _mouseDown is cleared only for the left button.
-        If e.button = 1% Then
+        If e.button = 1 Then
             _mouseDown = False
 
         End If
@@ -28,8 +28,8 @@ Partial Public Class seul
         chiffre1g = 3 : chiffre1d = 6 : chiffre1h = 1
         ' This scans the names "triangle1_1" to "triangle61_5" with an odd second index. Each name
         ' is found by walking all of Panel1.Controls, so every pass walks the panel 183 times.
-        For a = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
-            For b = 1% To 5% Step 2% 'translation sur le quadrill dans le sens vertical haut bas
+        For a = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
+            For b = 1 To 5 Step 2 'translation sur le quadrill dans le sens vertical haut bas
                 triangle = "triangle" & a & "_" & b
                 For Each ctrl In Panel1.Controls
                     If ctrl.Name = triangle Then
@@ -83,8 +83,8 @@ Partial Public Class seul
         ' The neighbour passes compare exact coordinates, so they are only meaningful after the
         ' snap above.
         If trg1 = 1 Then
-            For c = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
-                For d = 1% To 5% Step 2% 'translation sur le quadrill dans le sens vertical haut bas
+            For c = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
+                For d = 1 To 5 Step 2 'translation sur le quadrill dans le sens vertical haut bas
                     triangle2 = "triangle" & c & "_" & d
                     For Each ctrl2 In Panel1.Controls
                         If ctrl2.Name = triangle2 Then
@@ -121,8 +121,8 @@ Partial Public Class seul
             Next
         End If
         If trg1 = 1 Then
-            For f = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
-                For g = 1% To 5% Step 2% 'translation sur le quadrill dans le sens vertical haut bas
+            For f = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
+                For g = 1 To 5 Step 2 'translation sur le quadrill dans le sens vertical haut bas
                     triangle3 = "triangle" & f & "_" & g
                     For Each ctrl3 In Panel1.Controls
                         If ctrl3.Name = triangle3 Then
@@ -158,12 +158,12 @@ Partial Public Class seul
 
         ' This runs whether or not the first search matched, so a drop that lands exactly on such
         ' a tile is also sent back.
-        For h = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
+        For h = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
             ' This pass rejects the drop when a tile with an even second index already sits at
             ' exactly the same position. It runs after the neighbour checks, so flags may already
             ' be set. Exit Sub still returns before the exercise window opens or the counter
             ' changes.
-            For i = 2% To 6% Step 2% 'abaissement de ligne inutile (ici un seul niveau d'abaissement )
+            For i = 2 To 6 Step 2 'abaissement de ligne inutile (ici un seul niveau d'abaissement )
                 triangle4 = "triangle" & h & "_" & i
                 For Each ctrl4 In Panel1.Controls
                     If ctrl4.Name = triangle4 Then
@@ -363,8 +363,8 @@ Partial Public Class seul
         ' order: right of a tile, then left of a tile, then below one. Here the tile snaps 30
         ' pixels left of a placed tile and reads that tile's left edge (codes 3 or 4).
         If trg1 = 0 Then
-            For a = 1% To 61% ' 1er octogone translation sur le quadrill dans le sens horizontal droite gauche
-                For b = 1% To 5% Step 2% 'translation sur le quadrill dans le sens vertical haut bas
+            For a = 1 To 61 ' 1er octogone translation sur le quadrill dans le sens horizontal droite gauche
+                For b = 1 To 5 Step 2 'translation sur le quadrill dans le sens vertical haut bas
                     triangle = "triangle" & a & "_" & b
                     For Each ctrl In Panel1.Controls
                         If ctrl.Name = triangle Then
@@ -400,8 +400,8 @@ Partial Public Class seul
             Next
 
             If trg2 = 1 Then
-                For c = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
-                    For d = 1% To 5% Step 2% 'translation sur le quadrill dans le sens vertical haut bas
+                For c = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
+                    For d = 1 To 5 Step 2 'translation sur le quadrill dans le sens vertical haut bas
                         triangle2 = "triangle" & c & "_" & d
                         For Each ctrl2 In Panel1.Controls
                             If ctrl2.Name = triangle2 Then
@@ -434,8 +434,8 @@ Partial Public Class seul
                 Next
             End If
             If trg2 = 1 Then
-                For f = 1% To 61% ' 2eme translation sur le quadrill dans le sens horizontal droite gauche
-                    For g = 1% To 5% Step 2% 'translation sur le quadrill dans le sens vertical haut bas
+                For f = 1 To 61 ' 2eme translation sur le quadrill dans le sens horizontal droite gauche
+                    For g = 1 To 5 Step 2 'translation sur le quadrill dans le sens vertical haut bas
                         triangle3 = "triangle" & f & "_" & g
                         For Each ctrl3 In Panel1.Controls
                             If ctrl3.Name = triangle3 Then
@@ -473,8 +473,8 @@ Partial Public Class seul
             End If
             ' This is the same overlap check as after the first search. It also sends back a drop
             ' that did not snap but lands exactly on such a tile.
-            For h = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
-                For i = 2% To 6% Step 2% 'abaissement de ligne inutile (ici un seul niveau d'abaissement )
+            For h = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
+                For i = 2 To 6 Step 2 'abaissement de ligne inutile (ici un seul niveau d'abaissement )
                     triangle4 = "triangle" & h & "_" & i
                     For Each ctrl4 In Panel1.Controls
                         If ctrl4.Name = triangle4 Then
@@ -657,8 +657,8 @@ Partial Public Class seul
         ' to 4.
         If trg1 = 0 And trg2 = 0 Then ' recherche sur la ligne 2 
 
-            For a = 1% To 61%
-                For b = 1% To 5% Step 2%
+            For a = 1 To 61
+                For b = 1 To 5 Step 2
                     triangle = "triangle" & a & "_" & b
                     For Each ctrl In Panel1.Controls
                         If ctrl.Name = triangle Then
@@ -691,8 +691,8 @@ Partial Public Class seul
                 Next
             Next
             If trg3 = 1 Then
-                For c = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
-                    For d = 1% To 5% Step 2% 'translation sur le quadrill dans le sens vertical haut bas
+                For c = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
+                    For d = 1 To 5 Step 2 'translation sur le quadrill dans le sens vertical haut bas
                         triangle2 = "triangle" & c & "_" & d
                         For Each ctrl2 In Panel1.Controls
                             If ctrl2.Name = triangle2 Then
@@ -727,8 +727,8 @@ Partial Public Class seul
                 Next
             End If
             If trg3 = 1 Then
-                For f = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
-                    For g = 1% To 5% Step 2% 'translation sur le quadrill dans le sens vertical haut bas
+                For f = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
+                    For g = 1 To 5 Step 2 'translation sur le quadrill dans le sens vertical haut bas
                         triangle3 = "triangle" & f & "_" & g
                         For Each ctrl3 In Panel1.Controls
                             If ctrl3.Name = triangle3 Then
@@ -759,8 +759,8 @@ Partial Public Class seul
                 Next
             End If
 
-            For h = 1% To 61% ' translation sur le quadrill dans le sens horizontal droite gauche
-                For i = 2% To 6% Step 2% 'abaissement de ligne inutile (ici un seul niveau d'abaissement )
+            For h = 1 To 61 ' translation sur le quadrill dans le sens horizontal droite gauche
+                For i = 2 To 6 Step 2 'abaissement de ligne inutile (ici un seul niveau d'abaissement )
                     triangle4 = "triangle" & h & "_" & i
                     For Each ctrl4 In Panel1.Controls
                         If ctrl4.Name = triangle4 Then
