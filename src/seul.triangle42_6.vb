@@ -56,7 +56,7 @@ Partial Public Class seul
                             ' piece's right side, which touches this piece in this placement.
                             ' couleur1 is set just before couleur_triangle is called and couleur
                             ' is tested just after; keep that order.
-                            couleur1 = CStr("coul" + CStr(Mid(triangle, 9, 12)) + "d")
+                            couleur1 = "coul" + Mid(triangle, 9, 12) + "d"
                             couleur_triangle()
                             ' Snap window: within 10 px either way of the spot 30 px right of the
                             ' base piece, at the same Top. Example: base at Left 200, Top 100; a
@@ -67,7 +67,7 @@ Partial Public Class seul
                                 ' any other colour rejects the drop at once, even if a later piece
                                 ' in the scan would have matched.
                                 If couleur = 1 Or couleur = 2 Or couleur = 3 Or couleur = 4 Then
-                                    chiffre = CStr("coul" + CStr(Mid(triangle, 9, 12)) + "d")
+                                    chiffre = "coul" + Mid(triangle, 9, 12) + "d"
                                     ' chiffre holds the same key as couleur1. chiffred is copied
                                     ' into chiffre2d right after chiffrage is called, before any
                                     ' later call.
@@ -112,11 +112,11 @@ Partial Public Class seul
                     For Each ctrl2 In Panel1.Controls
                         If ctrl2.Name = triangle2 Then
                             If ctrl2.Enabled = False Then
-                                couleur1 = CStr("coul" + CStr(Mid(triangle2, 9, 12)) + "g")
+                                couleur1 = "coul" + Mid(triangle2, 9, 12) + "g"
                                 couleur_triangle()
                                 If triangle42_6.Left + 30 = ctrl2.Left And triangle42_6.Top = ctrl2.Top Then
                                     If couleur = 1 Or couleur = 4 Then
-                                        chiffre = CStr("coul" + CStr(Mid(triangle2, 9, 12)) + "g")
+                                        chiffre = "coul" + Mid(triangle2, 9, 12) + "g"
                                         chiffrage()
                                         chiffre3g = chiffreg
                                         trd1 = 1
@@ -149,11 +149,11 @@ Partial Public Class seul
                     For Each ctrl3 In Panel1.Controls
                         If ctrl3.Name = triangle3 Then
                             If ctrl3.Enabled = False Then
-                                couleur1 = CStr("coul" + CStr(Mid(triangle3, 9, 12)) + "b")
+                                couleur1 = "coul" + Mid(triangle3, 9, 12) + "b"
                                 couleur_triangle()
                                 If triangle42_6.Top - 53 = ctrl3.Top And triangle42_6.Left = ctrl3.Left Then
                                     If couleur = 2 Or couleur = 4 Then
-                                        chiffre = CStr("coul" + CStr(Mid(triangle3, 9, 12)) + "b")
+                                        chiffre = "coul" + Mid(triangle3, 9, 12) + "b"
                                         chiffrage()
                                         chiffre4b = chiffreb
                                         trh1 = 1
@@ -375,11 +375,11 @@ Partial Public Class seul
                             If ctrl.Enabled = False And triangle42_6.Top < socle1.Top - triangle1_1.Height Then
                                 ' g suffix: here the base piece's left side touches this piece,
                                 ' and it accepts only colours 1 or 4.
-                                couleur1 = CStr("coul" + CStr(Mid(triangle, 9, 12)) + "g")
+                                couleur1 = "coul" + Mid(triangle, 9, 12) + "g"
                                 couleur_triangle()
                                 If triangle42_6.Top - ctrl.Top <= 10 And triangle42_6.Top - ctrl.Top >= -10 And triangle42_6.Left - (ctrl.Left - 30) <= 10 And triangle42_6.Left - (ctrl.Left - 30) >= -10 Then
                                     If couleur = 1 Or couleur = 4 Then
-                                        chiffre = CStr("coul" + CStr(Mid(triangle, 9, 12)) + "g")
+                                        chiffre = "coul" + Mid(triangle, 9, 12) + "g"
                                         chiffrage()
                                         chiffre2g = chiffreg
 
@@ -417,11 +417,11 @@ Partial Public Class seul
                         For Each ctrl2 In Panel1.Controls
                             If ctrl2.Name = triangle2 Then
                                 If ctrl2.Enabled = False Then
-                                    couleur1 = CStr("coul" + CStr(Mid(triangle2, 9, 12)) + "d")
+                                    couleur1 = "coul" + Mid(triangle2, 9, 12) + "d"
                                     couleur_triangle()
                                     If triangle42_6.Left - 30 = ctrl2.Left And triangle42_6.Top = ctrl2.Top Then
                                         If couleur = 1 Or couleur = 2 Or couleur = 3 Or couleur = 4 Then
-                                            chiffre = CStr("coul" + CStr(Mid(triangle2, 9, 12)) + "d")
+                                            chiffre = "coul" + Mid(triangle2, 9, 12) + "d"
                                             chiffrage()
                                             chiffre3d = chiffred
                                             trd2 = 1
@@ -449,11 +449,11 @@ Partial Public Class seul
                         For Each ctrl3 In Panel1.Controls
                             If ctrl3.Name = triangle3 Then
                                 If ctrl3.Enabled = False Then
-                                    couleur1 = CStr("coul" + CStr(Mid(triangle3, 9, 12)) + "b")
+                                    couleur1 = "coul" + Mid(triangle3, 9, 12) + "b"
                                     couleur_triangle()
                                     If triangle42_6.Top - 53 = ctrl3.Top And triangle42_6.Left = ctrl3.Left Then
                                         If couleur = 2 Or couleur = 4 Then
-                                            chiffre = CStr("coul" + CStr(Mid(triangle3, 9, 12)) + "b")
+                                            chiffre = "coul" + Mid(triangle3, 9, 12) + "b"
                                             chiffrage()
                                             chiffre4b = chiffreb
                                             trh2 = 1
@@ -653,7 +653,7 @@ Partial Public Class seul
                     For Each ctrl In Panel1.Controls
                         If ctrl.Name = triangle Then
                             If ctrl.Enabled = False And triangle42_6.Top < socle1.Top - triangle1_1.Height Then
-                                couleur1 = CStr("coul" + CStr(Mid(triangle, 9, 12)) + "b")
+                                couleur1 = "coul" + Mid(triangle, 9, 12) + "b"
                                 couleur_triangle()
 
                                 ' Window: within 10 px of the spot 53 px below. Example: base at
@@ -661,7 +661,7 @@ Partial Public Class seul
                                 ' and 4 and snaps to 153, 200.
                                 If triangle42_6.Top - ctrl.Top - 53 <= 10 And triangle42_6.Top - ctrl.Top - 53 >= -10 And triangle42_6.Left - ctrl.Left <= 10 And triangle42_6.Left - ctrl.Left >= -10 Then
                                     If couleur = 2 Or couleur = 4 Then
-                                        chiffre = CStr("coul" + CStr(Mid(triangle, 9, 12)) + "b")
+                                        chiffre = "coul" + Mid(triangle, 9, 12) + "b"
                                         chiffrage()
                                         chiffre2b = chiffreb
 
@@ -693,11 +693,11 @@ Partial Public Class seul
                         For Each ctrl2 In Panel1.Controls
                             If ctrl2.Name = triangle2 Then
                                 If ctrl2.Enabled = False Then
-                                    couleur1 = CStr("coul" + CStr(Mid(triangle2, 9, 12)) + "d")
+                                    couleur1 = "coul" + Mid(triangle2, 9, 12) + "d"
                                     couleur_triangle()
                                     If triangle42_6.Left - 30 = ctrl2.Left And triangle42_6.Top = ctrl2.Top Then
                                         If couleur = 1 Or couleur = 2 Or couleur = 3 Or couleur = 4 Then
-                                            chiffre = CStr("coul" + CStr(Mid(triangle2, 9, 12)) + "d")
+                                            chiffre = "coul" + Mid(triangle2, 9, 12) + "d"
                                             chiffrage()
                                             chiffre3d = chiffred
                                             trd3 = 1
@@ -725,11 +725,11 @@ Partial Public Class seul
                         For Each ctrl3 In Panel1.Controls
                             If ctrl3.Name = triangle3 Then
                                 If ctrl3.Enabled = False Then
-                                    couleur1 = CStr("coul" + CStr(Mid(triangle3, 9, 12)) + "g")
+                                    couleur1 = "coul" + Mid(triangle3, 9, 12) + "g"
                                     couleur_triangle()
                                     If triangle42_6.Left + 30 = ctrl3.Left And triangle42_6.Top = ctrl3.Top Then
                                         If couleur = 1 Or couleur = 4 Then
-                                            chiffre = CStr("coul" + CStr(Mid(triangle3, 9, 12)) + "g")
+                                            chiffre = "coul" + Mid(triangle3, 9, 12) + "g"
                                             chiffrage()
                                             chiffre4g = chiffreg
                                             trh3 = 1
