@@ -488,11 +488,9 @@ Partial Public Class jeua2
     End Sub
 
     ''' <summary>
-    ''' The Handles clause, not the method name, binds this to triangle4_1.MouseMoveEvent. Renaming
-    ''' the method does not change which piece it drags. The drag rules are the same as for
-    ''' triangle1_6.
+    ''' The drag rules are the same as for triangle1_6.
     ''' </summary>
-    Private Sub triangle4_1_MouseMveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_1.MouseMoveEvent
+    Private Sub triangle4_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_1.MouseMoveEvent
         triangle4_1.BringToFront()
         If e.button = 1 Then
             If _mouseDown Then
