@@ -7,9 +7,8 @@ Partial Public Class jeua2
 
     Private Sub triangle43_6_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle43_6.MouseUpEvent
 
-        ' The ActiveX event passes the button as Short, hence the cast. The placement checks below
-        ' do not run after a right-click swap.
-        If e.button = CType(VbMouseButtonConstants.vbRightButton, Short) Then
+        ' The placement checks below do not run after a right-click swap.
+        If e.button = vbRightButton Then
             triangle43_6.Visible = False
             triangle43_1.Visible = True
             triangle43_1.BringToFront()
@@ -17,7 +16,7 @@ Partial Public Class jeua2
         End If
 
         ' Only a left release clears _mouseDown.
-        If e.button = CType(VbMouseButtonConstants.vbLeftButton, Short) Then
+        If e.button = vbLeftButton Then
             _mouseDown = False
         End If
 
