@@ -70,7 +70,7 @@ Partial Public Class jeua2
                         ' lower drop never snaps in this phase.
                         If ctrl.Enabled = False And triangle10_6.Top < socle1.Top - triangle1_1.Height Then
                             ' on teste le triangle inactif pour connaître sa couleur
-                            couleur1 = "coul" + CStr(Mid(triangle, 9, 12)) + "d"
+                            couleur1 = "coul" + Mid(triangle, 9, 12) + "d"
 
                             ' couleur is read right after this call, so couleur1 must be set
                             ' before it.
@@ -88,7 +88,7 @@ Partial Public Class jeua2
                                     ' Mid from position 9 drops the 8-character "triangle" prefix:
                                     ' "triangle10_3" gives "10_3", so the key is "coul10_3d". The
                                     ' length 12 just takes the rest of the name.
-                                    chiffre = "coul" + CStr(Mid(triangle, 9, 12)) + "d"
+                                    chiffre = "coul" + Mid(triangle, 9, 12) + "d"
                                     chiffrage()
                                     chiffre2d = chiffred
                                     ' Snapping to the exact spot lets the later neighbour checks
@@ -135,7 +135,7 @@ Partial Public Class jeua2
                         If ctrl2.Name = triangle2 Then
                             If ctrl2.Enabled = False Then
 
-                                couleur1 = "coul" + CStr(Mid(triangle2, 9, 12)) + "g"
+                                couleur1 = "coul" + Mid(triangle2, 9, 12) + "g"
                                 couleur_triangle()
 
                                 ' Exact equality works because the tile was snapped above. The
@@ -144,7 +144,7 @@ Partial Public Class jeua2
                                 If triangle10_6.Left + 30 = ctrl2.Left And triangle10_6.Top = ctrl2.Top Then
                                     If couleur = 1 Or couleur = 4 Then
 
-                                        chiffre = "coul" + CStr(Mid(triangle2, 9, 12)) + "g"
+                                        chiffre = "coul" + Mid(triangle2, 9, 12) + "g"
                                         chiffrage()
                                         chiffre3g = chiffreg
                                         trd1 = 1
@@ -181,7 +181,7 @@ Partial Public Class jeua2
                         If ctrl3.Name = triangle3 Then
                             If ctrl3.Enabled = False Then
 
-                                couleur1 = "coul" + CStr(Mid(triangle3, 9, 12)) + "b"
+                                couleur1 = "coul" + Mid(triangle3, 9, 12) + "b"
                                 couleur_triangle()
 
                                 ' The tile exactly 53 px above is read on its bottom side ("b");
@@ -189,7 +189,7 @@ Partial Public Class jeua2
                                 If triangle10_6.Top - 53 = ctrl3.Top And triangle10_6.Left = ctrl3.Left Then
                                     If couleur = 3 Or couleur = 4 Then
 
-                                        chiffre = "coul" + CStr(Mid(triangle3, 9, 12)) + "b"
+                                        chiffre = "coul" + Mid(triangle3, 9, 12) + "b"
                                         chiffrage()
                                         chiffre4b = chiffreb
                                         trh1 = 1
@@ -462,7 +462,7 @@ Partial Public Class jeua2
                             ' Same height condition as the first phase.
                             If ctrl.Enabled = False And triangle10_6.Top < socle1.Top - triangle1_1.Height Then
                                 ' on teste le triangle inactif pour connaître sa couleur
-                                couleur1 = "coul" + CStr(Mid(triangle, 9, 12)) + "g"
+                                couleur1 = "coul" + Mid(triangle, 9, 12) + "g"
                                 couleur_triangle()
                                 ' The drop must land within 10 px of the spot 30 px left of a
                                 ' placed tile. That tile is read on its left side ("g"), and
@@ -470,7 +470,7 @@ Partial Public Class jeua2
                                 If triangle10_6.Top - ctrl.Top <= 10 And triangle10_6.Top - ctrl.Top >= -10 And triangle10_6.Left - (ctrl.Left - 30) <= 10 And triangle10_6.Left - (ctrl.Left - 30) >= -10 Then
                                     If couleur = 1 Or couleur = 4 Then
 
-                                        chiffre = "coul" + CStr(Mid(triangle, 9, 12)) + "g"
+                                        chiffre = "coul" + Mid(triangle, 9, 12) + "g"
                                         chiffrage()
                                         chiffre2g = chiffreg
                                         triangle10_6.Top = ctrl.Top
@@ -505,14 +505,14 @@ Partial Public Class jeua2
 
                             If ctrl2.Name = triangle2 Then
                                 If ctrl2.Enabled = False Then
-                                    couleur1 = "coul" + CStr(Mid(triangle2, 9, 12)) + "d"
+                                    couleur1 = "coul" + Mid(triangle2, 9, 12) + "d"
                                     couleur_triangle()
                                     ' After the snap, the tile exactly 30 px further left is read
                                     ' on its right side ("d"), and couleur 2 or 4 matches.
                                     If triangle10_6.Left - 30 = ctrl2.Left And triangle10_6.Top = ctrl2.Top Then
                                         If couleur = 2 Or couleur = 4 Then
 
-                                            chiffre = "coul" + CStr(Mid(triangle2, 9, 12)) + "d"
+                                            chiffre = "coul" + Mid(triangle2, 9, 12) + "d"
                                             chiffrage()
                                             chiffre3d = chiffred
                                             trd2 = 1
@@ -546,14 +546,14 @@ Partial Public Class jeua2
 
                             If ctrl3.Name = triangle3 Then
                                 If ctrl3.Enabled = False Then
-                                    couleur1 = "coul" + CStr(Mid(triangle3, 9, 12)) + "b"
+                                    couleur1 = "coul" + Mid(triangle3, 9, 12) + "b"
                                     couleur_triangle()
                                     ' The tile exactly 53 px above is read on its bottom side;
                                     ' couleur 3 or 4 matches.
                                     If triangle10_6.Top - 53 = ctrl3.Top And triangle10_6.Left = ctrl3.Left Then
                                         If couleur = 3 Or couleur = 4 Then
 
-                                            chiffre = "coul" + CStr(Mid(triangle3, 9, 12)) + "b"
+                                            chiffre = "coul" + Mid(triangle3, 9, 12) + "b"
                                             chiffrage()
                                             chiffre4b = chiffreb
                                             trh2 = 1
@@ -794,7 +794,7 @@ Partial Public Class jeua2
                         If ctrl.Name = triangle Then
                             If ctrl.Enabled = False And triangle10_6.Top < socle1.Top - triangle1_1.Height Then
                                 ' on teste le triangle inactif pour connaître sa couleur
-                                couleur1 = "coul" + CStr(Mid(triangle, 9, 12)) + "b"
+                                couleur1 = "coul" + Mid(triangle, 9, 12) + "b"
                                 couleur_triangle()
                                 ' The drop must land within 10 px of the spot 53 px below a placed
                                 ' tile, e.g. a placed tile at Top 200 accepts Top 243 to 263. That
@@ -802,7 +802,7 @@ Partial Public Class jeua2
                                 If triangle10_6.Top - ctrl.Top - 53 <= 10 And triangle10_6.Top - ctrl.Top - 53 >= -10 And triangle10_6.Left - ctrl.Left <= 10 And triangle10_6.Left - ctrl.Left >= -10 Then
                                     If couleur = 3 Or couleur = 4 Then
 
-                                        chiffre = "coul" + CStr(Mid(triangle, 9, 12)) + "b"
+                                        chiffre = "coul" + Mid(triangle, 9, 12) + "b"
                                         chiffrage()
                                         chiffre2b = chiffreb
                                         triangle10_6.Top = ctrl.Top + 53
@@ -834,14 +834,14 @@ Partial Public Class jeua2
 
                             If ctrl2.Name = triangle2 Then
                                 If ctrl2.Enabled = False Then
-                                    couleur1 = "coul" + CStr(Mid(triangle2, 9, 12)) + "d"
+                                    couleur1 = "coul" + Mid(triangle2, 9, 12) + "d"
                                     couleur_triangle()
                                     ' The tile exactly 30 px to the left is read on its right side
                                     ' ("d"), and couleur 2 or 4 matches.
                                     If triangle10_6.Left - 30 = ctrl2.Left And triangle10_6.Top = ctrl2.Top Then
                                         If couleur = 2 Or couleur = 4 Then
 
-                                            chiffre = "coul" + CStr(Mid(triangle2, 9, 12)) + "d"
+                                            chiffre = "coul" + Mid(triangle2, 9, 12) + "d"
                                             chiffrage()
                                             chiffre3d = chiffred
                                             trd3 = 1
@@ -877,14 +877,14 @@ Partial Public Class jeua2
                             If ctrl3.Name = triangle3 Then
                                 If ctrl3.Enabled = False Then
 
-                                    couleur1 = "coul" + CStr(Mid(triangle3, 9, 12)) + "g"
+                                    couleur1 = "coul" + Mid(triangle3, 9, 12) + "g"
                                     couleur_triangle()
                                     ' The tile exactly 30 px to the right is read on its left side
                                     ' ("g"), and couleur 1 or 4 matches.
                                     If triangle10_6.Left + 30 = ctrl3.Left And triangle10_6.Top = ctrl3.Top Then
                                         If couleur = 1 Or couleur = 4 Then
 
-                                            chiffre = "coul" + CStr(Mid(triangle3, 9, 12)) + "g"
+                                            chiffre = "coul" + Mid(triangle3, 9, 12) + "g"
                                             chiffrage()
                                             chiffre4g = chiffreg
                                             trh3 = 1
