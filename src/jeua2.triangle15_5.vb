@@ -77,7 +77,7 @@ Partial Public Class jeua2
                             ' the anchor. Example: an anchor at Left 200, Top 100 and a drop at
                             ' Left 236, Top 95 give 6 and -5, so the piece snaps to Left 230, Top
                             ' 100.
-                            If Me.triangle15_5.Top - CInt(ctrl.Top) <= 10 And Me.triangle15_5.Top - CInt(ctrl.Top) >= -10 And (Me.triangle15_5.Left - (ctrl.Left + 30)) <= 10 And (Me.triangle15_5.Left - (ctrl.Left + 30)) >= -10 Then
+                            If Me.triangle15_5.Top - ctrl.Top <= 10 And Me.triangle15_5.Top - ctrl.Top >= -10 And (Me.triangle15_5.Left - (ctrl.Left + 30)) <= 10 And (Me.triangle15_5.Left - (ctrl.Left + 30)) >= -10 Then
 
                                 'SI LE TRIANGLE GAUCHE EST BIEN PLACE
 
@@ -538,7 +538,7 @@ Partial Public Class jeua2
                             ' Second case, tried only when no anchor matched on the left. Here the
                             ' anchor sits 30 px to the right, and its left colour (key ending in
                             ' g) must be 2 or 4.
-                            If ctrl.Enabled = False And CInt(ctrl.Top) < (socle1.Top - Me.triangle1_1.Height) Then
+                            If ctrl.Enabled = False And ctrl.Top < (socle1.Top - Me.triangle1_1.Height) Then
 
 
                                 couleur1 = "coul" & Mid(triangle, 9, 12) & "g"
@@ -550,7 +550,7 @@ Partial Public Class jeua2
                                 ' left of the anchor. Example: with the anchor at Left 200, a drop
                                 ' at Left 165 gives 165 - 170 = -5, inside the window, so the
                                 ' piece moves to Left 170.
-                                If Me.triangle15_5.Top - CInt(ctrl.Top) <= 10 And Me.triangle15_5.Top - CInt(ctrl.Top) >= -10 And Me.triangle15_5.Left - (ctrl.Left - 30) <= 10 And Me.triangle15_5.Left - (ctrl.Left - 30) >= -10 Then
+                                If Me.triangle15_5.Top - ctrl.Top <= 10 And Me.triangle15_5.Top - ctrl.Top >= -10 And Me.triangle15_5.Left - (ctrl.Left - 30) <= 10 And Me.triangle15_5.Left - (ctrl.Left - 30) >= -10 Then
 
                                     'SI LE TRIANGLE GAUCHE EST BIEN PLACE
 
@@ -1020,7 +1020,7 @@ Partial Public Class jeua2
                                 ' The target is 53 px above the anchor with the same Left, ±10 px.
                                 ' Example: an anchor at Top 200, Left 120 and a drop at Top 150,
                                 ' Left 125 give 3 and 5, so the piece snaps to Top 147, Left 120.
-                                If Me.triangle15_5.Top - CInt(ctrl.Top) + 53 <= 10 And Me.triangle15_5.Top - CInt(ctrl.Top) + 53 >= -10 And Me.triangle15_5.Left - CInt(ctrl.Left) <= 10 And Me.triangle15_5.Left - CInt(ctrl.Left) >= -10 Then
+                                If Me.triangle15_5.Top - ctrl.Top + 53 <= 10 And Me.triangle15_5.Top - ctrl.Top + 53 >= -10 And Me.triangle15_5.Left - ctrl.Left <= 10 And Me.triangle15_5.Left - ctrl.Left >= -10 Then
 
                                     'SI LE TRIANGLE HAUT EST BIEN PLACE
 
