@@ -2,16 +2,16 @@ Partial Public Class jeua2
     Inherits System.Windows.Forms.Form
 
     Private Sub triangle14_5_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle14_5.MouseUpEvent
-        ' &H2 is the right button. It hides this tile and shows triangle14_6, and the placement
+        ' Button 2 is the right button. It hides this tile and shows triangle14_6, and the placement
         ' logic below does not run on triangle14_5.
-        If e.button = &H2 Then
+        If e.button = 2 Then
             triangle14_5.Visible = False
             triangle14_6.Visible = True
             triangle14_6.BringToFront()
             Exit Sub
         End If
         ' Only a left-button release clears _mouseDown.
-        If e.button = &H1 Then _mouseDown = False
+        If e.button = 1 Then _mouseDown = False
         ' trg1, trg2 and trg3 record which placement rule snapped the tile. The trd and trh flags
         ' record the extra neighbours found afterwards. All are cleared on every release.
         trg1 = 0

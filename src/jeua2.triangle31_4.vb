@@ -13,14 +13,14 @@ Partial Public Class jeua2
     Private Sub triangle31_4_MouseUpEvent(ByVal eventSender As System.Object, ByVal eventArgs As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle31_4.MouseUpEvent
         ' A right button release swaps this piece on screen for triangle31_5. The handler leaves
         ' here, so the placement search below does not run for triangle31_4 after a right release.
-        If eventArgs.button = &H2 Then
+        If eventArgs.button = 2 Then
             triangle31_4.Visible = False
             triangle31_5.Visible = True
             triangle31_5.BringToFront()
             Exit Sub
         End If
         ' A left release ends the drag state kept in _mouseDown.
-        If eventArgs.button = &H1 Then
+        If eventArgs.button = 1 Then
             _mouseDown = False
         End If
         ' All nine flags must start at 0 on every release. trg marks the snap to the anchor
