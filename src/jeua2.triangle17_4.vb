@@ -18,8 +18,7 @@ Partial Public Class jeua2
 
         ' Button code 2 swaps this tile for triangle17_5 and brings that one to the front. The
         ' placement checks below do not run.
-        Dim leftbutton As Boolean = (e.button = 2)
-        If leftbutton Then
+        If e.button = 2 Then
             triangle17_4.Visible = False
             triangle17_5.Visible = True
             triangle17_5.BringToFront()
@@ -27,8 +26,7 @@ Partial Public Class jeua2
         End If
 
         ' Button code 1 ends the drag by clearing _mouseDown.
-        Dim leftbutt As Boolean = (e.button = 1)
-        If leftbutt Then
+        If e.button = 1 Then
             _mouseDown = False
 
         End If
