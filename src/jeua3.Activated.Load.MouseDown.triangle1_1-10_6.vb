@@ -7,7 +7,7 @@ Partial Public Class jeua3
     ''' This runs each time the form is activated. The work inside the If happens once per time
     ''' active is set to 1.
     ''' </summary>
-    Private Sub seul_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub jeua3_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Me.Refresh()
 
         If active = 1 Then

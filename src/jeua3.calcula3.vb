@@ -2,7 +2,7 @@ Partial Public Class jeua3
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Runs from seul_Activated once the exercise window has closed on a right answer. Turns 1, 4,
+    ''' Runs from jeua3_Activated once the exercise window has closed on a right answer. Turns 1, 4,
     ''' 7... are the first player's (score1), 2, 5, 8... the second's (score2) and 3, 6, 9... the
     ''' third's (score3), as the exercise window counts them. The turn's points go to that player's
     ''' total, the clock and nom1 pass to the next player, and a new piece fills the stand slot the
