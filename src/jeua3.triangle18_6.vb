@@ -12,9 +12,9 @@ Partial Public Class jeua3
         Dim calcul2 As calculseul
         Dim calcul3 As calculseul
 
-        ' &H2 is the right button in the ActiveX mouse event. It swaps this tile for triangle18_1.
+        ' 2 is the right button in the ActiveX mouse event. It swaps this tile for triangle18_1.
         ' The handler leaves here, so the placement checks below do not run.
-        If e.button = &H2 Then
+        If e.button = 2 Then
             triangle18_6.Visible = False
             triangle18_1.Visible = True
             triangle18_1.BringToFront()
@@ -22,8 +22,8 @@ Partial Public Class jeua3
 
         End If
 
-        ' &H1 is the left button. Clearing _mouseDown ends the drag before the drop is judged.
-        If e.button = &H1 Then
+        ' 1 is the left button. Clearing _mouseDown ends the drag before the drop is judged.
+        If e.button = 1 Then
             _mouseDown = False
         End If
 
