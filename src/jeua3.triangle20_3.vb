@@ -79,8 +79,8 @@ Partial Public Class jeua3
                                     chiffre = "coul" & Mid(triangle, 9, 12) & "d"
                                     chiffrage()
                                     chiffre2d = chiffred
-                                    triangle20_3.Top = CInt(ctrl.Top)
-                                    triangle20_3.Left = CInt(ctrl.Left + 30)
+                                    triangle20_3.Top = ctrl.Top
+                                    triangle20_3.Left = ctrl.Left + 30
                                     triangle20_3.Enabled = False
                                     trg1 = 1
                                 Else
@@ -384,8 +384,8 @@ Partial Public Class jeua3
                                         chiffre = "coul" & Mid(triangle, 9, 12) & "g"
                                         chiffrage()
                                         chiffre2g = chiffreg
-                                        triangle20_3.Top = CInt(ctrl.Top)
-                                        triangle20_3.Left = CInt(ctrl.Left - 30)
+                                        triangle20_3.Top = ctrl.Top
+                                        triangle20_3.Left = ctrl.Left - 30
                                         triangle20_3.Enabled = False
                                         trg2 = 1
                                         gauche = 1
@@ -651,7 +651,7 @@ Partial Public Class jeua3
                                         chiffre = "coul" & Mid(triangle, 9, 12) & "h"
                                         chiffrage()
                                         chiffre2h = chiffreh
-                                        triangle20_3.Top = CInt(ctrl.Top - 53)
+                                        triangle20_3.Top = ctrl.Top - 53
                                         triangle20_3.Left = ctrl.Left
                                         triangle20_3.Enabled = False
                                         trg3 = 1

@@ -9,14 +9,14 @@ Partial Public Class jeua3
     Private Sub triangle35_5_MouseUpEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle35_5.MouseUpEvent
         ' Right button: hide this piece and show triangle35_6 in its place, on top of the other
         ' controls. The placement checks below do not run afterwards.
-        If CInt(e.button) = 2 Then
+        If e.button = 2 Then
             triangle35_5.Visible = False
             triangle35_6.Visible = True
             triangle35_6.BringToFront()
             Exit Sub
         End If
         ' Left button release clears _mouseDown, so MouseMove stops dragging the piece.
-        If CInt(e.button) = 1 Then
+        If e.button = 1 Then
             _mouseDown = False
         End If
         ' These flags are declared outside this handler and keep their values between calls. They
