@@ -348,15 +348,15 @@ Partial Public Class jeua3
 			' When chiffremultiple is 1, the m labels show nombrechiffre followed by " x"
 			' beside each filled row. Rows blanked above get no label.
 			If chiffremultiple = 1 Then
-				calcul.m1.Text = CStr(nombrechiffre & " x")
-				calcul.m2.Text = CStr(nombrechiffre & " x")
+				calcul.m1.Text = nombrechiffre & " x"
+				calcul.m2.Text = nombrechiffre & " x"
 				If trd1 = 1 Then
-					calcul.m3.Text = CStr(nombrechiffre & " x")
-					calcul.m4.Text = CStr(nombrechiffre & " x")
+					calcul.m3.Text = nombrechiffre & " x"
+					calcul.m4.Text = nombrechiffre & " x"
 				End If
 				If trh1 = 1 Then
-					calcul.m5.Text = CStr(nombrechiffre & " x")
-					calcul.m6.Text = CStr(nombrechiffre & " x")
+					calcul.m5.Text = nombrechiffre & " x"
+					calcul.m6.Text = nombrechiffre & " x"
 				End If
 			End If
 		End If
@@ -626,15 +626,15 @@ Partial Public Class jeua3
 					calcul.total.Enabled = False
 				End If
 				If chiffremultiple = 1 Then
-					calcul.m1.Text = CStr(nombrechiffre & " x")
-					calcul.m2.Text = CStr(nombrechiffre & " x")
+					calcul.m1.Text = nombrechiffre & " x"
+					calcul.m2.Text = nombrechiffre & " x"
 					If trd2 = 1 Then
-						calcul.m3.Text = CStr(nombrechiffre & " x")
-						calcul.m4.Text = CStr(nombrechiffre & " x")
+						calcul.m3.Text = nombrechiffre & " x"
+						calcul.m4.Text = nombrechiffre & " x"
 					End If
 					If trh2 = 1 Then
-						calcul.m5.Text = CStr(nombrechiffre & " x")
-						calcul.m6.Text = CStr(nombrechiffre & " x")
+						calcul.m5.Text = nombrechiffre & " x"
+						calcul.m6.Text = nombrechiffre & " x"
 					End If
 				End If
 			End If
@@ -904,15 +904,15 @@ Partial Public Class jeua3
 					calcul.total.Enabled = False
 				End If
 				If chiffremultiple = 1 Then
-					calcul.m1.Text = CStr(nombrechiffre & " x")
-					calcul.m2.Text = CStr(nombrechiffre & " x")
+					calcul.m1.Text = nombrechiffre & " x"
+					calcul.m2.Text = nombrechiffre & " x"
 					If trd3 = 1 Then
-						calcul.m3.Text = CStr(nombrechiffre & " x")
-						calcul.m4.Text = CStr(nombrechiffre & " x")
+						calcul.m3.Text = nombrechiffre & " x"
+						calcul.m4.Text = nombrechiffre & " x"
 					End If
 					If trh3 = 1 Then
-						calcul.m5.Text = CStr(nombrechiffre & " x")
-						calcul.m6.Text = CStr(nombrechiffre & " x")
+						calcul.m5.Text = nombrechiffre & " x"
+						calcul.m6.Text = nombrechiffre & " x"
 					End If
 				End If
 			End If

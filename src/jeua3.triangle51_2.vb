@@ -246,7 +246,7 @@ Partial Public Class jeua3
                     calcul1.chiffre1.Text = CStr(chiffre1g)
                     calcul1.chiffre2.Text = CStr(chiffre2d)
                 End If
-                calcul1.signe1.Text = CStr("x")
+                calcul1.signe1.Text = "x"
 
             ElseIf operation = 4 Then
                 ' For division the larger value also goes first, so 2 and 8 become 8 : 2.
@@ -257,7 +257,7 @@ Partial Public Class jeua3
                     calcul1.chiffre1.Text = CStr(chiffre1g)
                     calcul1.chiffre2.Text = CStr(chiffre2d)
                 End If
-                calcul1.signe1.Text = CStr(":")
+                calcul1.signe1.Text = ":"
             End If
             ' Row 2 is filled only when the side neighbour was found. Its "g" value is paired with
             ' chiffre1d.
@@ -285,7 +285,7 @@ Partial Public Class jeua3
                         calcul1.chiffre3.Text = CStr(chiffre1d)
                         calcul1.chiffre4.Text = CStr(chiffre3g)
                     End If
-                    calcul1.signe2.Text = CStr("x")
+                    calcul1.signe2.Text = "x"
 
                 ElseIf operation = 4 Then
                     If chiffre3g > chiffre1d Then
@@ -295,7 +295,7 @@ Partial Public Class jeua3
                         calcul1.chiffre3.Text = CStr(chiffre1d)
                         calcul1.chiffre4.Text = CStr(chiffre3g)
                     End If
-                    calcul1.signe2.Text = CStr(":")
+                    calcul1.signe2.Text = ":"
                 End If
             End If
             ' Row 3 pairs the upper neighbour's "b" value with chiffre1h.
@@ -323,7 +323,7 @@ Partial Public Class jeua3
                         calcul1.chiffre5.Text = CStr(chiffre1h)
                         calcul1.chiffre6.Text = CStr(chiffre4b)
                     End If
-                    calcul1.signe3.Text = CStr("x")
+                    calcul1.signe3.Text = "x"
 
                 ElseIf operation = 4 Then
                     If chiffre4b > chiffre1h Then
@@ -333,7 +333,7 @@ Partial Public Class jeua3
                         calcul1.chiffre5.Text = CStr(chiffre1h)
                         calcul1.chiffre6.Text = CStr(chiffre4b)
                     End If
-                    calcul1.signe3.Text = CStr(":")
+                    calcul1.signe3.Text = ":"
                 End If
             End If
 
@@ -542,7 +542,7 @@ Partial Public Class jeua3
                         calcul2.chiffre1.Text = CStr(chiffre1d)
                         calcul2.chiffre2.Text = CStr(chiffre2g)
                     End If
-                    calcul2.signe1.Text = CStr("x")
+                    calcul2.signe1.Text = "x"
 
                 ElseIf operation = 4 Then
                     If chiffre2g > chiffre1d Then
@@ -552,7 +552,7 @@ Partial Public Class jeua3
                         calcul2.chiffre1.Text = CStr(chiffre1d)
                         calcul2.chiffre2.Text = CStr(chiffre2g)
                     End If
-                    calcul2.signe1.Text = CStr(":")
+                    calcul2.signe1.Text = ":"
                 End If
                 ' Row 2 pairs chiffre3d from the left neighbour with chiffre1g.
                 If trd2 = 1 Then
@@ -579,7 +579,7 @@ Partial Public Class jeua3
                             calcul2.chiffre3.Text = CStr(chiffre1g)
                             calcul2.chiffre4.Text = CStr(chiffre3d)
                         End If
-                        calcul2.signe2.Text = CStr("x")
+                        calcul2.signe2.Text = "x"
 
                     ElseIf operation = 4 Then
                         If chiffre3d > chiffre1g Then
@@ -589,7 +589,7 @@ Partial Public Class jeua3
                             calcul2.chiffre3.Text = CStr(chiffre1g)
                             calcul2.chiffre4.Text = CStr(chiffre3d)
                         End If
-                        calcul2.signe2.Text = CStr(":")
+                        calcul2.signe2.Text = ":"
                     End If
                 End If
                 If trh2 = 1 Then
@@ -616,7 +616,7 @@ Partial Public Class jeua3
                             calcul2.chiffre5.Text = CStr(chiffre1h)
                             calcul2.chiffre6.Text = CStr(chiffre4b)
                         End If
-                        calcul2.signe3.Text = CStr("x")
+                        calcul2.signe3.Text = "x"
 
                     ElseIf operation = 4 Then
                         If chiffre4b > chiffre1h Then
@@ -626,7 +626,7 @@ Partial Public Class jeua3
                             calcul2.chiffre5.Text = CStr(chiffre1h)
                             calcul2.chiffre6.Text = CStr(chiffre4b)
                         End If
-                        calcul2.signe3.Text = CStr(":")
+                        calcul2.signe3.Text = ":"
                     End If
                 End If
 
@@ -830,7 +830,7 @@ Partial Public Class jeua3
                             calcul3.chiffre1.Text = CStr(chiffre1h)
                             calcul3.chiffre2.Text = CStr(chiffre2b)
                         End If
-                        calcul3.signe1.Text = CStr("x")
+                        calcul3.signe1.Text = "x"
 
                     ElseIf operation = 4 Then
                         If chiffre2b > chiffre1h Then
@@ -840,7 +840,7 @@ Partial Public Class jeua3
                             calcul3.chiffre1.Text = CStr(chiffre1h)
                             calcul3.chiffre2.Text = CStr(chiffre2b)
                         End If
-                        calcul3.signe1.Text = CStr(":")
+                        calcul3.signe1.Text = ":"
                     End If
                     If trd3 = 1 Then
                         If operation = 1 Then
@@ -866,7 +866,7 @@ Partial Public Class jeua3
                                 calcul3.chiffre3.Text = CStr(chiffre1g)
                                 calcul3.chiffre4.Text = CStr(chiffre3d)
                             End If
-                            calcul3.signe2.Text = CStr("x")
+                            calcul3.signe2.Text = "x"
 
                         ElseIf operation = 4 Then
                             If chiffre3d > chiffre1g Then
@@ -876,7 +876,7 @@ Partial Public Class jeua3
                                 calcul3.chiffre3.Text = CStr(chiffre1g)
                                 calcul3.chiffre4.Text = CStr(chiffre3d)
                             End If
-                            calcul3.signe2.Text = CStr(":")
+                            calcul3.signe2.Text = ":"
                         End If
                     End If
                     If trh3 = 1 Then
@@ -903,7 +903,7 @@ Partial Public Class jeua3
                                 calcul3.chiffre5.Text = CStr(chiffre1d)
                                 calcul3.chiffre6.Text = CStr(chiffre4g)
                             End If
-                            calcul3.signe3.Text = CStr("x")
+                            calcul3.signe3.Text = "x"
 
                         ElseIf operation = 4 Then
                             If chiffre4g > chiffre1d Then
@@ -913,7 +913,7 @@ Partial Public Class jeua3
                                 calcul3.chiffre5.Text = CStr(chiffre1d)
                                 calcul3.chiffre6.Text = CStr(chiffre4g)
                             End If
-                            calcul3.signe3.Text = CStr(":")
+                            calcul3.signe3.Text = ":"
                         End If
                     End If
 
