@@ -214,7 +214,7 @@ Partial Public Class jeua3
                     calculs.chiffre1.Text = chiffre1g
                     calculs.chiffre2.Text = chiffre2d
                 End If
-                calculs.signe1.Text = CChar(":")
+                calculs.signe1.Text = ":"
             End If
 
             If trd1 = 1 Then
@@ -253,7 +253,7 @@ Partial Public Class jeua3
                         calculs.chiffre3.Text = chiffre1d
                         calculs.chiffre4.Text = chiffre3g
                     End If
-                    calculs.signe2.Text = CChar(":")
+                    calculs.signe2.Text = ":"
                 End If
             End If
             If trh1 = 1 Then
@@ -292,7 +292,7 @@ Partial Public Class jeua3
                         calculs.chiffre5.Text = chiffre1h
                         calculs.chiffre6.Text = chiffre4b
                     End If
-                    calculs.signe3.Text = CChar(":")
+                    calculs.signe3.Text = ":"
                 End If
             End If
             ' A side with no neighbour has no operation: its numbers and result show "/" and its
@@ -492,7 +492,7 @@ Partial Public Class jeua3
                         calculs.chiffre1.Text = chiffre1d
                         calculs.chiffre2.Text = chiffre2g
                     End If
-                    calculs.signe1.Text = CChar(":")
+                    calculs.signe1.Text = ":"
                 End If
 
                 If trd2 = 1 Then
@@ -528,7 +528,7 @@ Partial Public Class jeua3
                             calculs.chiffre3.Text = chiffre1g
                             calculs.chiffre4.Text = chiffre3d
                         End If
-                        calculs.signe2.Text = CChar(":")
+                        calculs.signe2.Text = ":"
                     End If
                 End If
                 If trh2 = 1 Then
@@ -564,7 +564,7 @@ Partial Public Class jeua3
                             calculs.chiffre5.Text = chiffre1h
                             calculs.chiffre6.Text = chiffre4b
                         End If
-                        calculs.signe3.Text = CChar(":")
+                        calculs.signe3.Text = ":"
                     End If
                 End If
                 If trd2 = 0 Then
@@ -759,7 +759,7 @@ Partial Public Class jeua3
                         calculs.chiffre1.Text = chiffre1h
                         calculs.chiffre2.Text = chiffre2b
                     End If
-                    calculs.signe1.Text = CChar(":")
+                    calculs.signe1.Text = ":"
                 End If
 
                 If trd3 = 1 Then
@@ -795,7 +795,7 @@ Partial Public Class jeua3
                             calculs.chiffre3.Text = chiffre1g
                             calculs.chiffre4.Text = chiffre3d
                         End If
-                        calculs.signe2.Text = CChar(":")
+                        calculs.signe2.Text = ":"
                     End If
                 End If
                 If trh3 = 1 Then
@@ -831,7 +831,7 @@ Partial Public Class jeua3
                             calculs.chiffre5.Text = chiffre1d
                             calculs.chiffre6.Text = chiffre4g
                         End If
-                        calculs.signe3.Text = CChar(":")
+                        calculs.signe3.Text = ":"
                     End If
                 End If
                 If trd3 = 0 Then
