@@ -192,8 +192,7 @@ Partial Public Class jeua3
                         If ctrl4.Enabled = False Then
                             ' The name test keeps the piece from blocking itself, because it was
                             ' disabled when it snapped.
-                            Dim lifeissimpleeeee = (triangle51_2.Top = ctrl4.Top And triangle51_2.Left = ctrl4.Left) And ctrl4.Name <> "triangle51_2"
-                            If lifeissimpleeeee Then
+                            If triangle51_2.Top = ctrl4.Top And triangle51_2.Left = ctrl4.Left And ctrl4.Name <> "triangle51_2" Then
                                 triangle51_2.Enabled = True
                                 triangle51_2.Top = triangle51_1.Top
                                 triangle51_2.Left = triangle51_1.Left
