@@ -230,7 +230,7 @@ Partial Public Class jeua3
                 ' Rnd returns a value from 0 up to but not including 1, so this yields 1 or 2 with
                 ' equal chance. For example, 0.7 gives Int(2.4) = 2. This picks the operand order
                 ' for multiplication at random.
-                mul = Int(2.0F * Rnd() + 1.0F)
+                mul = Int(2 * Rnd() + 1)
 
                 If mul = 1 Then
                     calcul.chiffre1.Text = chiffre2d
@@ -277,7 +277,7 @@ Partial Public Class jeua3
                 ElseIf operation = 3 Then
                     Randomize()
 
-                    mul = Int(2.0F * Rnd() + 1.0F)
+                    mul = Int(2 * Rnd() + 1)
 
                     If mul = 1 Then
                         calcul.chiffre3.Text = chiffre3g
@@ -324,7 +324,7 @@ Partial Public Class jeua3
                 ElseIf operation = 3 Then
                     Randomize()
 
-                    mul = Int(2.0F * Rnd() + 1.0F)
+                    mul = Int(2 * Rnd() + 1)
 
                     If mul = 1 Then
                         calcul.chiffre5.Text = chiffre4h
@@ -530,7 +530,7 @@ Partial Public Class jeua3
                 ElseIf operation = 3 Then
                     Randomize()
 
-                    mul = Int(2.0F * Rnd() + 1.0F)
+                    mul = Int(2 * Rnd() + 1)
 
                     If mul = 1 Then
                         calcul.chiffre1.Text = chiffre2g
@@ -570,7 +570,7 @@ Partial Public Class jeua3
                     ElseIf operation = 3 Then
                         Randomize()
 
-                        mul = Int(2.0F * Rnd() + 1.0F)
+                        mul = Int(2 * Rnd() + 1)
 
                         If mul = 1 Then
                             calcul.chiffre3.Text = chiffre3d
@@ -613,7 +613,7 @@ Partial Public Class jeua3
                     ElseIf operation = 3 Then
                         Randomize()
 
-                        mul = Int(2.0F * Rnd() + 1.0F)
+                        mul = Int(2 * Rnd() + 1)
 
                         If mul = 1 Then
                             calcul.chiffre5.Text = chiffre4h
@@ -804,7 +804,7 @@ Partial Public Class jeua3
                 ElseIf operation = 3 Then
                     Randomize()
 
-                    mul = Int(2.0F * Rnd() + 1.0F)
+                    mul = Int(2 * Rnd() + 1)
 
                     If mul = 1 Then
                         calcul.chiffre1.Text = chiffre2h
@@ -845,7 +845,7 @@ Partial Public Class jeua3
                     ElseIf operation = 3 Then
                         Randomize()
 
-                        mul = Int(2.0F * Rnd() + 1.0F)
+                        mul = Int(2 * Rnd() + 1)
 
                         If mul = 1 Then
                             calcul.chiffre3.Text = chiffre3d
@@ -888,7 +888,7 @@ Partial Public Class jeua3
                     ElseIf operation = 3 Then
                         Randomize()
 
-                        mul = Int(2.0F * Rnd() + 1.0F)
+                        mul = Int(2 * Rnd() + 1)
 
                         If mul = 1 Then
                             calcul.chiffre5.Text = chiffre4h
