@@ -651,8 +651,7 @@ Partial Public Class jeua3
 
 
     ''' <summary>
-    ''' The method name plays no part in the wiring; its Handles clause alone binds it to
-    ''' triangle4_1.MouseMoveEvent. Its body follows the same drag rules as the other pieces.
+    ''' Drags triangle4_1. Its body follows the same drag rules as the other pieces.
     ''' </summary>
     Private Sub triangle4_1_MouseMoveEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_1.MouseMoveEvent
 
