@@ -622,11 +622,9 @@ Partial Public Class jeua4
     End Sub
 
     ''' <summary>
-    ''' The Handles clause, not the method name, ties this routine to triangle4_1.MouseMoveEvent, so
-    ''' its name may differ from the others without effect. The drag rules are those of
-    ''' triangle1_5's handler.
+    ''' The drag rules are those of triangle1_5's handler.
     ''' </summary>
-    Private Sub triangle4_1_MouseMveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_1.MouseMoveEvent
+    Private Sub triangle4_1_MouseMoveEvent(ByVal sender As Object, ByVal e As AxTransPicture.__TransPictureCtl_MouseMoveEvent) Handles triangle4_1.MouseMoveEvent
         triangle4_1.BringToFront()
         If (e.button = 1) Then 'left button==1
             If _mouseDown = True Then
