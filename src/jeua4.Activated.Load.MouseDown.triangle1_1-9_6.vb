@@ -5,7 +5,7 @@ Partial Public Class jeua4
 	''' Runs every time the form regains focus, so the recompute below is gated by the active flag
 	''' rather than done on each activation.
 	''' </summary>
-	Private Sub seul_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+	Private Sub jeua4_Activated(sender As Object, e As EventArgs) Handles Me.Activated
 		Me.Refresh()
 		' The flag is cleared before calcula4 runs, so an Activated raised again while calcula4
 		' runs does not call it a second time.

@@ -2,7 +2,7 @@ Partial Public Class jeua4
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Runs from seul_Activated once the exercise window has closed on a right answer. Turns 1, 5,
+    ''' Runs from jeua4_Activated once the exercise window has closed on a right answer. Turns 1, 5,
     ''' 9... are the first player's (score1), 2, 6... the second's (score2), 3, 7... the third's
     ''' (score3) and 4, 8... the fourth's (score4), as the exercise window counts them. The turn's
     ''' points go to that player's total, the clock and nom1 pass to the next player, and a new piece
