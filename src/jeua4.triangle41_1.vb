@@ -2,9 +2,8 @@ Partial Public Class jeua4
     Inherits Form
 
     Private Sub triangle41_1_MouseUpEvent(sender As Object, e As AxTransPicture.__TransPictureCtl_MouseUpEvent) Handles triangle41_1.MouseUpEvent
-        ' The ActiveX control reports buttons as small codes, so the MouseButtons values are
-        ' scaled down to match. Right is &H200000, which gives 2. Left is &H100000, which gives 1.
-        If e.button = (MouseButtons.Right / &H100000) Then
+        ' The ActiveX control reports buttons as small codes: 2 is the right button, 1 the left.
+        If e.button = 2 Then
 
             ' A right release hides triangle41_1 and brings triangle41_2 forward. The placement
             ' checks below do not run on triangle41_1 afterwards.
@@ -15,7 +14,7 @@ Partial Public Class jeua4
         End If
 
         ' _mouseDown is cleared only on a left release.
-        If e.button = (MouseButtons.Left / &H100000) Then
+        If e.button = 1 Then
             _mouseDown = False
         End If
 
