@@ -62,7 +62,7 @@ Partial Public Class jeua4
 							' Mid from character 9 skips the 8 letters of "triangle", so
 							' "triangle12_3" gives "coul12_3d". couleur is tested only after
 							' couleur_triangle() has run with this couleur1.
-							couleur1 = "coul" & Mid(CStr(triangle), 9, 12) & "d"
+							couleur1 = "coul" & Mid(triangle, 9, 12) & "d"
 							
 							couleur_triangle()
 							
@@ -73,7 +73,7 @@ Partial Public Class jeua4
 								' Code 4 is accepted on every edge in every check. Otherwise each
 								' edge letter accepts one code: d takes 2, g takes 3, b takes 1.
 								If couleur = 2 Or couleur = 4 Then
-									chiffre = "coul" & Mid(CStr(triangle), 9, 12) & "d"
+									chiffre = "coul" & Mid(triangle, 9, 12) & "d"
 									chiffrage()
 									chiffre2d = chiffred
 									triangle38_2.Top = ctrl.Top
@@ -104,7 +104,7 @@ Partial Public Class jeua4
 					For Each ctrl2 In Panel1.Controls
 						If ctrl2.Name = triangle2 Then
 							If ctrl2.Enabled = False Then
-								couleur1 = "coul" & Mid(CStr(triangle2), 9, 12) & "g"
+								couleur1 = "coul" & Mid(triangle2, 9, 12) & "g"
 								
 								couleur_triangle()
 								
@@ -113,7 +113,7 @@ Partial Public Class jeua4
 								' its g edge must be 3 or 4.
 								If (triangle38_2.Left + 30 = ctrl2.Left) And (triangle38_2.Top = ctrl2.Top) Then 
 									If couleur = 3 Or couleur = 4 Then
-										chiffre = "coul" & Mid(CStr(triangle2), 9, 12) & "g"
+										chiffre = "coul" & Mid(triangle2, 9, 12) & "g"
 										chiffrage()
 										chiffre3g = chiffreg
 										trd1 = 1
@@ -140,7 +140,7 @@ Partial Public Class jeua4
 					For Each ctrl3 In Panel1.Controls
 						If ctrl3.Name = triangle3 Then
 							If ctrl3.Enabled = False Then
-								couleur1 = "coul" & Mid(CStr(triangle3), 9, 12) & "b"
+								couleur1 = "coul" & Mid(triangle3, 9, 12) & "b"
 								
 								couleur_triangle()
 								
@@ -148,7 +148,7 @@ Partial Public Class jeua4
 								' be 1 or 4.
 								If (triangle38_2.Top - 53 = ctrl3.Top) And (triangle38_2.Left = ctrl3.Left) Then 
 									If couleur = 1 Or couleur = 4 Then
-										chiffre = "coul" & Mid(CStr(triangle3), 9, 12) & "b"
+										chiffre = "coul" & Mid(triangle3, 9, 12) & "b"
 										chiffrage()
 										chiffre4b = chiffreb
 										trh1 = 1
@@ -367,12 +367,12 @@ Partial Public Class jeua4
 					For Each ctrl In Panel1.Controls
 						If ctrl.Name = triangle Then
 							If ctrl.Enabled = False And triangle38_2.Top < (socle1.Top - triangle1_1.Height) Then
-								couleur1 = "coul" & Mid(CStr(triangle), 9, 12) & "g"
+								couleur1 = "coul" & Mid(triangle, 9, 12) & "g"
 								
 								couleur_triangle()
 								If (triangle38_2.Top - ctrl.Top <= 10) And (triangle38_2.Top - ctrl.Top >= - 10) And (triangle38_2.Left - (ctrl.Left - 30) <= 10) And (triangle38_2.Left - (ctrl.Left - 30) >= - 10) Then
 									If couleur = 3 Or couleur = 4 Then
-										chiffre = "coul" & Mid(CStr(triangle), 9, 12) & "g"
+										chiffre = "coul" & Mid(triangle, 9, 12) & "g"
 										chiffrage()
 										chiffre2g = chiffreg
 										triangle38_2.Top = ctrl.Top
@@ -401,13 +401,13 @@ Partial Public Class jeua4
 						For Each ctrl2 In Panel1.Controls
 							If ctrl2.Name = triangle2 Then
 								If ctrl2.Enabled = False Then
-									couleur1 = "coul" & Mid(CStr(triangle2), 9, 12) & "d"
+									couleur1 = "coul" & Mid(triangle2, 9, 12) & "d"
 									
 									couleur_triangle()
 									
 									If (triangle38_2.Left - 30 = ctrl2.Left) And (triangle38_2.Top = ctrl2.Top) Then 
 										If couleur = 2 Or couleur = 4 Then
-											chiffre = "coul" & Mid(CStr(triangle2), 9, 12) & "d"
+											chiffre = "coul" & Mid(triangle2, 9, 12) & "d"
 											chiffrage()
 											chiffre3d = chiffred
 											trd2 = 1
@@ -433,13 +433,13 @@ Partial Public Class jeua4
 						For Each ctrl3 In Panel1.Controls
 							If ctrl3.Name = triangle3 Then
 								If ctrl3.Enabled = False Then
-									couleur1 = "coul" & Mid(CStr(triangle3), 9, 12) & "b"
+									couleur1 = "coul" & Mid(triangle3, 9, 12) & "b"
 									
 									couleur_triangle()
 									
 									If (triangle38_2.Top - 53 = ctrl3.Top) And (triangle38_2.Left = ctrl3.Left) Then 
 										If couleur = 1 Or couleur = 4 Then
-											chiffre = "coul" & Mid(CStr(triangle3), 9, 12) & "b"
+											chiffre = "coul" & Mid(triangle3, 9, 12) & "b"
 											chiffrage()
 											chiffre4b = chiffreb
 											trh2 = 1
@@ -649,13 +649,13 @@ Partial Public Class jeua4
 					For Each ctrl In Panel1.Controls
 						If ctrl.Name = triangle Then
 							If ctrl.Enabled = False And triangle38_2.Top < (socle1.Top - triangle1_1.Height) Then
-								couleur1 = "coul" & Mid(CStr(triangle), 9, 12) & "b"
+								couleur1 = "coul" & Mid(triangle, 9, 12) & "b"
 								
 								couleur_triangle()
 								
 								If (triangle38_2.Top - ctrl.Top - 53 <= 10) And (triangle38_2.Top - ctrl.Top - 53 >= - 10) And (triangle38_2.Left - ctrl.Left <= 10) And (triangle38_2.Left - ctrl.Left >= - 10) Then
 									If couleur = 1 Or couleur = 4 Then
-										chiffre = "coul" & Mid(CStr(triangle), 9, 12) & "b"
+										chiffre = "coul" & Mid(triangle, 9, 12) & "b"
 										chiffrage()
 										chiffre2b = chiffreb
 										triangle38_2.Top = ctrl.Top + 53
@@ -683,13 +683,13 @@ Partial Public Class jeua4
 						For Each ctrl2 In Panel1.Controls
 							If ctrl2.Name = triangle2 Then
 								If ctrl2.Enabled = False Then
-									couleur1 = "coul" & Mid(CStr(triangle2), 9, 12) & "d"
+									couleur1 = "coul" & Mid(triangle2, 9, 12) & "d"
 									
 									couleur_triangle()
 									
 									If (triangle38_2.Left - 30 = ctrl2.Left) And (triangle38_2.Top = ctrl2.Top) Then 
 										If couleur = 2 Or couleur = 4 Then
-											chiffre = "coul" & Mid(CStr(triangle2), 9, 12) & "d"
+											chiffre = "coul" & Mid(triangle2, 9, 12) & "d"
 											chiffrage()
 											chiffre3d = chiffred
 											trd3 = 1
@@ -717,13 +717,13 @@ Partial Public Class jeua4
 						For Each ctrl3 In Panel1.Controls
 							If ctrl3.Name = triangle3 Then
 								If ctrl3.Enabled = False Then
-									couleur1 = "coul" & Mid(CStr(triangle3), 9, 12) & "g"
+									couleur1 = "coul" & Mid(triangle3, 9, 12) & "g"
 									
 									couleur_triangle()
 									
 									If (triangle38_2.Left + 30 = ctrl3.Left) And (triangle38_2.Top = ctrl3.Top) Then 
 										If couleur = 3 Or couleur = 4 Then
-											chiffre = "coul" & Mid(CStr(triangle3), 9, 12) & "g"
+											chiffre = "coul" & Mid(triangle3, 9, 12) & "g"
 											chiffrage()
 											chiffre4g = chiffreg
 											trh3 = 1

@@ -38,7 +38,7 @@ Partial Public Class jeua4
             For b = 2 To 6 Step 2
                 triangle = "triangle" + a.ToString + "_" + b.ToString
                 For Each ctrl In Me.Panel1.Controls
-                    If CType(ctrl.Name, String) = triangle Then
+                    If ctrl.Name = triangle Then
                         ' A target must have its top more than one triangle height above socle1's
                         ' top. This keeps pieces near the tray from anchoring a drop. The
                         ' neighbour scans below do not apply this filter.
@@ -90,7 +90,7 @@ Partial Public Class jeua4
                 For d = 2 To 6 Step 2
                     triangle2 = "triangle" + c.ToString + "_" + d.ToString
                     For Each ctrl2 In Me.Panel1.Controls
-                        If CType(ctrl2.Name, String) = triangle2 Then
+                        If ctrl2.Name = triangle2 Then
                             If ctrl2.Enabled = False Then
                                 couleur1 = "coul" + Mid(triangle2, 9, 12) + "g"
                                 couleur_triangle()
@@ -124,7 +124,7 @@ Partial Public Class jeua4
                 For g = 2 To 6 Step 2
                     triangle3 = "triangle" + f.ToString + "_" + g.ToString
                     For Each ctrl3 In Me.Panel1.Controls
-                        If CType(ctrl3.Name, String) = triangle3 Then
+                        If ctrl3.Name = triangle3 Then
                             If ctrl3.Enabled = False Then
                                 couleur1 = "coul" + Mid(triangle3, 9, 12) + "h"
                                 couleur_triangle()
@@ -154,7 +154,7 @@ Partial Public Class jeua4
             For i = 1 To 5 Step 2
                 triangle4 = "triangle" + h.ToString + "_" + i.ToString
                 For Each ctrl4 In Me.Panel1.Controls
-                    If CType(ctrl4.Name, String) = triangle4 Then
+                    If ctrl4.Name = triangle4 Then
                         If ctrl4.Enabled = False Then
                             ' The name test is required because triangle52_3 itself ends in an odd
                             ' number and is disabled once it snaps. Without the test, the piece
@@ -343,7 +343,7 @@ Partial Public Class jeua4
                 For b = 2 To 6 Step 2
                     triangle = "triangle" + a.ToString + "_" + b.ToString
                     For Each ctrl In Me.Panel1.Controls
-                        If CType(ctrl.Name, String) = triangle Then
+                        If ctrl.Name = triangle Then
                             If ctrl.Enabled = False And ctrl.Top < socle1.Top - triangle1_1.Height Then
 
                                 couleur1 = "coul" + Mid(triangle, 9, 12) + "g"
@@ -379,7 +379,7 @@ Partial Public Class jeua4
                     For d = 2 To 6 Step 2
                         triangle2 = "triangle" + c.ToString + "_" + d.ToString
                         For Each ctrl2 In Me.Panel1.Controls
-                            If CType(ctrl2.Name, String) = triangle2 Then
+                            If ctrl2.Name = triangle2 Then
                                 If ctrl2.Enabled = False Then
                                     couleur1 = "coul" + Mid(triangle2, 9, 12) + "d"
                                     couleur_triangle()
@@ -410,7 +410,7 @@ Partial Public Class jeua4
                     For g = 2 To 6 Step 2
                         triangle3 = "triangle" + f.ToString + "_" + g.ToString
                         For Each ctrl3 In Me.Panel1.Controls
-                            If CType(ctrl3.Name, String) = triangle3 Then
+                            If ctrl3.Name = triangle3 Then
                                 If ctrl3.Enabled = False Then
                                     couleur1 = "coul" + Mid(triangle3, 9, 12) + "h"
                                     couleur_triangle()
@@ -438,7 +438,7 @@ Partial Public Class jeua4
                 For i = 1 To 5 Step 2
                     triangle4 = "triangle" + h.ToString + "_" + i.ToString
                     For Each ctrl4 In Me.Panel1.Controls
-                        If CType(ctrl4.Name, String) = triangle4 Then
+                        If ctrl4.Name = triangle4 Then
                             If ctrl4.Enabled = False Then
                                 If triangle52_3.Top = ctrl4.Top And triangle52_3.Left = ctrl4.Left And ctrl4.Name <> "triangle52_3" Then
                                     triangle52_3.Enabled = True
@@ -601,7 +601,7 @@ Partial Public Class jeua4
                 For b = 2 To 6 Step 2
                     triangle = "triangle" + a.ToString + "_" + b.ToString
                     For Each ctrl In Me.Panel1.Controls
-                        If CType(ctrl.Name, String) = triangle Then
+                        If ctrl.Name = triangle Then
                             If ctrl.Enabled = False And ctrl.Top < socle1.Top - triangle1_1.Height Then
                                 couleur1 = "coul" + Mid(triangle, 9, 12) + "h"
                                 couleur_triangle()
@@ -636,7 +636,7 @@ Partial Public Class jeua4
                     For d = 2 To 6 Step 2
                         triangle2 = "triangle" + c.ToString + "_" + d.ToString
                         For Each ctrl2 In Me.Panel1.Controls
-                            If CType(ctrl2.Name, String) = triangle2 Then
+                            If ctrl2.Name = triangle2 Then
                                 If ctrl2.Enabled = False Then
                                     couleur1 = "coul" + Mid(triangle2, 9, 12) + "d"
                                     couleur_triangle()
@@ -667,7 +667,7 @@ Partial Public Class jeua4
                     For g = 2 To 6 Step 2
                         triangle3 = "triangle" + f.ToString + "_" + g.ToString
                         For Each ctrl3 In Me.Panel1.Controls
-                            If CType(ctrl3.Name, String) = triangle3 Then
+                            If ctrl3.Name = triangle3 Then
                                 If ctrl3.Enabled = False Then
                                     couleur1 = "coul" + Mid(triangle3, 9, 12) + "g"
                                     couleur_triangle()
@@ -695,7 +695,7 @@ Partial Public Class jeua4
                 For i = 1 To 5 Step 2
                     triangle4 = "triangle" + h.ToString + "_" + i.ToString
                     For Each ctrl4 In Me.Panel1.Controls
-                        If CType(ctrl4.Name, String) = triangle4 Then
+                        If ctrl4.Name = triangle4 Then
                             If ctrl4.Enabled = False Then
                                 ' This overlap check runs after the neighbour scans, so a snapped
                                 ' piece that also matched neighbours is still rejected if another
