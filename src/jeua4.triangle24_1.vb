@@ -226,7 +226,7 @@ Partial Public Class jeua4
                         ' Int(2 * Rnd() + 1) yields 1 or 2. The factor order is therefore a coin
                         ' toss, and Randomize reseeds it from the timer each time.
                         Randomize()
-                        mul = [Int](2 * Rnd() + 1)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
 
                             calcul1.chiffre1.Text = chiffre2d
@@ -282,7 +282,7 @@ Partial Public Class jeua4
                         If operation = 3 Then
 
                             Randomize()
-                            mul = [Int](2 * Rnd() + 1)
+                            mul = Int(2 * Rnd() + 1)
 
                             If mul = 1 Then
 
@@ -336,7 +336,7 @@ Partial Public Class jeua4
                         If operation = 3 Then
 
                             Randomize()
-                            mul = [Int](2 * Rnd() + 1)
+                            mul = Int(2 * Rnd() + 1)
                             If mul = 1 Then
 
                                 calcul1.chiffre5.Text = chiffre4h
@@ -564,7 +564,7 @@ Partial Public Class jeua4
                         If operation = 3 Then
 
                             Randomize()
-                            mul = [Int](2 * Rnd() + 1)
+                            mul = Int(2 * Rnd() + 1)
                             If mul = 1 Then
 
                                 calcul2.chiffre1.Text = chiffre2g
@@ -616,7 +616,7 @@ Partial Public Class jeua4
                             If operation = 3 Then
 
                                 Randomize()
-                                mul = [Int](2 * Rnd() + 1)
+                                mul = Int(2 * Rnd() + 1)
                                 If mul = 1 Then
 
                                     calcul2.chiffre3.Text = chiffre3d
@@ -669,7 +669,7 @@ Partial Public Class jeua4
                             If operation = 3 Then
 
                                 Randomize()
-                                mul = [Int](2 * Rnd() + 1)
+                                mul = Int(2 * Rnd() + 1)
                                 If mul = 1 Then
 
                                     calcul2.chiffre5.Text = chiffre4h
@@ -892,7 +892,7 @@ Partial Public Class jeua4
                         If operation = 3 Then
 
                             Randomize()
-                            mul = [Int](2 * Rnd() + 1)
+                            mul = Int(2 * Rnd() + 1)
                             If mul = 1 Then
 
                                 calcul3.chiffre1.Text = chiffre2h
@@ -943,7 +943,7 @@ Partial Public Class jeua4
                             If operation = 3 Then
 
                                 Randomize()
-                                mul = [Int](2 * Rnd() + 1)
+                                mul = Int(2 * Rnd() + 1)
 
                                 If mul = 1 Then
 
@@ -997,7 +997,7 @@ Partial Public Class jeua4
                             If operation = 3 Then
 
                                 Randomize()
-                                mul = [Int](2 * Rnd() + 1)
+                                mul = Int(2 * Rnd() + 1)
                                 If mul = 1 Then
 
                                     calcul3.chiffre5.Text = chiffre4h

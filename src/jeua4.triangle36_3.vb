@@ -206,7 +206,7 @@ Partial Public Class jeua4
                 Randomize()
                 ' Rnd() is in [0, 1), so 2 * Rnd() + 1 is in [1, 3) and Int gives 1 or 2. That is
                 ' roughly a coin toss for which factor is shown first.
-                mul = CInt([Int](2 * Rnd() + 1))
+                mul = CInt(Int(2 * Rnd() + 1))
                 If mul = 1 Then
                     calculs.chiffre1.Text = chiffre2d
                     calculs.chiffre2.Text = chiffre1g
@@ -247,7 +247,7 @@ Partial Public Class jeua4
 
                 ElseIf operation = 3 Then 'bmultiplication
                     Randomize()
-                    mul = CInt([Int](2 * Rnd() + 1))
+                    mul = CInt(Int(2 * Rnd() + 1))
                     If mul = 1 Then
                         calculs.chiffre3.Text = chiffre3g
                         calculs.chiffre4.Text = chiffre1d
@@ -288,7 +288,7 @@ Partial Public Class jeua4
 
                 ElseIf operation = 3 Then 'bmultiplication
                     Randomize()
-                    mul = CInt([Int](2 * Rnd() + 1))
+                    mul = CInt(Int(2 * Rnd() + 1))
                     If mul = 1 Then
                         calculs.chiffre5.Text = chiffre4h
                         calculs.chiffre6.Text = chiffre1b
@@ -496,7 +496,7 @@ Partial Public Class jeua4
 
                 ElseIf operation = 3 Then 'bmultiplication
                     Randomize()
-                    mul = CInt([Int](2 * Rnd() + 1))
+                    mul = CInt(Int(2 * Rnd() + 1))
                     If mul = 1 Then
                         calculss.chiffre1.Text = chiffre2g
                         calculss.chiffre2.Text = chiffre1d
@@ -534,7 +534,7 @@ Partial Public Class jeua4
 
                     ElseIf operation = 3 Then 'bmultiplication
                         Randomize()
-                        mul = CInt([Int](2 * Rnd() + 1))
+                        mul = CInt(Int(2 * Rnd() + 1))
                         If mul = 1 Then
                             calculss.chiffre3.Text = chiffre3d
                             calculss.chiffre4.Text = chiffre1g
@@ -574,7 +574,7 @@ Partial Public Class jeua4
 
                     ElseIf operation = 3 Then 'bmultiplication
                         Randomize()
-                        mul = CInt([Int](2 * Rnd() + 1))
+                        mul = CInt(Int(2 * Rnd() + 1))
                         If mul = 1 Then
                             calculss.chiffre5.Text = chiffre4h
                             calculss.chiffre6.Text = chiffre1b
@@ -773,7 +773,7 @@ Partial Public Class jeua4
 
                 ElseIf operation = 3 Then 'bmultiplication
                     Randomize()
-                    mul = CInt([Int](2 * Rnd() + 1))
+                    mul = CInt(Int(2 * Rnd() + 1))
                     If mul = 1 Then
                         calculsss.chiffre1.Text = chiffre2h
                         calculsss.chiffre2.Text = chiffre1b
@@ -811,7 +811,7 @@ Partial Public Class jeua4
 
                     ElseIf operation = 3 Then 'bmultiplication
                         Randomize()
-                        mul = CInt([Int](2 * Rnd() + 1))
+                        mul = CInt(Int(2 * Rnd() + 1))
                         If mul = 1 Then
                             calculsss.chiffre3.Text = chiffre3d
                             calculsss.chiffre4.Text = chiffre1g
@@ -851,7 +851,7 @@ Partial Public Class jeua4
 
                     ElseIf operation = 3 Then 'bmultiplication
                         Randomize()
-                        mul = CInt([Int](2 * Rnd() + 1))
+                        mul = CInt(Int(2 * Rnd() + 1))
                         If mul = 1 Then
                             calculsss.chiffre5.Text = chiffre4h
                             calculsss.chiffre6.Text = chiffre1b

@@ -212,7 +212,7 @@ Partial Public Class jeua4
                 ' order of the factors comes up about half the time. Randomize reseeds from the
                 ' system timer.
                 Randomize()
-                mul = [Int](2 * Rnd() + 1)
+                mul = Int(2 * Rnd() + 1)
                 If mul = 1 Then
                     calcul.chiffre1.Text = chiffre2d
                     calcul.chiffre2.Text = chiffre1g
@@ -248,7 +248,7 @@ Partial Public Class jeua4
                     calcul.signe2.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    mul = [Int](2 * Rnd() + 1)
+                    mul = Int(2 * Rnd() + 1)
                     If mul = 1 Then
                         calcul.chiffre3.Text = chiffre3g
                         calcul.chiffre4.Text = chiffre1d
@@ -284,7 +284,7 @@ Partial Public Class jeua4
                     calcul.signe3.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    mul = [Int](2 * Rnd() + 1)
+                    mul = Int(2 * Rnd() + 1)
                     If mul = 1 Then
                         calcul.chiffre5.Text = chiffre4b
                         calcul.chiffre6.Text = chiffre1h
@@ -481,7 +481,7 @@ Partial Public Class jeua4
                     calcul.signe1.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    mul = [Int](2 * Rnd() + 1)
+                    mul = Int(2 * Rnd() + 1)
                     If mul = 1 Then
                         calcul.chiffre1.Text = chiffre2g
                         calcul.chiffre2.Text = chiffre1d
@@ -516,7 +516,7 @@ Partial Public Class jeua4
                         calcul.signe2.Text = "-"
                     ElseIf operation = 3 Then
                         Randomize()
-                        mul = [Int](2 * Rnd() + 1)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             calcul.chiffre3.Text = chiffre3d
                             calcul.chiffre4.Text = chiffre1g
@@ -552,7 +552,7 @@ Partial Public Class jeua4
                         calcul.signe3.Text = "-"
                     ElseIf operation = 3 Then
                         Randomize()
-                        mul = [Int](2 * Rnd() + 1)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             calcul.chiffre5.Text = chiffre4b
                             calcul.chiffre6.Text = chiffre1h
@@ -738,7 +738,7 @@ Partial Public Class jeua4
                     calcul.signe1.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    mul = [Int](2 * Rnd() + 1)
+                    mul = Int(2 * Rnd() + 1)
                     If mul = 1 Then
                         calcul.chiffre1.Text = chiffre2b
                         calcul.chiffre2.Text = chiffre1h
@@ -773,7 +773,7 @@ Partial Public Class jeua4
                         calcul.signe2.Text = "-"
                     ElseIf operation = 3 Then
                         Randomize()
-                        mul = [Int](2 * Rnd() + 1)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             calcul.chiffre3.Text = chiffre3d
                             calcul.chiffre4.Text = chiffre1g
@@ -809,7 +809,7 @@ Partial Public Class jeua4
                         calcul.signe3.Text = "-"
                     ElseIf operation = 3 Then
                         Randomize()
-                        mul = [Int](2 * Rnd() + 1)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             calcul.chiffre5.Text = chiffre4g
                             calcul.chiffre6.Text = chiffre1d
