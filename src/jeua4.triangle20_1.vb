@@ -263,9 +263,7 @@ Partial Public Class jeua4
                 ' 3) and Int gives 1 or 2 with about equal odds. Example: Rnd 0.7 gives 2.4, then
                 ' 2, so this tile's number comes first. Randomize reseeds from the system timer.
                 Randomize()
-                Dim entier As Single
-                entier = 2 * Rnd() + 1
-                mul = Int(entier)
+                mul = Int(2 * Rnd() + 1)
                 If mul = 1 Then
                     calcul.chiffre1.Text = chiffre2d
                     calcul.chiffre2.Text = chiffre1g
@@ -310,9 +308,7 @@ Partial Public Class jeua4
                     calcul.signe2.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    Dim entier As Single
-                    entier = 2 * Rnd() + 1
-                    mul = Int(entier)
+                    mul = Int(2 * Rnd() + 1)
                     If mul = 1 Then
                         calcul.chiffre3.Text = chiffre3g
                         calcul.chiffre4.Text = chiffre1d
@@ -359,9 +355,7 @@ Partial Public Class jeua4
                     calcul.signe3.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    Dim entier As Single
-                    entier = 2 * Rnd() + 1
-                    mul = Int(entier)
+                    mul = Int(2 * Rnd() + 1)
                     If mul = 1 Then
                         calcul.chiffre5.Text = chiffre4h
                         calcul.chiffre6.Text = chiffre1b
@@ -606,9 +600,7 @@ Partial Public Class jeua4
                     calcul.signe1.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    Dim entier As Single
-                    entier = 2 * Rnd() + 1
-                    mul = Int(entier)
+                    mul = Int(2 * Rnd() + 1)
                     If mul = 1 Then
                         calcul.chiffre1.Text = chiffre2g
                         calcul.chiffre2.Text = chiffre1d
@@ -653,9 +645,7 @@ Partial Public Class jeua4
                         calcul.signe2.Text = "-"
                     ElseIf operation = 3 Then
                         Randomize()
-                        Dim entier As Single
-                        entier = 2 * Rnd() + 1
-                        mul = Int(entier)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             calcul.chiffre3.Text = chiffre3d
                             calcul.chiffre4.Text = chiffre1g
@@ -701,9 +691,7 @@ Partial Public Class jeua4
                         calcul.signe3.Text = "-"
                     ElseIf operation = 3 Then
                         Randomize()
-                        Dim entier As Single
-                        entier = 2 * Rnd() + 1
-                        mul = Int(entier)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             calcul.chiffre5.Text = chiffre4h
                             calcul.chiffre6.Text = chiffre1b
@@ -943,9 +931,7 @@ Partial Public Class jeua4
                     calcul.signe1.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    Dim entier As Single
-                    entier = 2 * Rnd() + 1
-                    mul = Int(entier)
+                    mul = Int(2 * Rnd() + 1)
                     If mul = 1 Then
                         calcul.chiffre1.Text = chiffre2h
                         calcul.chiffre2.Text = chiffre1b
@@ -990,9 +976,7 @@ Partial Public Class jeua4
                         calcul.signe2.Text = "-"
                     ElseIf operation = 3 Then
                         Randomize()
-                        Dim entier As Single
-                        entier = 2 * Rnd() + 1
-                        mul = Int(entier)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             calcul.chiffre3.Text = chiffre3d
                             calcul.chiffre4.Text = chiffre1g
@@ -1038,9 +1022,7 @@ Partial Public Class jeua4
                         calcul.signe3.Text = "-"
                     ElseIf operation = 3 Then
                         Randomize()
-                        Dim entier As Single
-                        entier = 2 * Rnd() + 1
-                        mul = Int(entier)
+                        mul = Int(2 * Rnd() + 1)
                         If mul = 1 Then
                             calcul.chiffre5.Text = chiffre4h
                             calcul.chiffre6.Text = chiffre1b
