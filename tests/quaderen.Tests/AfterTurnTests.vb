@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-' Issue 4: calcula2, calcula3 and calcula4, run from each board's Activated handler once the
+' calcula2, calcula3 and calcula4, run from each board's Activated handler once the
 ' exercise window has closed (active = 1). Each turn is played as the program leaves it: the
 ' tile's MouseUp has placed a stand tile (disabled, off the stand) and counted the turn, the
 ' exercise window has set the turn's score variable and active = 1, then the board is activated.

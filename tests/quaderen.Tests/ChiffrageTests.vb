@@ -1,4 +1,4 @@
-' chiffrage (issue 3): the number on each side of a tile, on the four boards.
+' chiffrage: the number on each side of a tile, on the four boards.
 Public Class ChiffrageTests
 
     Private Function Tile(ByVal board As Form, ByVal piece As Integer, ByVal variante As Integer) As Control

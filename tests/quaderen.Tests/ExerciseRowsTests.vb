@@ -1,4 +1,4 @@
-' Issue 16: five tiles' handlers fill the exercise window's rows as the other handlers do. Each
+' Five tiles' handlers fill the exercise window's rows as the other handlers do. Each
 ' tile is released beside a placed tile as a drag leaves it (3 px off, so the snap shows), with
 ' the settings Jouer gives for addition and the multiplier 3.
 Public Class ExerciseRowsTests

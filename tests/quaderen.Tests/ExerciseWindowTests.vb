@@ -1,4 +1,4 @@
-' Job 10: the exercise window (class calculseul) that each placement opens.
+' The exercise window (class calculseul) that each placement opens.
 Public Class ExerciseWindowTests
     Private Function OpenExercise(ByVal sign As String, ByVal rows As Integer) As calculseul
         FromExeFolder()

@@ -1,4 +1,4 @@
-' Job 4: the settings' Aide shows the help text of the chosen language.
+' The settings' Aide shows the help text of the chosen language.
 Public Class HelpTests
     <Theory>
     <InlineData("RadioButton3", "Help", "initial, mean or strong")>

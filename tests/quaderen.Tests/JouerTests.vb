@@ -1,4 +1,4 @@
-' Jobs 8 and 9: the settings' Jouer opens the board of the chosen mode as a dialog, with the
+' The settings' Jouer opens the board of the chosen mode as a dialog, with the
 ' names typed for that mode and the sign of the one operation checked.
 Public Class JouerTests
     Private Function Jouer(ByVal reglages As REGLAGES, ByVal mode As RadioButton, ByVal coche As CheckBox) As Form

@@ -1,6 +1,6 @@
 Imports AxTransPicture
 
-' Issue 6: jeua2's triangle14_1 and triangle19_2 and jeua3's triangle44_4 had no MouseUp handler.
+' The MouseUp handlers of jeua2's triangle14_1 and triangle19_2 and of jeua3's triangle44_4.
 ' Each test opens the board as the program does (New, then Show), lays an anchor tile as Load lays
 ' the dealt one (Enabled = False, above the stand), puts the tile beside it as a drag leaves it and
 ' releases the left button through the control, whose OnMouseUp raises MouseUpEvent.
@@ -76,7 +76,7 @@ Public Class MissingHandlerTests
 
     <Fact>
     Public Sub Jeua2RightReleaseBesideAPlacedTileOnlyShowsTheNextVariant()
-        ' Issue 19: triangle15_4 lies where a left release snaps it, right of triangle1_3 (right side
+        ' triangle15_4 lies where a left release snaps it, right of triangle1_3 (right side
         ' colour 3, which fits), and the right button (VB6 code 2) is released on it.
         FromExeFolder()
         Dim p As New jeua2
@@ -100,7 +100,7 @@ Public Class MissingHandlerTests
 
     <Fact>
     Public Sub Jeua2DraggedTileFollowsTheCursor()
-        ' Issue 19: a left press, then a move of the cursor over the board; the tile's MouseMove puts
+        ' A left press, then a move of the cursor over the board; the tile's MouseMove puts
         ' its top-left corner on the cursor, wherever the board sits on the screen.
         FromExeFolder()
         Dim p As New jeua2

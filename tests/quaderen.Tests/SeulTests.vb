@@ -1,4 +1,4 @@
-' Playing against the computer on the board seul (issue 5): the board opens with its tiles dealt,
+' Playing against the computer on the board seul: the board opens with its tiles dealt,
 ' a player's turn scores for the player and the computer answers with a tile placed where the
 ' colours fit, scoring for the PC; the level changes the place it takes; the end of the game fills
 ' fin_partie; Quitter closes the board. The tiles are dropped through their own mouse events.

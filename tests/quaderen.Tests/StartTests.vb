@@ -1,5 +1,5 @@
-' Job 1 (start), 2 (settings persist), 3 (language) and 7 (Jouer with a wrong setting): the
-' settings window as Module2.main opens it.
+' The start, settings that persist, the language and Jouer with a wrong setting: the settings
+' window as Module2.main opens it.
 Public Class StartTests
     Private Function OpenSettings() As REGLAGES
         FromExeFolder()
@@ -100,7 +100,7 @@ Public Class StartTests
         reglages.Close()
     End Sub
 
-    ' Job 5: an xdg-open of the tests' own, first on PATH, writes down the file it is asked to open.
+    ' An xdg-open of the tests' own, first on PATH, writes down the file it is asked to open.
     <Fact>
     Public Sub AideVideoOpensTheVideoWithTheDesktopsPlayer()
         Dim dossier As String = IO.Directory.CreateDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ouvreur")).FullName
