@@ -903,10 +903,9 @@ Public Class REGLAGES
     End Sub
 
     ''' <summary>
-    ''' Named TextBox3, but bound to nom3 by its Handles clause. It writes on every keystroke, so
-    ''' the file follows the box without pressing Save.
+    ''' It writes nom3 on every keystroke, so the file follows the box without pressing Save.
     ''' </summary>
-    Private Sub TextBox3_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nom3.TextChanged
+    Private Sub nom3_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nom3.TextChanged
         ecrireINI("joueurs", "nom3", nom3.Text)
     End Sub
 
