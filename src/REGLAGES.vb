@@ -1081,12 +1081,11 @@ Public Class REGLAGES
     End Sub
 
     ''' <summary>
-    ''' The Handles clause, not the method name, decides which button runs this code. This one runs
-    ''' for RadioButton1, saved under the key francais, and sets langue 3. The other language
-    ''' handlers are crossed the same way: RadioButton2 (allemand) sets 1, RadioButton3 (anglais)
-    ''' sets 2, and RadioButton4 (italien) sets 4.
+    ''' Runs for RadioButton1, saved under the key francais, and sets langue 3. The other language
+    ''' handlers: RadioButton2 (allemand) sets 1, RadioButton3 (anglais) sets 2, and RadioButton4
+    ''' (italien) sets 4.
     ''' </summary>
-    Private Sub RadioButton3_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton1.CheckedChanged
+    Private Sub RadioButton1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton1.CheckedChanged
         langue = 3
         ' Every caption set here must also be set in the other three language handlers, or
         ' switching language leaves a string in the previous language.
@@ -1115,7 +1114,7 @@ Public Class REGLAGES
     ''' <summary>
     ''' Runs for RadioButton2, the allemand button, and sets langue 1.
     ''' </summary>
-    Private Sub RadioButton1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton2.CheckedChanged
+    Private Sub RadioButton2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton2.CheckedChanged
 
 
         langue = 1
@@ -1144,7 +1143,7 @@ Public Class REGLAGES
     ''' <summary>
     ''' Runs for RadioButton3, the anglais button, and sets langue 2.
     ''' </summary>
-    Private Sub RadioButton2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton3.CheckedChanged
+    Private Sub RadioButton3_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioButton3.CheckedChanged
         langue = 2
         Button1.Text = "play"
         Button2.Text = "Help Video"
@@ -1214,8 +1213,7 @@ Public Class REGLAGES
         If multiplication.Checked = True Then ecrireINI("choix des operations", "multiplication", "1") Else ecrireINI("choix des operations", "multiplication", "0")
 
 
-        ' Each language key is written by its INI name. Because the handlers are crossed,
-        ' RadioButton1 is the francais key even though its handler is named RadioButton3.
+        ' Each language key is written by its INI name: RadioButton1 is the francais key.
         If RadioButton1.Checked = True Then ecrireINI("langue", "francais", "1") Else ecrireINI("langue", "francais", "0")
         If RadioButton2.Checked = True Then ecrireINI("langue", "allemand", "1") Else ecrireINI("langue", "allemand", "0")
         If RadioButton3.Checked = True Then ecrireINI("langue", "anglais", "1") Else ecrireINI("langue", "anglais", "0")
