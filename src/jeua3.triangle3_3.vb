@@ -223,7 +223,7 @@ Partial Public Class jeua3
                 ' Rnd returns a value from 0 up to but not including 1, so 2 * Rnd() + 1 lies from
                 ' 1 up to 3 and Int gives 1 or 2 with even odds. The factor order is picked at
                 ' random because a product does not depend on it.
-                mul = [Int]((2 * Rnd()) + 1)
+                mul = Int((2 * Rnd()) + 1)
                 If mul = 1 Then
                     calcul1.chiffre1.Text = chiffre2d
                     calcul1.chiffre2.Text = chiffre1g
@@ -266,7 +266,7 @@ Partial Public Class jeua3
 
                 ElseIf operation = 3 Then
                     Randomize()
-                    mul = [Int]((2 * Rnd()) + 1)
+                    mul = Int((2 * Rnd()) + 1)
                     If mul = 1 Then
                         calcul1.chiffre3.Text = chiffre3g
                         calcul1.chiffre4.Text = chiffre1d
@@ -311,7 +311,7 @@ Partial Public Class jeua3
 
                 ElseIf operation = 3 Then
                     Randomize()
-                    mul = [Int]((2 * Rnd()) + 1)
+                    mul = Int((2 * Rnd()) + 1)
                     If mul = 1 Then
                         calcul1.chiffre5.Text = chiffre4h
                         calcul1.chiffre6.Text = chiffre1b
@@ -530,7 +530,7 @@ Partial Public Class jeua3
                     calcul2.signe1.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    mul = [Int]((2 * Rnd()) + 1)
+                    mul = Int((2 * Rnd()) + 1)
                     If mul = 1 Then
                         calcul2.chiffre1.Text = chiffre2g
                         calcul2.chiffre2.Text = chiffre1d
@@ -571,7 +571,7 @@ Partial Public Class jeua3
 
                     ElseIf operation = 3 Then
                         Randomize()
-                        mul = [Int]((2 * Rnd()) + 1)
+                        mul = Int((2 * Rnd()) + 1)
                         If mul = 1 Then
                             calcul2.chiffre3.Text = chiffre3d
                             calcul2.chiffre4.Text = chiffre1g
@@ -611,7 +611,7 @@ Partial Public Class jeua3
 
                     ElseIf operation = 3 Then
                         Randomize()
-                        mul = [Int]((2 * Rnd()) + 1)
+                        mul = Int((2 * Rnd()) + 1)
                         If mul = 1 Then
                             calcul2.chiffre5.Text = chiffre4h
                             calcul2.chiffre6.Text = chiffre1b
@@ -829,7 +829,7 @@ Partial Public Class jeua3
                     calcul3.signe1.Text = "-"
                 ElseIf operation = 3 Then
                     Randomize()
-                    mul = [Int]((2 * Rnd()) + 1)
+                    mul = Int((2 * Rnd()) + 1)
                     If mul = 1 Then
                         calcul3.chiffre1.Text = chiffre2h
                         calcul3.chiffre2.Text = chiffre1b
@@ -870,7 +870,7 @@ Partial Public Class jeua3
 
                     ElseIf operation = 3 Then
                         Randomize()
-                        mul = [Int]((2 * Rnd()) + 1)
+                        mul = Int((2 * Rnd()) + 1)
                         If mul = 1 Then
                             calcul3.chiffre3.Text = chiffre3d
                             calcul3.chiffre4.Text = chiffre1g
@@ -913,7 +913,7 @@ Partial Public Class jeua3
 
                     ElseIf operation = 3 Then
                         Randomize()
-                        mul = [Int]((2 * Rnd()) + 1)
+                        mul = Int((2 * Rnd()) + 1)
                         If mul = 1 Then
                             calcul3.chiffre5.Text = chiffre4h
                             calcul3.chiffre6.Text = chiffre1b
